@@ -1,0 +1,12 @@
+Imports SolbeLia.Library.Types
+
+Imports SolbeLia.Interfaces.Cad
+
+''' <summary>
+''' Acts both as a command source and as a command factory.
+''' </summary>
+Public Class ExcelCommandSource
+    Inherits CommandSource
+    Implements ICommandFactory
+
+End Class

@@ -1,0 +1,15 @@
+Imports SolbeLia.Interfaces.Application
+Imports SolbeLia.Library
+
+
+''' <summary>
+''' Adds nothing to PresenterBase, so all behaviour comes from the base class.
+''' </summary>
+Public Class LoginDialogPresenter
+    Inherits PresenterBase
+    Public Sub New(ByVal serviceContainer As IServiceContainer)
+        MyBase.New(serviceContainer)
+
+    End Sub
+
+End Class

@@ -1,0 +1,131 @@
+Imports SolbeLia.Interfaces
+Imports System.ComponentModel
+Imports SolbeLia.Library.Application
+
+''' <summary>
+''' Editor model for the ObveVik custom action command. It holds the profile file path, mode
+''' name and custom action name, and offers a browse command for picking the profile file.
+''' </summary>
+Public Class ObveVikCustomActionCommandEditor
+    Inherits SolbeLia.Interfaces.TypedCommandEditorPresenter(Of SolbeLia.Interfaces.Cad.ObveVikCustomActionCommand)
+    Private _profilePath As String
+
+    Public Property ProfilePath() As String
+        Get
+            Return _profilePath
+        End Get
+        Set(ByVal value As String)
+            _profilePath = value
+            Me.OnPropertyChanged(New PropertyChangedEventArgs("ProfilePath"))
+        End Set
+    End Property
+
+#Region " Browse Command method "
+
+    ''' <summary>
+    ''' WithEvents attaches the Executing and Executed handlers below to whatever instance is
+    ''' assigned to this field.
+    ''' </summary>
+    Private WithEvents _browseCommand As SolbeLia.Library.Application.FileDialogCommand
+
+    Private Sub _browseCommand_Executed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _browseCommand.Executed
+        ' Only an OK result changes the path. A cancelled dialog leaves the current profile in
+        ' place.
+        If DirectCast(e, SolbeLia.Library.Application.DialogResultEventArgs).Result = System.Windows.Forms.DialogResult.OK Then
+            ProfilePath = _browseCommand.SelectedFileName
+        End If
+    End Sub
+
+    Private Sub _browseCommand_Executing(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _browseCommand.Executing
+        ' Seeds the dialog with the current path before it opens.
+        _browseCommand.SelectedFileName = _profilePath
+    End Sub
+
+    ''' <summary>
+    ''' Gets the browse command for the profile file.
+    ''' </summary>
+    Public ReadOnly Property BrowseCommand() As SolbeLia.Library.Application.FileDialogCommand
+        Get
+            Return _browseCommand
+        End Get
+    End Property
+
+#End Region
+
+    Private _modeName As String
+
+    Public Property ModeName() As String
+        Get
+            Return _modeName
+        End Get
+        Set(ByVal value As String)
+            _modeName = value
+            Me.OnPropertyChanged(New PropertyChangedEventArgs("ModeName"))
+        End Set
+    End Property
+
+    Private _customActionName As String
+
+    Public Property CustomActionName() As String
+        Get
+            Return _customActionName
+        End Get
+        Set(ByVal value As String)
+            _customActionName = value
+            Me.OnPropertyChanged(New PropertyChangedEventArgs("CustomActionName"))
+        End Set
+    End Property
+
+
+#Region "Constructor"
+    ''' <summary>
+    ''' Initializes a new instance of the ObveVikCustomActionCommandEditor class.
+    ''' </summary>
+    ''' <param name="commandPresenter">Owner presenter</param>
+    Public Sub New(ByVal commandPresenter As CommandPresenter)
+        MyBase.New(commandPresenter)
+
+        ' Dialog filter made of display text and pattern pairs separated by "|": profile files
+        ' first, then all files.
+        Dim fileDialogMask As String = "ObveVik profiles (*.cwpx)|*.cwpx|All files(*.*)|*.*"
+
+        _browseCommand = New SolbeLia.Library.Application.BrowseForFileCommand(commandPresenter.ServiceContainer, String.Empty, fileDialogMask, True, False)
+
+    End Sub
+
+#End Region
+
+#Region " Command overrides "
+    ''' <summary>
+    ''' Updates the command with the values currently set in the editor.
+    ''' </summary>
+    Protected Overrides Sub UpdateCommand()
+        MyBase.UpdateCommand()
+        ' ProfilePath lives on ObveVikCommand. The command must derive from it, or DirectCast
+        ' throws InvalidCastException.
+        DirectCast(Command, SolbeLia.Interfaces.Cad.ObveVikCommand).ProfilePath = _profilePath
+        Command.ModeName = _modeName
+        Command.CustomActionName = _customActionName
+
+    End Sub
+
+    ''' <summary>
+    ''' Activates the command editor model, reading or writing its data as requested.
+    ''' </summary>
+    ''' <param name="readDataFromModel">Specifies whether or not visible data should be
+    '''             read from the underlying model.</param>
+    Public Overrides Sub Activate(ByVal readDataFromModel As Boolean)
+        MyBase.Activate(readDataFromModel)
+        ' Same cast as in UpdateCommand. The fields are reloaded whatever readDataFromModel says.
+        _profilePath = DirectCast(Command, SolbeLia.Interfaces.Cad.ObveVikCommand).ProfilePath
+        _modeName = Command.ModeName
+        _customActionName = Command.CustomActionName
+
+        ' The fields were assigned without the setters, so bound views are notified here.
+        OnPropertyChanged(New PropertyChangedEventArgs("ProfilePath"))
+        OnPropertyChanged(New PropertyChangedEventArgs("ModeName"))
+        OnPropertyChanged(New PropertyChangedEventArgs("CustomActionName"))
+    End Sub
+#End Region
+
+End Class

@@ -1,0 +1,49 @@
+Imports System.Diagnostics
+Imports SolbeLia.AutomateWorks.UsageProxy
+Imports SolbeLia.Library.Application
+Imports SolbeLia.Library.Resources
+
+Public Class WorkerApplication
+  Inherits Library.Application.Application
+
+  ''' <summary>
+  ''' The product settings are the same as in AutomateWorksApplication; the validation assembly name
+  ''' and the usage recorder differ.
+  ''' </summary>
+  Public Sub New()
+    MyBase.New()
+    DataFolderName = "Traffic"
+    RegistryProductString = Application_NoLocalize.AutomateWorks
+    RegistrySubProductString = Application_NoLocalize.AutomateWorks_SubKey
+    SolutionName = "AutomateWorks_2014"
+    ProductId = 3
+    HtmlHelpName = Application_NoLocalize.AutomateWorksHtmlHelpName
+    ServerName = "Cad"
+    ProductKeyString = Application_NoLocalize.AutomateWorks
+    ApplicationId = SolbeLia.Interfaces.Security.Application.AutomateWorks
+
+    CommandManagerObject = New CommandManager()
+
+    Dim userChoice = SolbeLia.Wpf.AutomateWorks.Api.UserChoice.Create() _
+      .ForAutomateWorks() _
+      .WithDefaultChoice()
+
+    ' Validation is keyed to the worker assembly name, not the main add-in's.
+    SelectableObjectValidationManagerObject = New SelectionValidationManager(userChoice, AssemblyNameConstants.AutomateWorksWorker)
+    ModelessDialogFactoryObject = New ModelessDialogFactory()
+  End Sub
+
+  Protected Overrides Async Function SendUsageAsync() As Task
+    ' Any exception from the upload is traced and swallowed; a False result is not logged.
+    Try
+      Trace.TraceInformation("Sending usage data...", GetType(Library.Application.Application).Name)
+      Dim usageSuccess = Await AutomateWorksWorker.UsageRecorder.SendUsageToServer()
+      If usageSuccess Then
+        Trace.TraceInformation("Sending usae data succeeded.", GetType(Library.Application.Application).Name)
+      End If
+    Catch e As Exception
+      Trace.TraceError("Failed to send usage data: " + e.Message, GetType(Library.Application.Application).Name)
+    End Try
+  End Function
+
+End Class

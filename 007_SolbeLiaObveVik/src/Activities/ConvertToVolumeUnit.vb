@@ -1,0 +1,19 @@
+Imports CI = SolbeLia.Interfaces.Cad
+Imports SolbeLia.ObveVik.Activities.Api
+Imports System.ComponentModel
+
+Namespace SolbeLia.ObveVik.Activities
+
+    ''' <summary> Represents an activity to convert a value into the
+    ''' active volume unit. </summary>
+    <ActivityGroup("Interact with Documents"),
+     Designer(GetType(ConvertToUnitDesigner))>
+    Public Class ConvertToVolumeUnit
+        Inherits ConvertToUnit
+
+        Protected Overrides Function GetUnitScale() As CI.UnitScale
+            Return CI.UnitScale.MassPropertyVolume
+        End Function
+
+    End Class
+End Namespace

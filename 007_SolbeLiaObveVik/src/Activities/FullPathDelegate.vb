@@ -1,0 +1,6 @@
+Imports System.Activities
+Imports SolbeLia.ObveVik
+
+Namespace SolbeLia.ObveVik.Activities
+
+End Namespace

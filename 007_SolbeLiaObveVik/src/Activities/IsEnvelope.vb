@@ -1,0 +1,36 @@
+Option Strict On
+Imports System.Activities
+Imports SolbeLia.ObveVik.Activities.Api
+Imports SolbeLia.Interfaces.Cad
+
+Namespace SolbeLia.ObveVik.Activities
+<ActivityGroupAttribute("Document Conditions")>
+Public Class IsEnvelope
+    Inherits ConditionActivity(Of IsEnvelopeCondition)
+End Class
+
+''' <summary>
+''' Matches rows flagged as envelope components.
+''' </summary>
+Public Class IsEnvelopeCondition
+    Inherits DocumentCondition
+
+    Public Sub New(classifications As ClassificationsSection)
+        MyBase.New(classifications)
+    End Sub
+
+    Protected Overrides Function AppliesTo(document As DocumentReference) As Boolean
+        ' Envelope is a component property, so a document reference never matches.
+        Return False
+    End Function
+
+    Protected Overrides Function AppliesTo(row As BomRow) As Boolean
+        Return row.IsEnvelope
+    End Function
+
+    Protected Overrides Function AppliesTo(item As Item) As Boolean
+        If item.BomRow Is Nothing Then Return False
+        Return AppliesTo(item.BomRow)
+    End Function
+End Class
+End Namespace

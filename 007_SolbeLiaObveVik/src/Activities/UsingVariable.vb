@@ -1,0 +1,16 @@
+Imports System.Activities
+Imports System.ComponentModel
+Imports SolbeLia.ObveVik.Activities.Api
+
+Namespace SolbeLia.ObveVik.Activities
+
+''' <summary>
+''' All behaviour comes from UsingVariableBase; this adds the designer attribute.
+''' </summary>
+<ActivityGroup("Variables")>
+<Designer(GetType(UsingVariableDesigner))>
+Public Class UsingVariable
+    Inherits UsingVariableBase
+
+End Class
+End Namespace

@@ -1,0 +1,74 @@
+Imports System.Activities.Statements
+Imports System.Activities
+Imports System.Collections.ObjectModel
+Imports System.ComponentModel
+
+Namespace SolbeLia.ObveVik
+
+
+  ''' <summary>
+  ''' Adds the numbers written by its inner activities and appends the sum to the enclosing builder.
+  ''' </summary>
+  <Designer(GetType(Activities.AddDesigner))>
+  Public NotInheritable Class Add
+    Inherits ActivityBase
+
+
+    ' Inner activities container
+    Private _innerSequence As Sequence = New Sequence
+
+    ' A Variable<T> that will store the object we are working with
+    Private _adder As Variable(Of Adder) = New Variable(Of Adder)
+
+    ' Expose our inner activities to the designer
+    Public ReadOnly Property Activities() As Collection(Of Activity)
+      Get
+        Return _innerSequence.Activities
+      End Get
+    End Property
+
+    Protected Overrides Sub CacheMetadata(ByVal metadata As NativeActivityMetadata)
+      MyBase.CacheMetadata(metadata)
+
+      ' Declare internal variables and store object into metadata
+      metadata.AddImplementationVariable(_adder)
+
+      ' Declare internal activities and store object into metadata
+      metadata.AddImplementationChild(_innerSequence)
+    End Sub
+
+    Protected Overrides Sub Execute(ByVal context As NativeActivityContext)
+      MyBase.Execute(context)
+
+      ' Create and store default implementation of out object
+      Dim currentAdder As Adder = New Adder()
+      _adder.Set(context, currentAdder)
+
+      Dim resourceStacks As ResourceStacks = New ResourceStacks(context)
+      ' Pushing the adder as a builder makes the inner activities' Append calls feed their numbers
+      ' into it.
+      resourceStacks.StringBuilder.Push(currentAdder, Me)
+
+      ' Schedule inner activities
+      context.ScheduleActivity(_innerSequence, AddressOf OnCompleted)
+    End Sub
+
+    Protected Overrides Sub OnCompleted(ByVal context As NativeActivityContext, ByVal activity As ActivityInstance)
+      Dim resourceStacks As ResourceStacks = New ResourceStacks(context)
+      ' Popped before Peek so the sum goes to the enclosing builder and not back into the adder.
+      resourceStacks.StringBuilder.Pop(Me)
+
+      Dim currentAdder As Adder = _adder.Get(context)
+      Dim builder = resourceStacks.StringBuilder.Peek
+      If builder IsNot Nothing Then
+
+        ' If no number was parsed, this appends an empty string.
+        builder.Append(currentAdder.ToString())
+      End If
+      currentAdder.Dispose()
+
+      MyBase.OnCompleted(context, activity)
+    End Sub
+  End Class
+
+End Namespace

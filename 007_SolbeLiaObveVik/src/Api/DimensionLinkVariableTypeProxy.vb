@@ -1,0 +1,14 @@
+Namespace SolbeLia.ObveVik.Api
+''' <summary>
+''' Plain wrapper; all behaviour comes from VariableTypeProxy.
+''' </summary>
+Public Class DimensionLinkVariableTypeProxy
+    Inherits VariableTypeProxy
+
+    Friend Sub New(ByVal variable As VariableProxy)
+        MyBase.New(variable)
+    End Sub
+
+
+End Class
+End Namespace

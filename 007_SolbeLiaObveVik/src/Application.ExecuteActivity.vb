@@ -1,0 +1,64 @@
+Imports System.Threading
+Imports SolbeLia.ObveVik.Profile
+Imports SolbeLia.Library.Application
+
+Namespace SolbeLia.ObveVik
+
+Partial Public Class Application
+
+
+    ''' <summary>
+    ''' Runs the named profile activity inside DocumentManagerMode. It returns False when no
+    ''' activity with that name is configured, and in that case no mode change happens.
+    ''' </summary>
+    Public Function ExecuteWorkflowActivity(token As CancellationToken, activityName As String, parameters As Dictionary(Of String, Object)) As Boolean
+
+        ' Find activity to run.
+        '
+        Dim activityConfiguration = Me.Profile.Root.ActivitySections.FirstOrDefault(Function(a) a.Name = activityName)
+        If activityConfiguration Is Nothing Then
+            Me.SubmitError(Me, "Activity {0} not found in profile configuration.", activityName)
+            Return False
+        End If
+
+        Dim exceptionOccured = False
+
+        SubmitInfo(Me, "Activating DocumentManagerMode to run workflow activity {0}.", activityName)
+        ' Activity helpers live on DocumentManagerMode, so it must be active before the cast and
+        ' lookup below.
+        ActivateMode(AvailableModes.FirstOrDefault(Function(a) a.ModeType Is GetType(DocumentManagerMode)))
+
+        Dim mode = DirectCast(ActiveMode, DocumentManagerMode)
+
+        ' Helpers are keyed by the section Id, not by the activity name.
+        Dim helper As ActivityHelper = mode.Activities.Item(activityConfiguration.Id)
+
+        Dim createdByFeature = DirectCast(activityConfiguration.CreatedByFeature, CreateSectionFeatureSection)
+
+        Dim started = Sub()
+                      End Sub
+        Dim completed = Sub(workflowResult As Boolean, message As String, returnValue As Object)
+                            ' The token is only consulted for this message; the run itself is
+                            ' given CancellationToken.None.
+                            If token.IsCancellationRequested Then
+                                Me.SubmitInfo(Me, "Application workflow was cancelled.", Me)
+                            Else
+                                Me.SubmitInfo(Me, "Application workflow completed.")
+                            End If
+                        End Sub
+        Dim finished = Sub()
+                       End Sub
+        Dim failed = Sub(ex As Exception)
+                         Me.SubmitError(Me, "Unhandled exception occured in activity: " & vbCrLf & ex.ToString())
+                         exceptionOccured = False
+                     End Sub
+
+        mode.RunWorkflowActivity(helper, CType(createdByFeature, FeatureSection), parameters,
+                                 started, completed, finished, failed,
+                                 CancellationToken.None, False, CancellationToken.None)
+        Return Not exceptionOccured
+    End Function
+
+End Class
+
+End Namespace

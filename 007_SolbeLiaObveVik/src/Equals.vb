@@ -1,0 +1,18 @@
+Imports System.Activities.Statements
+Imports System.Activities
+Imports System.ComponentModel
+
+Namespace SolbeLia.ObveVik
+<Designer(GetType(Activities.ComparisonDesigner))>
+Public Class [Equals]
+    Inherits Comparison
+
+    ''' <summary>
+    ''' Ordinal, case-sensitive test; two empty strings count as equal.
+    ''' </summary>
+    Protected Overrides Function Compare(ByVal valueA As String, ByVal valueB As String) As Boolean
+        Return [String].Equals(valueA, valueB)
+    End Function
+
+End Class
+End Namespace

@@ -1,0 +1,11 @@
+Namespace SolbeLia.ObveVik
+    ''' <summary>
+    ''' How text is matched: whole value, substring, prefix or suffix.
+    ''' </summary>
+    Public Enum FindMatchMode
+        Equals
+        Contains
+        StartsWith
+        EndsWith
+    End Enum
+End Namespace

@@ -1,0 +1,25 @@
+Imports System.Activities.Statements
+Imports System.Activities
+Imports System.ComponentModel
+
+Namespace SolbeLia.ObveVik
+<Designer(GetType(Activities.ComparisonDesigner))>
+Public Class [LessThan]
+    Inherits Comparison
+
+    Protected Overrides Function Compare(ByVal valueA As String, ByVal valueB As String) As Boolean
+        Dim dValueA As Double
+        Dim dValueB As Double
+        ' The non-short-circuit And runs both parses. If either text is not a number, the result
+        ' is false. Example: "9" is less than "10" as numbers.
+        Return Double.TryParse(valueA, dValueA) And Double.TryParse(valueB, dValueB) AndAlso dValueA < dValueB
+    End Function
+
+    Public Overrides ReadOnly Property OperandBDescription As String
+        Get
+            Return "Is less than..."
+        End Get
+    End Property
+
+End Class
+End Namespace

@@ -1,0 +1,72 @@
+Imports System.Activities.Statements
+Imports System.Activities
+Imports System.Collections.ObjectModel
+Imports System.ComponentModel
+
+Namespace SolbeLia.ObveVik
+  ''' <summary>
+  ''' Multiplies the numbers written by its inner activities and appends the product to the
+  ''' enclosing builder.
+  ''' </summary>
+  <Designer(GetType(Activities.AddDesigner))>
+  Public Class Multiply
+    Inherits ActivityBase
+
+    ' Inner activities container
+    Private _innerSequence As Sequence = New Sequence
+
+    ' A Variable<T> that will store the object we are working with
+    Private _multiplier As Variable(Of Multiplier) = New Variable(Of Multiplier)
+
+    ' Expose our inner activities to the designer
+    Public ReadOnly Property Activities() As Collection(Of Activity)
+      Get
+        Return _innerSequence.Activities
+      End Get
+    End Property
+
+    Protected Overrides Sub CacheMetadata(ByVal metadata As NativeActivityMetadata)
+      MyBase.CacheMetadata(metadata)
+      ' Declare internal variables and store object into metadata
+      metadata.AddImplementationVariable(_multiplier)
+
+      ' Declare internal activities and store object into metadata
+      metadata.AddImplementationChild(_innerSequence)
+    End Sub
+
+    Protected Overrides Sub Execute(ByVal context As NativeActivityContext)
+      MyBase.Execute(context)
+      ' Create and store default implementation of out object
+      Dim _multiplier As Multiplier = New Multiplier
+      Me._multiplier.Set(context, _multiplier)
+
+      Dim resourceStacks As ResourceStacks = New ResourceStacks(context)
+      ' Pushing the multiplier as a builder makes the inner activities' Append calls feed their
+      ' numbers into it.
+      resourceStacks.StringBuilder.Push(_multiplier, Me)
+
+      ' Schedule inner activities
+      context.ScheduleActivity(Me._innerSequence, AddressOf OnCompleted)
+    End Sub
+
+    Protected Overrides Sub OnCompleted(ByVal context As NativeActivityContext, activity As ActivityInstance)
+      Dim resourceStacks As ResourceStacks = New ResourceStacks(context)
+      ' Popped before Peek so the product goes to the enclosing builder and not back into the
+      ' multiplier.
+      resourceStacks.StringBuilder.Pop(Me)
+
+      Dim _multiplier As Multiplier = Me._multiplier.Get(context)
+      Dim builder = resourceStacks.StringBuilder.Peek
+      If builder IsNot Nothing Then
+
+        ' If no number was parsed, this appends an empty string.
+        builder.Append(_multiplier.ToString())
+      End If
+      _multiplier.Dispose()
+
+
+      MyBase.OnCompleted(context, activity)
+    End Sub
+  End Class
+
+End Namespace

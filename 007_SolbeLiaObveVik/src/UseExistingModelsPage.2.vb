@@ -1,0 +1,6 @@
+Namespace SolbeLia.ObveVik
+Partial Public Class UseExistingModelsPage
+    Inherits ProfileWizardPage
+
+End Class
+End Namespace

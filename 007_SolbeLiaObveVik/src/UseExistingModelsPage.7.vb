@@ -1,0 +1,37 @@
+Option Explicit On
+
+Imports SolbeLia.Library.Common
+Imports SolbeLia.Library.Common.PathCommon
+Imports SolbeLia.Library.Xml.XPath
+
+Imports System.Windows
+Imports System.Windows.Controls
+Imports System.Windows.Controls.Primitives
+
+Imports Microsoft.Win32
+
+Imports SolbeLia.ObveVik.View.Dialogs
+
+Namespace SolbeLia.ObveVik
+
+    ''' <summary>
+    ''' Profile wizard page for using existing models. It declares no members beyond
+    ''' ProfileWizardPage.
+    ''' </summary>
+    Public Class UseExistingModelsPage
+        Inherits ProfileWizardPage
+
+#Region "Properties"
+
+#End Region
+
+#Region "Internal Functions"
+
+#End Region
+
+#Region "Helper Functions"
+
+#End Region
+
+    End Class
+End Namespace

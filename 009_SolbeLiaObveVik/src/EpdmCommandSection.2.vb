@@ -1,0 +1,204 @@
+Imports System.ComponentModel
+Imports SolbeLia.Library.Common
+Imports System.Xml.Linq
+
+Namespace SolbeLia.ObveVik
+Public Class EpdmCommandSection : Inherits UserDefinedProfileSection
+
+    Public Sub New(ByVal parent As EpdmCommandsSection, ByVal serializedSection As SerializedProfileSection)
+        MyBase.New(parent, serializedSection)
+    End Sub
+
+    Friend Sub New(ByVal e As XElement)
+        MyBase.New(e)
+    End Sub
+
+    Public Sub New()
+    End Sub
+
+#Region " Property interface "
+
+    ''' <summary>
+    ''' Gets or sets the name of this section.
+    ''' </summary>
+    <IsEditableProperty()>
+    <Category("GeneralProperties")>
+    Public Property Name() As String
+        Get
+            Return Me.Property("Name").Value
+        End Get
+        Set(ByVal value As String)
+            Me.Property("Name").Value = value
+        End Set
+    End Property
+
+    <Category("GeneralProperties")>
+    <IsEditableProperty()>
+    Public Property Description() As String
+        Get
+            Return Me.Property("Description").Value
+        End Get
+        Set(ByVal value As String)
+            Me.Property("Description").Value = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' the text the command should use on the menu, such as "Properties..." or "Copy"
+    ''' </summary>
+    <IsEditableProperty()>
+    <Category("GeneralProperties")>
+    Public Property MenuString As String
+        Get
+            Return Me.Property("MenuString").Value
+        End Get
+        Set(ByVal value As String)
+            Me.Property("MenuString").Value = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' the status bar help text to display for the command
+    ''' </summary>
+    <IsEditableProperty()>
+    <Category("GeneralProperties")>
+    Public Property StatusBarHelp As String
+        Get
+            Return Me.Property("StatusBarHelp").Value
+        End Get
+        Set(ByVal value As String)
+            Me.Property("StatusBarHelp").Value = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' indicates the text to display for the toolbar button
+    ''' </summary>
+    <IsEditableProperty()>
+    <Category("GeneralProperties")>
+    Public Property ToolbarToolTip As String
+        Get
+            Return Me.Property("ToolbarToolTip").Value
+        End Get
+        Set(ByVal value As String)
+            Me.Property("ToolbarToolTip").Value = value
+        End Set
+    End Property
+
+    <IsEditableProperty()>
+    <Category("GeneralProperties")>
+    Public Property ToolbarButtonIndex() As Integer
+        Get
+            Return Me.TypedProperty(Of Integer)("ToolbarButtonIndex").TypedValue
+        End Get
+        Set(ByVal value As Integer)
+            Me.TypedProperty(Of Integer)("ToolbarButtonIndex").TypedValue = value
+        End Set
+    End Property
+
+    <IsEditableProperty()>
+    <Category("GeneralProperties")>
+    Public Property ToolbarImageId() As String
+        Get
+            Return Me.Property("ToolbarImageId").Value
+        End Get
+        Set(ByVal value As String)
+            Me.Property("ToolbarImageId").Value = value
+        End Set
+    End Property
+
+
+    ''' <summary>
+    ''' determines whether to launch this command using this host application sequentially rather than 
+    ''' in a new process 
+    ''' </summary>
+    <Category("GeneralProperties")>
+    <IsEditableProperty()>
+    Public Property RunSynchronously As Boolean
+        Get
+            Return Me.TypedProperty(Of Boolean)("RunSynchronously").TypedValue
+        End Get
+        Set(value As Boolean)
+            Me.TypedProperty(Of Boolean)("RunSynchronously").TypedValue = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Flag ids are stored as EpdmMenuFlag children of a container named Flags. Task definitions
+    ''' use MenuFlags instead, so the two are not interchangeable.
+    ''' </summary>
+    Public Property MenuFlags() As IEnumerable(Of Integer)
+        Get
+            ' Returns a new list on each read, so changing it does not touch the XML. Assign the
+            ' property to store flags.
+            Dim results = New List(Of Integer)
+            Dim flagId As Integer
+            For Each flag In Element.Elements(XNamespace.Get("http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd").GetName("Flags")).Elements(XNamespace.Get("http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd").GetName("EpdmMenuFlag"))
+                ' A missing or non-numeric FlagId is skipped rather than failing. For FlagId
+                ' values "2", "", "7" the result is {2, 7}, in document order, with duplicates
+                ' kept.
+                If Integer.TryParse(flag.@FlagId, flagId) Then
+                    results.Add(flagId)
+                End If
+            Next
+            Return results
+        End Get
+        Set(value As IEnumerable(Of Integer))
+            Dim ns As XNamespace = XNamespace.Get("http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd")
+            Dim parentElements As IEnumerable(Of XElement) = Element.Elements(ns.GetName("Flags"))
+            ' Clears the children of every Flags element, but new flags are added to the first one
+            ' only.
+            parentElements.Elements.Remove()
+            Dim child As XElement
+            For Each v As Integer In value
+                child = New XElement(ns.GetName("EpdmMenuFlag"))
+                ' Writing {2, 7} gives two EpdmMenuFlag elements with FlagId "2" and "7".
+                child.Add(New XAttribute(XNamespace.Get("").GetName("FlagId"), v))
+                ' XNamespace.Xmlns.GetName("cw") is the same name as XNamespace.Xmlns + "cw", so
+                ' each flag element repeats the cw prefix declaration.
+                child.Add(New XAttribute(XNamespace.Xmlns.GetName("cw"), ns))
+                ' First throws when no Flags element exists. A non-empty value therefore needs the
+                ' container that CreateElement adds, while an empty value only clears.
+                parentElements.First.Add(child)
+            Next
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Gets the activity that executes in response to the CommandInvoked extension event.
+    ''' </summary>
+    <IsActivityReference("EpdmCommand")>
+    <Category("GeneralProperties")>
+    Public Property Activity As ActivitySection
+        Get
+            Return Me.TypedProperty(Of ActivitySection)("Activity").TypedValue
+        End Get
+        Set(value As ActivitySection)
+            Me.TypedProperty(Of ActivitySection)("Activity").TypedValue = value
+        End Set
+    End Property
+
+#End Region
+
+#Region " Construction "
+
+    ''' <summary>
+    ''' A new command definition gets a fresh GUID Id and an empty Flags container, which the
+    ''' MenuFlags setter depends on.
+    ''' </summary>
+    Protected Overrides Function CreateElement() As XElement
+        Dim ns As XNamespace = XNamespace.Get("http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd")
+        Dim flags As XName = ns.GetName("Flags")
+
+        Dim n = New XElement(ns.GetName("EpdmCommandDefinition"))
+        With n
+            .Add(New XAttribute(XNamespace.Get("").GetName("Id"), Guid.NewGuid.ToString))
+            .Add(New XAttribute(XNamespace.Xmlns + "cw", ns))
+            .Add(New XElement(flags))
+        End With
+        Return n
+    End Function
+
+#End Region
+End Class
+End Namespace

@@ -1,0 +1,163 @@
+Imports SolbeLia.ObveVik.Evaluate
+Imports <xmlns:cw="http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd">
+
+Namespace SolbeLia.ObveVik
+
+	Public MustInherit Class DataColumnSectionBase
+
+		Inherits UserDefinedProfileSection
+
+		Protected Sub New(ByVal parent As ProfileSection, ByVal serializedSection As SerializedProfileSection)
+
+			MyBase.New(parent, serializedSection)
+
+		End Sub
+
+		'''<summary>
+		'''Initializes a new empty instance of the <see cref="SolbeLia.ObveVik.DataColumnSectionBase"/> class.
+		'''</summary>
+
+		Protected Sub New()
+
+		End Sub
+
+		Protected Sub New(ByVal e As XElement)
+
+			MyBase.New(e)
+
+		End Sub
+
+		Public Overrides ReadOnly Property IsBuiltinSection As Boolean
+			Get
+				Return False
+			End Get
+		End Property
+
+		Private _queryParameterName As String
+
+		Public ReadOnly Property QueryParameterName As String
+			Get
+				' The name is built on first read as "@" plus Id without spaces, so "a b" gives
+				' "@ab". Once cached, it does not follow later changes to Id.
+				If _queryParameterName Is Nothing Then
+					_queryParameterName = "@" & Id.Replace(" ", "")
+				End If
+				Return _queryParameterName
+			End Get
+		End Property
+
+		Protected Overrides Function CreateElement() As XElement
+			' New columns get a GUID Id, so their parameter name is "@" followed by that GUID.
+			Dim result As XElement = <cw:Column Id=<%= Guid.NewGuid.ToString() %>/>
+			Return result
+		End Function
+
+		Protected Overrides Sub ParseLegacyData()
+			ParseLegacyData(Of GroupKeySection)(Element.<cw:GroupKey>, "Group keys", Nothing)
+			MyBase.ParseLegacyData()
+		End Sub
+
+		Public ReadOnly Property GroupKeys As IEnumerable(Of GroupKeySection)
+			Get
+				Dim result As New List(Of GroupKeySection)
+				' Only the first GroupKeysSection child is used. An empty list is returned when
+				' there is none.
+				Dim gkeys = (From c In Me.Children Where TypeOf c Is GroupKeysSection Select DirectCast(c, GroupKeysSection)).FirstOrDefault
+				If gkeys IsNot Nothing Then
+					Dim gkeysC = From c In gkeys.Children Where TypeOf c Is GroupKeySection Select DirectCast(c, GroupKeySection)
+					result.AddRange(gkeysC)
+				End If
+				Return result
+			End Get
+		End Property
+		<IsEditableProperty>
+		<PropertyCategory("GeneralProperties")>
+		Public Property Name() As String
+			Get
+				Return [Property]("Name").Value
+			End Get
+			Set(ByVal Value As String)
+				' RenameColumn runs only on an actual change and gets the old name before it is
+				' overwritten.
+				If [Property]("Name").Value <> Value Then
+					RenameColumn([Property]("Name").Value, Value)
+					[Property]("Name").Value = Value
+				End If
+			End Set
+		End Property
+
+		Public Overrides ReadOnly Property DisplayName As String
+			Get
+				Return Name
+			End Get
+		End Property
+
+		Private Sub RenameColumn(ByVal oldName As String, ByVal newName As String)
+		End Sub
+
+		Public Overloads Function ReplaceWith(Of t As DataColumnSectionBase)(ByVal newId As String) As t
+			' The replacement takes newId instead of keeping this section's Id.
+			Dim r = MyBase.ReplaceWith(Of t)(Nothing)
+			r.SetId(newId)
+			Return r
+		End Function
+
+	End Class
+
+	Public MustInherit Class DataFileSection
+		Inherits ListSection
+
+		Protected Sub New(parent As ProfileSection, serializedSection As SerializedProfileSection)
+			MyBase.New(parent, serializedSection)
+		End Sub
+
+		Friend Sub New()
+			MyBase.New()
+		End Sub
+
+		Friend Sub New(e As XElement)
+			MyBase.New(e)
+		End Sub
+
+		<IsFileInfoProperty("Text files (*.txt)|*.txt|Csv files (*.csv)|*.csv|All files (*.*)|*.*")>
+		<PropertyCategory("GeneralProperties")>
+		Public Property FileName As IO.FileInfo
+			Get
+				Return TypedProperty(Of IO.FileInfo)("FileName").TypedValue
+			End Get
+			Set(value As IO.FileInfo)
+				TypedProperty(Of IO.FileInfo)("FileName").TypedValue = value
+			End Set
+		End Property
+
+		Public Overrides ReadOnly Property IsEditable As Boolean
+			Get
+				Return True
+			End Get
+		End Property
+
+		Public Overrides Function LaunchEditor(listEditorExecutable As String) As ListEditorListener
+			' A missing file returns Nothing and starts no process.
+			MyBase.LaunchEditor(listEditorExecutable)
+			If FileName.Exists Then
+				Dim result As TextFileEditorListener
+				Dim pi As New ProcessStartInfo
+				' The path is quoted so that a path with spaces stays a single argument.
+				pi.Arguments = """" & FileName.FullName & """"
+				pi.FileName = listEditorExecutable
+				result = New TextFileEditorListener(FileName.FullName)
+				' The listener is disposed when the editor process raises Exited.
+				AddHandler Process.Start(pi).Exited, Sub()
+														  result.Dispose()
+														  result = Nothing
+													  End Sub
+				Return result
+			Else
+				Return Nothing
+			End If
+		End Function
+
+
+	End Class
+
+End Namespace

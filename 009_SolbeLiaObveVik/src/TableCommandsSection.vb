@@ -1,0 +1,31 @@
+Imports <xmlns:cw="http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd">
+
+Namespace SolbeLia.ObveVik
+    Public Class TableCommandsSection
+        Inherits BuiltinProfileSection
+
+        Friend Sub New(e As XElement)
+            MyBase.New(e)
+        End Sub
+
+        Friend Sub New()
+            MyBase.New()
+        End Sub
+
+        Protected Overrides Sub ParseLegacyData()
+            Dim CommandName = GetXmlNamespace(cw).GetName("Command")
+            ' The element is detached from any parent first. Legacy Command children are then
+            ' converted to CommandSection before the base class parses the rest.
+            If Element.Parent IsNot Nothing Then Element.Remove()
+            ParseLegacyData(Of CommandSection)(Element.Elements(CommandName), "Table commands", Nothing)
+            MyBase.ParseLegacyData()
+        End Sub
+
+        Protected Overrides Function CreateElement() As XElement
+            Dim e = GetXmlNamespace(cw).GetName("Commands")
+            Return New XElement(e,
+                                New XAttribute(XNamespace.Xmlns + "cw", GetXmlNamespace(cw).NamespaceName))
+        End Function
+
+    End Class
+End Namespace

@@ -1,0 +1,32 @@
+Imports <xmlns:cw="http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd">
+
+Namespace SolbeLia.ObveVik
+    Public Class TableItemReferencesSection
+        Inherits BuiltinProfileSection
+
+        Friend Sub New(e As XElement)
+            MyBase.New(e)
+        End Sub
+
+        Friend Sub New()
+            MyBase.New()
+        End Sub
+
+        Protected Overrides Sub ParseLegacyData()
+            Dim tableItemReferenceName = GetXmlNamespace(cw).GetName("TableItemReferenceDefinitionSection")
+            ' The element is detached from any parent first. Legacy
+            ' TableItemReferenceDefinitionSection children are converted to section objects before
+            ' the base class parses the rest.
+            If Element.Parent IsNot Nothing Then Element.Remove()
+            ParseLegacyData(Of TableItemReferenceDefinitionSection)(Element.Elements(tableItemReferenceName), "Table item references", Nothing)
+            MyBase.ParseLegacyData()
+        End Sub
+
+        Protected Overrides Function CreateElement() As XElement
+            Dim e = GetXmlNamespace(cw).GetName("TableItemReferences")
+            Return New XElement(e,
+                                New XAttribute(XNamespace.Xmlns + "cw", GetXmlNamespace(cw).NamespaceName))
+        End Function
+
+    End Class
+End Namespace

@@ -1,0 +1,27 @@
+Imports <xmlns:cw="http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd">
+
+Namespace SolbeLia.ObveVik
+    Public Class TableItemValidationsSection
+        Inherits BuiltinProfileSection
+
+        Friend Sub New(e As XElement)
+            MyBase.New(e)
+        End Sub
+
+
+        Friend Sub New()
+            MyBase.New()
+        End Sub
+
+        ''' <summary>
+        ''' Validations carry no Id attribute, only the cw namespace declaration, so the element can
+        ''' be written alone.
+        ''' </summary>
+        Protected Overrides Function CreateElement() As XElement
+            Dim e = GetXmlNamespace(cw).GetName("TableItemValidations")
+            Return New XElement(e,
+                                New XAttribute(XNamespace.Xmlns + "cw", GetXmlNamespace(cw).NamespaceName))
+        End Function
+
+    End Class
+End Namespace

@@ -1,0 +1,16 @@
+Imports System.Runtime.InteropServices
+
+''' <summary>
+''' COM clients bind to this GUID, so changing it breaks them.
+''' </summary>
+<Guid("219D62A5-35D6-43E6-A8A0-BF5E887FD108")>
+<InterfaceType(ComInterfaceType.InterfaceIsDual)>
+Public Interface IObveVikAddIn
+
+  Function GetActiveProfileName() As String
+
+  Sub LoadProfile(ByVal fileName As String)
+
+  Sub ReloadProfile()
+
+End Interface

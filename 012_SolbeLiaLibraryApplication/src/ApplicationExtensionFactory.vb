@@ -1,0 +1,106 @@
+Imports SolbeLia.Interfaces.Application
+Imports Microsoft.Win32
+Imports System.IO
+Imports System.Reflection
+
+Namespace SolbeLia.Library.Application
+
+    Partial Public Class ApplicationExtensionFactory
+
+        ''' <summary>
+        ''' The registry is read and assemblies are loaded only as the caller enumerates. An
+        ''' extension loads only when its subkey has an IsEnabled DWORD equal to 1 and a DLL named
+        ''' after the subkey exists in this assembly's directory.
+        ''' </summary>
+        Public Iterator Function CreateExtensions(ByVal _application As ApplicationBase) As IEnumerable(Of ApplicationExtension)
+
+            'Open the sub registry key containing all extension keys.
+            Using _extensionsKey As RegistryKey = Registry.CurrentUser.OpenSubKey(Me._extensionRegistryKey)
+
+                ' A missing extensions key yields an empty sequence rather than failing.
+                If _extensionsKey Is Nothing Then
+                    Return
+                End If
+
+                'Reference each extension key.
+                Dim _registeredExtensions() As String = _extensionsKey.GetSubKeyNames()
+
+                'Extract current executing path of application.
+                Dim _appDirectory As String = Path.GetDirectoryName(Me.GetType().Assembly.Location)
+
+                'Loop through each registered extension.
+                For Each _extension In _registeredExtensions
+
+                    'Make a reference to the extension key.
+                    Using _extensionKey As RegistryKey = _extensionsKey.OpenSubKey(_extension)
+
+                        'Extract the enabled state value.
+                        If _extensionKey.GetValueNames().Contains("IsEnabled") Then
+                            ' A value of any other kind, such as the string "1", leaves the
+                            ' extension disabled.
+                            If _extensionKey.GetValueKind("IsEnabled") = RegistryValueKind.DWord Then
+                                Dim _extensionState As Integer = CInt(_extensionKey.GetValue("IsEnabled", 0))
+                                If Not _extensionState = 1 Then
+                                    Continue For
+                                End If
+                            Else
+                                Continue For
+                            End If
+                        Else
+                            Continue For
+                        End If
+
+                        'Extract path to extension.
+                        Dim _extensionFile As String = String.Format("{0}\{1}.dll", _appDirectory, _extension)
+                        ' A missing DLL skips the extension without any message.
+                        If Not File.Exists(_extensionFile) Then
+                            Continue For
+                        End If
+
+                        'Load assembly file.
+                        Dim _extensionAssembly As Assembly = Assembly.LoadFile(_extensionFile)
+
+                        'Make a reference to all available types in the assembly.
+                        For Each _configType In _extensionAssembly.GetTypes()
+
+                            'Make a reference to the extension extension class.
+                            If GetType(ApplicationExtension).IsAssignableFrom(_configType) Then
+
+                                'Find the 1 parameter constructor.
+                                Dim _constructorInfos = _configType.GetConstructors()
+                                ' Every matching constructor yields its own instance, so a class
+                                ' with two matching constructors is created twice.
+                                For Each _constructorInfo In _constructorInfos
+
+                                    'Check number and types of parameters.
+                                    Dim _parameterInfos = _constructorInfo.GetParameters()
+                                    ' Only constructors with exactly one parameter qualify.
+                                    If _parameterInfos.Count <> 1 Then
+                                        Continue For
+                                    End If
+                                    ' A parameter typed as a subclass of ApplicationBase also
+                                    ' passes, and Invoke then needs _application to be of that
+                                    ' subclass.
+                                    If Not GetType(ApplicationBase).IsAssignableFrom(_parameterInfos.First().ParameterType) Then
+                                        Continue For
+                                    End If
+
+                                    'Invoke the constructor.
+                                    Yield CType(_constructorInfo.Invoke(New Object(0) {_application}), ApplicationExtension)
+
+                                Next
+
+                            End If
+
+                        Next
+
+                    End Using
+                Next
+
+            End Using
+
+        End Function
+
+    End Class
+
+End Namespace

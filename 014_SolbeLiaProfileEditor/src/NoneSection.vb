@@ -1,0 +1,24 @@
+Imports SolbeLia.Interfaces.Application
+Imports Microsoft.Practices.EnterpriseLibrary.Common.Configuration
+
+Public Class NoneSection
+  Inherits SelectedSectionItem
+
+  ''' <summary>
+  ''' Resolved from the Enterprise Library container. Resolution fails if no ITranslationProvider
+  ''' is registered.
+  ''' </summary>
+  Private Shared Function TranslateHeader() As String
+    Dim _translationProvider = EnterpriseLibraryContainer.Current.GetInstance(Of ITranslationProvider)()
+    Return _translationProvider.Translate("Modes.ProfileEditorMode.ProfileSections.SelectedSection.None")
+  End Function
+
+  ''' <summary>
+  ''' Friend: outside this assembly, SelectedSectionItem.None is the only instance.
+  ''' </summary>
+  Friend Sub New()
+    MyBase.New(TranslateHeader())
+
+  End Sub
+
+End Class

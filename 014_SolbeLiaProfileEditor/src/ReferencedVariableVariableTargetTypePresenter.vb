@@ -1,0 +1,32 @@
+Imports SolbeLia.ObveVik
+Imports SolbeLia.Interfaces.Application
+Imports SolbeLia.Library
+
+''' <summary>
+''' Presenter for referenced-variable targets. It has no FeatureName override, so the base class
+''' value applies.
+''' </summary>
+Public Class ReferencedVariableVariableTargetTypePresenter
+    Inherits VariableTargetTypePresenter(Of ReferencedVariableTargetSection)
+
+    Friend Sub New(serviceContainer As IServiceContainer)
+        MyBase.New(serviceContainer)
+    End Sub
+    Friend Sub New(serviceContainer As IServiceContainer, targetType As ReferencedVariableTargetSection)
+        MyBase.New(serviceContainer, targetType)
+    End Sub
+    Friend Overrides Function CreatePresenter(parent As PresenterBase) As IPresenter
+        Return New ReferencedVariableEditorPresenter(parent)
+    End Function
+
+    ''' <summary>
+    ''' The copy gets TargetType.Clone, not the shared section. A presenter with no section
+    ''' clones to one without a section.
+    ''' </summary>
+    Friend Overrides Function Clone() As VariableTargetTypePresenter
+        If TargetType Is Nothing Then
+            Return New ReferencedVariableVariableTargetTypePresenter(ServiceContainer)
+        End If
+        Return New ReferencedVariableVariableTargetTypePresenter(ServiceContainer, TargetType.Clone)
+    End Function
+End Class

@@ -1,0 +1,9 @@
+Imports SolbeLia.ObveVik
+
+''' <summary>
+''' Declares no members; editing comes entirely from ListEditorPresenter for TextFileSection.
+''' </summary>
+Public Class TextFileListEditorPresenter
+    Inherits ListEditorPresenter(Of TextFileSection)
+
+End Class

@@ -1,0 +1,6 @@
+Public Interface IActionControllerStatusListener
+    ''' <summary>
+    ''' The controller whose status changed is passed as sender.
+    ''' </summary>
+    Sub OnStatusChanged(ByVal sender As ActivationController)
+End Interface

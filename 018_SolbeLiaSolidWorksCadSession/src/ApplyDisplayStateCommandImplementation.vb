@@ -1,0 +1,27 @@
+Imports SolbeLia.Interfaces.Cad
+Imports SolidWorks.Interop.sldworks
+Imports System.Threading
+
+Namespace SolbeLia.SolidWorks.CadSession
+
+Public Class ApplyDisplayStateCommandImplementation
+    Inherits ModelingCommandImplementation(Of ApplyDisplayStateCommand)
+
+    Friend Sub New(info As ApplyDisplayStateCommand, context As DocumentContext)
+
+        MyBase.New(info, context)
+    End Sub
+
+    ''' <summary>
+    ''' Only the active configuration of the active model takes the named display state; other
+    ''' configurations keep theirs.
+    ''' </summary>
+    Public Overrides Sub Execute(token As CancellationToken)
+
+        Dim activeModel = CType(GetActiveModel(), IModelDoc2)
+        Dim activeConfiguration = CType(activeModel.GetActiveConfiguration(), IConfiguration)
+        activeConfiguration.ApplyDisplayState(Command.StateName)
+
+    End Sub
+End Class
+End Namespace

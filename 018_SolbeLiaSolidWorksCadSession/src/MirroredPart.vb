@@ -1,0 +1,38 @@
+Imports SolbeLia.Interfaces.Cad
+Imports swFeature = SolidWorks.Interop.sldworks.Feature
+
+Namespace SolbeLia.SolidWorks.CadSession
+
+    ''' <summary>
+    ''' Mirrored part feature. Its Type equals the value FeatureTypeConverter gives for the native
+    ''' name "MirrorStock", so change both together.
+    ''' </summary>
+    Public Class MirroredPart
+        Inherits ExternalReferenceFeature
+
+#Region "Constructor(s)"
+        Friend Sub New(ByVal parentDocument As Document, ByVal nativeFeature As swFeature)
+
+            MyBase.New(parentDocument, nativeFeature)
+
+        End Sub
+
+        Friend Sub New(ByVal parentFeature As Feature, ByVal nativeFeature As swFeature)
+
+            MyBase.New(parentFeature, nativeFeature)
+
+        End Sub
+#End Region
+#Region "Overrides"
+
+        Public Overrides ReadOnly Property Type() As FeatureType
+            Get
+                Return FeatureType.SolidWorksMirrorPart
+            End Get
+        End Property
+
+#End Region
+
+    End Class
+
+End Namespace

@@ -1,0 +1,71 @@
+Imports System.Runtime.Serialization
+Imports SolbeLia.Interfaces.Cad
+
+Namespace SolbeLia.SolidWorks.CadSession
+  Public Class ReplaceComponentCommandImplementation
+    Inherits ModelingCommandImplementation(Of Interfaces.Cad.ReplaceComponentCommand)
+
+    Friend Sub New(info As Interfaces.Cad.ReplaceComponentCommand, context As DocumentContext)
+      MyBase.New(info, context)
+    End Sub
+
+    ''' <summary>
+    ''' Rooted names are used as given. Relative names are joined to the source root directory, so
+    ''' C:\Models with Parts\a.sldprt gives C:\Models\Parts\a.sldprt, which ToAbsolutePath then
+    ''' receives.
+    ''' </summary>
+    Public ReadOnly Property EffectiveFileName As String
+      Get
+        Dim path As String
+        Dim paths As New List(Of String)
+        Dim cf = Command.EffectiveComponentFileName
+        If IO.Path.IsPathRooted(cf) Then
+          path = cf
+        Else
+          paths.Add(Command.SourceInfo.RootDirectoryName)
+          paths.Add(Command.EffectiveComponentFileName)
+          path = DocumentPrefixCommand.ToAbsolutePath(String.Join(IO.Path.DirectorySeparatorChar, paths))
+        End If
+        Return path
+      End Get
+    End Property
+
+  End Class
+
+
+  <Serializable>
+  Public Class ReplacingComponentFailedException
+    Inherits SelectionException
+
+
+    ''' <summary>
+    ''' This is serialized under the key "ComponentFileName". GetObjectData and the deserialization
+    ''' constructor must use the same key.
+    ''' </summary>
+    Dim _componentFileName As String
+
+    Sub New(message As String, selectionName As String, componentFileName As String)
+      MyBase.New(message, selectionName)
+      _componentFileName = componentFileName
+    End Sub
+
+    ''' <summary>
+    ''' Generates a serializable exception.
+    ''' </summary>
+    Protected Sub New(info As SerializationInfo, context As StreamingContext)
+      MyBase.New(info, context)
+      _componentFileName = info.GetString("ComponentFileName")
+    End Sub
+
+    Public ReadOnly Property ComponentFileName As String
+      Get
+        Return _componentFileName
+      End Get
+    End Property
+
+    Public Overrides Sub GetObjectData(info As SerializationInfo, context As StreamingContext)
+      MyBase.GetObjectData(info, context)
+      info.AddValue("ComponentFileName", _componentFileName)
+    End Sub
+  End Class
+End Namespace

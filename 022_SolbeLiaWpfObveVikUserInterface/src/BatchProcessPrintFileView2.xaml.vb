@@ -1,0 +1,42 @@
+Imports SolbeLia.Interfaces.Application
+Imports SolbeLia.ObveVik
+
+''' <summary>
+''' Declared as the view for BatchProcessPrintFilePresenter, in light and dark themes.
+''' </summary>
+<Represents(GetType(BatchProcessPrintFilePresenter))>
+<Theme("Light")>
+<Theme("Dark")>
+Public Class BatchProcessPrintFileView2
+    Implements IView
+
+    ''' <summary>
+    ''' Initializes a new instance of the <see cref="BatchProcessPrintFileView2"/> class.
+    ''' </summary>
+    Public Sub New()
+
+        ' This call is required by the designer.
+        InitializeComponent()
+
+        ' Add any initialization after the InitializeComponent() call.
+
+    End Sub
+
+#Region "Properties"
+    ''' <summary>
+    ''' Gets or sets the presenter for this view.
+    ''' </summary>
+    ''' <value>The presenter for this view.</value>
+    Public Property Presenter As IPresenter Implements IView.Presenter
+        Get
+            ' DirectCast throws InvalidCastException when DataContext is not a presenter, while
+            ' Nothing passes through as Nothing.
+            Return DirectCast(Me.DataContext, IPresenter)
+        End Get
+        Set(value As IPresenter)
+            Me.DataContext = value
+        End Set
+    End Property
+#End Region
+
+End Class

@@ -1,0 +1,33 @@
+Imports SolbeLia.Interfaces.Application
+Imports SolbeLia.ObveVik
+
+''' <summary>
+''' Interaction logic for DimensionTextView2.xaml
+''' </summary>
+<Represents(GetType(DimensionTextPresenter))>
+<Theme("Light")>
+<Theme("Dark")>
+Partial Public Class DimensionTextView2
+    Implements IView
+
+
+    Public Sub New()
+        ' This call is required by the designer.
+        InitializeComponent()
+        ' Add any initialization after the InitializeComponent() call.
+    End Sub
+
+    ''' <summary>
+    ''' The presenter is the DataContext; a non-IPresenter value stored there makes this getter
+    ''' throw.
+    ''' </summary>
+    Public Property Presenter As IPresenter Implements IView.Presenter
+        Get
+            Return DataContext
+        End Get
+        Set(ByVal value As IPresenter)
+            DataContext = value
+        End Set
+    End Property
+
+End Class

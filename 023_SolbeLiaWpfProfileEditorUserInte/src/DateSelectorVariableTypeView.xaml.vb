@@ -1,0 +1,33 @@
+Imports System.Windows
+Imports System.Windows.Controls
+Imports SolbeLia.Interfaces.Application
+Imports SolbeLia.ProfileEditor
+
+<Represents(GetType(DateSelectorVariableTypeEditorPresenter))>
+Partial Public Class DateSelectorVariableTypeView
+        Inherits UserControl
+        Implements IView
+
+        Public Sub New()
+
+            ' This call is required by the designer.
+            InitializeComponent()
+
+            ' Add any initialization after the InitializeComponent() call.            
+
+        End Sub
+
+    ''' <summary>
+    ''' Assigning the presenter sets DataContext, so changing it rebinds every binding in this view
+    ''' at once.
+    ''' </summary>
+    Public Property Presenter As IPresenter Implements IView.Presenter
+        Get
+            Return Me.DataContext
+        End Get
+        Set(ByVal value As IPresenter)
+            Me.DataContext = value
+        End Set
+    End Property
+
+End Class

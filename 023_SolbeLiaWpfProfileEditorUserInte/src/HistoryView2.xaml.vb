@@ -1,0 +1,33 @@
+''' <summary> 
+''' Interaction logic for HistoryView.xaml
+''' </summary>
+<SolbeLia.Interfaces.Application.Represents(GetType(SolbeLia.ProfileEditor.HistoryPresenter))>
+<SolbeLia.Interfaces.Application.Theme("Light")>
+<SolbeLia.Interfaces.Application.Theme("Dark")>
+Partial Public Class HistoryView2
+    Implements SolbeLia.Interfaces.Application.IView
+
+    Public Sub New()
+
+        ' This call is required by the designer.
+        InitializeComponent()
+
+        ' Add any initialization after the InitializeComponent() call.
+
+    End Sub
+
+
+    ''' <summary>
+    ''' The presenter lives only in the DataContext. Assigning it replaces the DataContext, and
+    ''' reading it converts the DataContext to IPresenter.
+    ''' </summary>
+    Public Property Presenter As SolbeLia.Interfaces.Application.IPresenter Implements SolbeLia.Interfaces.Application.IView.Presenter
+        Get
+            Return Me.DataContext
+        End Get
+        Set
+            Me.DataContext = Value
+        End Set
+    End Property
+
+End Class

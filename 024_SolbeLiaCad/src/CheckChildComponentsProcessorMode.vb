@@ -1,0 +1,9 @@
+''' <summary>
+''' Each value is a separate bit, so modes combine: Check Or Children = 5.
+''' </summary>
+Public Enum CheckChildComponentsProcessorMode
+    Check = 1
+    Uncheck = 2
+    Children = 4
+    Parents = 8
+End Enum

@@ -1,0 +1,7 @@
+''' <summary>
+''' Succesful is 0, so an unassigned result reads as Succesful.
+''' </summary>
+Public Enum ComponentProcessorResult
+    Succesful
+    Failed
+End Enum

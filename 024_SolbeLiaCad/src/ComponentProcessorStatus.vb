@@ -1,0 +1,11 @@
+''' <summary>
+''' Idle is 0, so an unassigned status reads as Idle.
+''' </summary>
+Public Enum ComponentProcessorStatus
+    Idle
+    Started
+    PreProcessing
+    PostProcessing
+    Finished
+    Failed
+End Enum

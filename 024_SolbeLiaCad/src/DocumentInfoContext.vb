@@ -1,0 +1,8 @@
+Public Enum DocumentInfoContext
+    ''' <summary>
+    ''' None is 0, so an unassigned context is neither Online nor Offline.
+    ''' </summary>
+    None
+    Online
+    Offline
+End Enum

@@ -1,0 +1,6 @@
+''' <summary>
+''' Code-behind for a settings panel whose XAML defines no controls.
+''' </summary>
+Public Class XmlProcessorUI
+
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class CopyModeSettingsUI
+    Inherits System.Windows.Controls.UserControl
+
+End Class

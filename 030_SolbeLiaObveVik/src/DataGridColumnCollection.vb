@@ -1,0 +1,30 @@
+Imports System.Collections.ObjectModel
+Imports System.Windows.Markup
+
+''' <summary>
+''' Collection of data grid columns.
+''' </summary>
+
+<ContentProperty("Content")> _
+Public Class DataGridColumnCollection
+    Inherits ObservableCollection(Of Microsoft.Windows.Controls.DataGridColumn)
+
+    Public Property Content() As System.Collections.IList
+        Get
+            ' ToList builds a new list, so adding to the returned list leaves this collection
+            ' unchanged.
+            Return Items.ToList()
+        End Get
+        Set(ByVal value As System.Collections.IList)
+            Dim column As Microsoft.Windows.Controls.DataGridColumn
+            ' Setting appends without clearing first, and silently drops entries that are not data
+            ' grid columns.
+            For Each obj As Object In value
+                column = TryCast(obj, Microsoft.Windows.Controls.DataGridColumn)
+                If column IsNot Nothing Then
+                    Me.Add(column)
+                End If
+            Next
+        End Set
+    End Property
+End Class

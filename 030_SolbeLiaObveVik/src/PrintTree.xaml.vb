@@ -1,0 +1,15 @@
+Imports System.Windows
+Imports System.Windows.Controls
+Imports System.Windows.Markup
+Imports SolbeLia.Cad.Proxies
+Imports SolbeLia.Library.AppLib
+Imports SolbeLia.Library.AppLib.WpfHelpers
+Imports QuaneniaSoftware.Windows.Controls.Ribbon
+Imports SolbeLia.Wpf.Helpers
+
+''' <summary>
+''' Interaction logic for PrintTree.xaml
+'''</summary>
+
+Public Class PrintTree
+End Class

@@ -1,0 +1,6 @@
+''' <summary>
+''' An empty WPF control that TaskSetupHost shows through ElementHost1.
+''' </summary>
+Public Class TaskSetup
+
+End Class

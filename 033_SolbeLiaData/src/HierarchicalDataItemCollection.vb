@@ -1,0 +1,10 @@
+Imports System.Collections.ObjectModel
+
+''' <summary>
+''' Observable, so bound controls see items as they are added.
+''' </summary>
+Public Class HierarchicalDataItemCollection
+    Inherits ObservableCollection(Of HierarchicalDataItem)
+
+
+End Class

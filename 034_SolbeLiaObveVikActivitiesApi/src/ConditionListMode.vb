@@ -1,0 +1,9 @@
+''' <summary>
+''' Values follow declaration order (All 0, Any 1, None 2), so reordering changes each member's
+''' number.
+''' </summary>
+Public Enum ConditionListMode
+    All
+    Any
+    None
+End Enum

@@ -1,0 +1,6 @@
+''' <summary>
+''' Base class for all custom activities.
+''' </summary>
+Public MustInherit Class CustomActivity
+    Inherits ActivityBase
+End Class

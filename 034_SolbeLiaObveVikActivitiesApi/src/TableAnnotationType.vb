@@ -1,0 +1,8 @@
+''' <summary>
+''' Values follow declaration order: Generic 0, Bom 1, CutList 2.
+''' </summary>
+Public Enum TableAnnotationType
+    Generic
+    Bom
+    CutList
+End Enum

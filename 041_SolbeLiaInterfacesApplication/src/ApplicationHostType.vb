@@ -1,0 +1,25 @@
+''' <summary>
+''' Values are implicit, starting at 0 with Standalone. Reordering the members changes the
+''' number behind any stored or compared value.
+''' </summary>
+Public Enum ApplicationHostType
+    ''' <summary>
+    ''' Application runs as a standalone program.
+    ''' </summary>
+    Standalone
+
+    ''' <summary>
+    ''' Application runs as an add-in for another application.
+    ''' </summary>
+    AddIn
+
+    ''' <summary>
+    ''' Application runs as a background process.
+    ''' </summary>
+    Console
+
+    ''' <summary>
+    ''' Application runs as a Windows service.
+    ''' </summary>
+    Service
+End Enum

@@ -1,0 +1,6 @@
+Imports System.Activities.Presentation
+
+Partial Public Class IgnoreDocumentEventsDesigner
+  Inherits ActivityDesigner
+
+End Class

@@ -1,0 +1,70 @@
+Option Strict On
+Option Explicit On
+
+
+Namespace My.Resources
+    
+    '''<summary>
+    '''  A strongly-typed resource class, for looking up localized strings, etc.
+    '''</summary>
+    <Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Resources.Tools.StronglyTypedResourceBuilder", "4.0.0.0"), _
+     Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+     Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute(), _
+     Global.Microsoft.VisualBasic.HideModuleNameAttribute()> _
+    Friend Module Resources
+
+        Private resourceMan As Global.System.Resources.ResourceManager
+
+        Private resourceCulture As Global.System.Globalization.CultureInfo
+
+        '''<summary>
+        '''  Returns the cached ResourceManager instance used by this class.
+        '''</summary>
+        <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
+        Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
+            Get
+                If Object.ReferenceEquals(resourceMan, Nothing) Then
+                    Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("SolbeLia.Library.Resources.Resources", GetType(Resources).Assembly)
+                    resourceMan = temp
+                End If
+                Return resourceMan
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Overrides the current thread's CurrentUICulture property for all
+        '''  resource lookups using this strongly typed resource class.
+        '''</summary>
+        <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
+        Friend Property Culture() As Global.System.Globalization.CultureInfo
+            Get
+                Return resourceCulture
+            End Get
+            Set(ByVal value As Global.System.Globalization.CultureInfo)
+                resourceCulture = value
+            End Set
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized string similar to &lt;?xml version=&quot;1.0&quot;?&gt;
+        '''
+        '''&lt;xs:schema xmlns:xs=&quot;http://www.w3.org/2001/xMLSchema&quot;
+        '''    xmlns=&quot;http://www.solbelia.com/Schemas/Library/StringResource.1.2.0.xsd&quot;
+        '''    targetNamespace=&quot;http://www.solbelia.com/Schemas/Library/StringResource.1.2.0.xsd&quot;
+        '''    elementFormDefault=&quot;qualified&quot;&gt;
+        '''    &lt;xs:!-- Resource element --&gt;
+        '''    &lt;xs:element name=&quot;Resource&quot;&gt;
+        '''        &lt;xs:complexType&gt;
+        '''            &lt;xs:choice maxOccurs=&quot;unbounded&quot;&gt;
+        '''                &lt;xs:element ref=&quot;Option&quot; /&gt;
+        '''                &lt;xs:element ref=&quot;Strings&quot; /&gt;
+        '''            &lt;/xs:choice&gt;
+        '''    [rest of string was truncated]&quot;;.
+        '''</summary>
+        Friend ReadOnly Property StringResource() As String
+            Get
+                Return ResourceManager.GetString("StringResource", resourceCulture)
+            End Get
+        End Property
+    End Module
+End Namespace

@@ -1,0 +1,3 @@
+Partial Public Class AutomateWorksLogoIcon78x78
+
+End Class

@@ -1,0 +1,2 @@
+Partial Public Class BrowseIcon
+End Class

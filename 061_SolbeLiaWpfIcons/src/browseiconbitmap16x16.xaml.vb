@@ -1,0 +1,3 @@
+Partial Public Class BrowseIconBitmap16x16
+
+End Class

@@ -1,0 +1,3 @@
+Partial Public Class KeyIcon16x16
+
+End Class

@@ -1,0 +1,3 @@
+Partial Public Class SettingsIcon16x16
+
+End Class

@@ -1,0 +1,2 @@
+Partial Public Class SolbeLiaLogoBitmap
+End Class

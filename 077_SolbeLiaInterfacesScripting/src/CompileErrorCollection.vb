@@ -1,0 +1,11 @@
+Imports System.Collections.ObjectModel
+
+''' <summary>
+''' Observable, so bound views update as errors are added or cleared.
+''' </summary>
+Public Class CompileErrorCollection
+    Inherits ObservableCollection(Of CompileError)
+
+    Public Sub New()
+    End Sub
+End Class

@@ -1,0 +1,65 @@
+'''<summary>
+'''AutomateWorksSettingsModeView2
+'''</summary>
+Partial Public Class AutomateWorksSettingsModeView2
+    Inherits System.Windows.Controls.UserControl
+    Implements System.Windows.Markup.IComponentConnector
+    
+    
+    #ExternalSource("..\..\..\UI2\SettingsMode\AutomateWorksSettingsModeView2.xaml",35)
+    <System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.Performance", "CA1823:AvoidUnusedPrivateFields")>  _
+    Friend WithEvents PdmWorksPasswordBox As System.Windows.Controls.PasswordBox
+    
+    #End ExternalSource
+    
+    Private _contentLoaded As Boolean
+    
+    '''<summary>
+    '''InitializeComponent
+    '''</summary>
+    <System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0")>  _
+    Public Sub InitializeComponent() Implements System.Windows.Markup.IComponentConnector.InitializeComponent
+        If _contentLoaded Then
+            Return
+        End If
+        _contentLoaded = true
+        Dim resourceLocater As System.Uri = New System.Uri("/SolbeLia.Wpf.AutomateWorks.UserInterface;component/ui2/settingsmode/automatewo" &
+                    "rkssettingsmodeview2.xaml", System.UriKind.Relative)
+        
+        #ExternalSource("..\..\..\UI2\SettingsMode\AutomateWorksSettingsModeView2.xaml",1)
+        System.Windows.Application.LoadComponent(Me, resourceLocater)
+        
+        #End ExternalSource
+    End Sub
+    
+    <System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0"),  _
+     System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.NoInlining),  _
+     System.Runtime.CompilerServices.CompilerGeneratedAttribute()>  _
+    Friend Function _CreateDelegate(ByVal delegateType As System.Type, ByVal handler As String) As System.Delegate
+        Return System.Delegate.CreateDelegate(delegateType, Me, handler)
+    End Function
+    
+    '''<summary>
+    '''Connect
+    '''</summary>
+    <System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0"),  _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Never),  _
+     System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.Design", "CA1033:InterfaceMethodsShouldBeCallableByChildTypes"),  _
+     System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.Maintainability", "CA1502:AvoidExcessiveComplexity"),  _
+     System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.Performance", "CA1800:DoNotCastUnnecessarily")>  _
+    Public Sub Connect(ByVal connectionId As Integer, ByVal target As Object) Implements System.Windows.Markup.IComponentConnector.Connect
+        If (connectionId = 1) Then
+            Me.PdmWorksPasswordBox = CType(target,System.Windows.Controls.PasswordBox)
+            
+            #ExternalSource("..\..\..\UI2\SettingsMode\AutomateWorksSettingsModeView2.xaml",36)
+            AddHandler Me.PdmWorksPasswordBox.PasswordChanged, New System.Windows.RoutedEventHandler(AddressOf Me.PdmWorksPasswordBox_PasswordChanged)
+            
+            #End ExternalSource
+            Return
+        End If
+        Me._contentLoaded = true
+    End Sub
+End Class

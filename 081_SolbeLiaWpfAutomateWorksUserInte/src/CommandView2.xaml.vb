@@ -1,0 +1,39 @@
+Imports SolbeLia.Interfaces.Application
+
+''' <summary>
+''' Interaction logic for CommandView2.xaml
+''' </summary>
+<Represents(GetType(ICommandPresenter))>
+<Theme("Light")>
+<Theme("Dark")>
+Partial Public Class CommandView2 : Inherits System.Windows.Controls.UserControl : Implements IView
+
+    Public Sub New()
+
+        ' This call is required by the designer.
+        InitializeComponent()
+
+        ' Add any initialization after the InitializeComponent() call.
+
+    End Sub
+
+#Region "IView Interface"
+
+    ''' <summary>
+    ''' Gets or Sets the presenter for this view.
+    ''' </summary>
+    Public Property Presenter As IPresenter Implements IView.Presenter
+        Get
+            ' CType throws InvalidCastException if DataContext holds a non-IPresenter object.
+            ' It returns Nothing only when DataContext is Nothing.
+            Return CType(Me.DataContext, IPresenter)
+        End Get
+        Set(value As IPresenter)
+            ' The presenter becomes the binding source for this view and its child elements.
+            Me.DataContext = value
+        End Set
+    End Property
+
+#End Region
+
+End Class

@@ -1,0 +1,26 @@
+Imports SolbeLia.Interfaces.Application
+
+<RepresentsAttribute(GetType(SolbeLia.AutomateWorks.ObveVikRunWorkflowCommandEditor))>
+Partial Public Class ObveVikRunWorkflowCommandEditorView 
+    Implements SolbeLia.Interfaces.Application.IView
+
+
+    Public Sub New()
+        ' This call is required by the designer.
+        InitializeComponent()
+
+        ' Add any initialization after the InitializeComponent() call.
+    End Sub
+
+    Public Property Presenter() As IPresenter Implements IView.Presenter
+        Get
+            ' Gives Nothing when unset; any DataContext that is not a presenter throws
+            ' InvalidCastException.
+            Return CType(DataContext, IPresenter)
+        End Get
+        Set(value As IPresenter)
+            ' Child elements inherit this as their DataContext for binding.
+            DataContext = value
+        End Set
+    End Property
+End Class

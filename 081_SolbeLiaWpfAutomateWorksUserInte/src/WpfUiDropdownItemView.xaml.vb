@@ -1,0 +1,25 @@
+Option Explicit On
+Option Strict On
+
+Imports System.Windows.Controls
+Imports SolbeLia.AutomateWorks
+Imports SolbeLia.Interfaces.Application
+
+<Represents(GetType(WpfUiDropdownItem))>
+Partial Public Class WpfUiDropdownItemView
+  Implements IView
+
+  ''' <summary>
+  ''' The presenter is kept as the DataContext, so bindings see it directly. CType throws if the
+  ''' DataContext holds anything else.
+  ''' </summary>
+  Public Property Presenter As IPresenter Implements IView.Presenter
+    Get
+      Return CType(DataContext, IPresenter)
+    End Get
+    Set(value As IPresenter)
+      DataContext = value
+    End Set
+  End Property
+
+End Class

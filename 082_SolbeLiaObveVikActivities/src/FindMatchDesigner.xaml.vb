@@ -1,0 +1,2 @@
+Partial Class FindMatchDesigner
+End Class

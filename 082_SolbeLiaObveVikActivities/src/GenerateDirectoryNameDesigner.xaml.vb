@@ -1,0 +1,4 @@
+Imports System.Activities.Presentation
+Partial Public Class GenerateDirectoryNameDesigner
+    Inherits ActivityDesigner
+End Class

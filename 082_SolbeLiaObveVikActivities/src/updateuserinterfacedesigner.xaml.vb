@@ -1,0 +1,5 @@
+''' <summary>
+''' UpdateUserInterfaceDesigner.xaml completes this class through its x:Class attribute.
+''' </summary>
+Public Class UpdateUserInterfaceDesigner
+End Class

@@ -1,0 +1,5 @@
+''' <summary>
+''' Declares no members, properties or event handlers of its own.
+''' </summary>
+Public Class ButtonPropertiesControl
+End Class

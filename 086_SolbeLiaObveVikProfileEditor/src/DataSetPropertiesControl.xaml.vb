@@ -1,0 +1,6 @@
+Imports System.Windows.Controls
+
+
+Public Partial Class DataSetPropertiesControl
+    Inherits UserControl
+End Class

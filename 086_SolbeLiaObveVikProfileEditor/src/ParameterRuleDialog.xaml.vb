@@ -1,0 +1,32 @@
+Imports System.Windows
+Imports System.Windows.Controls
+Imports SolbeLia.ObveVik.Profile
+Imports QuaneniaSoftware.Windows.Controls.SyntaxEditor
+Imports QuaneniaSoftware.Windows.Controls.SyntaxEditor.Highlighting
+
+Partial Public Class ParameterRuleDialog
+
+
+    Private _rule As ParameterRuleInfo
+
+    Public ReadOnly Property Result As ParameterRuleInfo
+        Get
+            Return _rule
+        End Get
+    End Property
+
+
+    ''' <summary>
+    ''' Clearing _rule makes Result Nothing after Cancel. Setting DialogResult closes a window shown
+    ''' with ShowDialog.
+    ''' </summary>
+    Private Sub CancelButton_Click(sender As Object, e As RoutedEventArgs) Handles CancelButton.Click
+        _rule = Nothing
+        DialogResult = False
+    End Sub
+
+    Private Sub ParameterRuleWindow_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+
+    End Sub
+
+End Class

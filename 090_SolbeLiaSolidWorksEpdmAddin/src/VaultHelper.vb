@@ -1,0 +1,31 @@
+Imports EPDM.Interop.epdm
+
+Public Class VaultHelper
+    ''' <summary>
+    ''' True when the path starts with any local vault view path. The match is a plain text
+    ''' prefix, compared with the current culture.
+    ''' </summary>
+    Public Shared Function IsVaultProfile(ByVal path As String) As Boolean
+        Dim vault As EdmVault5 = New EdmVault5()
+        ' An empty array is passed in, and GetVaultViews fills it with the views.
+        Dim views() As EdmViewInfo = New EdmViewInfo(-1) {}
+        DirectCast(vault, IEdmVault11).GetVaultViews(views, False)
+        For Each v As EdmViewInfo In views
+            If path.StartsWith(v.mbsPath) Then Return True
+        Next v
+        Return False
+    End Function
+
+    Public Shared Function StripVaultRoot(ByVal path As String) As String
+        Dim vault As EdmVault5 = New EdmVault5()
+        Dim views() As EdmViewInfo = New EdmViewInfo(-1) {}
+        DirectCast(vault, IEdmVault11).GetVaultViews(views, False)
+        For Each v As EdmViewInfo In views
+            ' The first matching view wins. For example, view "C:\Vault" and path
+            ' "C:\Vault\Profiles\a.xml" give "\Profiles\a.xml", which keeps the leading
+            ' separator. A path with no match comes back unchanged.
+            If path.StartsWith(v.mbsPath) Then Return path.Substring(v.mbsPath.Length)
+        Next v
+        Return path
+    End Function
+End Class

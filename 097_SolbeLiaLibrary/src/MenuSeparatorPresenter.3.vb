@@ -1,0 +1,9 @@
+Imports SolbeLia.Interfaces.Application
+
+''' <summary>
+''' MenuSeparatorPresenter Class
+''' </summary>
+Public Class MenuSeparatorPresenter
+    Inherits MenuItemPresenterBase
+
+End Class

@@ -1,0 +1,8 @@
+''' <summary>
+''' Values are fixed at 0 to 2. The default is GroupByDocumentName.
+''' </summary>
+Public Enum PartConfigurationGrouping
+    GroupByDocumentName = 0
+    GroupByConfigurationName = 1
+    GroupByPartNumber = 2
+End Enum

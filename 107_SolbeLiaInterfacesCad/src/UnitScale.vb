@@ -1,0 +1,9 @@
+''' <summary>
+''' Selects which kind of quantity a scale applies to. Mass is the default.
+''' </summary>
+Public Enum UnitScale
+    Mass
+    Linear
+    Area
+    Volume
+End Enum

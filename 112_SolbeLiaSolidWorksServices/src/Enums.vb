@@ -1,0 +1,9 @@
+Public Enum SearchMode
+    DrawingFileNameSameAsModelFileName
+    AllDrawingsFiles
+End Enum
+
+Public Enum ReferenceSearchContext
+    Online
+    Offline
+End Enum
