@@ -13,6 +13,10 @@ End Interface
 
 Public Interface IDataSource
 
+    ReadOnly Property Id() As String
+    ReadOnly Property Name() As String
+    ReadOnly Property Description() As String
+    Function ToXml() As XElement
     Function FillDataset(ByVal fillData As Boolean) As Boolean
     Function FillTable(ByVal table As Global.System.Data.DataTable, ByVal fillData As Boolean) As Boolean
 
@@ -47,5 +51,9 @@ Public Interface IDataTableSource
     ''' interface, so a class serving both must implement each.
     ''' </summary>
     Function FillTable(ByVal table As Global.System.Data.DataTable, ByVal fillData As Boolean) As Boolean
+    ReadOnly Property Id() As String
+    ReadOnly Property Name() As String
+    ReadOnly Property Description() As String
+    Function ToXml() As XElement
 
 End Interface
