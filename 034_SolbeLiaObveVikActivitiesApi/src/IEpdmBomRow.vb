@@ -14,6 +14,7 @@ Public Interface IEpdmBomRow
     Property Quantity As Double
     Property Level As Integer
     ReadOnly Property Variables As IEnumerable(Of IEpdmBomRowVariable)
+    Sub AddVariable(name As String, value As Object)
     ''' <summary>
     ''' As the default property, row("Name") returns the variable with that name.
     ''' </summary>

@@ -14,6 +14,7 @@ Public Interface IEpdmFile
     ReadOnly Property IsLatestVersion As Boolean
     ReadOnly Property LocalVersion As Integer
     ReadOnly Property LatestVersion As Integer
+    ReadOnly Property Version As Integer
     ReadOnly Property LocalRevision As String
     ReadOnly Property CurrentState As IEpdmState
 

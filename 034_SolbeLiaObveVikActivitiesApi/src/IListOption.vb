@@ -4,9 +4,8 @@ Imports System.Collections.Generic
 ''' Its Value is typed ListOptionItem through IValueOption(Of ListOptionItem).
 ''' </summary>
 Public Interface IListOption
-    Inherits IValueOption(Of ListOptionItem)
+    Inherits IValueOption(Of ListOptionItem), ICustomListOption
 
-    Property TextValue As String
     Property Items As List(Of ListOptionItem)
 
 End Interface

@@ -13,5 +13,6 @@ Public Interface IPDMWDocument
     Function TakeOwnership() As Boolean
     Function ReleaseOwnership() As Boolean
     Function ChangeOwnership(user As String) As Boolean
+    Sub AddProperty(name As String, value As String)
 
 End Interface

@@ -5,5 +5,6 @@ Public Interface IPDMWVaultConnection
     ''' </summary>
     Sub Login(user As String, password As String, vault As String, port As Integer, dataPort As Integer)
     Sub Logout()
+    Function Search(options As PDMWSearchOptions) As IEnumerable(Of PDMWSearchResult)
 
 End Interface

@@ -11,5 +11,6 @@ Public Interface IVariable
     ReadOnly Property IsReadOnly As Boolean
     ReadOnly Property IsEmpty As Boolean
     ReadOnly Property Exists As Boolean
+    ReadOnly Property IsChangedByUser As Boolean
 
 End Interface

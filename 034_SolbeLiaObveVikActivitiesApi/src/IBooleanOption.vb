@@ -1,0 +1,3 @@
+Public Interface IBooleanOption
+    Inherits IValueOption(Of Boolean)
+End Interface

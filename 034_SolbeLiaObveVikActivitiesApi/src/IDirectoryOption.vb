@@ -1,0 +1,3 @@
+Public Interface IDirectoryOption
+    Inherits IValueOption(Of IO.DirectoryInfo)
+End Interface

@@ -1,0 +1,6 @@
+''' <summary>
+''' A variable defined in an EPDM vault.
+''' </summary>
+Public Interface IEpdmVariable
+    ReadOnly Property Name As String
+End Interface

@@ -1,0 +1,3 @@
+Public Interface IFileOption
+    Inherits IValueOption(Of IO.FileInfo)
+End Interface

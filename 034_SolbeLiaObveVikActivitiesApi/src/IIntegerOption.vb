@@ -1,0 +1,3 @@
+Public Interface IIntegerOption
+    Inherits IValueOption(Of Integer)
+End Interface

@@ -1,0 +1,3 @@
+Public Interface IStringOption
+    Inherits IValueOption(Of String)
+End Interface
