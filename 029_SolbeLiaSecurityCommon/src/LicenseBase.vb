@@ -87,13 +87,14 @@ Public MustInherit Class LicenseBase
     End Property
 
     ''' <summary>
-    ''' Only Not_Initialized and None count as invalid, so any other license type, including one
-    ''' added later, makes the license valid.
+    ''' Not_Initialized, None and Invalid count as invalid; Invalid is what a failed check-out or
+    ''' heartbeat sets, a missing, invalid or expired license. Any other license type, including
+    ''' one added later, makes the license valid.
     ''' </summary>
     Public ReadOnly Property IsValid As Boolean Implements ILicense.IsValid
         Get
             Select Case LicenseType
-                Case LicenseType.Not_Initialized, LicenseType.None
+                Case LicenseType.Not_Initialized, LicenseType.None, LicenseType.Invalid
                     Return False
                 Case Else
                     Return True

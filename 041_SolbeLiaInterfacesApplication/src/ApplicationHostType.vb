@@ -22,4 +22,29 @@ Public Enum ApplicationHostType
     ''' Application runs as a Windows service.
     ''' </summary>
     Service
+
+    ''' <summary>
+    ''' Application runs as a standalone trial version.
+    ''' </summary>
+    TrialVersion
+
+    ''' <summary>
+    ''' Application runs inside AutoCAD.
+    ''' </summary>
+    AutoCAD
+
+    ''' <summary>
+    ''' Application runs inside a GarneRia host.
+    ''' </summary>
+    GarneRia
+
+    ''' <summary>
+    ''' Application runs in a debug runner.
+    ''' </summary>
+    DebugRunner
+
+    ''' <summary>
+    ''' Application runs as a plug-in of a CAD program.
+    ''' </summary>
+    Plugin
 End Enum

@@ -29,6 +29,16 @@ Public Interface IApplicationMode
     Sub Activate(parameters As Object())
 
     ''' <summary>
+    ''' Gets the parameters the mode was activated with.
+    ''' </summary>
+    ReadOnly Property Args As Object()
+
+    ''' <summary>
+    ''' Gets a value that indicates whether the mode has been disposed.
+    ''' </summary>
+    ReadOnly Property IsDisposed As Boolean
+
+    ''' <summary>
     ''' Called to initiate the mode's termination process.
     ''' </summary>
     ''' <param name="callback">

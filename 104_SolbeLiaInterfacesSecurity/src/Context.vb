@@ -184,6 +184,7 @@ Public Class LicenseTypeInfo
     Public Property ActivateForDays As Integer
 End Class
 
+#If LEGACY_ACTIVATION_SERVER_INFO Then
 Public Class ActivationServerInfo
 
     <Clonable()>
@@ -220,3 +221,4 @@ Public Class ActivationServerInfo
     Public Property Password As String = "<password>"
 
 End Class
+#End If

@@ -317,4 +317,24 @@ Public Enum LicenseType
     ''' </summary>
     Roaming = 4
 
+    ''' <summary>
+    ''' A license read from a local license file, without a license server.
+    ''' </summary>
+    Local = 5
+
+    ''' <summary>
+    ''' A license checked out from a license server on the network.
+    ''' </summary>
+    Network = 6
+
+    ''' <summary>
+    ''' A roamed license that can be returned to the license server.
+    ''' </summary>
+    Provider = 7
+
+    ''' <summary>
+    ''' No check-out has been attempted yet.
+    ''' </summary>
+    Not_Initialized = -1
+
 End Enum
