@@ -24,6 +24,14 @@ Public Class UndoRedoManager
         AddHandlers()
     End Sub
 
+    ''' <summary>
+    ''' Records the edits under <paramref name="rootElement"/>, for example a document's root.
+    ''' </summary>
+    Sub New(rootElement As XElement)
+        _rootElement = rootElement
+        AddHandlers()
+    End Sub
+
     Public ReadOnly Property RootElement As XElement
         Get
             Return _rootElement
