@@ -24,6 +24,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon
 	using QuaneniaSoftware.Windows.Media;
 	using ThemeManager = QuaneniaSoftware.Windows.Themes.ThemeManager;
 	using ResizeDirection = global::RibbonWindowInterop.ResizeDirection;
+	using StackPanel = System.Windows.Controls.StackPanel;
 	#endregion
 
 	#region RibbonWindow

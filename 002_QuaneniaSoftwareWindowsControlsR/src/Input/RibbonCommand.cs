@@ -9,7 +9,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.Input {
 	/// <summary>
 	/// Represents a command that supports various ribbon-specific UI properties.
 	/// </summary>
-	public class RibbonCommand : RoutedCommand, IRibbonCommandUIProvider {
+	public partial class RibbonCommand : RoutedCommand, IRibbonCommandUIProvider {
 		
 		private ImageSource _imageSourceLarge;
 		private ImageSource _imageSourceSmall;

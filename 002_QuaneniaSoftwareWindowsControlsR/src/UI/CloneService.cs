@@ -12,7 +12,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.UI {
 	/// <summary>
 	/// Offers services related to the deep cloning of dependency objects.
 	/// </summary>
-	public static class CloneService {
+	public static partial class CloneService {
 
 		private static Dictionary<WeakReference, List<WeakReference>> cloneItemMapping = new Dictionary<WeakReference, List<WeakReference>>();
 

@@ -12,7 +12,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.UI {
 	/// <summary>
 	/// A static service that manages showing the mini toolbar when needed.
 	/// </summary>
-	public class MiniToolBarService {
+	public partial class MiniToolBarService {
 
 		// Fields
 		private const double mouseLocationOffset = 44; // 44

@@ -8,7 +8,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.UI {
 	/// <summary>
 	/// Provides information about various elements and their measurements in a <see cref="Ribbon" />.
 	/// </summary>
-	public static class RibbonMeasurements {
+	public static partial class RibbonMeasurements {
 		#region Constants
 
 		/// <summary>

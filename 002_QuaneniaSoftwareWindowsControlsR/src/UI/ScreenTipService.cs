@@ -17,7 +17,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.UI
 	/// <summary>
 	/// Provides the attached properties and the service that display screen tips for ribbon elements.
 	/// </summary>
-	public class ScreenTipService
+	public partial class ScreenTipService
 	{
 		//============================================================
 		// Service-Wide Static Members

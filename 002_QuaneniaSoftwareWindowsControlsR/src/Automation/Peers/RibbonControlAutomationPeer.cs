@@ -18,7 +18,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.Automation.Peers {
 	/// Users of the Microsoft UI Automation mechanism who do not own the control should generally use the <see cref="AutomationPeer"/> properties and methods rather than working directly with the individual UI Automation patterns or properties. 
 	/// Control authors can implement <see cref="AutomationPeer"/> methods as needed to support consumption by automation mechanisms, and to ensure that this control works properly with UI Automation.
 	/// </remarks>
-	public class RibbonControlAutomationPeer : FrameworkElementAutomationPeer, IExpandCollapseProvider, IInvokeProvider, IToggleProvider {
+	public partial class RibbonControlAutomationPeer : FrameworkElementAutomationPeer, IExpandCollapseProvider, IInvokeProvider, IToggleProvider {
 
 		/// <summary>
 		/// Fixed at construction; subclasses pass their own type, while the public constructor

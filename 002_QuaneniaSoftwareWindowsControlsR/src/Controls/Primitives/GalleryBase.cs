@@ -13,7 +13,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.Controls.Primitives {
 	/// <summary>
 	/// Represents an item gallery.
 	/// </summary>
-	public abstract class GalleryBase : ItemsControlBase {
+	public abstract partial class GalleryBase : ItemsControlBase {
 		private object _commandParameter;
 
 		/// <summary>

@@ -2,7 +2,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.Controls.Primitives {
 	/// <summary>
 	/// Represents a horizontal selector that scrolls when content doesn't fit.
 	/// </summary>
-	public class ScrollableHorizontalSelector : System.Windows.Controls.Primitives.Selector {
+	public partial class ScrollableHorizontalSelector : System.Windows.Controls.Primitives.Selector {
 		
 		// Fields
 		private static readonly System.Windows.DependencyPropertyKey CanScrollLeftPropertyKey = System.Windows.DependencyProperty.RegisterReadOnly("CanScrollLeft", typeof(bool), typeof(ScrollableHorizontalSelector), new System.Windows.FrameworkPropertyMetadata(false));
