@@ -12,7 +12,7 @@ Imports System.Text
 ''' </summary>
 <RunInstaller(True)>
 Public Class RegAsmCodeBaseInstaller
-    Inherits Installer
+    Inherits System.Configuration.Install.Installer
 
     ''' <summary>
     ''' The assembly's full name serves as the event log source for every entry this installer

@@ -5,4 +5,6 @@ Public Enum ConnectionState
     Disconnected = 0
     ConnectedToRunningInstance = 1
     ConnectedToNewInstance = 2
+    ConnectedToObject = ConnectedToRunningInstance
+    ConnectedViaProcess = ConnectedToNewInstance
 End Enum

@@ -30,6 +30,26 @@ Public Class DataAdapterException
 End Class
 
 <Serializable>
+Public Class ConnectionFailedException
+    Inherits DataAdapterException
+
+    Public Sub New(message As String)
+        MyBase.New(message)
+    End Sub
+
+    Public Sub New(message As String, inner As Exception)
+        MyBase.New(message, inner)
+    End Sub
+
+
+    Protected Sub New(
+        info As SerializationInfo,
+        context As StreamingContext)
+        MyBase.New(info, context)
+    End Sub
+End Class
+
+<Serializable>
 Public Class ConnectionLostException
     Inherits DataAdapterException
 

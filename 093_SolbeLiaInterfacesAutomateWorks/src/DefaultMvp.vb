@@ -23,6 +23,7 @@ Public Interface IWorkbookPresenter
     Inherits Application.ICompositePresenter
 
     ReadOnly Property Workbook As IWorkbook
+    ReadOnly Property DataAdapter As IDataAdapter
     Property FileName As String
     Sub Run(commandListName As String)
 
@@ -62,6 +63,8 @@ Public Enum Severity
     [Error]
     Warning
     Information
+    SeriousWarning
+    Serious = SeriousWarning
 End Enum
 
 ''' <summary>
@@ -79,6 +82,7 @@ Public Interface IMessageService
     Inherits Application.IPresenter
 
     ReadOnly Property HasMessages As Boolean
+    Property IsExpanded As Boolean
     ReadOnly Property Messages As MessagePresenterCollection
     ReadOnly Property ClearCommand As Application.ICommandPresenter
     Property SelectedMessage As IMessagePresenter

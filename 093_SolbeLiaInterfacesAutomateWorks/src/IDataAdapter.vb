@@ -2,9 +2,7 @@
 ''' The adapter is IDisposable, so its owner must dispose it to release the connection.
 ''' </summary>
 Public Interface IDataAdapter
-    Inherits IDisposable
-
-    ReadOnly Property ProcessId As Integer
+    Inherits IDisposable, IAdapter
 
     ''' <summary>
     ''' By default it attaches without starting a process, with retries set to 10. Optional
@@ -13,9 +11,14 @@ Public Interface IDataAdapter
     ''' </summary>
     Sub StartUp(Optional startProcess As Boolean = False, Optional retries As Integer = 10)
 
-    ReadOnly Property ConnectionState As ConnectionState
+    Function TryConnect() As Boolean
+    Sub Connect()
     Sub ShutDown()
     Property IsVisible As Boolean
+    Property EnableCalculation As Boolean
+    Sub LoadAddIn(path As Object)
+    Sub RunMacro(methodName As String)
+    Sub RunMacro(methodName As String, argument As Object)
 
     Function GetWorkbook(fileName As String) As IWorkbook
     Function GetActiveWorkbook() As IWorkbook

@@ -18,6 +18,9 @@ Public Interface IWorkbook
     Sub SaveAs(fileName As String)
 
     Sub Close()
+    Property ScreenUpdating As Boolean
+    Function NamedRanges() As IEnumerable(Of NamedRange)
+    Sub WriteRows(worksheetName As String, startRow As Integer, startColumn As Integer, rows As List(Of Object()))
 
     ''' <summary>
     ''' An address string, optionally transposed, gives a general range. A sheet name with a row

@@ -7,6 +7,7 @@ Public Interface IListRange
     ''' Values here can only be enumerated, not assigned, unlike IMultiCellRange.Value.
     ''' </summary>
     ReadOnly Property Value As System.Collections.IEnumerable
+    ReadOnly Property Transpose As Boolean
 
 End Interface
 
