@@ -1,0 +1,6 @@
+Public Partial Class ItemIcon
+
+    Sub New()
+        Me.InitializeComponent()
+    End Sub
+End Class

@@ -1,0 +1,6 @@
+Public Partial Class Wizard
+
+    Sub New()
+        Me.InitializeComponent()
+    End Sub
+End Class

@@ -1,0 +1,8 @@
+Partial Public Class PropertiesModeIcon
+    Public Sub New()
+        'This call is required by the designer.
+        Me.InitializeComponent()
+
+    End Sub
+
+End Class

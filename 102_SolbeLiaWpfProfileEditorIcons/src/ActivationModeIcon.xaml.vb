@@ -1,0 +1,15 @@
+Imports System.Windows.Controls
+
+Partial Public Class ActivationModeIcon
+    Inherits UserControl
+
+    Public Sub New()
+
+        ' This call is required by the designer.
+        InitializeComponent()
+
+        ' Add any initialization after the InitializeComponent() call.
+
+    End Sub
+
+End Class
