@@ -110,7 +110,9 @@ Public Class UsageRecorder
     Private Shared Function GetOrganization() As String
         Dim domainName = Environment.MachineName
         Dim name = WindowsIdentity.GetCurrent().Name
-        name = name.Substring(0, name.IndexOf("\"))
+        ' A name without a domain part counts as a local account.
+        Dim separator = name.IndexOf("\")
+        name = If(separator < 0, domainName, name.Substring(0, separator))
         If name = domainName Then
             name = "Unknown"
         End If
@@ -252,7 +254,7 @@ Public Class UsageRecorder
                 _stream.Seek(0, SeekOrigin.Begin)
                 ' The file name is the session Guid, which is new on every BeginSession. CreateNew
                 ' throws if that file already exists.
-                Using logFile = New FileStream($"{LogPath}\{_sessionId}.log.xml", FileMode.CreateNew)
+                Using logFile = New FileStream(IO.Path.Combine(LogPath, $"{_sessionId}.log.xml"), FileMode.CreateNew)
                     Using sw = New StreamWriter(logFile)
                         Using sr = New StreamReader(_stream)
                             Do

@@ -9,7 +9,7 @@ Public Class ApplicationCommand
     Inherits SimpleCommand
     Private _target As UIElement
     Private _command As RoutedUICommand
-    Public Sub New(serviceContainer As IServiceContainer, target As UIElement, command As RoutedUICommand)
+    Public Sub New(serviceContainer As Interfaces.Application.IServiceContainer, target As UIElement, command As RoutedUICommand)
         MyBase.New(serviceContainer, Nothing)
         _target = target
         _command = command

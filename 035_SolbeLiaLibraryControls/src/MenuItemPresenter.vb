@@ -17,7 +17,7 @@ Public Class MenuItemPresenter
         _name = name
     End Sub
 
-    Public Property Command As ICommand
+    Public Property Command As System.Windows.Input.ICommand
 
     Public Property Children As List(Of MenuItemPresenter)
 End Class

@@ -40,7 +40,7 @@ Public Class ResourceManager
     ''' A second registration of the same assembly is ignored even with a different resource path,
     ''' so the first base name stays in effect.
     ''' </summary>
-    Public Sub RegisterAssembly(ByVal assembly As Assembly, ByVal resourcePath As String)
+    Public Sub RegisterAssembly(ByVal assembly As Assembly, ByVal resourcePath As String) Implements SolbeLia.Interfaces.Application.IResourceManager.RegisterAssembly
         ''                                                                      Don't register an assembly twice
         If _resourceManagers.ContainsKey(assembly) Then Exit Sub
 
@@ -71,7 +71,7 @@ Public Class ResourceManager
         End Set
     End Property
 
-    Public Sub RegisterCallingAssembly(ByVal resourcePath As String)
+    Public Sub RegisterCallingAssembly(ByVal resourcePath As String) Implements SolbeLia.Interfaces.Application.IResourceManager.RegisterCallingAssembly
         ' GetCallingAssembly names the assembly of the method that called this one, so a helper in
         ' another assembly registers its own assembly, not its caller's.
         Dim callingAssembly As Assembly = Assembly.GetCallingAssembly()

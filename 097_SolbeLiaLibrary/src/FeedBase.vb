@@ -64,7 +64,7 @@ Public Class FeedBase
     End Property
 
     'methods 
-    Public Overridable Function ToXml() As XElement
+    Public Overridable Function ToXml() As XElement Implements Interfaces.Application.IFeed.ToXml
 
         ' Named after the runtime type, so each subclass gets its own element name, for
         ' example TaskListWorkerFeed.

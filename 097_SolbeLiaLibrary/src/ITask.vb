@@ -27,7 +27,7 @@ Public MustInherit Class Task
     End Sub
 
     ' methods
-    Public Overridable Function ToXml() As Xml.Linq.XElement Implements Interfaces.Application.ISerializableToXml.ToXml
+    Public Overridable Function ToXml() As Xml.Linq.XElement Implements Interfaces.Application.ITask.ToXml
         ' Only an empty element named after the concrete type; subclasses override this to add
         ' their state.
         Return New Xml.Linq.XElement(Me.GetType().Name)
@@ -36,7 +36,7 @@ Public MustInherit Class Task
     ''' <summary>
     ''' Sets the requested flag for cancellation.
     ''' </summary>
-    Public Sub Cancel() Implements Interfaces.Application.ICancelable.Cancel
+    Public Sub Cancel() Implements Interfaces.Application.ICancellable.Cancel
 
         ' Cancellation is cooperative: only the flag is set, and Execute must check IsCanceled
         ' itself. The flag is never cleared in this class.
@@ -44,13 +44,13 @@ Public MustInherit Class Task
 
     End Sub
 
-    Public ReadOnly Property IsCanceled As Boolean Implements Interfaces.Application.ICancelable.IsCanceled
+    Public ReadOnly Property IsCanceled As Boolean Implements Interfaces.Application.ICancellable.IsCanceled
         Get
             Return Me._isCanceled
         End Get
     End Property
 
-    Public ReadOnly Property IsWorking As Boolean Implements Interfaces.Application.IWorking.IsWorking
+    Public ReadOnly Property IsWorking As Boolean Implements Interfaces.Application.ICancellable.IsWorking
         Get
             Return Me._isWorking
         End Get

@@ -27,7 +27,7 @@ Public Class TaskListWorker
     End Property
 
     ' methods
-    <ComponentModel.Description("By default runs the tasks in the task list sequentially.")>
+    <System.ComponentModel.Description("By default runs the tasks in the task list sequentially.")>
     Protected Overrides Sub DoWork()
 
         ' A copy is iterated, so changes to Tasks during a run affect only later runs.

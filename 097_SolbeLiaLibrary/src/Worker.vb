@@ -77,7 +77,7 @@ Public MustInherit Class Worker(Of T)
     End Sub
     Protected MustOverride Sub DoWork()
 
-    Public Overridable Function ToXml() As XElement Implements IXmlExport.ToXml
+    Public Overridable Function ToXml() As XElement Implements IWorker(Of T).ToXml
         ' The Name attribute is left out when the name is empty.
         Dim xmlElement As New XElement(Me.GetType.Name)
         If Not String.IsNullOrEmpty(_name) Then

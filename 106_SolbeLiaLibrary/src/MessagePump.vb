@@ -59,7 +59,7 @@ Public Class MessagePump
 
     Private Function StartMessagePump() As Thread
         ' Create Thread that will be used for message pump processing
-        Dim t As New Threading.Thread(AddressOf InvokeDispatcher)
+        Dim t As New System.Threading.Thread(AddressOf InvokeDispatcher)
         ' Background, so the pump does not keep the process alive.
         t.IsBackground = True
         ' Shows in trace lines via NameOrId; an empty name falls back to the thread id.
