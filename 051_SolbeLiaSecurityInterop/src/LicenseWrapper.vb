@@ -251,4 +251,76 @@ Public Class LicenseWrapper
 #End Region
 
 
+#Region " License state and operations "
+
+    ''' <summary>
+    ''' The host id of this machine as the license manager reports it. Without a manager, after a
+    ''' failed Initialize, a manager is opened on the registry settings just to read it.
+    ''' </summary>
+    Public ReadOnly Property HostId As String
+        Get
+            If _licenseManager IsNot Nothing Then Return _licenseManager.HostId
+            Using manager As New SolbeLia.Security.RepriseImplementation.LicenseManager()
+                manager.Initialize(_licenseDirectoryName, _activationServerUri)
+                Return manager.HostId
+            End Using
+        End Get
+    End Property
+
+    Public ReadOnly Property IsRoaming As Boolean
+        Get
+            Return _license IsNot Nothing AndAlso _license.LicenseType = LicenseType.Roaming
+        End Get
+    End Property
+
+    Public ReadOnly Property ExpirationDate As Date?
+        Get
+            If _license Is Nothing Then Return Nothing
+            Return _license.ExpirationDate
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The license type by the names the activation providers use: a local license file is
+    ''' NodeLocked, a license from a license server is Floating. Invalid when there is no license.
+    ''' </summary>
+    Public ReadOnly Property LicenseTypeString As String
+        Get
+            If _license Is Nothing Then Return LicenseType.Invalid.ToString()
+            Select Case _license.LicenseType
+                Case LicenseType.Local
+                    Return LicenseType.NodeLocked.ToString()
+                Case LicenseType.Network
+                    Return LicenseType.Floating.ToString()
+                Case Else
+                    Return _license.LicenseType.ToString()
+            End Select
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Starts again from the registry settings, so changed settings and license files are read.
+    ''' </summary>
+    Public Sub UpdateLicense()
+        Terminate()
+        Initialize(_productName)
+    End Sub
+
+    Public Sub Release()
+        If _license Is Nothing Then Throw New ReleaseFailedException(_message)
+        _license.Release()
+    End Sub
+
+    Public Sub Roam(days As Integer)
+        If _license Is Nothing Then Throw New RoamingFailedException(_message)
+        _license.Roam(days)
+    End Sub
+
+    Public Sub ReturnRoaming()
+        If _license Is Nothing Then Throw New RoamingFailedException(_message)
+        _license.ReturnRoaming(False)
+    End Sub
+
+#End Region
+
 End Class

@@ -307,7 +307,7 @@ Public Class License
     ' <LicenseDirectoryName>\<ProductName>.lic.
     If rc >= 0 Then
 
-      Using licFileStream As New FileStream(LicenseManager.LicenseDirectoryName & "\" & ProductName & ".lic", FileMode.OpenOrCreate)
+      Using licFileStream As New FileStream(LicenseManager.LicenseDirectoryName & "\" & ProductName & ".lic", FileMode.Create)
         Using writer As New StreamWriter(licFileStream)
           Dim str As String = (New System.Text.ASCIIEncoding).GetString(alf)
           writer.Write(str)
@@ -345,7 +345,7 @@ Public Class License
     End Try
 
     If rc >= 0 Then
-      Using licFileStream As New FileStream(LicenseManager.LicenseDirectoryName & "\" & ProductName & ".lic", FileMode.OpenOrCreate)
+      Using licFileStream As New FileStream(LicenseManager.LicenseDirectoryName & "\" & ProductName & ".lic", FileMode.Create)
         Using writer As New StreamWriter(licFileStream)
           Dim str As String = (New System.Text.ASCIIEncoding).GetString(alf)
           writer.Write(str)

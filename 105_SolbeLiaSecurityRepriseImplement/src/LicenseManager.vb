@@ -66,7 +66,7 @@ Public Class LicenseManager
                         Dim count = RLM.rlm_product_count(products)
                         Dim used = RLM.rlm_product_current_inuse(products)
                         resultList.Add(
-                        New ProductInfo(productName, count, used,  New Version(versionString), expirationDate)
+                        New SolbeLia.Security.Common.ProductInfo(productName, count, used,  New Version(versionString), expirationDate)
                             )
                     End If
 

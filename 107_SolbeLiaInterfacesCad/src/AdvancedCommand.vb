@@ -93,7 +93,7 @@ End Class
 ''' <summary>
 ''' Represents an operation that performs a task in a Job.
 ''' </summary>
-Public MustInherit Class Command
+Partial Public MustInherit Class Command
     Implements INotifyPropertyChanged
 
 #Region "Constructor"
@@ -775,7 +775,7 @@ Public MustInherit Class Command
         End If
 
         'Return all arguments ordered by name so result is always predictable 
-        Dim argumentString As New StringBuilder()
+        Dim argumentString As New System.Text.StringBuilder()
         ' Sorted by argument name with the default string comparer. Arguments Timeout=500 and
         ' Name=x give "Name=x;Timeout=500". With no arguments the result is an empty string.
         Dim enumerator As IEnumerator(Of KeyValuePair(Of PropertyInfo, KeyValuePair(Of String, String))) = (From kvp As KeyValuePair(Of PropertyInfo, KeyValuePair(Of String, String)) In argumentValues Order By kvp.Value.Key).GetEnumerator()

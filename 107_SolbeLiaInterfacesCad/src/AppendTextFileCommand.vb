@@ -3,6 +3,7 @@ Imports System.Runtime.Serialization
 ''' <summary>
 ''' Base for Write and WriteLine. Both take Text and a handle that is marked Reference by name.
 ''' </summary>
+<System.Runtime.Serialization.DataContract()>
 Public MustInherit Class AppendTextFileCommand
     Inherits TextFileCommand
 

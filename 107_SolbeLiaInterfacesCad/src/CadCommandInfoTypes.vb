@@ -601,6 +601,7 @@ Public Class EpdmLoginWindowsCommandInfo
 
 End Class
 
+<System.Runtime.Serialization.DataContract()>
 Public MustInherit Class EpdmPathCommandInfo
     Inherits EpdmCommandInfo
     Protected Sub New()
@@ -621,6 +622,7 @@ Public MustInherit Class EpdmPathCommandInfo
 End Class
 
 
+<System.Runtime.Serialization.DataContract()>
 Public MustInherit Class EpdmFileCommandInfo
     Inherits EpdmPathCommandInfo
     Protected Sub New()
@@ -630,6 +632,7 @@ Public MustInherit Class EpdmFileCommandInfo
 End Class
 
 
+<System.Runtime.Serialization.DataContract()>
 Public MustInherit Class EpdmFolderCommandInfo
     Inherits EpdmPathCommandInfo
     Protected Sub New()

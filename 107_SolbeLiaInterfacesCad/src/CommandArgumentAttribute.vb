@@ -25,6 +25,10 @@ Public Class CommandArgumentAttribute : Inherits Attribute
         _argumentName = String.Empty
     End Sub
 
+    Public Sub New(ByVal argumentName As String)
+        _argumentName = argumentName
+    End Sub
+
     Public Sub New(ByVal omitDefaultValue As Boolean)
         _omitDefaultValue = omitDefaultValue
     End Sub

@@ -142,4 +142,6 @@ Public Enum CommandType As Integer
     ObveVikExportTable = 131
     ObveVikCustomAction = 132
     ObveVikRunWorkflow = 133
+    PdmLoginEx = 134
+    ResolveAllLightweight = 135
 End Enum

@@ -4,7 +4,7 @@
 ''' </summary>
 <CommandType(CommandType.Comment)>
 <SelectionType(SelectionType.Unknown)>
-Public Class CommentCommand
+Partial Public Class CommentCommand
     Inherits JobExecutionCommand
 
 #Region "Properties"

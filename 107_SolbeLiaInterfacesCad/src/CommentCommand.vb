@@ -2,7 +2,7 @@ Imports System.Runtime.Serialization
 
 <DataContract>
 <CommandType(CommandType.Comment)>
-Public Class CommentCommand : Inherits Command
+Partial Public Class CommentCommand : Inherits JobExecutionCommand
     Private _message As String
     Private _comment As String
 

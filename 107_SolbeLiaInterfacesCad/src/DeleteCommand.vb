@@ -4,6 +4,7 @@ Imports System.ComponentModel
 ''' Base for all delete commands. A deletion carries no value, so Value is always an empty string
 ''' and the target comes only from the selection name.
 ''' </summary>
+<System.Runtime.Serialization.DataContract()>
 Public MustInherit Class DeleteCommand
     Inherits SelectionCommand
 

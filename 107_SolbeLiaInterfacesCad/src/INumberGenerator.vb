@@ -8,4 +8,6 @@ Public Interface INumberGenerator
     Function GetNextNumber() As String
 
     ReadOnly Property CurrentValue() As String
+
+    Function GetNumbers(ByVal count As Integer) As IEnumerable(Of String)
 End Interface

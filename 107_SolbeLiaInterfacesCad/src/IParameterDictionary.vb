@@ -1,7 +1,7 @@
 Imports System.ComponentModel
 
 Public Interface IParameterDictionary
-    Inherits IDisposable, INotifyPropertyChanged
+    Inherits IDisposable, INotifyPropertyChanged, IDisposableObject
 
     ReadOnly Property Document As IDocument
     ReadOnly Property IsDisposed As Boolean

@@ -3,7 +3,7 @@
 ''' IParameter.
 ''' </summary>
 Public Interface IParameterInfo
-    Inherits IDisposable
+    Inherits IDisposable, IDisposableObject
 
     ReadOnly Property IsDisposed As Boolean
     ReadOnly Property Name As String

@@ -62,6 +62,7 @@ End Class
 ''' <summary>
 ''' Represents the object which defines the pdm file commands interface.
 ''' </summary>
+<System.Runtime.Serialization.DataContract()>
 Public MustInherit Class PdmFileCommand
     Inherits DocumentPrefixCommand
     Implements IPdmCommand, IPdmPathCommand
@@ -125,6 +126,7 @@ End Class
 ''' <summary>
 ''' Represents the object which defines the pdm folder commands interface.
 ''' </summary>
+<System.Runtime.Serialization.DataContract()>
 Public MustInherit Class PdmFolderCommand
     Inherits PdmCommand
     Implements IPdmPathCommand

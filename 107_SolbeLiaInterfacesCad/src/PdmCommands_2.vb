@@ -73,6 +73,7 @@ End Class
 ''' Booleans, and no combination of them is checked here. Revision is a string while Version is
 ''' an integer, so an unset Version deserializes as 0.
 ''' </summary>
+<System.Runtime.Serialization.DataContract()>
 Public MustInherit Class PdmGetFileCopyCommand
     Inherits PdmFileCommand
 

@@ -103,7 +103,7 @@ End Class
 ''' <summary>
 ''' Dimension related command.
 ''' </summary>
-
+<DataContract()>
 Public MustInherit Class DimensionCommandBase
 
     Inherits DocumentPrefixCommand

@@ -28,5 +28,11 @@ Public Enum SelectionType
 
     DrawingSheet = 1024
 
+    Configuration = 2048
+
+    CustomProperty = 4096
+
+    AssemblyDocument = 8192
+
     Whatever = -1
 End Enum

@@ -11,6 +11,10 @@ Public Class SelectionTypeAttribute : Inherits Attribute
         _selectionType = selectionType
     End Sub
 
+    Public Sub New(ByVal selectionType As SelectionType, ByVal version As Integer)
+        Me.New(selectionType)
+    End Sub
+
     Public ReadOnly Property SelectionType As SelectionType
         Get
             Return _selectionType

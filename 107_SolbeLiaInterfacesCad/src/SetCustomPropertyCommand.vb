@@ -87,12 +87,30 @@ Public Class SetCustomPropertyCommand
             Return MyBase.SelectionName
         End Get
         Set(value As String)
+            ' A deserialized command already holds the selection part; its property name
+            ' follows as its own data member.
+            If _deserializing Then
+                MyBase.SelectionName = value
+                Return
+            End If
             ' The property name is taken from the raw value before the base stores only the
             ' selection part.
             _propertyName = ExtractPropertyName(value)
             MyBase.SelectionName = ExtractActualSelection(value)
         End Set
     End Property
+
+    Private _deserializing As Boolean
+
+    <System.Runtime.Serialization.OnDeserializing()>
+    Private Sub OnDeserializing(context As System.Runtime.Serialization.StreamingContext)
+        _deserializing = True
+    End Sub
+
+    <System.Runtime.Serialization.OnDeserialized()>
+    Private Sub OnDeserialized(context As System.Runtime.Serialization.StreamingContext)
+        _deserializing = False
+    End Sub
 
     Private _propertyName As String
     <CommandArgument()> <System.Runtime.Serialization.DataMember()>

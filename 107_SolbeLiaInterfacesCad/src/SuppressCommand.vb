@@ -4,6 +4,7 @@ Imports System.ComponentModel
 ''' Base for suppress commands. The one flag is both the argument and the reported Value, so the two
 ''' always agree.
 ''' </summary>
+<System.Runtime.Serialization.DataContract()>
 Public MustInherit Class SuppressCommand
     Inherits SelectionCommand
 

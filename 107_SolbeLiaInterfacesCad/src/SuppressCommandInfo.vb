@@ -1,6 +1,7 @@
 Imports System.ComponentModel
 Imports System.Runtime.Serialization
 
+<System.Runtime.Serialization.DataContract()>
 Public MustInherit Class SuppressCommandInfo
   Inherits SelectionCommandInfo
 

@@ -4,6 +4,7 @@ Imports System.Runtime.Serialization
 ''' Handle names the file handle. ObjectName returns that name, so the handle appears as the
 ''' command's object.
 ''' </summary>
+<System.Runtime.Serialization.DataContract()>
 Public MustInherit Class TextFileCommand
     Inherits Command
 

@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Runtime.Serialization
 
+<System.Runtime.Serialization.DataContract()>
 Public MustInherit Class TextFilePathCommand
     Inherits TextFileCommand
 

@@ -1,0 +1,2 @@
+Public Class ContextIdleEventArgs : Inherits EventArgs
+End Class

@@ -1,0 +1,5 @@
+Public Interface IActiveDocumentChangedFeed
+    Inherits IDocumentContextFeed
+
+    ReadOnly Property DocumentType As DocumentType
+End Interface

@@ -1,0 +1,3 @@
+Public Interface IContextIdleFeed
+    Inherits IDocumentContextFeed
+End Interface

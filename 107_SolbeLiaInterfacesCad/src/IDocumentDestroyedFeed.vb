@@ -1,0 +1,3 @@
+Public Interface IDocumentDestroyedFeed
+    Inherits IDocumentContextFeed
+End Interface

@@ -1,0 +1,3 @@
+Public Interface IDocumentLoadedFeed
+    Inherits IDocumentContextFeed
+End Interface

@@ -1,0 +1,3 @@
+Public Interface IDocumentLoadingFeed
+    Inherits IDocumentContextFeed
+End Interface

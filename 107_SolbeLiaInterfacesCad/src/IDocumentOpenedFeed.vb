@@ -1,0 +1,3 @@
+Public Interface IDocumentOpenedFeed
+    Inherits IDocumentContextFeed
+End Interface

@@ -1,0 +1,3 @@
+Public Interface IDocumentWatcher
+    Event Invalidated As EventHandler(Of EventArgs)
+End Interface

@@ -1,0 +1,3 @@
+Public Interface INoActiveDocumentFeed
+    Inherits IDocumentContextFeed
+End Interface

@@ -1,0 +1,7 @@
+Public Class OpeningDocumentFailedException
+    Inherits Exception
+
+    Public Sub New(ByVal message As String)
+        MyBase.New(message)
+    End Sub
+End Class

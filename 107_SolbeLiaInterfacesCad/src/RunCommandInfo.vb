@@ -1,0 +1,10 @@
+Imports System.Runtime.Serialization
+
+<DataContract()>
+Public MustInherit Class RunCommandInfo
+    Inherits CommandInfo
+
+    Protected Sub New()
+    End Sub
+
+End Class

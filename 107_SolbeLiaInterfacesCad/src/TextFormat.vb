@@ -1,0 +1,5 @@
+''' <summary>
+''' Text format of a document user preference.
+''' </summary>
+Public Class TextFormat
+End Class
