@@ -78,6 +78,25 @@ Partial Class MainWindow
 
     Private WithEvents _export As cExport
 
+    ''' <summary>
+    ''' Runs the export of the script on the worker thread. A failure raised here reaches
+    ''' RunWorkerCompleted as e.Error, where reading e.Result rethrows it to the UI thread.
+    ''' </summary>
+    Private Sub _backgroundWorker_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles _backgroundWorker.DoWork
+        _isProcessing = True
+        Try
+            _export = New cExport
+            _export.set_Name(CType(e.Argument, String))
+            If _export.BeginExport() Then
+                e.Result = "Finished"
+            Else
+                e.Result = "Export failed."
+            End If
+        Finally
+            _isProcessing = False
+        End Try
+    End Sub
+
     Private Sub _backgroundWorker_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles _backgroundWorker.ProgressChanged
         Status = CType(e.UserState, String)
     End Sub

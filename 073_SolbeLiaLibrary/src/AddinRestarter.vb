@@ -24,7 +24,7 @@ Friend Module AddinRestarter
 		'
 		' Parse arguments
 		'
-		Dim commandLineParser As New CommandLineParser()
+		Dim commandLineParser As New Better.CommandLineParser()
 		' These abbreviations must match the Case labels below, or the values stay empty.
 		Call commandLineParser.Commands.Add("filename", "FileName")
 		Call commandLineParser.Commands.Add("message", "Message")

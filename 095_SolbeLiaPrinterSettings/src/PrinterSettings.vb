@@ -167,9 +167,9 @@ Public Class PrinterSettings
             If node.HasChildNodes Then
                 Dim child As System.Xml.XmlNode = node.ChildNodes(0)
                 Dim doc2 As New System.Xml.XmlDocument()
-                ' The section element itself, with its whole subtree, becomes the root of a
+                ' The section's first child, with its whole subtree, becomes the root of a
                 ' separate document that is handed to the serializer.
-                Dim dstNode As Xml.XmlNode = doc2.ImportNode(node, True)
+                Dim dstNode As Xml.XmlNode = doc2.ImportNode(child, True)
                 doc2.AppendChild(dstNode)
                 doc2.Save(serializationStream)
                 serializationStream.Position = 0

@@ -355,7 +355,7 @@ namespace CW2007Export
 	/// __cExport_Event receive events raised during BeginExport.
 	/// </summary>
 	[ComImport, Guid("5D806E75-C86D-41E6-9E43-70748C651A9A"), TypeLibType(TypeLibTypeFlags.FCanCreate), ClassInterface(ClassInterfaceType.None), ComSourceInterfaces("CW2007Export.__cExport\0\0")]
-	public class cExportClass : _cExport, cExport, __cExport_Event
+	public partial class cExportClass : _cExport, cExport, __cExport_Event
 	{
 		[DispId(1745027072)]
 		[SpecialName]
