@@ -4,7 +4,7 @@ Imports System.Xml
 Imports SolbeLia.Library
 Imports SolbeLia.Library.Xml
 Imports System.Xml.Linq
-Imports <xmlns:data="http://www.solbelia.example/Schemas/Data.1.1.0.xsd">
+Imports <xmlns:data="http://www.solbelia.com/Schemas/Data.1.1.0.xsd">
 
 ''' <summary>
 ''' Overrides the default .NET DataSet for the application's needs
@@ -12,6 +12,7 @@ Imports <xmlns:data="http://www.solbelia.example/Schemas/Data.1.1.0.xsd">
 ''' <remarks></remarks>
 Public Class DataSet
     Inherits System.Data.DataSet
+    Implements Global.SolbeLia.Interfaces.Data.IDataSet
 
 #Region "Parsing"
 
@@ -155,12 +156,12 @@ Public Class DataSet
     Private Sub TablesChangedHandler(sender As Object, e As CollectionChangeEventArgs)
         ' Attaches or detaches the NeedsUpdate relay as necessary
         Select Case e.Action
-            Case ComponentModel.CollectionChangeAction.Add
+            Case System.ComponentModel.CollectionChangeAction.Add
                 ' Note: DataTable.NeedsUpdate event is raised when DataTable.Update is called
                 If e.Element.GetType Is GetType(DataTable) Then
                     AddHandler CType(e.Element, DataTable).NeedsUpdate, AddressOf TableNeedsUpdateHandler
                 End If
-            Case ComponentModel.CollectionChangeAction.Remove
+            Case System.ComponentModel.CollectionChangeAction.Remove
                 If e.Element.GetType Is GetType(DataTable) Then
                     ' Detaching on removal stops a removed table from still raising
                     ' TableNeedsUpdate through this set.

@@ -123,7 +123,7 @@ Public Class DataTable
                 Dim dataList As New List(Of Object)
                 Dim dataElements As List(Of XElement) = row.<data:Data>.ToList()
                 Dim columnIndex As Integer
-                For Each data In dataElements
+                For Each data As XElement In dataElements
                     ' XElement compares by reference, so IndexOf gives the element's position.
                     ' The nth Data element fills the nth column, and names are not checked.
                     columnIndex = dataElements.IndexOf(data)

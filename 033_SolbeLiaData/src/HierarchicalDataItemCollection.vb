@@ -4,7 +4,7 @@ Imports System.Collections.ObjectModel
 ''' Observable, so bound controls see items as they are added.
 ''' </summary>
 Public Class HierarchicalDataItemCollection
-    Inherits ObservableCollection(Of HierarchicalDataItem)
+    Inherits ObservableCollection(Of IHierarchicalDataItem)
 
 
 End Class

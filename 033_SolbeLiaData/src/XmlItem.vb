@@ -111,6 +111,7 @@ Public Class XmlItem
 
                     End Select
 
+                    childItems.Add(item)
                 End If
 
             Next

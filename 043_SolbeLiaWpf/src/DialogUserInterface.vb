@@ -26,6 +26,8 @@ Public Class DialogUserInterface
 	End Sub
 
 	Public Overridable Sub Initialize() Implements IUserInterface.Initialize
+		' Shows the dialog and its view modeless, as Show() does.
+		IUserInterface_Show(False)
 	End Sub
 
 	Public Overridable Sub Terminate() Implements IUserInterface.Terminate

@@ -394,7 +394,7 @@ Public Class WindowUserInterface
         End If
     End Function
 
-    Public Shadows Sub Hide()
+    Public Shadows Sub Hide() Implements IUserInterface.Hide
         MyBase.Hide()
     End Sub
 
@@ -412,6 +412,8 @@ Public Class WindowUserInterface
 
 
     Public Overridable Sub Initialize() Implements IUserInterface.Initialize
+        ' Shows the window and its view modeless, as Show() does.
+        IUserInterface_Show(False)
     End Sub
 
 
@@ -457,7 +459,7 @@ Public Class WindowUserInterface
         Return Nothing
     End Function
 
-    Public Shadows Property State As WindowState
+    Public Shadows Property State As WindowState Implements IUserInterface.State
         Get
             Return WindowState
         End Get
@@ -476,7 +478,7 @@ Public Class WindowUserInterface
     End Property
 
     Private _applicationName As String
-    Public Property ApplicationName As String
+    Public Property ApplicationName As String Implements IUserInterface.ApplicationName
         Get
             Return _applicationName
         End Get
@@ -490,7 +492,7 @@ Public Class WindowUserInterface
     End Property
 
     Private _documentName As String
-    Public Property DocumentName As String
+    Public Property DocumentName As String Implements IUserInterface.DocumentName
         Get
             Return _documentName
         End Get
@@ -500,7 +502,7 @@ Public Class WindowUserInterface
         End Set
     End Property
 
-    Shadows Property Header As String
+    Shadows Property Header As String Implements IUserInterface.Header
         Get
             Return Title
         End Get
@@ -510,7 +512,7 @@ Public Class WindowUserInterface
     End Property
 
     Private _iconResourceKey As String
-    Public Property IconResourceKey As String
+    Public Property IconResourceKey As String Implements IUserInterface.IconResourceKey
         Get
             Return _iconResourceKey
         End Get
@@ -529,7 +531,7 @@ Public Class WindowUserInterface
         End Set
     End Property
 
-    Public Shadows Property View As IView
+    Public Shadows Property View As IView Implements IUserInterface.View
         Get
             ' Returns Nothing when the content does not implement IView.
             Return TryCast(_contentPresenter.Content, IView)
@@ -541,7 +543,7 @@ Public Class WindowUserInterface
         End Set
     End Property
 
-    Shadows Property Visible As Boolean
+    Shadows Property Visible As Boolean Implements IUserInterface.Visible
         Get
             Return (Visibility = Visibility.Visible)
         End Get
@@ -555,7 +557,7 @@ Public Class WindowUserInterface
         End Set
     End Property
 
-    Public Shadows Property Height As Double
+    Public Shadows Property Height As Double Implements IUserInterface.Height
         Get
             Return MyBase.Height
         End Get
@@ -564,7 +566,7 @@ Public Class WindowUserInterface
         End Set
     End Property
 
-    Public Shadows Property Left As Double
+    Public Shadows Property Left As Double Implements IUserInterface.Left
         Get
             Return MyBase.Left
         End Get
@@ -576,7 +578,7 @@ Public Class WindowUserInterface
         End Set
     End Property
 
-    Public Shadows Property Top As Double
+    Public Shadows Property Top As Double Implements IUserInterface.Top
         Get
             Return MyBase.Top
         End Get
@@ -596,7 +598,7 @@ Public Class WindowUserInterface
         End Set
     End Property
 
-    Public ReadOnly Property CanBeClosed As Boolean
+    Public ReadOnly Property CanBeClosed As Boolean Implements IUserInterface.CanBeClosed
         Get
             Return True
         End Get

@@ -222,7 +222,7 @@ Public Class EventMethodBinding
     ''' <remarks></remarks>
     Protected Overridable Sub HandleEvent(ByVal sender As Object, ByVal e As RoutedEventArgs)
 
-        Diagnostics.Trace.WriteLine(String.Format("Handling Event {0} from {1}", Me.Event, Me.EventSource))
+        Trace.WriteLine(String.Format("Handling Event {0} from {1}", Me.Event, Me.EventSource))
 
         ' Without a target the event is ignored.
         If Me.TargetObject Is Nothing Then Exit Sub
@@ -245,7 +245,7 @@ Public Class EventMethodBinding
             ' traced and rethrown to whatever raised the event.
             Me.ReturnValue = method.Invoke(Me.TargetObject, methodParameters)
         Catch ex As Exception
-            Diagnostics.Trace.WriteLine(ex)
+            Trace.WriteLine(ex)
             Throw
         End Try
 

@@ -69,7 +69,7 @@ Public MustInherit Class DataSource
         End Set
     End Property
 
-    Public ReadOnly Property DataTableSources() As DataTableSourceCollection Implements IDataSource.DataTableSources
+    Public ReadOnly Property DataTableSources() As DataTableSourceCollection
         Get
             Return _dataTableSources
         End Get

@@ -12,7 +12,7 @@ Public Class DataSourceDictionary
   Public Sub Parse(ByVal source As XElement, _
     ByVal dataSets As Interfaces.Data.IDataSetDictionary, _
     ByVal defaultDirectoryName As String, _
-    ByVal materialPaths As String())
+    ByVal materialPaths As String()) Implements Interfaces.Data.IDataSourceDictionary.Parse
 
     StructuredTraceSource.Instance.Enter()
 

@@ -11,6 +11,7 @@ Public Class MaterialDataSource
     End Sub
 
     Private _fileNames As New List(Of String)
+    Private _filling As Boolean
 
     Public ReadOnly Property FileNames As List(Of String)
         Get
@@ -27,22 +28,31 @@ Public Class MaterialDataSource
             Throw New ArgumentNullException("table")
         End If
 
-        ' The table is cleared once, so rows from all files accumulate.
-        table.Clear()
+        ' Setting FileName below makes DataFile.UpdateTable call this again; that call leaves the table to this one.
+        If _filling Then
+            Return True
+        End If
+        _filling = True
+        Try
+            ' The table is cleared once, so rows from all files accumulate.
+            table.Clear()
 
-        Dim success = True
+            Dim success = True
 
-        For Each file In Me.FileNames
-            Me.FileName = file
-            ' And does not short-circuit, so every file is still read after a failure. The
-            ' result is True only if all files succeed.
-            success = success And Me.FillTableData(table, fillData)
-        Next
+            For Each file In Me.FileNames
+                Me.FileName = file
+                ' And does not short-circuit, so every file is still read after a failure. The
+                ' result is True only if all files succeed.
+                success = success And Me.FillTableData(table, fillData)
+            Next
 
-        ' FileName is left empty after the loop.
-        Me.FileName = String.Empty
+            ' FileName is left empty after the loop.
+            Me.FileName = String.Empty
 
-        Return success
+            Return success
+        Finally
+            _filling = False
+        End Try
     End Function
 
 End Class
