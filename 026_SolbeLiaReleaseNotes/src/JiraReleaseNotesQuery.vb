@@ -93,7 +93,7 @@ Public Class JiraReleaseNotesQuery
     ''' <returns>An XDocument containing the Release Notes information.</returns>
     Public Overrides Function Execute() As XDocument
         ' setup namespaces
-        Dim nsNotes As XNamespace = XNamespace.Get("http://www.solbelia.example/Schemas/ReleaseNotes.1.1.0.xsd")
+        Dim nsNotes As XNamespace = XNamespace.Get("http://www.solbelia.com/Schemas/ReleaseNotes.1.1.0.xsd")
         Dim nsNameVersions As XName = nsNotes.GetName("Versions")
         Dim nsNameIssues As XName = nsNotes.GetName("Issues")
 
@@ -177,6 +177,10 @@ Public Class JiraReleaseNotesQuery
 
         Return doc
     End Function
+
+    Public Overrides Sub CreateNewRelease(sourceVersionName As String, newVersionName As String, releaseStatus As String, releaseResolution As String)
+        Throw New NotSupportedException()
+    End Sub
 
     ''' <summary>
     ''' Get the issue type name from the issue id.

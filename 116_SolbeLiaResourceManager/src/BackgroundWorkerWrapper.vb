@@ -91,7 +91,7 @@ Public Class BackgroundWorkerWrapper
         RaiseEvent RunWorkerCompleted(e.Result, e.Cancelled)
     End Sub
 
-    Public Event DoWork(ByVal Argument As Object, ByVal Result As Object)
+    Public Event DoWork(ByVal Argument As Object, ByRef Result As Object)
     Public Event ProgressChanged(ByVal ProgressPercentage As Integer)
     Public Event RunWorkerCompleted(ByVal Result As Object, ByVal Cancelled As Boolean)
 

@@ -6,7 +6,7 @@ Option Strict On
 <System.Runtime.InteropServices.InterfaceType(System.Runtime.InteropServices.ComInterfaceType.InterfaceIsIDispatch)> _
 Public Interface IBackgroundWorkerWrapperEvents
 
-    Sub DoWork(ByVal Argument As Object, ByVal Result As Object)
+    Sub DoWork(ByVal Argument As Object, ByRef Result As Object)
     Sub ProgressChanged(ByVal ProgressPercentage As Integer)
     Sub RunWorkerCompleted(ByVal Result As Object, ByVal Cancelled As Boolean)
 End Interface
