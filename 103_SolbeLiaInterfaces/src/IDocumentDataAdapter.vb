@@ -35,6 +35,8 @@ Public Interface IDocumentDataAdapter
 
     Function GetDocumentInfo(ByVal documentName As String) As IDocumentInfo
 
+    Function GetDocument(ByVal documentName As String) As IDocument
+
     ''' <summary>
     ''' Determine a context name (such as application window) for a given document.
     ''' </summary>

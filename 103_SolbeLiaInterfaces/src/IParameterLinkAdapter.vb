@@ -1,10 +1,9 @@
 Imports SolbeLia.Library.Xml
 
 Public Interface IParameterLinkAdapter
+    Inherits IParameterLinkSource
 
     Property Selection As ISelection
-
-    ReadOnly Property ParameterLinks As System.Collections.Generic.List(Of ParameterLink)
 
     ''' <summary>
     ''' Overloaded: looks up a value either by link type or by one link item.
@@ -13,7 +12,5 @@ Public Interface IParameterLinkAdapter
     Function GetValue(ByVal item As ParameterLinkItem) As ParameterValue
 
     Function GetParameters(ByVal selection As ISelectionInfo) As ParameterInfoCollection
-
-    Function GetSchemaSource() As ISchemaSource
 
 End Interface

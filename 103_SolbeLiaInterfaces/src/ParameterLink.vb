@@ -147,11 +147,13 @@ Public Class ParameterLink
                 ' Only the selected type stays wired. Otherwise an unselected type's content
                 ' changes would still overwrite Value and LinkData.
                 RemoveHandler DirectCast(e.OldValue, ParameterLinkType).ContentChanged, AddressOf LinkTypeContentChangedHandler
+                RemoveHandler DirectCast(e.OldValue, ParameterLinkType).RequestChangeFocus, AddressOf RequestChangeFocusHandler
             End If
 
             ' Connect to new type.
             If e.NewValue IsNot Nothing Then
                 AddHandler DirectCast(e.NewValue, ParameterLinkType).ContentChanged, AddressOf LinkTypeContentChangedHandler
+                AddHandler DirectCast(e.NewValue, ParameterLinkType).RequestChangeFocus, AddressOf RequestChangeFocusHandler
             End If
 
             ' Update link value, link expression, reset link data, etc.
