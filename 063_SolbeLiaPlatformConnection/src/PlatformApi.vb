@@ -15,18 +15,21 @@ Public Class PlatformApi
     Private _serverDependant As String
     Private _region As String
     Private _tenantId As String
+    Private _serverUrl As String
     Private _uriBuilder As PlatformUriBuilder
     Private _modeler As ModelerWebServices
     Private _application As ApplicationWebServices
 
 
-    Public Sub New(ByVal tenantId As String, ByVal region As String, ByVal serverDependant As String)
+    ''' <param name="serverUrl">Optional address that takes the place of the platform's hosts in every URL.</param>
+    Public Sub New(ByVal tenantId As String, ByVal region As String, ByVal serverDependant As String, Optional ByVal serverUrl As String = Nothing)
         _serverDependant = serverDependant
+        _serverUrl = serverUrl
         _region = region
         ' Stored upper-cased; TenantId and CreateUriBuilderFor use this form. A Nothing
         ' tenantId throws here.
         _tenantId = tenantId.ToUpper()
-        _uriBuilder = New PlatformUriBuilder("https", tenantId, region, serverDependant, "space", "-")
+        _uriBuilder = New PlatformUriBuilder("https", tenantId, region, serverDependant, "space", "-", serverUrl)
 
         ' _httpClient is still Nothing at this point, so these constructors cannot send
         ' requests through it.
@@ -90,7 +93,7 @@ Public Class PlatformApi
     ''' its separator changed.
     ''' </summary>
     Friend Function CreateUriBuilderFor(ByVal service As String, Optional ByVal serviceSeparator As String = "-") As PlatformUriBuilder
-        Return New PlatformUriBuilder("https", _tenantId, _region, _serverDependant, service, serviceSeparator)
+        Return New PlatformUriBuilder("https", _tenantId, _region, _serverDependant, service, serviceSeparator, _serverUrl)
     End Function
 
 

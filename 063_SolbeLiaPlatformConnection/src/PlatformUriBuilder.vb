@@ -15,13 +15,15 @@ Public Class PlatformUriBuilder
         Me.RootPath = parent.RootPath
         Me.ObjectId = parent.ObjectId
         _ServiceSeparator = parent.ServiceSeparator
+        _ServerUrl = parent.ServerUrl
         ' Rebuilding the collection from its string form gives the copy its own query, so adding
         ' parameters to a copy never changes the parent.
         _query = HttpUtility.ParseQueryString(parent.Query.ToString())
     End Sub
 
-    Public Sub New(schema As String, tenantId As String, region As String, serverDependant As String, service As String, Optional serviceSeparator As String = "-")
+    Public Sub New(schema As String, tenantId As String, region As String, serverDependant As String, service As String, Optional serviceSeparator As String = "-", Optional serverUrl As String = Nothing)
         _Service = service
+        _ServerUrl = serverUrl
         _Region = region
         _Schema = schema
         _TenantId = tenantId
@@ -54,6 +56,11 @@ Public Class PlatformUriBuilder
     Public ReadOnly Property TenantId As String
     Public ReadOnly Property ServerDependant As String
     Public ReadOnly Property ServiceSeparator As String = "-"
+    ''' <summary>
+    ''' When set (for example "http://127.0.0.1:8080"), BuildUrl starts with it in place of the schema and
+    ''' the tenant, region, service and server host.
+    ''' </summary>
+    Public ReadOnly Property ServerUrl As String
 
     Public Property Corpus As String
     Public Property Type As String
@@ -105,7 +112,9 @@ Public Class PlatformUriBuilder
         Dim url As New StringBuilder()
         ' An empty or Nothing tenant drops the tenant segment. The tenant is always joined to the
         ' region with "-", whatever ServiceSeparator is.
-        If (String.IsNullOrEmpty(TenantId)) Then
+        If Not String.IsNullOrEmpty(ServerUrl) Then
+            url.Append(ServerUrl.TrimEnd("/"c))
+        ElseIf (String.IsNullOrEmpty(TenantId)) Then
             url.Append($"{Schema}://{Region}{ServiceSeparator}{Service}.{ServerDependant}")
         Else
             url.Append($"{Schema}://{TenantId}-{Region}{ServiceSeparator}{Service}.{ServerDependant}")

@@ -1,0 +1,31 @@
+Imports System.Collections.Concurrent
+Imports SolbeLia.Platform.Connection
+Imports Xunit
+
+Public Class EventListenerTests
+
+    <Fact>
+    Public Sub EventListener_HandsBrokerEventToCallback_AndAcknowledgesIt()
+        Using broker As New BrokerStandIn()
+            broker.Agents("agent1") = "agent-pw"
+            Dim received As New BlockingCollection(Of Message)
+            Dim settings = New ConnectionSettings With {.BrokerUris = {broker.Uri}, .AgentId = "agent1", .Password = "agent-pw", .TenantId = "R1132100"}
+            Dim listener = New EventListener(settings, Sub(m) received.Add(m), Sub(s) Trace.WriteLine(s))
+            listener.OpenConnection()
+            Try
+                Assert.True(broker.Publish("3dsevents.R1132100.3DSpace.user",
+                    "{""id"":""e1"",""time"":""2024-05-02T10:00:00Z"",""metadata"":{""tenantId"":""R1132100""}," &
+                    """data"":{""eventClass"":""Document"",""eventType"":""Modify"",""subject"":{""identifier"":""DRW1""}}}", TimeSpan.FromSeconds(10)))
+                Dim message As Message = Nothing
+                Assert.True(received.TryTake(message, TimeSpan.FromSeconds(10)))
+
+                Assert.Equal("Document DRW1 Modify", message.ToString())
+                Assert.Equal("R1132100", message.Metadata.TenantId)
+                Assert.True(Threading.SpinWait.SpinUntil(Function() broker.Acknowledged.Contains("msg-1"), 5000))
+            Finally
+                listener.CloseConnection()
+            End Try
+        End Using
+    End Sub
+
+End Class
