@@ -40,7 +40,7 @@ namespace SolbeLia.Scripting
         /// EnableDebugBinding Dependency Property.
         /// </summary>
         public static readonly DependencyProperty EnableDebugProperty =
-                        DependencyProperty.Register("EnableDebug", typeof(bool), typeof(ScriptHost), new UIPropertyMetadata(false));
+                        DependencyProperty.Register("EnableDebug", typeof(bool), typeof(ScriptHost), new PropertyMetadata(false));
 
         /// <summary>
         /// ImplementationBinding Dependency Property.

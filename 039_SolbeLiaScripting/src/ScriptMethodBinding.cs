@@ -102,7 +102,7 @@ namespace SolbeLia.Scripting
                         break;
                 }
             }
-            catch (Scripting.ScriptInvocationException invocEx)
+            catch (Interfaces.Scripting.ScriptInvocationException invocEx)
             {
                 // The failure is logged and then rethrown, so the caller still receives the
                 // ScriptInvocationException.
@@ -123,7 +123,7 @@ namespace SolbeLia.Scripting
             {
                 var behavior = sel.Behavior;
                 ParameterValue results = ParameterValue.Empty;
-                if (behavior == ConfigurationBehavior.Table)
+                if (behavior == ConfigurationBehavior.ConfigurationSpecific)
                 {
                     foreach (IConfigurationInfo ci in SelectedItemProxy.Configurations)
                     {
@@ -191,7 +191,7 @@ namespace SolbeLia.Scripting
             foreach (ISelection sel in SelectedItemProxy.Selections)
             {
                 var behavior = sel.Behavior;
-                if (behavior == ConfigurationBehavior.Table)
+                if (behavior == ConfigurationBehavior.ConfigurationSpecific)
                 {
                     foreach (IConfigurationInfo ci in SelectedItemProxy.Configurations)
                     {

@@ -22,12 +22,12 @@ Public Class ScriptHostFactory
                 From xReference In source.Elements(
                                                    XName.Get(
                                                              "AssemblyReferences",
-                                                             "http://schemas.example/Schemas/Scripting/ScriptHost.1.1.0.xsd"
+                                                             "http://www.solbelia.com/Schemas/Scripting/ScriptHost.1.1.0.xsd"
                                                             )
                                                   ).First.Elements(
                                                                   XName.Get(
                                                                             "AssemblyReference",
-                                                                            "http://schemas.example/Schemas/Scripting/ScriptHost.1.1.0.xsd"
+                                                                            "http://www.solbelia.com/Schemas/Scripting/ScriptHost.1.1.0.xsd"
                                                                            )
                                                                  )
                 Select New Interfaces.Scripting.AssemblyReference(
@@ -45,7 +45,7 @@ Public Class ScriptHostFactory
             Dim codeSource = source.Elements(
                                               XName.Get(
                                                         "Code",
-                                                        "http://schemas.example/Schemas/Scripting/ScriptHost.1.1.0.xsd"
+                                                        "http://www.solbelia.com/Schemas/Scripting/ScriptHost.1.1.0.xsd"
                                                        )
                                              ).First
             ' An absent or empty FileName means the script is inline. Value joins all text inside
