@@ -4,7 +4,7 @@ Namespace SolbeLia.Library.Application
 ''' a fresh ActivationManagerPresenter for the current one. Edits made in that manager are written
 ''' back to the application settings.
 ''' </summary>
-Public Class ActivationModePresenter
+Partial Public Class ActivationModePresenter
     Inherits PresenterBase
     Implements SolbeLia.Interfaces.Application.IActivationModePresenter
     Private _licensedApplications As List(Of String)
@@ -16,7 +16,7 @@ Public Class ActivationModePresenter
     Private ReadOnly _activationMode As ActivationMode
     Private WithEvents _activationManager As SolbeLia.Interfaces.Application.IActivationManagerPresenter
 
-    Public Property CurrentLicensedApplication() As String Implements SolbeLia.Interfaces.Application.IActivationModePresenter.CurrentLicensedApplication
+    Public Property CurrentLicensedApplication() As String
         Get
             Return Me._currentLicensedApplication
         End Get
@@ -86,13 +86,13 @@ Public Class ActivationModePresenter
         End Get
     End Property
 
-    Public ReadOnly Property CloseCommand() As SolbeLia.Interfaces.Application.ICommandPresenter Implements SolbeLia.Interfaces.Application.IApplicationPresenter.CloseCommand
+    Public ReadOnly Property CloseCommand() As SolbeLia.Interfaces.Application.ICommandPresenter Implements SolbeLia.Interfaces.Application.IActivationModePresenter.CloseCommand
         Get
             Return Me._closeCommand
         End Get
     End Property
 
-    Public ReadOnly Property ActivationMode() As ActivationMode Implements SolbeLia.Interfaces.Application.IActivationModePresenter.ActivationMode
+    Public ReadOnly Property ActivationMode() As ActivationMode
         Get
             Return Me._activationMode
         End Get
@@ -127,13 +127,13 @@ Public Class ActivationModePresenter
         Me.OnPropertyChanged(New System.ComponentModel.PropertyChangedEventArgs("ActivationManager"))
     End Sub
 
-    Public ReadOnly Property HasMultipleLicenses() As Boolean Implements SolbeLia.Interfaces.Application.IActivationModePresenter.HasMultipleLicenses
+    Public ReadOnly Property HasMultipleLicenses() As Boolean
         Get
             Return Me._licensedApplications.Count > 1
         End Get
     End Property
 
-    Public ReadOnly Property LicenseIsValid() As Boolean
+    Public ReadOnly Property LicenseIsValid() As Boolean Implements SolbeLia.Interfaces.Application.IActivationModePresenter.LicenseIsValid
         Get
             If Me._activationMode.Application IsNot Nothing AndAlso Me._activationMode.Application.License IsNot Nothing Then
                 Return Me._activationMode.Application.License.IsValid

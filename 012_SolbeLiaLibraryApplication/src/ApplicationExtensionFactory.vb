@@ -51,7 +51,7 @@ Namespace SolbeLia.Library.Application
                         End If
 
                         'Extract path to extension.
-                        Dim _extensionFile As String = String.Format("{0}\{1}.dll", _appDirectory, _extension)
+                        Dim _extensionFile As String = Path.Combine(_appDirectory, _extension & ".dll")
                         ' A missing DLL skips the extension without any message.
                         If Not File.Exists(_extensionFile) Then
                             Continue For

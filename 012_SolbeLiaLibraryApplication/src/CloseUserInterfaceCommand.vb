@@ -16,7 +16,7 @@ Public Class CloseUserInterfaceCommand
   ''' </summary>
   Private _dialogResult As Boolean?
 
-  Public Sub New(ByVal serviceContainer As IServiceContainer, userInterface As IUserInterface)
+  Public Sub New(ByVal serviceContainer As SolbeLia.Interfaces.Application.IServiceContainer, userInterface As IUserInterface)
     MyBase.New(serviceContainer)
 
     _userInterface = userInterface
@@ -29,7 +29,7 @@ Public Class CloseUserInterfaceCommand
 
   End Sub
 
-  Public Sub New(serviceContainer As IServiceContainer, userInterface As IUserInterface, localizationPath As String)
+  Public Sub New(serviceContainer As SolbeLia.Interfaces.Application.IServiceContainer, userInterface As IUserInterface, localizationPath As String)
     MyBase.New(serviceContainer, localizationPath)
     _userInterface = userInterface
     

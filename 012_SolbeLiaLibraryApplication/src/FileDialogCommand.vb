@@ -31,7 +31,7 @@ Public MustInherit Class FileDialogCommand
 
 	Private _selectedFileName As String
 
-	Protected Sub New(serviceContainer As IServiceContainer, localizationPath As String, filter As String, checkIfExists As Boolean)
+	Protected Sub New(serviceContainer As SolbeLia.Interfaces.Application.IServiceContainer, localizationPath As String, filter As String, checkIfExists As Boolean)
 		MyBase.New(serviceContainer, localizationPath)
     
 		CanExecute = True
@@ -39,7 +39,7 @@ Public MustInherit Class FileDialogCommand
 		_checkIfExists = checkIfExists
 	End Sub
 
-	Public Sub New(serviceContainer As IServiceContainer, localizationPath As String, helpTopic As String, filter As String, checkIfExists As Boolean)
+	Public Sub New(serviceContainer As SolbeLia.Interfaces.Application.IServiceContainer, localizationPath As String, helpTopic As String, filter As String, checkIfExists As Boolean)
 		MyBase.New(serviceContainer, localizationPath, helpTopic)
     
 		CanExecute = True

@@ -151,6 +151,7 @@ Namespace SolbeLia.Library.Application
         Public Property StatusCode() As HttpStatusCode
         Public Property Headers() As Net.Http.Headers.HttpResponseHeaders
     End Class
+#If LIBRARY_APPLICATION_RESPONSE_DATA Then
     Public Class ResponseData(Of T)
 
         Public Property Content As String
@@ -162,4 +163,5 @@ Namespace SolbeLia.Library.Application
         Public Property Headers As HttpHeaders
 
     End Class
+#End If
 End Namespace

@@ -68,7 +68,7 @@ Public Class Mode
     ''' <summary>
     ''' Returns the mode attribute defined for the current mode.
     ''' </summary>
-    Public ReadOnly Property ModeAttribute As ModeAttribute
+    Public ReadOnly Property ModeAttribute As ModeAttribute Implements IApplicationMode.ModeAttribute
         Get
             Return _modeAttribute
         End Get
@@ -94,16 +94,16 @@ Public Class Mode
     ''' <summary>
     ''' Closes the mode by returning to the home mode.
     ''' </summary>
-    Public Overridable Sub Close()
+    Public Overridable Sub Close() Implements IApplicationMode.Close
         ' Application must derive from ApplicationBase, or DirectCast throws InvalidCastException.
         DirectCast(Application, ApplicationBase).ActivateHomeMode()
     End Sub
 
-    Public Overridable Sub OnPause()
+    Public Overridable Sub OnPause() Implements IApplicationMode.OnPause
         Trace.WriteLine(String.Format("Mode {0} has been paused.", Me.GetType.Name), Me.GetType.Name)
     End Sub
 
-    Public Overridable Sub OnResume()
+    Public Overridable Sub OnResume() Implements IApplicationMode.OnResume
         Trace.WriteLine(String.Format("Mode {0} has been resumed.", Me.GetType.Name), Me.GetType.Name)
     End Sub
 
@@ -113,7 +113,7 @@ Public Class Mode
     ''' Returns the interface reference to the
     ''' application associated to the mode.
     ''' </summary>
-    Public ReadOnly Property Application As IApplication Implements IFeed.Application
+    Public ReadOnly Property Application As IApplication Implements IApplicationMode.Application
         Get
             Return _application
         End Get
@@ -130,7 +130,7 @@ Public Class Mode
     ''' Returns a String value uniquely identifying the IApplicationMode.  
     ''' The String value is basically the mode FullName (namespace qualified).
     ''' </summary>
-    Public ReadOnly Property Key As String Implements IFeed.Key
+    Public ReadOnly Property Key As String Implements IApplicationMode.Key
         Get
             ' Example: class Survey in namespace A.B gives "A.B.Survey". Menu items compare keys
             ' to decide their checked state.
@@ -305,6 +305,9 @@ Public Class Mode
             Return False
         End Get
     End Property
+
+    Public Overridable Sub Cancel() Implements IApplicationMode.Cancel
+    End Sub
 
     Public Overridable Function GetService(Of T As Class)() As T Implements IApplicationMode.GetService
         Return Nothing

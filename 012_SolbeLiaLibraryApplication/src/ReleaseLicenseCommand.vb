@@ -62,7 +62,7 @@ Public Class ReleaseLicenseCommand
                 Dim proceed As Boolean = True
                 ' A False result from DoReleaseLicense skips check-in and file deletion. Other
                 ' sources go straight to check-in.
-                If _activationManagerPresenter.Source = LicenseSource.License3 Then
+                If _activationManagerPresenter.Source = LicenseSource.ActivationServer Then
                     proceed = _activationManagerPresenter.DoReleaseLicense()
                 End If
                 If proceed Then

@@ -11,7 +11,7 @@ Public Class ShowHelpTopicCommand
     ''' Friend, so only this assembly can create it. It is always enabled; whether help can be shown
     ''' is settled only at execution.
     ''' </summary>
-    Friend Sub New(serviceContainer As IServiceContainer, helpTopic As String)
+    Friend Sub New(serviceContainer As SolbeLia.Interfaces.Application.IServiceContainer, helpTopic As String)
         MyBase.New(serviceContainer)
         _helpTopic = helpTopic
         Me.CanExecute = True

@@ -59,7 +59,7 @@ Public Class TestConnectionCommand
                     ' Each port gets 100 ms. A connect still pending then is closed and counted as
                     ' failed, so a reply after 150 ms reports failure while one after 50 ms
                     ' succeeds.
-                    Await Task.WhenAny(connectTask, Task.Delay(100))
+                    Await Threading.Tasks.Task.WhenAny(connectTask, Threading.Tasks.Task.Delay(100))
                     theClient.Close()
                     If connectTask.IsFaulted Or (Not connectTask.IsCompleted) Then
                         _presenter.PortConnectionTestResults.Add(String.Format("Connection to port {0} failed.", thePort))

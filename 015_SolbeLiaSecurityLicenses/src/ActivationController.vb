@@ -88,7 +88,19 @@ Public Class ActivationController
         End Get
     End Property
 
-    Public Sub Init(context As ActivationContext)
+    Public Sub New()
+    End Sub
+
+    ''' <summary>
+    ''' Creates the license at once, as Init does, and keeps the given settings.
+    ''' </summary>
+    Public Sub New(settings As ActivationControllerSettings, context As SolbeLia.Interfaces.Security.ActivationContext)
+        If settings Is Nothing Then Throw New ArgumentNullException(NameOf(settings))
+        Init(context)
+        Me.Settings = settings
+    End Sub
+
+    Public Sub Init(context As SolbeLia.Interfaces.Security.ActivationContext)
         Using New TraceCategory
             If context Is Nothing Then
                 Throw New ArgumentNullException(NameOf(context))
@@ -98,7 +110,7 @@ Public Class ActivationController
             Settings = New ActivationControllerSettings
             ' Normalises the base URL to end with one slash. This changes the caller's context
             ' object.
-            If Not context.ActivationServer.BaseUrl.EndsWith("/") Then context.ActivationServer.BaseUrl &= "/"
+            If Not context.ActivationServer.BaseAddress.AbsoluteUri.EndsWith("/") Then context.ActivationServer.BaseAddress = New Uri(context.ActivationServer.BaseAddress.AbsoluteUri & "/")
             Trace.TraceInformation("Activation context settings:")
             Trace.WriteLine(Settings)
             Trace.TraceInformation("Activation context:")

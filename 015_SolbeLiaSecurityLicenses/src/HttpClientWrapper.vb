@@ -7,7 +7,7 @@ Imports System.Reflection
 ''' Each call creates and disposes its own HttpClient and blocks until the reply body is read.
 ''' BaseAddress is copied onto that client, so relative URLs resolve against it.
 ''' </summary>
-Public Class HttpClientWrapper
+Partial Public Class HttpClientWrapper
 
   Public Property BaseAddress As Uri
 

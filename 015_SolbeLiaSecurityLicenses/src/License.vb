@@ -138,7 +138,7 @@ Public Class License
         Using tc As New TraceCategory
             Try
                 ' initialize client
-                Me._client.BaseAddress = New Uri(Me._context.ActivationServer.BaseUrl)
+                Me._client.BaseAddress = Me._context.ActivationServer.BaseAddress
                 Trace.TraceInformation(String.Format("Using base address: {0}", Me._client.BaseAddress.AbsoluteUri))
 
                 ' Get token
@@ -148,13 +148,13 @@ Public Class License
                 ' The values are inserted as given, e.g. user "u" and password "p" give
                 ' "username=u&password=p".
                 Dim postData As String = String.Format("username={0}&password={1}",
-                                                       Me._context.ActivationServer.Username,
-                                                       Me._context.ActivationServer.Password)
+                                                       New Net.NetworkCredential(String.Empty, Me._context.ActivationServer.Username).Password,
+                                                       New Net.NetworkCredential(String.Empty, Me._context.ActivationServer.Password).Password)
 
                 ' TokenUrl is resolved against BaseAddress. The joined url below only goes
                 ' into error reports.
-                Dim responseData As ResponseData(Of TokenResult) = Me._client.PostJSON(Of TokenResult)(Me._context.ActivationServer.TokenUrl, postData, headers, Nothing)
-                Dim url As String = String.Format("{0}{1}", Me._context.ActivationServer.BaseUrl, Me._context.ActivationServer.TokenUrl)
+                Dim responseData As ResponseData(Of TokenResult) = Me._client.PostJSON(Of TokenResult)(Me._context.ActivationServer.TokenPath, postData, headers, Nothing)
+                Dim url As String = New Uri(Me._context.ActivationServer.BaseAddress, Me._context.ActivationServer.TokenPath).AbsoluteUri
                 ' An HTML reply counts as a failed sign-in, and the page is appended to the
                 ' message.
                 If responseData.IsHtml Then Throw New LicenseActivationFailedException(-1, "Authentication failed." & vbCrLf & responseData.Content, url)
@@ -197,7 +197,7 @@ Public Class License
             Trace.WriteLine(request)
 
             ' initialize client
-            Me._client.BaseAddress = New Uri(Me._context.ActivationServer.BaseUrl)
+            Me._client.BaseAddress = Me._context.ActivationServer.BaseAddress
             Trace.TraceInformation("Using base address: {0}", Me._client.BaseAddress.AbsoluteUri)
 
             ' mime headers for post
@@ -208,17 +208,17 @@ Public Class License
             Dim requestHeaders As New Dictionary(Of String, String)
             ' AuthorizationHeader is a format string whose {0} takes the token, e.g. "Token
             ' {0}" with "abc" gives "Token abc".
-            Dim authorization As String = String.Format(Me._context.ActivationServer.AuthorizationHeader, authToken)
+            Dim authorization As String = Me._context.ActivationServer.AuthorizationHeader(authToken)
             requestHeaders.Add("Authorization", authorization)
 
             ' activation url
-            Dim activationUrl As String = String.Format("{0}{1}", Me._context.ActivationServer.BaseUrl, Me._context.ActivationServer.ActivateUrl)
+            Dim activationUrl As String = New Uri(Me._context.ActivationServer.BaseAddress, Me._context.ActivationServer.LicenseActivatePath).AbsoluteUri
             Trace.TraceInformation("Activate url: '{0}'", activationUrl)
 
             ' do the job
             Dim responseData As ResponseData(Of ActivationResult) = Nothing
             Try
-                responseData = Me._client.PostJSON(Of ActivationResult)(Me._context.ActivationServer.ActivateUrl, request, postMimeHeaders, requestHeaders)
+                responseData = Me._client.PostJSON(Of ActivationResult)(Me._context.ActivationServer.LicenseActivatePath, request, postMimeHeaders, requestHeaders)
             Catch ex As Exception
 
                 ' Reraise
@@ -266,16 +266,16 @@ Public Class License
         Dim result As Integer = -1
         Using tc As New TraceCategory
             ' initialize client
-            Me._client.BaseAddress = New Uri(Me._context.ActivationServer.BaseUrl)
+            Me._client.BaseAddress = Me._context.ActivationServer.BaseAddress
             Trace.TraceInformation(String.Format("Using base address: {0}", Me._client.BaseAddress.AbsoluteUri))
 
             ' authentication token
             Dim requestHeaders As New Dictionary(Of String, String)
-            Dim authorization As String = String.Format(Me._context.ActivationServer.AuthorizationHeader, authToken)
+            Dim authorization As String = Me._context.ActivationServer.AuthorizationHeader(authToken)
             requestHeaders.Add("Authorization", authorization)
 
             ' site url: send token via url
-            Dim url As String = String.Format(Me._context.ActivationServer.LicenseStatusUrl, fileKey)
+            Dim url As String = Me._context.ActivationServer.LicenseFileStatusPath(fileKey)
             ' There is no Try here, so transport errors from GetJSON reach the caller
             ' unwrapped.
             Dim responseData As ResponseData(Of LicenseFileStatusResult) = Me._client.GetJSON(Of LicenseFileStatusResult)(url, requestHeaders)
@@ -301,16 +301,16 @@ Public Class License
         Using tc As New TraceCategory
 
             ' initialize client
-            Me._client.BaseAddress = New Uri(Me._context.ActivationServer.BaseUrl)
+            Me._client.BaseAddress = Me._context.ActivationServer.BaseAddress
             Trace.TraceInformation(String.Format("Using base address: {0}", Me._client.BaseAddress.AbsoluteUri))
 
             ' authentication token
             Dim requestHeaders As New Dictionary(Of String, String)
-            Dim authorization As String = String.Format(Me._context.ActivationServer.AuthorizationHeader, authToken)
+            Dim authorization As String = Me._context.ActivationServer.AuthorizationHeader(authToken)
             requestHeaders.Add("Authorization", authorization)
 
             ' retrieve url
-            Dim url As String = String.Format(Me._context.ActivationServer.LicenseDownloadUrl, fileKey)
+            Dim url As String = Me._context.ActivationServer.LicenseFileDownloadPath(fileKey)
             ' The body is returned as received, with no status check or conversion.
             Dim responseData As ResponseData(Of String) = Me._client.GetContent(url, requestHeaders)
             result = responseData.Data
@@ -334,11 +334,11 @@ Public Class License
             request.HostId = Me._context.Workstation.HostId
             request.Version = Me._context.Version.AsString
 
-            Me._client.BaseAddress = New Uri(Me._context.ActivationServer.BaseUrl)
+            Me._client.BaseAddress = Me._context.ActivationServer.BaseAddress
             Trace.TraceInformation(String.Format("Using base address: {0}", Me._client.BaseAddress.AbsoluteUri))
 
             ' Used only in exceptions. The request posts to the relative ReleaseUrl.
-            Dim url As String = String.Format("{0}{1}", Me._context.ActivationServer.BaseUrl, Me._context.ActivationServer.ReleaseUrl)
+            Dim url As String = New Uri(Me._context.ActivationServer.BaseAddress, Me._context.ActivationServer.LicenseReleasePath).AbsoluteUri
 
 
             ' mime headers for post
@@ -348,14 +348,14 @@ Public Class License
 
             ' authentication token
             Dim requestHeaders As New Dictionary(Of String, String)
-            Dim authorization As String = String.Format(Me._context.ActivationServer.AuthorizationHeader, authToken)
+            Dim authorization As String = Me._context.ActivationServer.AuthorizationHeader(authToken)
             requestHeaders.Add("Authorization", authorization)
 
 
             ' do the job
             Dim responseData As ResponseData(Of ActivationResult) = Nothing
             Try
-                responseData = Me._client.PostJSON(Of ActivationResult)(Me._context.ActivationServer.ReleaseUrl, request, postMimeHeaders, requestHeaders)
+                responseData = Me._client.PostJSON(Of ActivationResult)(Me._context.ActivationServer.LicenseReleasePath, request, postMimeHeaders, requestHeaders)
             Catch ex As Exception
 
                 ' Reraise

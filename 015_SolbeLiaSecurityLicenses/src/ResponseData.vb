@@ -2,7 +2,7 @@
 ''' Wraps a typed server response with its raw text; ServerError is derived from Content whenever
 ''' Content is assigned.
 ''' </summary>
-Public Class ResponseData(Of T)
+Partial Public Class ResponseData(Of T)
     Public Property Data As T
 
     Private _content As String

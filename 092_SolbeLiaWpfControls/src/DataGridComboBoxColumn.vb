@@ -7,7 +7,7 @@ Imports SolbeLia.Data
 ''' Represents a System.Windows.Controls.Grid column that enables you to display and edit values from a System.Data.DataTable. This class is intended for use in an WPF application.
 ''' </summary>
 Public Class DataGridComboBoxColumn
-    Inherits Microsoft.Windows.Controls.DataGridComboBoxColumn
+    Inherits System.Windows.Controls.DataGridComboBoxColumn
     ''' <summary>
     ''' Identifies the <see cref="DataSets"/> dependency property.
     ''' </summary>

@@ -4,7 +4,7 @@ Imports System.Windows
 Imports System.Windows.Data
 Imports System.Windows.Input
 
-Imports Microsoft.Windows.Controls
+Imports System.Windows.Controls
 Imports SolbeLia.Data
 
 Partial Public Class DataTableEditor

@@ -166,6 +166,7 @@ Public Class Library
 End Class
 End Namespace
 
+#If LIBRARY_APPLICATION_USAGE_RECORDER Then
 Namespace SolbeLia.Library.Application
 Public Class UsageRecorder
     Private Const _registryKey As String = "Software\SolbeLia\UsageRecorder"
@@ -479,3 +480,4 @@ Public Class UsageRecorder
     End Function
 End Class
 End Namespace
+#End If

@@ -2,7 +2,7 @@ Imports System.Diagnostics
 Imports System.Runtime.CompilerServices
 Imports System.Reflection
 
-Namespace SolbeLia.Library.Application
+Namespace Global.SolbeLia.Library
 
     Public Class Log
 

@@ -5,13 +5,13 @@ Imports System.Runtime.CompilerServices
 Imports System.IO
 Imports System.Net.Configuration
 
-Namespace SolbeLia.Library.Application
+Namespace Global.SolbeLia.Library
 
     ''' <summary>
     ''' Message and timestamp are fixed at construction, and only Indent can change. Subclasses add
     ''' their own payload.
     ''' </summary>
-    Public Class LogEntry
+    Partial Public Class LogEntry
         Implements INotifyPropertyChanged
 
 #Region "Public Properties"

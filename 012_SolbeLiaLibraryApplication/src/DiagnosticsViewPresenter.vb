@@ -6,11 +6,13 @@ Imports SolbeLia.Library
 Imports System.Collections.Specialized
 Imports System.Collections.ObjectModel
 
+Namespace SolbeLia.Library.Application
+
 ''' <summary>
 ''' Helper class to handle log entries
 ''' </summary>
 ''' <remarks></remarks>
-Public Class DiagnosticsViewPresenter
+Partial Public Class DiagnosticsViewPresenter
     Inherits PresenterBase
 
     'Holds the reference to the logging object
@@ -20,12 +22,12 @@ Public Class DiagnosticsViewPresenter
     ''' rebuilds it and HandleEntriesChanged appends to it.
     ''' </summary>
     Private _filteredEntries As ObservableCollection(Of LogEntry) = New ObservableCollection(Of LogEntry)
-    Private _flushCommand As ICommandPresenter = New FlushCommandPresenter()
+    Private _flushCommand As ICommandPresenter
     ''' <summary>
     ''' Me is passed from a field initializer, which runs before the constructor body. The
     ''' command keeps the presenter and only reads from it when executed.
     ''' </summary>
-    Private _copyToClipboardCommand As ICommandPresenter = New CopyToClipboardCommandPresenter(Me)
+    Private _copyToClipboardCommand As ICommandPresenter
     'Filters
     Private _infoFilter As Boolean = True
     ''' <summary>
@@ -110,7 +112,9 @@ Public Class DiagnosticsViewPresenter
     ''' <param name="application">Application to process in</param>
     ''' <remarks></remarks>
     Public Sub New(application As IApplication)
-        MyBase.New()
+        MyBase.New(application)
+        _flushCommand = New FlushCommandPresenter(application)
+        _copyToClipboardCommand = New CopyToClipboardCommandPresenter(application, Me)
 
         'Assign log listener
         _logListener = TryCast(Trace.Listeners.Cast(Of Object)().Where(Function(l) TypeOf l Is LogTraceListener).FirstOrDefault(), LogTraceListener)
@@ -477,3 +481,4 @@ Public Class DiagnosticsViewPresenter
     End Property
 
 End Class
+End Namespace
