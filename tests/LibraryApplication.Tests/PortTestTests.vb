@@ -19,6 +19,10 @@ Public Class PortTestTests
         Dim openPort = DirectCast(listener.LocalEndpoint, IPEndPoint).Port
         Dim closedPort = DirectCast(closed.LocalEndpoint, IPEndPoint).Port
         closed.Stop()
+        ' The command gives each port 100 ms: a first connect warms the socket code up beforehand.
+        Using warmUp As New TcpClient()
+            warmUp.ConnectAsync(IPAddress.Loopback, openPort).Wait()
+        End Using
         Dim context As New SingleThreadContext()
         Dim previous = Threading.SynchronizationContext.Current
         Threading.SynchronizationContext.SetSynchronizationContext(context)
