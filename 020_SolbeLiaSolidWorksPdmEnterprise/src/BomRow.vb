@@ -30,7 +30,7 @@ Public Class BomRow
         End Set
     End Property
 
-    Public Sub AddVariable(name As String, value As Object)
+    Public Sub AddVariable(name As String, value As Object) Implements IEpdmBomRow.AddVariable
         Dim item As New BomRowVariable
         item.Name = name
         item.Value = value
@@ -58,7 +58,7 @@ Public Class BomRow
 
     Public ReadOnly Property Children As New List(Of BomRow)
 
-    Public Property Status As RowStatus = RowStatus.Ok Implements IEpdmBomRow.Status
+    Public Property Status As RowStatus = RowStatus.Ok
 
     Public Property DisplayName As String
         Get
@@ -99,7 +99,7 @@ Public Class BomRow
 
 
     Public Overrides Function ToString() As String
-        Dim result As New StringBuilder
+        Dim result As New System.Text.StringBuilder
 
         If Status <> RowStatus.Ok Then
             result.Append(Status.ToString & " ")
@@ -120,7 +120,7 @@ Public Class BomRow
     End Property
 
     Public Function ToCsv() As String
-        Dim result As New StringBuilder
+        Dim result As New System.Text.StringBuilder
 
         ' The header has one VariableValues column, but each variable adds its own field in the
         ' order added, so line length varies with the variable count.
@@ -148,7 +148,7 @@ Public Class BomRow
     ''' when all rules match.
     ''' </summary>
     Public Function GetReasons(row2 As BomRow, rules As List(Of ComparisonRule)) As String
-        Dim result As New StringBuilder
+        Dim result As New System.Text.StringBuilder
         For Each rule In rules
             If Not rule.AreEqual(Me, row2) Then
                 result.AppendLine(rule.Description)

@@ -16,6 +16,7 @@ Imports EPDM.Interop.epdm
 Public Class File
     Inherits EpdmObject
     Implements IEpdmFile
+    Implements IFile
 
     Dim _version As Integer = 0
     Dim _parentFolderId As Integer = 0
@@ -65,7 +66,7 @@ Public Class File
     ''' <summary>
     ''' Get's the file's local path
     ''' </summary>
-    Public ReadOnly Property LocalPath As String Implements IFile.LocalPath
+    Public ReadOnly Property LocalPath As String Implements IFile.LocalPath, IEpdmFile.LocalPath
         Get
             ' The path is resolved for the chosen parent folder, so a file in several folders
             ' reports the path for that folder only.
@@ -138,7 +139,7 @@ Public Class File
     ''' Re-Initializes this object to get latest version and possibly update parent folder. This
     ''' method does not update any object owned by the vault.
     ''' </summary>
-    Public Sub Update()
+    Public Sub Update() Implements IEpdmFile.Update
         ' Keeps the stored version. An instance following the latest (0) picks up new
         ' versions; one pinned to a number stays pinned.
         Call Init(_version, _parentFolderId)
@@ -148,7 +149,7 @@ Public Class File
     ''' Re-initializes this object to a specific version without updating any object owned by the vault.
     ''' </summary>
     ''' <param name="newVersion">Version</param>
-    Public Sub Update(newVersion As Integer)
+    Public Sub Update(newVersion As Integer) Implements IEpdmFile.Update
         Call Init(newVersion, _parentFolderId)
     End Sub
 
@@ -248,7 +249,7 @@ Public Class File
     ''' Gets a value indicating whether this instance is assembly.
     ''' </summary>
     ''' <value><c>true</c> if this instance is assembly; otherwise, <c>false</c>.</value>
-    Public ReadOnly Property IsAssembly As Boolean
+    Public ReadOnly Property IsAssembly As Boolean Implements IEpdmFile.IsAssembly
         Get
             ' The name is upper-cased first, so ".sldasm" and ".SLDASM" both match.
             Return Me.Reference.Name.ToUpper.EndsWith(".SLDASM")
@@ -259,7 +260,7 @@ Public Class File
     ''' Gets a value indicating whether this instance is part.
     ''' </summary>
     ''' <value><c>true</c> if this instance is part; otherwise, <c>false</c>.</value>
-    Public ReadOnly Property IsPart As Boolean
+    Public ReadOnly Property IsPart As Boolean Implements IEpdmFile.IsPart
         Get
             Return Me.Reference.Name.ToUpper.EndsWith(".SLDPRT")
         End Get
@@ -269,7 +270,7 @@ Public Class File
     ''' Is drawing?
     ''' </summary>
     ''' <value><c>true</c> if this instance is drawing; otherwise, <c>false</c>.</value>
-    Public ReadOnly Property IsDrawing As Boolean
+    Public ReadOnly Property IsDrawing As Boolean Implements IEpdmFile.IsDrawing
         Get
             Return Me.Reference.Name.ToUpper.EndsWith(".SLDDRW")
         End Get
@@ -421,7 +422,7 @@ Public Class File
         ' per error, with the code and description resolved by the vault.
         If batchUtil.CommitUpdate(errors, Nothing) > 0 Then
             ' Yeah Batch Failed!
-            Dim errorMsg As New StringBuilder()
+            Dim errorMsg As New System.Text.StringBuilder()
             errorMsg.AppendLine($"Failed to batch update variables for file: {Me.Name}")
             For Each ebe2 In errors
                 Dim errorCode As String = String.Empty
@@ -494,7 +495,7 @@ Public Class File
         Dim results() As EdmBatchError2 = Nothing
         If batchUtility.CommitUpdate(results, Nothing) > 0 Then
             ' Oops! Batch failed 
-            Dim errorMsg As New StringBuilder()
+            Dim errorMsg As New System.Text.StringBuilder()
             errorMsg.AppendLine($"Failed to batch update variables for file: {Me.Name}")
             For Each ebe2 In results
                 Dim errorCode As String = String.Empty
@@ -527,7 +528,7 @@ Public Class File
         If batchUpdate.CommitUpdate(results, Nothing) > 0 Then
 
             ' Yeah Batch Failed!
-            Dim errorMsg As New StringBuilder()
+            Dim errorMsg As New System.Text.StringBuilder()
             errorMsg.AppendLine($"Failed to batch update variables for file: {Me.Name}")
             For Each ebe2 In results
                 Dim errorCode As String = String.Empty
@@ -553,6 +554,12 @@ Public Class File
 
     End Function
 
+    Private Function IEpdmFile_GetVariableValue(variableName As String, configuration As String) As ObveVik.Activities.Api.VariableValue Implements IEpdmFile.GetVariableValue
+        Dim value = GetVariableValue(variableName, configuration)
+        Return New ObveVik.Activities.Api.VariableValue With {.Configuration = value.Configuration, .Version = value.Version, .VariableName = value.VariableName,
+            .VariableId = value.VariableId, .Variable = value.Variable, .Value = value.Value}
+    End Function
+
     Public Function GetVariableValue(variable As Variable) As VariableValue
         Dim configstr As String = ""
         If Me.SupportsConfigurations Then
@@ -563,7 +570,7 @@ Public Class File
         Return GetVariableValue(variable, configstr)
     End Function
 
-    Public ReadOnly Property ModelConfiguration As String
+    Public ReadOnly Property ModelConfiguration As String Implements IEpdmFile.ModelConfiguration
         Get
             ' The same rule as GetVariableValue(variable): "@" for SOLIDWORKS files, empty for
             ' all others.
@@ -592,7 +599,7 @@ Public Class File
         ' result. The message carries the variable id, configuration and folder id to help
         ' trace it.
         If varValue Is Nothing Then
-            Dim errorMsg As New StringBuilder()
+            Dim errorMsg As New System.Text.StringBuilder()
             errorMsg.AppendLine($"Could not read value from file variable: {variable.Id}")
             errorMsg.AppendLine($"Configuration: {configuration}")
             errorMsg.AppendLine($"Parent folder id: {Me.ParentFolder.Id}")
@@ -610,7 +617,7 @@ Public Class File
     ''' <returns>Related drawing</returns>
     Public Function GetRelatedDrawing(opt As DrawingSearchOption) As IEpdmFile
         ' Only the same-name search is handled. Any other option returns Nothing.
-        If opt = DrawingSearchOption.sdoNameofPartorAssembly Then
+        If opt = DrawingSearchOption.ExactFileName Then
 
             Dim fileLocalPath = Me.LocalPath
 
@@ -673,19 +680,19 @@ Public Class File
         Me.Reference.GetFileCopy(0, revisionName, copyPath, fgs.GetFlags(), "")
     End Sub
 
-    Public ReadOnly Property LocalVersion As Integer
+    Public ReadOnly Property LocalVersion As Integer Implements IEpdmFile.LocalVersion
         Get
             Return Me.Reference.GetLocalVersionNo(Me.ParentFolder.Id)
         End Get
     End Property
 
-    Public ReadOnly Property LocalRevision As String
+    Public ReadOnly Property LocalRevision As String Implements IEpdmFile.LocalRevision
         Get
             Return Me.Reference.GetLocalRevisionName(Me.ParentFolder.Id)
         End Get
     End Property
 
-    Public ReadOnly Property IsLatestVersion As Boolean
+    Public ReadOnly Property IsLatestVersion As Boolean Implements IEpdmFile.IsLatestVersion
         Get
             ' Compares the local copy with the vault's current version. A file with no local
             ' copy has a different local number, so this is False.
@@ -693,7 +700,7 @@ Public Class File
         End Get
     End Property
 
-    Public ReadOnly Property LatestVersion As Integer
+    Public ReadOnly Property LatestVersion As Integer Implements IEpdmFile.LatestVersion
         Get
             Return Me.Reference.CurrentVersion
         End Get

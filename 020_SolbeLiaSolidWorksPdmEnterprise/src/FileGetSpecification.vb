@@ -53,7 +53,7 @@ Public Class FileGetSpecification
     ''' last pair.
     ''' </summary>
     Public Overrides Function ToString() As String
-        Dim writer As New StringBuilder()
+        Dim writer As New System.Text.StringBuilder()
 
         writer.AppendFormat("DisableRefresh = '{0}'", DisableRefresh)
         writer.AppendLine()

@@ -23,7 +23,7 @@ Public Class Folder
         End Get
     End Property
 
-    Public Sub AddFiles(files As IEnumerable(Of String))
+    Public Sub AddFiles(files As IEnumerable(Of String)) Implements Interfaces.Cad.IVaultFolder.AddFiles
         ' Convert paths to edmAddFileInfo array
         Dim fileInfoList = New List (Of EdmAddFileInfo)()
 
@@ -52,13 +52,13 @@ Public Class Folder
     End Sub
 
 #Region "Interface IEpdmFolder"
-    Public ReadOnly Property Name() As String Implements ObveVik.Activities.Api.IEpdmFolder.Name
+    Public ReadOnly Property Name() As String Implements ObveVik.Activities.Api.IEpdmFolder.Name, Interfaces.Cad.IVaultFolder.Name
         Get
             Return Reference.Name
         End Get
     End Property
 
-    Public ReadOnly Property LocalPath() As String Implements ObveVik.Activities.Api.IEpdmFolder.LocalPath
+    Public ReadOnly Property LocalPath() As String Implements ObveVik.Activities.Api.IEpdmFolder.LocalPath, Interfaces.Cad.IVaultFolder.LocalPath
         Get
             Return Reference.LocalPath
         End Get

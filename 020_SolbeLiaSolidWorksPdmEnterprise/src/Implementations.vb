@@ -199,6 +199,7 @@ Public Class PdmExecuteTemplateCommandImplementation
     Public Overrides Sub Execute(ByVal token As CancellationToken)
         MyBase.Execute(token)
         If String.IsNullOrWhiteSpace(Command.TemplateName) = False Then
+            Vault.LoginAuto()
             ' This uses Command.PdmPath as given, whereas the variable commands resolve
             ' EffectivePdmPath.
             Dim folder = Vault.GetFolder(Command.PdmPath)

@@ -100,7 +100,7 @@ Public Class EpdmObject
         End Get
     End Property
 
-    Public ReadOnly Property Id As Integer
+    Public ReadOnly Property Id As Integer Implements IVaultObject.Id
         Get
             Return Reference.ID
         End Get
@@ -116,7 +116,7 @@ Public Class EpdmObject
 
 
     <DispIdAttribute(-514)>
-    Public Property ObjectId As Integer Implements IVaultObject.ObjectId
+    Public Property ObjectId As Integer
         Get
             Return Me.Id
         End Get

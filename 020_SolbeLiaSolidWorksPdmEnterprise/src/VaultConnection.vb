@@ -30,7 +30,7 @@ Public Class VaultConnection
     End Property
 #End Region ' Interface Interfaces.Cad.IVaultConnection
 
-    Public ReadOnly Property VaultName() As String
+    Public ReadOnly Property VaultName() As String Implements Interfaces.Cad.IVaultConnection.VaultName
         Get
             Return _VaultName
         End Get
@@ -189,7 +189,7 @@ Public Class VaultConnection
     End Function
 
 
-    Public Sub OpenConnection() Implements ObveVik.Activities.Api.IEpdmVaultConnection.OpenConnection
+    Public Sub OpenConnection() Implements ObveVik.Activities.Api.IEpdmVaultConnection.OpenConnection, Interfaces.Cad.IVaultConnection.OpenConnection
         ' Does nothing when already logged in, so it can be called repeatedly.
         If Not IsOpen Then
             If _loginAuto Then
@@ -199,6 +199,10 @@ Public Class VaultConnection
                 _vault.Login(_user, _password)
             End If
         End If
+    End Sub
+
+    Public Sub Open()
+        OpenConnection()
     End Sub
 
     Public ReadOnly Property IsOpen() As Boolean Implements Interfaces.Cad.IVaultConnection.IsOpen

@@ -63,7 +63,7 @@ Public Class VaultService
     ''' <summary>
     ''' After this, GetConnection builds a new connection for every view.
     ''' </summary>
-    Public Sub FlushConnections()
+    Public Sub FlushConnections() Implements Interfaces.Cad.IVaultService.FlushConnections
         _connections.Clear()
     End Sub
 

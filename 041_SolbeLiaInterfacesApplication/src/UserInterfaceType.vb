@@ -13,4 +13,5 @@ Public Enum UserInterfaceType
     PropertyManagerView = 5
     ModelView = 6
     UiElement = 7
+    TaskPane = 8
 End Enum

@@ -25,6 +25,14 @@ Public Class LegacyNumberGenerator
         _fileInfo = fileInfo
     End Sub
 
+    ''' <summary>
+    ''' From a profile's LegacyNumberGenerator element, with the file name and folder the factory
+    ''' resolved from it.
+    ''' </summary>
+    Public Sub New(source As XElement, fileName As String, directoryName As String)
+        Me.New(New FileInfo(Path.Combine(If(directoryName, String.Empty), fileName)))
+    End Sub
+
     Private _fileInfo As FileInfo
 
     Public ReadOnly Property FileInfo As FileInfo

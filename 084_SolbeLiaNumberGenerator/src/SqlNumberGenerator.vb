@@ -20,6 +20,13 @@ Public Class SqlNumberGenerator
 
     End Sub
 
+    ''' <summary>
+    ''' From a profile's SqlNumberGenerator element: ConnectionString and CounterName.
+    ''' </summary>
+    Public Sub New(source As XElement)
+        Me.New(source.@ConnectionString, source.@CounterName)
+    End Sub
+
 
     Public ReadOnly Property ConnectionString As String
         Get

@@ -20,6 +20,15 @@ Public Class XmlNumberGenerator : Inherits NumberGeneratorBase
 
     End Sub
 
+    ''' <summary>
+    ''' From a profile's XmlNumberGenerator element: FileName (relative to defaultDirectoryName unless
+    ''' rooted) and CounterRef.
+    ''' </summary>
+    Public Sub New(source As XElement, defaultDirectoryName As String)
+        Me.New(New FileInfo(If(Path.IsPathRooted(source.@FileName) OrElse String.IsNullOrEmpty(defaultDirectoryName), source.@FileName, Path.Combine(defaultDirectoryName, source.@FileName))),
+               source.@CounterRef, defaultDirectoryName)
+    End Sub
+
     Public ReadOnly Property FileInfo() As FileInfo
         Get
             Return Me._fileInfo

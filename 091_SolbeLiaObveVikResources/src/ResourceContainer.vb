@@ -48,7 +48,7 @@ Public Class ResourceContainer
 
 #Region " Public Interface "
 
-    Public ReadOnly Property Resources As ResourceDictionary
+    Public ReadOnly Property Resources As ResourceDictionary Implements IResourceContainer.Resources
         Get
             Return GetValue(ResourcesProperty)
         End Get

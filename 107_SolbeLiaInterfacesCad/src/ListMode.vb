@@ -4,4 +4,5 @@
 Public Enum ListMode
     Clear = 0
     Append = 1
+    FullData = 2
 End Enum

@@ -1,9 +1,9 @@
-Namespace SolbeLia.Library.Application
+Namespace Global.SolbeLia.Interfaces.Application
 
     ''' <summary>
-    ''' An error whose message is written for the user; the application shows it without
-    ''' recording it as a fault.
+    ''' An error whose message is written for the user, who is shown it as it stands.
     ''' </summary>
+    <Serializable>
     Public Class UserFriendlyException
         Inherits Exception
 
