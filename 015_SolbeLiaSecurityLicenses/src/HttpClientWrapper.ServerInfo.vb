@@ -43,19 +43,16 @@ Partial Public Class HttpClientWrapper
     End Sub
 
     ''' <summary>
-    ''' Sets the headers every request to the server carries. The session cookies given to the
-    ''' constructor are sent as the Cookie header.
+    ''' Sets the headers every request to the server carries. The session cookies go with the
+    ''' wrapper's handler.
     ''' </summary>
     Protected Overridable Sub SetRequestHeaders(client As HttpClient)
         client.DefaultRequestHeaders.Accept.Add(New MediaTypeWithQualityHeaderValue("application/json"))
-        If Not String.IsNullOrEmpty(_sessionCookies) Then
-            client.DefaultRequestHeaders.Add("Cookie", _sessionCookies)
-        End If
     End Sub
 
     Private Function CreateClient() As HttpClient
-        Dim client As New HttpClient
-        client.BaseAddress = If(_serverInfo Is Nothing, BaseAddress, _serverInfo.BaseAddress)
+        Dim client As New HttpClient(Handler, False)
+        client.BaseAddress = ServiceAddress
         If _serverInfo IsNot Nothing AndAlso _serverInfo.RequestTimeout > TimeSpan.Zero Then
             client.Timeout = _serverInfo.RequestTimeout
         End If
