@@ -1,7 +1,5 @@
 Imports System.Windows.Input
 
-Imports GarneRia.TranslationMatrix.Extensions.Ex
-
 ''' <summary>
 ''' Provides base functionality for command presenters in MVP paradigm.
 ''' </summary>

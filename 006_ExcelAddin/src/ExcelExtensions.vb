@@ -10,6 +10,7 @@ Module ExcelExtensions
     ''' <summary>
     ''' Accepts either an A1-style address or a defined name.
     ''' </summary>
+    <Runtime.CompilerServices.Extension()>
     Public Sub UsingRange(sheet As Excel.Worksheet, rangeNameOrAddress As String, callback As Action(Of Excel.Range))
         Dim r = sheet.Range(rangeNameOrAddress) '.Net must do something stupid
 
@@ -21,6 +22,7 @@ Module ExcelExtensions
         End Try
     End Sub
 
+    <Runtime.CompilerServices.Extension()>
     Public Sub UsingColumns(sheet As Excel.Worksheet, rangeNameOrAddress As String, callback As Action(Of Excel.Range))
         Dim columns = sheet.Columns
         Dim col = columns.Range(rangeNameOrAddress) '.Net must do something stupid
@@ -36,6 +38,7 @@ Module ExcelExtensions
         End Try
     End Sub
 
+    <Runtime.CompilerServices.Extension()>
     Public Sub UsingInterior(r As Excel.Range, callback As Action(Of Excel.Interior))
         Dim interi = (r.Interior)
 
@@ -47,6 +50,7 @@ Module ExcelExtensions
         End Try
     End Sub
 
+    <Runtime.CompilerServices.Extension()>
     Public Sub UsingStyle(r As Excel.Range, callback As Action(Of Excel.Style))
         Dim sty = DirectCast(r.Style, Excel.Style)
 
@@ -58,6 +62,7 @@ Module ExcelExtensions
         End Try
     End Sub
 
+    <Runtime.CompilerServices.Extension()>
     Public Sub UsingFont(r As Excel.Range, callback As Action(Of Excel.Font))
         Dim font As Excel.Font = r.Font
 
@@ -69,6 +74,7 @@ Module ExcelExtensions
         End Try
     End Sub
 
+    <Runtime.CompilerServices.Extension()>
     Public Sub UsingBorder(r As Excel.Range, whichOne As Excel.XlBordersIndex, callback As Action(Of Excel.Border))
         Dim borders = r.Borders
         Dim bor As Excel.Border = borders(whichOne)
@@ -84,6 +90,7 @@ Module ExcelExtensions
         End Try
     End Sub
 
+    <Runtime.CompilerServices.Extension()>
     Public Sub UsingName(r As Excel.Range, callback As Action(Of Excel.Name))
         Dim excelName As Excel.Name = DirectCast(r.Name, Excel.Name)
 
@@ -99,6 +106,7 @@ Module ExcelExtensions
     ''' Counts the contiguous blocks of the range, for example 2 for "A1:B2,D4". Only the Areas
     ''' collection is created and released.
     ''' </summary>
+    <Runtime.CompilerServices.Extension()>
     Public Function AreasCount(r As Excel.Range) As Integer
         Dim areas = r.Areas
         Dim c As Integer
@@ -113,6 +121,7 @@ Module ExcelExtensions
         Return c
     End Function
 
+    <Runtime.CompilerServices.Extension()>
     Public Function RowsCount(r As Excel.Range) As Integer
         Dim rows = r.Rows
         Dim result As Integer
@@ -127,6 +136,7 @@ Module ExcelExtensions
         Return result
     End Function
 
+    <Runtime.CompilerServices.Extension()>
     Public Function ColumnsCount(r As Excel.Range) As Integer
         Dim cols = r.Columns
         Dim result As Integer
@@ -144,6 +154,7 @@ Module ExcelExtensions
     ''' <summary>
     ''' Count of all cells, for example 6 for A1:B3.
     ''' </summary>
+    <Runtime.CompilerServices.Extension()>
     Public Function CellsCount(r As Excel.Range) As Integer
         Dim cells = r.Cells
         Dim result As Integer
@@ -162,6 +173,7 @@ Module ExcelExtensions
     ''' The index is 1-based. When it exceeds the area count, the callback is not called and nothing
     ''' is reported.
     ''' </summary>
+    <Runtime.CompilerServices.Extension()>
     Public Sub UsingArea(r As Excel.Range, index As Integer, callback As Action(Of Excel.Range))
         Dim areas = r.Areas
 
@@ -184,6 +196,7 @@ Module ExcelExtensions
         End Try
     End Sub
 
+    <Runtime.CompilerServices.Extension()>
     Public Sub UsingWorksheet(r As Excel.Range, callback As Action(Of Excel.Worksheet))
         Dim worksheet = r.Worksheet
 
@@ -195,6 +208,7 @@ Module ExcelExtensions
         End Try
     End Sub
 
+    <Runtime.CompilerServices.Extension()>
     Public Sub UsingRow(sheet As Excel.Worksheet, rangeNameOrAddress As String, callback As Action(Of Excel.Range))
         Dim row = sheet.Rows
         Dim r = row.Range(rangeNameOrAddress) '.Net must do something stupid
@@ -221,6 +235,7 @@ Module ExcelExtensions
     ''' If neither before or after is specified, the new sheet is added after the last worksheet in the collection.
     ''' If before and after are both specified, an error occurs.
     ''' </remarks>
+    <Runtime.CompilerServices.Extension()>
     Public Sub AddWorksheet(workbook As Excel.Workbook, sheetName As String, callback As Action(Of Excel.Worksheet), Optional before As Excel.Worksheet = Nothing, Optional after As Excel.Worksheet = Nothing)
         Dim sheets = workbook.Worksheets
         Dim sheet As Excel.Worksheet
@@ -253,6 +268,7 @@ Module ExcelExtensions
         sheets = Nothing
     End Sub
 
+    <Runtime.CompilerServices.Extension()>
     Public Sub UsingActiveWorkbook(excel As Excel.Application, callback As Action(Of Excel.Workbook))
         Dim workbook = excel.ActiveWorkbook
         ' When no workbook is open, the callback is skipped without error.
@@ -266,6 +282,7 @@ Module ExcelExtensions
         End If
     End Sub
 
+    <Runtime.CompilerServices.Extension()>
     Public Sub UsingActiveWorksheet(wb As Excel.Workbook, callback As Action(Of Excel.Worksheet))
         Dim worksheet = DirectCast(wb.ActiveSheet, Excel.Worksheet)
         If worksheet IsNot Nothing Then
@@ -278,6 +295,7 @@ Module ExcelExtensions
         End If
     End Sub
 
+    <Runtime.CompilerServices.Extension()>
     Public Sub UsingSelection(excel As Excel.Application, callback As Action(Of Excel.Range))
         Dim selection As Object = excel.Selection
         ' The selection can be a shape or chart instead of cells. The callback runs only when it
@@ -298,6 +316,7 @@ Module ExcelExtensions
     ''' Iteration stops as soon as the callback returns False. Exit Sub still runs both Finally
     ''' blocks, so the current sheet and the collection are released.
     ''' </summary>
+    <Runtime.CompilerServices.Extension()>
     Public Sub ForEachWorksheet(workbook As Excel.Workbook, callback As Func(Of Excel.Worksheet, Boolean))
         Dim sheets = workbook.Worksheets
         Try
@@ -318,6 +337,7 @@ Module ExcelExtensions
     ''' The sheet is looked up by name; an unknown name fails in the lookup before the callback
     ''' runs.
     ''' </summary>
+    <Runtime.CompilerServices.Extension()>
     Public Sub UsingWorksheet(workbook As Excel.Workbook, sheetName As String, callback As Action(Of Excel.Worksheet))
         Dim sheets = workbook.Worksheets
         Dim sheet = DirectCast(sheets(sheetName), Excel.Worksheet) '.Net changes ByRef objects to something stupid. Reported and was answered "By design"
@@ -336,6 +356,7 @@ Module ExcelExtensions
     ''' <summary>
     ''' The sheet index is 1-based, following Excel collections.
     ''' </summary>
+    <Runtime.CompilerServices.Extension()>
     Public Sub UsingWorksheet(workbook As Excel.Workbook, sheetIndex As Integer, callback As Action(Of Excel.Worksheet))
         Dim sheets = workbook.Worksheets
         Dim sheet = DirectCast(sheets(sheetIndex), Excel.Worksheet) '.Net treats ByRef objects stupidly
@@ -354,6 +375,7 @@ Module ExcelExtensions
     ''' <summary>
     ''' Only the Worksheets collection is counted, so chart sheets are excluded.
     ''' </summary>
+    <Runtime.CompilerServices.Extension()>
     Public Function WorksheetCount(workbook As Excel.Workbook) As Integer
         Dim sheets = workbook.Worksheets
         Dim result As Integer

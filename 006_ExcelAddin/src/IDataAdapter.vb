@@ -63,6 +63,8 @@ Public Interface IRange
     Inherits IPresenter
 
     ReadOnly Property Address As String
+    Sub NotifyValueUpdated()
+    Sub NotifyCalculated()
 
 End Interface
 

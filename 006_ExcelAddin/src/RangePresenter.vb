@@ -157,7 +157,7 @@ Friend MustInherit Class RangePresenter
     ''' <remarks>Parameter range must contain only one cell.</remarks>
     Friend MustOverride Function Contains(ByVal range As Excel.Range) As Boolean
 
-    Protected MustOverride Sub NotifyValueUpdated()
+    Protected MustOverride Sub NotifyValueUpdated() Implements IRange.NotifyValueUpdated
 
-    Protected MustOverride Sub NotifyCalculated()
+    Protected MustOverride Sub NotifyCalculated() Implements IRange.NotifyCalculated
 End Class

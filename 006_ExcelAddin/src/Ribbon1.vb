@@ -160,6 +160,11 @@ Public Class Ribbon1
         Using helper As New ExcelHelper
 
             _xlApp = Globals.ThisAddIn.Application
+            AddHandler _xlApp.WorkbookOpen, AddressOf ExcelApplication_WorkbookOpen
+            AddHandler _xlApp.NewWorkbook, AddressOf ExcelApplication_NewWorkbook
+            AddHandler _xlApp.WorkbookActivate, AddressOf ExcelApplication_WorkbookActivate
+            AddHandler _xlApp.WorkbookBeforeClose, AddressOf ExcelApplication_WorkbookBeforeClose
+            AddHandler _xlApp.SheetActivate, AddressOf ExcelApplication_SheetActivate
 
             Globals.ThisAddIn.Translate(Me)
 
@@ -173,6 +178,11 @@ Public Class Ribbon1
     Private Sub Ribbon1_Close(sender As Object, e As EventArgs) Handles MyBase.Close
         Using helper As New ExcelHelper
             System.Diagnostics.Trace.WriteLine("Closing ribbon")
+            RemoveHandler _xlApp.WorkbookOpen, AddressOf ExcelApplication_WorkbookOpen
+            RemoveHandler _xlApp.NewWorkbook, AddressOf ExcelApplication_NewWorkbook
+            RemoveHandler _xlApp.WorkbookActivate, AddressOf ExcelApplication_WorkbookActivate
+            RemoveHandler _xlApp.WorkbookBeforeClose, AddressOf ExcelApplication_WorkbookBeforeClose
+            RemoveHandler _xlApp.SheetActivate, AddressOf ExcelApplication_SheetActivate
             Try
                 ' Empty
             Finally
