@@ -80,7 +80,7 @@ Partial Public MustInherit Class AddinBase : Implements IApplicationHost, IAddIn
     Protected MustOverride Function GetPartnerEntitlement() As String
 
     <CLSCompliant(False)>
-    Public ReadOnly Property Application As IApplication Implements IApplicationHost.Application
+    Public ReadOnly Property Application As IApplication
         Get
             Return _application
         End Get
@@ -215,7 +215,7 @@ Partial Public MustInherit Class AddinBase : Implements IApplicationHost, IAddIn
     ''' Called when the application is terminating.
     ''' </summary>
     <CLSCompliant(False)>
-    Public Overridable Sub OnApplicationTerminating(app As IApplication) Implements IAddIn.OnApplicationTerminating
+    Public Overridable Sub OnApplicationTerminating(app As IApplication)
         ' This is where you can clean up commands created by the command manager or any other add-in artifacts created by
         ' this add-in.
     End Sub
@@ -223,7 +223,7 @@ Partial Public MustInherit Class AddinBase : Implements IApplicationHost, IAddIn
     ''' <summary>
     ''' This is where the add-in will have removed itself from solidworks.
     ''' </summary>
-    Public Overridable Sub OnApplicationTerminated() Implements IAddIn.OnApplicationTerminated
+    Public Overridable Sub OnApplicationTerminated()
 
     End Sub
 #End Region
@@ -274,7 +274,7 @@ Partial Public MustInherit Class AddinBase : Implements IApplicationHost, IAddIn
     ''' <summary>
     ''' Handle to the SolidWorks main window.
     ''' </summary>
-    Public ReadOnly Property HWnd As Integer Implements IAddIn.HWnd
+    Public ReadOnly Property HWnd As Integer Implements IApplicationHost.HWnd
         Get
             If _solidWorks Is Nothing Then Throw New InvalidOperationException("Add-in is not initialized properly.")
             Dim hWndx As Integer
@@ -293,7 +293,7 @@ Partial Public MustInherit Class AddinBase : Implements IApplicationHost, IAddIn
     ''' <summary>
     ''' This will close the add-in by calling ISldWorks.UnloadAddIn.
     ''' </summary>
-    Public Sub Close() Implements IAddIn.Close
+    Public Sub Close() Implements IApplicationHost.Close
         If _solidWorks IsNot Nothing Then
             ' Unloads by the assembly path of the derived runtime type, not of this base
             ' class.
@@ -304,7 +304,7 @@ Partial Public MustInherit Class AddinBase : Implements IApplicationHost, IAddIn
     ''' <summary>
     ''' Indicates the type of application this implementation is hosting.
     ''' </summary>
-    Public ReadOnly Property HostType As ApplicationHostType Implements IAddIn.HostType
+    Public ReadOnly Property HostType As ApplicationHostType Implements IApplicationHost.HostType
         Get
             Return ApplicationHostType.Plugin
         End Get

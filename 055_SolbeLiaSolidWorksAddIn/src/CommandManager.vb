@@ -175,7 +175,7 @@ Public Class CommandManager
 
         'Temporary hack because image seems to be missing from the strip when
         'the number of icons is different for each size.
-        Threading.Thread.Sleep(500)
+        System.Threading.Thread.Sleep(500)
 
         iconList.Add(toolbarImageFileName)
 

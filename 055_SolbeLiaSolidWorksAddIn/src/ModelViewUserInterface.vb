@@ -114,7 +114,7 @@ Public Class ModelViewUserInterface
         Throw New NotImplementedException()
     End Function
 
-    Public Sub Initialize()
+    Public Sub Initialize() Implements SolbeLia.Interfaces.Application.IUserInterface.Initialize
         ' Reading Handle forces the Win32 window to be created, so a real handle is passed to
         ' the model view.
         Dim handle As IntPtr = _userControl.Handle
@@ -138,13 +138,13 @@ Public Class ModelViewUserInterface
         End If
     End Sub
 
-    Public Sub Activate()
+    Public Sub Activate() Implements SolbeLia.Interfaces.Application.IUserInterface.Activate
         ' Requires Initialize; before it the view manager is Nothing.
         _modelViewManager.ActivateControlTab(_header)
         Me.HideTabControlButtons()
     End Sub
 
-    Public Sub Close()
+    Public Sub Close() Implements SolbeLia.Interfaces.Application.IUserInterface.Close
         ' Only switches back to the model tab; the control tab and the hosted view stay until
         ' Terminate.
         _modelViewManager.ActivateModelTab()
@@ -154,7 +154,7 @@ Public Class ModelViewUserInterface
         Throw New NotImplementedException()
     End Sub
 
-    Public Sub Terminate()
+    Public Sub Terminate() Implements SolbeLia.Interfaces.Application.IUserInterface.Terminate
         ' Remove the control tab for the user control.
         Try
             ' When Initialize never ran, no tab calls are made and cleanup still proceeds.

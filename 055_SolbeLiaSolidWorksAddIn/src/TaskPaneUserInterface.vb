@@ -52,7 +52,7 @@ Public Class TaskPaneUserInterface
         ' thread.
         _dispatcher = Dispatcher.CurrentDispatcher
     End Sub
-    Public ReadOnly Property Parent As Object Implements IUserInterface.Parent
+    Public ReadOnly Property Parent As Object
         Get
             Return _parent
         End Get
@@ -62,7 +62,7 @@ Public Class TaskPaneUserInterface
             Return _createUsingNativeDotNet
         End Get
     End Property
-    Public ReadOnly Property Dispatcher As Dispatcher Implements IUserInterface.Dispatcher
+    Public ReadOnly Property Dispatcher As Dispatcher
         Get
             Return _dispatcher
         End Get
@@ -199,11 +199,11 @@ Public Class TaskPaneUserInterface
         Throw New NotImplementedException()
     End Function
 
-    Public Property View() As IView Implements IUserInterface.View
+    Public Property View() As SolbeLia.Interfaces.Application.IView Implements IUserInterface.View
         Get
             Return _view
         End Get
-        Set(value As IView)
+        Set(value As SolbeLia.Interfaces.Application.IView)
             ' When a host exists, the new view replaces its child at once; otherwise
             ' Initialize places it.
             _view = value

@@ -289,6 +289,14 @@ Namespace SolidWorks.Interop.sldworks
 #End Region
 
 #Region "Add-ins and user interface"
+        Private ReadOnly _addInCallbacks As New Dictionary(Of Integer, Object)
+
+        ''' <summary>Keeps the object on which the command callbacks of the add-in with this cookie are called by name.</summary>
+        Public Function SetAddinCallbackInfo2(ModuleHandle As Long, AddinCallbacks As Object, Cookie As Integer) As Boolean
+            _addInCallbacks(Cookie) = AddinCallbacks
+            Return True
+        End Function
+
         ''' <summary>Loads an add-in assembly by path: 0 when loaded, 2 when it is loaded already, -1 when it cannot be found.</summary>
         Public Function LoadAddIn(FileName As String) As Integer
             If _addIns.ContainsKey(FileName) Then Return 2
