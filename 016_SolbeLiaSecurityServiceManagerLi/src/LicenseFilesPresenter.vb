@@ -221,7 +221,7 @@ Public Class LicenseFilesPresenter
 		' Any failure reading the host id is swallowed and String.Empty is returned.
 		Using lm As New RepriseImplementation.LicenseManager()
 
-			lm.Initialize(WorkingDirectory, "")
+			lm.Initialize(WorkingDirectory, Nothing)
 
 			Try
 				MacHostID = DirectCast(lm, SolbeLia.Security.Common.LicenseManagerBase).HostId
@@ -237,18 +237,14 @@ Public Class LicenseFilesPresenter
 		Dim context = New ActivationContext()
 		context.ActivationKey = activationKey
 		Dim activationServer = New ActivationServerInfo()
-		activationServer.BaseUrl = _activationServerUrl
-		' The trailing slash lets the relative API paths below be appended to the base URL.
-		If (Not activationServer.BaseUrl.EndsWith("/")) Then
-			activationServer.BaseUrl &= "/"
+		Dim baseUrl = _activationServerUrl
+		' The trailing slash lets the relative API paths of ActivationServerInfo be appended to the base URL.
+		If (Not baseUrl.EndsWith("/")) Then
+			baseUrl &= "/"
 		End If
-		activationServer.AuthorizationHeader = "JWT {0}"
-		activationServer.TokenUrl = "api/token-auth/"
-		activationServer.ActivateUrl = "api/licenses/activate/"
-		activationServer.LicenseStatusUrl = "api/licenses/files/{0}/status/"
-		activationServer.LicenseDownloadUrl = "/licenses/download/{0}/"
-		activationServer.Username = "networklicensemanager.application"
-		activationServer.Password = "<password>"
+		activationServer.BaseAddress = New Uri(baseUrl)
+		activationServer.Username = Encryption.ToSecureString("networklicensemanager.application")
+		activationServer.Password = Encryption.ToSecureString("<password>")
 		context.ActivationServer = activationServer
 
 		' get the directory + license filename
@@ -296,7 +292,7 @@ Public Class LicenseFilesPresenter
 		Try
 			' Sends a GET and discards the response; any failure is only traced, so callers
 			' never see an exception.
-			Dim request = WebRequest.Create("http://localhost:5054/goform/rlmreread_process/")
+			Dim request = WebRequest.Create(My.Settings.ServerAdministrationUrl & "goform/rlmreread_process/")
 			request.Method = "GET"
 			request.Timeout = 15000
 			DirectCast(request, HttpWebRequest).KeepAlive = False

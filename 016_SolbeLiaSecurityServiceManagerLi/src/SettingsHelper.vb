@@ -21,7 +21,7 @@ Public Class SettingsHelper
             Return max
         End If
 
-        Return value
+        Return v
     End Function
 
     Private Shared Function GetValue(valueName As String, Optional valueWhenEmpty As String = "") As String
@@ -118,8 +118,8 @@ Public Class SettingsHelper
     Public Shared Property ServerPort() As Integer
         Get
             Dim result = -1
-            ' An empty value arrives as "-1" and parses to -1. Clamp then returns -1, because
-            ' -1 is not below the minimum of -1.
+            ' An empty value arrives as "-1" and parses to -1, which Clamp turns into the
+            ' default 5053.
             Int32.TryParse(GetValue("ServerPort", "-1"), result)
             Return Clamp(result, -1, 65536, 5053)
         End Get

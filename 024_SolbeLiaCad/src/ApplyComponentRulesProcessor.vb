@@ -88,7 +88,7 @@ Public Class ApplyComponentRulesProcessor
 				If Not String.IsNullOrEmpty(rules) Then
 					' split strings
 					Dim strs As String() = rules.Split(New Char() {";"c})
-					For Each str In strs
+					For Each str As String In strs
 
 						If str.Trim().StartsWith("{Parameter}") Then
 							' Parameter Rule

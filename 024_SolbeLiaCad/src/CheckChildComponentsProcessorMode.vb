@@ -6,4 +6,6 @@ Public Enum CheckChildComponentsProcessorMode
     Uncheck = 2
     Children = 4
     Parents = 8
+    ChildComponents = Children
+    ParentComponents = Parents
 End Enum

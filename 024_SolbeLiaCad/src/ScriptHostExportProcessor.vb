@@ -233,7 +233,7 @@ Public Class ScriptHostExportProcessor
             Dim settings As SettingResource = ResourceContainer.Resources("ApplicationSettings")
 
             Dim initialExportPath As String = settings.Sections("Export").Sections(key).Settings("PreviousExportPath").Value
-            Dim path = _scriptHost.Implementation.Invoke("StartTraverseNotify", initialExportPath, Me.RootComponent)
+            Dim path = _scriptHost.Implementation.Invoke("StartTraverseNotify", New Object() {initialExportPath, Me.RootComponent})
 
             ' Nothing or False aborts, and the abort exception is itself wrapped by the handler
             ' below. Any other value is saved as text for the next run and marks the run
@@ -292,7 +292,7 @@ Public Class ScriptHostExportProcessor
             ' The children are copied into an ArrayList, so changes the script makes to the list
             ' do not reach ChildComponents.
             Dim childComponents = New ArrayList(component.ChildComponents)
-            Dim result = Me._scriptHost.Implementation.Invoke("SubAssemblyFinished", childComponents, component)
+            Dim result = Me._scriptHost.Implementation.Invoke("SubAssemblyFinished", New Object() {childComponents, component})
 
             If result IsNot Nothing Then
                 If Object.Equals(result, True) Then
@@ -309,7 +309,7 @@ Public Class ScriptHostExportProcessor
     Private Sub CallMainAssemblyFinished()
         Try
             Dim childComponents = New ArrayList(Me.RootComponent.ChildComponents)
-            Dim result = Me._scriptHost.Implementation.Invoke("MainAssemblyFinished", childComponents, Me.RootComponent)
+            Dim result = Me._scriptHost.Implementation.Invoke("MainAssemblyFinished", New Object() {childComponents, Me.RootComponent})
             If result IsNot Nothing Then
                 If Object.Equals(result, True) Then
                     Logging.LogVerbose(String.Format("MainAssemblyFinished returned {0}", result.ToString))

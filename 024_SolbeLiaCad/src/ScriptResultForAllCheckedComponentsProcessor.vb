@@ -69,7 +69,7 @@ Public Class ScriptResultForAllCheckedComponentsProcessor
 		MyBase.Initialize()
 
 		' ScriptInvoker must be assigned before Initialize; otherwise this line throws.
-		ScriptInvoker.Mode = ScriptInvocationMode.All
+		ScriptInvoker.Mode = ScriptInvocationMode.ForAllSelections
 
 	End Sub
 

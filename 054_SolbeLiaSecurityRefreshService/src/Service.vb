@@ -195,7 +195,7 @@ Partial Public Class RefreshService
       End Try
    End Function
 
-   Private Function IsServiceRunning(name As String) As Boolean
+   Protected Overridable Function IsServiceRunning(name As String) As Boolean
       Dim Service As ServiceProcess.ServiceController = FindServiceByName(name)
       If Service Is Nothing Then
          Return False
@@ -213,7 +213,7 @@ Partial Public Class RefreshService
       Dim ActivationServerUrl As String = SettingsHelper.ActivationServerUrl
 
 
-      Dim NetworkLicenseManagerDisplayName As String = "SolbeLia Network License Manager"
+      Dim NetworkLicenseManagerDisplayName As String = "GarneRia Software Network License Manager"
 
       Dim IsNetworkLicenseManagerRunning As Boolean = IsServiceRunning(NetworkLicenseManagerDisplayName)
 

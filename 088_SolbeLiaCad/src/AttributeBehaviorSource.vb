@@ -28,14 +28,14 @@ Public Class AttributeBehaviorSource
                 ' Used when no Configuration option exists. The stored text "This
                 ' Configuration" maps to ActiveConfiguration. Any other value must be a member
                 ' name matched case-sensitively, or Parse throws.
-                Dim behavior = ConfigurationSpecificity.AllConfigurations
+                Dim behavior = ConfigurationSpecificity.Generic
                 Dim options = (From e In ReadOptionsXmlFromParameter().Root.<cwad:Option>
                                Where (e.@Name = "Configuration")
                                Select e)
                 If options.Count > 0 Then
                     Dim valueString = options(0).@Value
                     If valueString = "This Configuration" Then
-                        behavior = ConfigurationSpecificity.ActiveConfiguration
+                        behavior = ConfigurationSpecificity.Specific
                     Else
                         behavior = ConfigurationSpecificity.Parse(GetType(ConfigurationSpecificity), valueString)
                     End If

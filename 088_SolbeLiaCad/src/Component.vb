@@ -961,7 +961,7 @@ Public Class Component
 	''' The document must always match. The configuration and the feature are compared only when at
 	''' least one side has one, so two Nothing values count as equal.
 	''' </summary>
-	Public Shared Function Equals( d1 As Component, d2 As Component ) As Boolean
+	Public Overloads Shared Function Equals( d1 As Component, d2 As Component ) As Boolean
 
 		If Not Object.Equals( d1.ReferencedDocument, d2.ReferencedDocument ) Then Return False
 
@@ -974,7 +974,7 @@ Public Class Component
 
 	End Function
 
-	Public Overrides Function Equals( obj As Object ) As Boolean
+	Public Overloads Overrides Function Equals( obj As Object ) As Boolean
 
 		Dim component As Component = TryCast( obj, Component )
 		If component Is Nothing Then Return False
@@ -1004,13 +1004,13 @@ Public Class Component
 
 #Region " ISelection Implementation "
 
-	Public ReadOnly Property ComponentFileName() As String Implements ISelection.ComponentFileName
+	Public ReadOnly Property ComponentFileName() As String
 		Get
 			Return Me.ReferencedDocument.FullPath
 		End Get
 	End Property
 
-	Public ReadOnly Property ModelKey() As String Implements ISelection.ModelKey
+	Public ReadOnly Property ModelKey() As String
 		Get
 			Dim configurationName As String = String.Empty
 			If Me.ReferencedConfiguration IsNot Nothing AndAlso Not String.IsNullOrEmpty( Me.ReferencedConfiguration.Name ) Then
@@ -1026,7 +1026,7 @@ Public Class Component
 		End Get
 	End Property
 
-    Public ReadOnly Property Type() As SelectionType Implements ISelection.Type
+    Public ReadOnly Property Type() As SelectionType
         Get
             Select Case Me.ReferencedDocument.Type
                 Case DocumentType.Assembly : Return SelectionType.Assembly
@@ -1076,7 +1076,7 @@ Public Class Component
 	Private Sub MoveProperties( newBehavior As ConfigurationBehavior )
 	End Sub
 
-	Private Property Value( parameterPath As String ) As ParameterValue Implements ISelection.Value
+	Private Property Value( parameterPath As String ) As ParameterValue Implements ISelection.ParameterValue
 		Get
 			Dim configuration As Configuration
 			Dim parameterSource As IParameterSource
@@ -1108,7 +1108,7 @@ Public Class Component
 		End Set
 	End Property
 
-	Private Property Value( parameterPath As String, configurationName As String ) As ParameterValue Implements ISelection.Value
+	Private Property Value( parameterPath As String, configurationName As String ) As ParameterValue Implements ISelection.ParameterValue
 		Get
 			Dim configuration As Configuration
 			Dim parameterSource As IParameterSource
@@ -1192,7 +1192,7 @@ Public Class Component
 
 
 	Private _isSuppressed As Boolean = False
-	Public Property IsSuppressed As Boolean Implements ISelection.IsSuppressed
+	Public Property IsSuppressed As Boolean
 		Get
 			Return _isSuppressed
 		End Get

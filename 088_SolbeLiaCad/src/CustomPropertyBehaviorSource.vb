@@ -57,15 +57,15 @@ Public Class CustomPropertyBehaviorSource
                     ' AllConfigurations.
                     If String.IsNullOrEmpty(sBehavior) Then
                         'Default: This is how it is implemented in CATCustomProperty
-                        _behavior = ConfigurationSpecificity.None
+                        _behavior = ConfigurationSpecificity.Default
                     ElseIf sBehavior.Equals("YES") Then
                         'This behavior was the one you got if you specificly changed 
                         'a value in a configuration.
-                        _behavior = ConfigurationSpecificity.ActiveConfiguration
+                        _behavior = ConfigurationSpecificity.Specific
                     Else
                         'This is the behavior that happens if you define it
                         'on the root label.
-                        _behavior = ConfigurationSpecificity.AllConfigurations
+                        _behavior = ConfigurationSpecificity.Generic
                     End If
                 Else
                     Try
@@ -73,7 +73,7 @@ Public Class CustomPropertyBehaviorSource
                         ' AllConfigurations instead of throwing.
                         _behavior = ConfigurationSpecificity.Parse(GetType(ConfigurationSpecificity), sBehavior, True)
                     Catch ex As Exception
-                        _behavior = ConfigurationSpecificity.AllConfigurations
+                        _behavior = ConfigurationSpecificity.Generic
                     End Try
                 End If
             End If
@@ -94,7 +94,7 @@ Public Class CustomPropertyBehaviorSource
         Get
             'The source is a property of the document, so it is always available.
             'If it is not configured, ConfigurationSpecificity will be 
-            'SolbeLia.Interfaces.Cad.ConfigurationSpecificity.None.
+            'SolbeLia.Interfaces.Cad.ConfigurationSpecificity.Default.
             Return True
         End Get
     End Property

@@ -4,6 +4,8 @@ Imports System.ComponentModel
 Imports System.IO
 Imports System.Threading
 Imports SolbeLia.ObveVik.Activities.Api
+Imports IDocument = SolbeLia.Interfaces.Cad.IDocument
+Imports IConfiguration = SolbeLia.Interfaces.Cad.IConfiguration
 
 Public MustInherit Class Document
     Inherits ObservableBase(Of IDocumentFeed)
@@ -27,7 +29,7 @@ Public MustInherit Class Document
     ''' </summary>
     Private _settingConfigurationSpecificityByMyself As Boolean = False
 
-    Public Event ConfigurationSpecificityChanged As EventHandler Implements IDocument.ConfigurationSpecificityChanged
+    Public Event ConfigurationSpecificityChanged As EventHandler
 
     Private _hash As Integer?
 
@@ -63,13 +65,14 @@ Public MustInherit Class Document
     Protected Sub New(context As IDocumentContext, fullPath As String)
         _context = context
         _fullPath = fullPath
+        _originalFullPath = fullPath
         _parameters = New ParameterDictionary(Me)
 
     End Sub
 #End Region
 
 #Region "IDocument Properties"
-    Public ReadOnly Property Id As Integer Implements Interfaces.Cad.IDocument.Id
+    Public ReadOnly Property Id As Integer
         Get
             ' The id is drawn from a counter shared by all documents the first time it is
             ' read, not at construction. If A is built before B but B.Id is read first, B gets
@@ -157,7 +160,7 @@ Public MustInherit Class Document
     ''' <summary>
     ''' Get a unique string for the combination of Document and Configuration
     ''' </summary> 
-    Public ReadOnly Property ModelKey As String Implements IDocument.ModelKey
+    Public ReadOnly Property ModelKey As String
         Get
             Return String.Concat(GetConfigurationString(), "@", Me.FileName)
         End Get
@@ -208,7 +211,7 @@ Public MustInherit Class Document
         Throw New NotImplementedException("Document.SetSaveFlag")
     End Sub
 
-    Public Function GetFeaturesByType(ByVal type As FeatureType) As IEnumerable(Of IFeature)
+    Public Function GetFeaturesByType(ByVal type As FeatureType) As IEnumerable(Of IFeature) Implements IDocument.GetFeaturesByType
         Dim list As New List(Of IFeature)
         ' The lambda calls itself through addFunc, which is already assigned when the first
         ' call runs. It walks depth-first, so a parent precedes its children and matches are
@@ -307,14 +310,14 @@ Public MustInherit Class Document
 #End Region
 
 #Region "IDisposable"
-    Public Event Disposed As EventHandler Implements IDisposable.Disposed
+    Public Event Disposed As EventHandler Implements IDocument.Disposed
 
     Protected Sub OnDisposed(ByVal e As EventArgs)
         RaiseEvent Disposed(Me, e)
     End Sub
 
 
-    Public ReadOnly Property IsDisposed As Boolean Implements IDisposable.IsDisposed
+    Public ReadOnly Property IsDisposed As Boolean Implements IDocument.IsDisposed
         Get
             Return Me._isDisposed
         End Get
@@ -438,6 +441,17 @@ Public MustInherit Class Document
         End Get
     End Property
 
+    Private _originalFullPath As String = String.Empty
+
+    ''' <summary>
+    ''' The path the document was created with; renames and SetFullPath leave it unchanged.
+    ''' </summary>
+    Public ReadOnly Property OriginalFullPath As String Implements Interfaces.Cad.IDocument.OriginalFullPath
+        Get
+            Return _originalFullPath
+        End Get
+    End Property
+
     ''' <summary>
     ''' Changes the path and raises NameChanged together with the PropertyChanged notifications
     ''' for it.
@@ -455,7 +469,7 @@ Public MustInherit Class Document
         _fullPath = newFullPath
     End Sub
 
-    Public Overridable Function GetActiveConfiguration() As Interfaces.Cad.IConfiguration Implements Interfaces.Cad.IDocument.GetActiveConfiguration
+    Public Overridable Function GetActiveConfiguration() As Interfaces.Cad.IConfiguration
         Return Nothing
     End Function
 
@@ -514,7 +528,7 @@ Public MustInherit Class Document
         End Get
     End Property
 
-    Default Public ReadOnly Property Parameter(parameterPath As String) As IParameter
+    Default Public ReadOnly Property Parameter(parameterPath As String) As IParameter Implements IDocument.Parameter
         Get
             Dim param As IParameter = Nothing
             Dim info = Me.ParameterInfo(parameterPath)
@@ -533,7 +547,7 @@ Public MustInherit Class Document
     '''  Gibt zu einem ParameterPath und Configurationname einen IParameter zurück
     ''' </summary>
     ''' <param name="configurationName">Wenn Configurationname Nothing, leer oder "", so wird der Parameter aus der activeConfiguration zurückgeliefert</param>
-    Default Public ReadOnly Property Parameter(parameterPath As String, configurationName As String) As IParameter
+    Default Public ReadOnly Property Parameter(parameterPath As String, configurationName As String) As IParameter Implements IDocument.Parameter
         Get
             ' Nothing or an empty name delegates to the one-argument overload.
             If String.IsNullOrEmpty(configurationName) Then
@@ -599,7 +613,7 @@ Public MustInherit Class Document
     ''' <summary>
     ''' Raises ContextChanged on request. The document's own Context is not replaced here.
     ''' </summary>
-    Public Sub EnforceContextChanged(ByVal newContextDocument As IDocument)
+    Public Sub EnforceContextChanged(ByVal newContextDocument As IDocument) Implements IDocument.EnforceContextChanged
         OnContextChanged(New ContextChangedEventArgs(newContextDocument))
     End Sub
 

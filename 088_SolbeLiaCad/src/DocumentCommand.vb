@@ -36,7 +36,7 @@ Public Class CloseDocumentCommand
 
         Using r = Me.DocumentContextService.CreateDocumentReader(fi.FullName)
             Using d = r.Read(token, False)
-                If d.Context.ContextType = DocumentContextType.Persistent Then
+                If d.Context.ContextType = DocumentContextType.CadSession Then
                     d.Close()
                 End If
             End Using

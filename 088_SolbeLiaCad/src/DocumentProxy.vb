@@ -2,6 +2,8 @@ Imports System.Threading
 Imports SolbeLia.Interfaces.Cad
 Imports SolbeLia.Library
 Imports SolbeLia.ObveVik.Activities.Api
+Imports IDocument = SolbeLia.Interfaces.Cad.IDocument
+Imports IConfiguration = SolbeLia.Interfaces.Cad.IConfiguration
 
 ''' <summary>
 ''' One stable handle per design document. Every member delegates to the document currently
@@ -104,7 +106,7 @@ Public Class DocumentProxy
         'Tell the proxied document to begin disposal
         doc.Dispose()
         If Not IsDisposed Or _context Is Nothing Then
-            Dim context = _context.GetContext(DocumentContextType.DocumentService)
+            Dim context = _context.ContextService.GetContext(DocumentContextType.FileSystem)
 
             If context IsNot Nothing Then
                 ' When the document service still has the same path, the proxy rebinds to that
@@ -200,12 +202,12 @@ Public Class DocumentProxy
         VerifyNotDisposed()
         ' This reads Context from the wrapped document, so the proxy must not be disposed when
         ' Open is called.
-        Dim context = CType(Me.Context.ContextService.GetContext(DocumentContextType.CadApplication), ICadApplicationContext)
+        Dim context = Me.Context.ContextService.GetContext(DocumentContextType.CadSession)
 
         If context Is Nothing Then Throw New InvalidOperationException("Document proxy cannot open document: cad session is not registered.")
         If _actualDocument Is Nothing Then Throw New InvalidOperationException("Document proxy cannot open document: actual document==Null")
 
-        If (_actualDocument.Context.ContextType = DocumentContextType.CadApplication) Then
+        If (_actualDocument.Context.ContextType = DocumentContextType.CadSession) Then
             _actualDocument.Activate()
         Else
 
@@ -244,7 +246,7 @@ Public Class DocumentProxy
     ''' The cast throws InvalidCastException if the wrapped document does not implement
     ''' IParameterSource.
     ''' </summary>
-    Public Property ConfigurationSpecificity As ConfigurationSpecificity Implements IParameterizedObject.ConfigurationSpecificity
+    Public Property ConfigurationSpecificity As ConfigurationSpecificity Implements IParameterSource.ConfigurationSpecificity
         Get
             VerifyNotDisposed()
             Return CType(_actualDocument, IParameterSource).ConfigurationSpecificity
@@ -307,6 +309,13 @@ Public Class DocumentProxy
     Public ReadOnly Property FullPath As String Implements IDocument.FullPath
         Get
             Return _fullPath
+        End Get
+    End Property
+
+    Public ReadOnly Property OriginalFullPath As String Implements IDocument.OriginalFullPath
+        Get
+            VerifyNotDisposed()
+            Return _actualDocument.OriginalFullPath
         End Get
     End Property
 
@@ -460,7 +469,7 @@ Public Class DocumentProxy
         _actualDocument.OpenConnection(allowReadOnly)
     End Sub
 
-    Public Overloads ReadOnly Property Parameters() As IParameterDictionary Implements IParameterSource.Parameters
+    Public Overloads ReadOnly Property Parameters() As IParameterDictionary Implements IDocument.Parameters
         Get
             VerifyNotDisposed()
             Return _actualDocument.Parameters
@@ -493,7 +502,7 @@ Public Class DocumentProxy
     ''' failed Open, or after a rebind that found no file. Otherwise the wrapped document's own
     ''' IsDisposed is reported through its IParameterSource interface.
     ''' </summary>
-    Public ReadOnly Property IsDisposed As Boolean
+    Public ReadOnly Property IsDisposed As Boolean Implements IDocument.IsDisposed
         Get
             If _actualDocument Is Nothing Then
                 Return True

@@ -8,7 +8,7 @@ Public MustInherit Class DocumentReferenceReader
 
     Private _configuration As Cad.Configuration
 
-    Public MustOverride Function Read(ByVal cancellationToken As System.Threading.CancellationToken) As System.Collections.Generic.IEnumerable(Of Interfaces.Cad.IDocumentReference)
+    Public MustOverride Function Read(ByVal cancellationToken As System.Threading.CancellationToken) As System.Collections.Generic.IEnumerable(Of Interfaces.Cad.IDocumentReference) Implements Interfaces.Cad.IDocumentReferenceReader.Read
 
     Public ReadOnly Property Configuration As Cad.Configuration
         Get

@@ -21,7 +21,7 @@ Public Class DocumentSelectionConverter
               GetType(DocumentSelectionConverter), _
                 new FrameworkPropertyMetadata() )
 
-    Public Property SelectionInfos() As SelectionInfoCollection
+    Public Property SelectionInfos() As SelectionInfoCollection Implements ISelectionConverter.SelectionInfos
         Get
             Return GetValue(SelectionInfosProperty)
         End Get
@@ -42,7 +42,7 @@ Public Class DocumentSelectionConverter
     End Property
 
     Private _selections As New SelectionCollection
-    Public ReadOnly Property Selections() As SelectionCollection
+    Public ReadOnly Property Selections() As SelectionCollection Implements ISelectionConverter.Selections
 
         Get
             Return _selections

@@ -215,7 +215,7 @@ Public MustInherit Class Feature
         End Get
     End Property
 
-    Public Overridable Function GetParameters() As IDictionary(Of String, IParameterInfo)
+    Public Overridable Function GetParameters() As IDictionary(Of String, IParameterInfo) Implements IFeature.GetParameters
         Return New ReadOnlyDictionary(Of String, IParameterInfo)(New ParameterInfoDictionary(Me))
     End Function
 
@@ -282,7 +282,7 @@ Public MustInherit Class Feature
 
     Private _isDisposed As Boolean = False
 
-    Public ReadOnly Property IsDisposed As Boolean
+    Public ReadOnly Property IsDisposed As Boolean Implements IFeature.IsDisposed
         ' Implementing IDisposable
         Get
             Return _isDisposed
@@ -348,7 +348,7 @@ Public MustInherit Class Feature
 
     Public Overridable ReadOnly Property CutListItemType As CutListItemType Implements IFeature.CutListItemType
         Get
-            Return Interfaces.Cad.CutListItemType.None
+            Return Interfaces.Cad.CutListItemType.NoCutList
         End Get
     End Property
 

@@ -22,7 +22,7 @@ Public Class MassProperties
     ''' Document units of length.
     ''' </summary>
     ''' <value>The document units of length.</value>
-    Public ReadOnly Property LengthUnit As LengthUnit
+    Public ReadOnly Property LengthUnit As LengthUnit Implements IMassProperties.LengthUnit
         Get
             Return _lengthUnit
         End Get
@@ -131,15 +131,15 @@ Public Class MassProperties
     ''' </summary>
     Public Shared Function GetMassInDocumentUnit(massInKg As Double, unit As MassUnit) As Double
         Select Case unit
-            Case MassUnit.Milligrams
+            Case MassUnit.Milligram
                 Return massInKg * 1000000
-            Case MassUnit.Grams
+            Case MassUnit.Gram
                 Return massInKg * 1000
-            Case MassUnit.Kilograms
+            Case MassUnit.Kilogram
                 Return massInKg
             Case MassUnit.Pounds
                 Return massInKg * 2.20462
-            Case MassUnit.Undefined
+            Case MassUnit.Unknown
                 Return massInKg
             Case Else
                 Throw New ArgumentException("Invalid mass unit specified.")
@@ -153,27 +153,27 @@ Public Class MassProperties
     ''' </summary>
     Public Shared Function GetLenthInDocumentUnit(lengthInMeters As Double, unit As LengthUnit) As Double
         Select Case unit
-            Case LengthUnit.Centimeters
+            Case LengthUnit.Centimeter
                 Return lengthInMeters * 100
-            Case LengthUnit.Feet
+            Case LengthUnit.Foot
                 Return lengthInMeters * 3.28084
-            Case LengthUnit.Inches
+            Case LengthUnit.Inch
                 Return lengthInMeters * 39.3701
-            Case LengthUnit.Meters
+            Case LengthUnit.Meter
                 Return lengthInMeters
-            Case LengthUnit.Millimeters
+            Case LengthUnit.Millimeter
                 Return lengthInMeters * 1000
             Case LengthUnit.Angstrom
                 Return lengthInMeters * 10000000000
-            Case LengthUnit.Nanometers
+            Case LengthUnit.Nanometer
                 Return lengthInMeters * 1000000000
-            Case LengthUnit.Micrometers
+            Case LengthUnit.Micrometer
                 Return lengthInMeters * 1000000
-            Case LengthUnit.Mils
+            Case LengthUnit.Mil
                 Return lengthInMeters * 39370.1
-            Case LengthUnit.Microinches
+            Case LengthUnit.MicroInch
                 Return lengthInMeters * 39370000
-            Case LengthUnit.Undefined
+            Case LengthUnit.Unknown
                 Return lengthInMeters
             Case Else
                 Throw New ArgumentException("Invalid length unit specified.")
@@ -187,27 +187,27 @@ Public Class MassProperties
     ''' </summary>
     Public Shared Function GetAreaInDocumentUnit(areaInSquareMeters As Double, unit As LengthUnit) As Double
         Select Case unit
-            Case LengthUnit.Centimeters
+            Case LengthUnit.Centimeter
                 Return areaInSquareMeters * 10000
-            Case LengthUnit.Feet
+            Case LengthUnit.Foot
                 Return areaInSquareMeters * 10.7639
-            Case LengthUnit.Inches
+            Case LengthUnit.Inch
                 Return areaInSquareMeters * 1550.0031
-            Case LengthUnit.Meters
+            Case LengthUnit.Meter
                 Return areaInSquareMeters
-            Case LengthUnit.Millimeters
+            Case LengthUnit.Millimeter
                 Return areaInSquareMeters * 1000000
             Case LengthUnit.Angstrom
                 Return areaInSquareMeters * 1.0E+20
-            Case LengthUnit.Nanometers
+            Case LengthUnit.Nanometer
                 Return areaInSquareMeters * 1.0E+18
-            Case LengthUnit.Micrometers
+            Case LengthUnit.Micrometer
                 Return areaInSquareMeters * 1.0E+12
-            Case LengthUnit.Mils
+            Case LengthUnit.Mil
                 Return areaInSquareMeters * 1550003.1
-            Case LengthUnit.Microinches
+            Case LengthUnit.MicroInch
                 Return areaInSquareMeters * 1550000000
-            Case LengthUnit.Undefined
+            Case LengthUnit.Unknown
                 Return areaInSquareMeters
             Case Else
                 Throw New ArgumentException("Invalid length unit specified.")
@@ -222,25 +222,23 @@ Public Class MassProperties
     ''' </summary>
     Public Shared Function GetVolumeInDocumentUnit(volumeInCubicMeters As Double, unit As VolumeUnit) As Double
         Select Case unit
-            Case VolumeUnit.CubicAngstroms
+            Case VolumeUnit.Angstroms3
                 Return volumeInCubicMeters * 1.0E+30
-            Case VolumeUnit.CubicNanometers
+            Case VolumeUnit.Nanometers3
                 Return volumeInCubicMeters * 1.0E+27
-            Case VolumeUnit.CubicMicrometers
+            Case VolumeUnit.Microns3
                 Return volumeInCubicMeters * 1.0E+18
-            Case VolumeUnit.CubicMillimeters
+            Case VolumeUnit.Millimeters3
                 Return volumeInCubicMeters * 1000000000
-            Case VolumeUnit.CubicCentimeters
+            Case VolumeUnit.Centimeters3
                 Return volumeInCubicMeters * 1000000
-            Case VolumeUnit.CubicMeters
+            Case VolumeUnit.Meters3
                 Return volumeInCubicMeters
-            Case VolumeUnit.CubicMils
+            Case VolumeUnit.Mils3
                 Return volumeInCubicMeters * 61023744094732.8
-            Case VolumeUnit.CubicInches
+            Case VolumeUnit.Inches3
                 Return volumeInCubicMeters * 61023.7440947328
-            Case VolumeUnit.CubicFeetInches
-                Return volumeInCubicMeters * 61023.7441
-            Case VolumeUnit.CubicFeet
+            Case VolumeUnit.Feet3
                 Return volumeInCubicMeters * 35.3147
             Case VolumeUnit.Microliters
                 Return volumeInCubicMeters * 1000000000
@@ -254,17 +252,17 @@ Public Class MassProperties
                 Return volumeInCubicMeters * 1000
             Case VolumeUnit.HectoLiters
                 Return volumeInCubicMeters * 10
-            Case VolumeUnit.FluidOuncesUS
+            Case VolumeUnit.USFluidOunce
                 Return volumeInCubicMeters * 33814.0227
-            Case VolumeUnit.PintsUS
+            Case VolumeUnit.USPints
                 Return volumeInCubicMeters * 2113.376
-            Case VolumeUnit.GallonsUS
+            Case VolumeUnit.USGallons
                 Return volumeInCubicMeters * 264.172
-            Case VolumeUnit.GallonsImperial
+            Case VolumeUnit.IMPGallons
                 Return volumeInCubicMeters * 219.969
-            Case VolumeUnit.CubicYards
+            Case VolumeUnit.IMPCubicYards
                 Return volumeInCubicMeters * 1.30795
-            Case VolumeUnit.Undefined
+            Case VolumeUnit.Unknown
                 Return volumeInCubicMeters
             Case Else
                 Throw New ArgumentException("Invalid volume unit specified.")

@@ -10,6 +10,7 @@ Imports SolbeLia.Interfaces.Cad
 Public Class Parameter
 
     Implements IParameter
+    Implements IParameterCommit
     Implements INotifyPropertyChanged
 
     ''' <summary>
@@ -35,7 +36,7 @@ Public Class Parameter
     ''' </summary>
     Private _SettingValue As Boolean
 
-    Private _State As ParameterValueState = ParameterValueState.None
+    Private _State As ParameterValueState = ParameterValueState.Uninitialized
     ''' <summary>
     ''' Gets the state of the parameter
     ''' </summary>
@@ -70,10 +71,10 @@ Public Class Parameter
     Public ReadOnly Property Configuration As IConfiguration Implements IParameter.Configuration
 
     Private _OriginalValue As ParameterValue = ParameterValue.Empty
-    Private Property OriginalValue As ParameterValue Implements IParameter.OriginalValue
+    Private Property OriginalValue As ParameterValue
         Get
             'Initialize the value if necessary
-            If Not Me._SettingValue And Me.State = ParameterValueState.None Then
+            If Not Me._SettingValue And Me.State = ParameterValueState.Uninitialized Then
                 ' The first read while the state is None pulls the value from the CAD system.
                 ' If that read fails, the state becomes Invalid and the stored value is
                 ' returned unchanged, so later reads do not retry until Update is called.
@@ -88,9 +89,9 @@ Public Class Parameter
                 Me._OriginalValue = value
             End If
             If Me.OriginalValue.Equals(Me.CurrentValue) Then
-                Me.SetState(ParameterValueState.Current)
+                Me.SetState(ParameterValueState.UpToDate)
             Else
-                Me.SetState(ParameterValueState.Modified)
+                Me.SetState(ParameterValueState.ChangedByUser)
             End If
         End Set
     End Property
@@ -99,7 +100,7 @@ Public Class Parameter
     Friend Property CurrentValue As ParameterValue
         Get
             'Initialize the value if necessary
-            If Not Me._SettingValue And Me.State = ParameterValueState.None Then
+            If Not Me._SettingValue And Me.State = ParameterValueState.Uninitialized Then
                 Me.Update()
             End If
             Return Me._CurrentValue
@@ -117,9 +118,9 @@ Public Class Parameter
                 ' State is recomputed even when the value is unchanged, so assigning the
                 ' original value back turns Modified into Current.
                 If Me.OriginalValue.Equals(Me.CurrentValue) Then
-                    Me.SetState(ParameterValueState.Current)
+                    Me.SetState(ParameterValueState.UpToDate)
                 Else
-                    Me.SetState(ParameterValueState.Modified)
+                    Me.SetState(ParameterValueState.ChangedByUser)
                 End If
                 ' All three value notices fire together on any change, including an
                 ' expression-only edit, and they follow any state notices.
@@ -155,8 +156,8 @@ Public Class Parameter
         ' Only Current drops back to None, to be re-read on next access. Modified edits and
         ' the Invalid state are kept.
         Select Case Me.State
-            Case ParameterValueState.Current
-                Me.SetState(ParameterValueState.None)
+            Case ParameterValueState.UpToDate
+                Me.SetState(ParameterValueState.Uninitialized)
         End Select
     End Sub
 
@@ -172,7 +173,7 @@ Public Class Parameter
             ' the CAD value differs from the previous original, then Current.
             Me.CurrentValue = Me.ReadValue()
             Me.OriginalValue = Me.CurrentValue
-            Me.SetState(ParameterValueState.Current)
+            Me.SetState(ParameterValueState.UpToDate)
             Me._Exception = Nothing
         Catch ex As Exception
             Me._Exception = ex
@@ -182,6 +183,13 @@ Public Class Parameter
         ' the Exception property.
         Return True
     End Function
+
+    ''' <summary>
+    ''' Rereads the value from the CAD application and document.
+    ''' </summary>
+    Public Sub SetDirty() Implements IParameter.SetDirty
+        Me.Update()
+    End Sub
 
     ''' <summary>
     ''' Read the current value of the parameter
@@ -214,13 +222,13 @@ Public Class Parameter
     Public Function Commit() As Boolean Implements IParameterCommit.Commit
         ' Only Modified values are written. Current, None and Invalid are left as they are,
         ' and the call still returns True.
-        If Me.State = ParameterValueState.Modified Then
+        If Me.State = ParameterValueState.ChangedByUser Then
             Try
                 If Me.IsDisposed Then
                     Throw New ObjectDisposedException(String.Format("{0} {1}", Me.GetType.Name, Me.Info.Name))
                 End If
                 Me.WriteValue(Me.CurrentValue)
-                Me.SetState(ParameterValueState.Current)
+                Me.SetState(ParameterValueState.UpToDate)
                 Me._Exception = Nothing
             Catch ex As Exception
                 Me._Exception = ex
@@ -247,7 +255,7 @@ Public Class Parameter
     Public Function Rollback() As Boolean Implements IParameterCommit.Rollback
         ' Unlike Commit, failures here are rethrown to the caller, including
         ' ObjectDisposedException.
-        If Me.State = ParameterValueState.Modified Then
+        If Me.State = ParameterValueState.ChangedByUser Then
             Me._Resetting = True
             Try
                 If IsDisposed Then
@@ -287,6 +295,7 @@ Public Class Parameter
             ' Starts from Empty, so any previous expression is replaced. Setting 2.5 gives the
             ' expression "2.5" as formatted by ToString, and Nothing gives an empty
             ' expression.
+            If Me.State = ParameterValueState.Uninitialized Then Me.Update()
             Dim modifiedValue As ParameterValue = ParameterValue.Empty
             modifiedValue.EvaluatedValue = value
             If value Is Nothing Then
@@ -301,7 +310,7 @@ Public Class Parameter
     ''' <summary>
     ''' Occurs when the expression for the parameter has been changed.
     ''' </summary>
-    Public Event ExpressionChanged As EventHandler(Of EventArgs) Implements IParameter.ExpressionChanged
+    Public Event ExpressionChanged As EventHandler(Of EventArgs)
 
     ''' <summary>
     ''' Raises the <see cref="ExpressionChanged"/> event.
@@ -314,7 +323,7 @@ Public Class Parameter
     ''' <summary>
     ''' Occurs when the value of the parameter has been changed.
     ''' </summary>
-    Public Event ValueChanged As EventHandler(Of EventArgs) Implements IParameter.ValueChanged
+    Public Event ValueChanged As EventHandler(Of EventArgs)
 
     ''' <summary>
     ''' Raises the ValueChanged event.

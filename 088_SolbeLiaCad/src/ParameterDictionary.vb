@@ -49,7 +49,7 @@ Public Class ParameterDictionary
         Next
     End Sub
 
-    Public ReadOnly Property Keys As IEnumerable(Of ParameterConfigurationVector) Implements Interfaces.Cad.IParameterDictionary.Keys
+    Public ReadOnly Property Keys As IEnumerable(Of ParameterConfigurationVector)
         Get
             ' Returns a copy, so callers can enumerate while entries are added or removed.
             Return _values.Keys.ToList

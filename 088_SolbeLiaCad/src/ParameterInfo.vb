@@ -48,15 +48,15 @@ Public Class ParameterInfo
 
     Protected Function GetDefaultDataType(ByVal parameterTpe As Interfaces.Cad.ParameterType) As Type
         Select Case parameterTpe
-            Case Interfaces.Cad.ParameterType.FeatureValue, Interfaces.Cad.ParameterType.Value
+            Case Interfaces.Cad.ParameterType.LinearDimension, Interfaces.Cad.ParameterType.AngularDimension
                 Return GetType(Double)
-            Case Interfaces.Cad.ParameterType.Count
+            Case Interfaces.Cad.ParameterType.InstanceCount
                 Return GetType(Integer)
-            Case Interfaces.Cad.ParameterType.Text
+            Case Interfaces.Cad.ParameterType.CustomProperty, Interfaces.Cad.ParameterType.SummaryInfo
                 Return GetType(String)
-            Case Interfaces.Cad.ParameterType.Status
+            Case Interfaces.Cad.ParameterType.SuppressionState
                 Return GetType(Boolean)
-            Case Interfaces.Cad.ParameterType.Equation, Interfaces.Cad.ParameterType.Reference
+            Case Interfaces.Cad.ParameterType.ReferencedDocumentName, Interfaces.Cad.ParameterType.ReferencedConfigurationName
                 Return GetType(String)
             Case Interfaces.Cad.ParameterType.Material
                 Return GetType(String)

@@ -94,7 +94,7 @@ Public Class ParameterProxy
         End Set
     End Property
 
-    Public ReadOnly Property State() As ParameterValueState Implements SolbeLia.Interfaces.IParameter.State
+    Public ReadOnly Property State() As ParameterValueState
         Get
 
         End Get

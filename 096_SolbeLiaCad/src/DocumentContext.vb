@@ -9,7 +9,7 @@ Imports Library = SolbeLia.Library
 ''' AddHandlers, or that document's disposal never reaches the feed.
 ''' </summary>
 Public MustInherit Class DocumentContext
-    Inherits SolbeLia.Library.ObservableBase(Of SolbeLia.Interfaces.Application.IFeed)
+    Inherits SolbeLia.Library.ObservableBase(Of IDocumentContextFeed)
 
     Implements SolbeLia.Interfaces.Cad.IDocumentContext
 
@@ -100,7 +100,7 @@ Public MustInherit Class DocumentContext
 
     End Function
 
-    Public Overridable Function GetOpenDocuments() As ReadOnlyDocumentCollection Implements IDocumentContext.GetOpenDocuments
+    Public Overridable Function GetOpenDocuments() As IDocument() Implements IDocumentContext.GetOpenDocuments
         Throw New NotImplementedException
 
     End Function

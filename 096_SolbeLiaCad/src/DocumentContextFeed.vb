@@ -8,6 +8,7 @@ Imports SolbeLia.Interfaces.Cad
 ''' </summary>
 Public Class DocumentContextFeed
 Inherits FeedBase
+Implements IDocumentContextFeed
 
 Private _contextType As DocumentContextType
 Private _documentPath As String
@@ -31,6 +32,13 @@ Public ReadOnly Property DocumentPath As String
         Return _documentPath
     End Get
 
+End Property
+
+Public ReadOnly Property FileName As String Implements IDocumentContextFeed.FileName
+    Get
+        If String.IsNullOrEmpty(_documentPath) Then Return String.Empty
+        Return System.IO.Path.GetFileName(_documentPath)
+    End Get
 End Property
 
 ''' <summary>

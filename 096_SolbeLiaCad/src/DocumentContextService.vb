@@ -4,7 +4,7 @@ Imports SolbeLia.Interfaces.Cad
 Imports SolbeLia.Library
 
 Public Class DocumentContextService
-    Inherits ObservableBase(Of IFeed)
+    Inherits ObservableBase(Of IDocumentContextFeed)
     Implements IDocumentContextService
 
 #Region " Fields "
@@ -45,8 +45,8 @@ Public Class DocumentContextService
     ''' Gets the open documents in all contexts.
     ''' </summary>
     ''' <returns>ReadOnlyDocumentCollection.</returns>
-    Public Function GetOpenDocuments() As ReadOnlyDocumentCollection Implements IDocumentContextService.GetOpenDocuments
-        Dim cadContext = GetContext(DocumentContextType.Cad) 'We only ever need to get the open documents from the cad context..
+    Public Function GetOpenDocuments() As IDocument() Implements IDocumentContextService.GetOpenDocuments
+        Dim cadContext = GetContext(DocumentContextType.CadSession) 'We only ever need to get the open documents from the cad context..
         ' Only the Cad context is asked for open documents. Documents open in other contexts are
         ' not listed.
         If cadContext Is Nothing Then Throw New InvalidOperationException("CadSession context was not found in this DocumentContextService.")
@@ -60,7 +60,7 @@ Public Class DocumentContextService
             convertedDocuments.Add(Me.GetDocument(document.FullPath))
         Next
 
-        Return New ReadOnlyDocumentCollection(convertedDocuments)
+        Return convertedDocuments.ToArray()
 
     End Function
 
@@ -131,7 +131,7 @@ Public Class DocumentContextService
         Get
             ' Reports Document so that the service can be told apart from the contexts it
             ' aggregates.
-            Return DocumentContextType.Document
+            Return DocumentContextType.DocumentContextService
         End Get
     End Property 'ContextType
 
@@ -282,14 +282,14 @@ Public Class DocumentContextService
     End Property
 
     Public Function GetDocumentType(fileName As String) As DocumentType Implements IDocumentContextService.GetDocumentType
-        Dim result As DocumentType = DocumentType.None
+        Dim result As DocumentType = DocumentType.Unknown
         'Ideally, the best way to handle this is to create a class that handles this type of processing???
         For Each context In AvailableContexts
             Try
                 result = context.GetDocumentType(fileName)
-                ' DocumentType.None means "not recognised", so the search moves on to the next
+                ' DocumentType.Unknown means "not recognised", so the search moves on to the next
                 ' context. The result is None when no context knows the file.
-                If result <> DocumentType.None Then Exit For
+                If result <> DocumentType.Unknown Then Exit For
             Catch ex As NotImplementedException
             End Try
         Next

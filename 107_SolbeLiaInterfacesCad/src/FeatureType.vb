@@ -24,4 +24,11 @@ Public Enum FeatureType As Integer
     ImportedPart = 18
     MirroredPart = 19
     ExternallySavedBody = 20
+    SOLID_BODIES_FOLDER = 21
+    SHEET_METAL_FOLDER = 22
+    SURFACE_BODIES_FOLDER = 23
+    MATES_FOLDER = 24
+    J3D_FEATURES_FOLDER = 25
+    ASSEMBLY_FOLDER = 26
+    CUT_LIST_FOLDER = 27
 End Enum

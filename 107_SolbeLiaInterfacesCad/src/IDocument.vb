@@ -27,6 +27,7 @@ Public Interface IDocument
     ReadOnly Property FileName As String
 
     ReadOnly Property FullPath As String
+    ReadOnly Property OriginalFullPath As String
     ReadOnly Property FileExtension As String
 
     ReadOnly Property ActiveConfigurationName As String

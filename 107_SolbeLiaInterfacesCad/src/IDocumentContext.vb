@@ -47,6 +47,8 @@ Public Interface IDocumentContext
 
     Function OpenDocument(ByVal documentPath As String) As IDocument
 
+    Function CreateDocumentReader(ByVal documentPath As String) As IDocumentReader
+
     Function DocumentExists(documentName As String) As Boolean
 
     Function GetDocumentType(fileName As String) As DocumentType

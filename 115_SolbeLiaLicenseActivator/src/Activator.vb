@@ -27,7 +27,7 @@ Public Class Activator
                 If pi IsNot Nothing Then
                     Dim encryptedValue As String = cfg.AppSettings.Settings(key).Value
                     Dim decryptedValue As Object
-                    If pi.PropertyType Is GetType(Security.SecureString) Then
+                    If pi.PropertyType Is GetType(System.Security.SecureString) Then
                         decryptedValue = Library.Encryption.DecryptSecureString(encryptedValue)
                     Else
                         decryptedValue = Library.Encryption.DecryptString(encryptedValue)

@@ -39,6 +39,18 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+        
+        '''<summary>
+        '''  The RLM server's web administration, which RereadISV asks to reread the license files.
+        '''</summary>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:5054/")>  _
+        Public ReadOnly Property ServerAdministrationUrl() As String
+            Get
+                Return CType(Me("ServerAdministrationUrl"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 

@@ -1,0 +1,5 @@
+''' <summary>
+''' The COM face of an ErrorCollection.
+''' </summary>
+Public Interface IErrorCollection
+End Interface

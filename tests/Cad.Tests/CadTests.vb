@@ -1,0 +1,96 @@
+Imports System.IO
+Imports SolbeLia.Cad
+Imports SolbeLia.Interfaces.Cad
+Imports Xunit
+
+Public Class ParameterEditTests
+
+    ' Job 3: a parameter edited in two documents, one edit committed, the other rolled back.
+    <Fact>
+    Public Sub EditsAreWrittenOnCommitAndDiscardedOnRollback()
+        Dim context As New FakeContext(DocumentContextType.FileSystem)
+        Dim first = context.Add(Path.Combine("parts", "first.sldprt"))
+        Dim second = context.Add(Path.Combine("parts", "second.sldprt"))
+        first.Values("Description@CustomProperties") = "Bracket"
+        second.Values("Description@CustomProperties") = "Plate"
+
+        Dim p1 = first.Parameter("Description@CustomProperties")
+        Dim p2 = second.Parameter("Description@CustomProperties")
+        p1.Value = "Bracket, welded"
+        p2.Value = "Plate, bent"
+
+        Assert.Same(p1, first.Parameter("Description@CustomProperties"))
+        Assert.Equal(ParameterValueState.ChangedByUser, CType(p1, IParameterCommit).State)
+        Assert.Equal("Bracket", first.Values("Description@CustomProperties"))
+
+        CType(p1, IParameterCommit).Commit()
+        CType(p2, IParameterCommit).Rollback()
+
+        Assert.Equal("Bracket, welded", first.Values("Description@CustomProperties"))
+        Assert.Equal("Plate", second.Values("Description@CustomProperties"))
+        Assert.Equal("Plate", p2.Value)
+        Assert.Equal(ParameterValueState.UpToDate, CType(p1, IParameterCommit).State)
+        Assert.Equal(ParameterValueState.UpToDate, CType(p2, IParameterCommit).State)
+    End Sub
+
+    <Fact>
+    Public Sub FailedCommitMarksTheParameterInvalidAndKeepsTheEdit()
+        Dim context As New FakeContext(DocumentContextType.FileSystem)
+        Dim doc = context.Add(Path.Combine("parts", "locked.sldprt"))
+        doc.Values("Description@CustomProperties") = "Bracket"
+        Dim p = doc.Parameter("Description@CustomProperties")
+        p.Value = "Bracket, welded"
+        doc.FailWrites = True
+
+        CType(p, IParameterCommit).Commit()
+
+        Assert.Equal(ParameterValueState.Invalid, CType(p, IParameterCommit).State)
+        Assert.IsType(Of IOException)(CType(p, IParameterCommit).Exception)
+        Assert.Equal("Bracket, welded", p.Value)
+        Assert.Equal("Bracket", doc.Values("Description@CustomProperties"))
+    End Sub
+
+    <Fact>
+    Public Sub LegacyYesMarksTheDocumentConfigurationSpecific()
+        Dim context As New FakeContext(DocumentContextType.FileSystem)
+        Dim doc = context.Add(Path.Combine("parts", "legacy.sldprt"))
+        doc.Values("CW_ConfigSpecific@CustomProperties") = "YES"
+
+        Assert.Equal(ConfigurationSpecificity.Specific, doc.ConfigurationSpecificity)
+    End Sub
+End Class
+
+Public Class DocumentContextServiceTests
+
+    <Fact>
+    Public Sub DocumentsComeAsProxiesFromTheContextThatHoldsThem()
+        Dim service As New DocumentContextService()
+        Dim files As New FakeContext(DocumentContextType.FileSystem)
+        Dim cad As New FakeContext(DocumentContextType.CadSession)
+        Dim model = cad.Add(Path.Combine("parts", "model.sldasm"))
+        cad.ActivePath = model.FullPath
+        service.AddContext(files)
+        Dim changedTo As String = Nothing
+        AddHandler service.ActiveDocumentChanged, Sub(s, e) changedTo = service.ActiveDocumentPath
+
+        service.AddContext(cad)
+
+        Assert.Equal(model.FullPath, changedTo)
+        Dim proxy = Assert.IsType(Of DocumentProxy)(service.GetDocument(model.FullPath))
+        Assert.Same(model, proxy.WrappedDocument)
+        Assert.Equal("model.sldasm", proxy.FileName)
+        Assert.Null(service.GetDocument(Path.Combine("parts", "missing.sldprt")))
+        Assert.Same(cad, service.GetContext(DocumentContextType.CadSession))
+    End Sub
+End Class
+
+Public Class MassPropertiesTests
+
+    <Fact>
+    Public Sub ValuesAreConvertedToTheDocumentUnits()
+        Assert.Equal(2000.0, MassProperties.GetMassInDocumentUnit(2, MassUnit.Gram), 6)
+        Assert.Equal(9.842525, MassProperties.GetLenthInDocumentUnit(0.25, LengthUnit.Inch), 6)
+        Assert.Equal(2.0, MassProperties.GetVolumeInDocumentUnit(0.002, VolumeUnit.Liters), 6)
+        Assert.Throws(Of ArgumentException)(Function() MassProperties.GetLenthInDocumentUnit(1, LengthUnit.FootInches))
+    End Sub
+End Class
