@@ -114,9 +114,6 @@ Public Class DocumentDataAdapter
     Dim holder As DocumentHolder = GetDocumentHolder(parentFeature.ParentDocument.FullPath)
     Dim feature As FeatureHolder
     Select Case parentFeature.Type
-      ' Folder features have no child features of their own, so an empty collection is returned
-      ' without a feature lookup.
-      Case FeatureType.PartFeatureFolder, FeatureType.AssemblyFeatureFolder, FeatureType.DrawingSheetFolder, FeatureType.SSAssemblyComponentFolder : Return New FeatureInfoCollection
       Case Else
         If holder Is Nothing Then Throw New DocumentMissingException("Document holder for " & parentFeature.ParentDocument.FileName & " not found")
         feature = holder.GetFeatureByFeatureInfo(parentFeature)
@@ -129,11 +126,6 @@ Public Class DocumentDataAdapter
   Public Function GetParameters(ByVal feature As IFeatureInfo) As ParameterInfoCollection Implements IDocumentDataAdapter.GetParameters
     StructuredTraceSource.Instance.Enter()
     Select Case feature.Type
-      ' Folder features carry no parameters, so these types return an empty collection before
-      ' any document lookup.
-      Case FeatureType.AssemblyFeatureFolder, FeatureType.DrawingSheetFolder, FeatureType.PartFeatureFolder, FeatureType.SSAssemblyComponentFolder
-        StructuredTraceSource.Instance.Leave()
-        Return New ParameterInfoCollection
       Case Else
         Dim holder As DocumentHolder = GetDocumentHolder(feature.ParentDocument.FullPath)
         Dim owner As FeatureHolder = holder.GetFeatureByFeatureInfo(feature)
@@ -199,6 +191,14 @@ Public Class DocumentDataAdapter
       StructuredTraceSource.Instance.Leave()
       Return document.Info
     End If
+  End Function
+
+  ''' <summary>
+  ''' The holders of this adapter describe documents but are no document model, so the base
+  ''' adapter returns Nothing. Subclasses that have one override this.
+  ''' </summary>
+  Public Overridable Function GetCadDocument(ByVal documentName As String) As IDocument Implements IDocumentDataAdapter.GetDocument
+    Return Nothing
   End Function
 
   Public Function CanProvideDataFor(ByVal documentFileName As String) As Boolean Implements IDocumentDataAdapter.CanProvideDataFor
@@ -302,7 +302,7 @@ Public Class DocumentDataAdapter
     Return Nothing
   End Function
 
-  Public Sub Reset() Implements IDocumentDataAdapter.Reset
+  Public Sub Reset()
     ' The pairs are copied first so that removing holders does not change the collection being
     ' walked.
     Dim keyvaluePairs() As KeyValuePair(Of String, DocumentHolder) = _documents.ToArray

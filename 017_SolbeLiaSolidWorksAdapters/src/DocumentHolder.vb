@@ -316,7 +316,7 @@ Public Class DocumentHolder
 
     Public Overridable ReadOnly Property Type() As DocumentType Implements IDocumentInfo.Type
         Get
-            Return DocumentType.CircuitAssembly
+            Return DocumentType.Unknown
         End Get
     End Property
 

@@ -136,7 +136,7 @@ namespace SolbeLia.Cad.Proxies
                 {
                     var behavior = sel.Behavior;
                     var IsConfigurationValueSet = false;
-                    if (behavior == ConfigurationBehavior.Respect)
+                    if (behavior == ConfigurationBehavior.ConfigurationSpecific)
                     {
                         foreach (ConfigurationProxy cp in _selectedItemProxy.Configurations)
                         {
@@ -233,13 +233,13 @@ namespace SolbeLia.Cad.Proxies
             var result = new List<ParameterValue>();
             var behavior = selection.Behavior;
             var configurationProxies = _selectedItemProxy.Configurations.Where(c => c.IsSelected);
-            if (behavior == ConfigurationBehavior.Respect && configurationProxies.Count() > 0)
+            if (behavior == ConfigurationBehavior.ConfigurationSpecific && configurationProxies.Count() > 0)
             {
                 foreach (ConfigurationProxy cp in configurationProxies)
                 {
                     if (selection.ConfigurationExists(cp.Name))
                     {
-                        var p = selection.get_Parameter(this.Path, cp.Name);
+                        var p = selection[this.Path, cp.Name];
                         if (p.Configuration != null) IsConfigurationSpecific = true;
                         result.Add(p.Value);
                     }
@@ -247,7 +247,7 @@ namespace SolbeLia.Cad.Proxies
             }
             else
             {
-                var p = selection.get_Parameter(this.Path, selection.ReferencedConfigurationName);
+                var p = selection[this.Path, selection.ReferencedConfigurationName];
                 if (p.Configuration != null) IsConfigurationSpecific = true;
                 result.Add(p.Value);
             }

@@ -173,13 +173,13 @@ namespace SolbeLia.Cad.Proxies
 
         protected void ParameterValueChangedHandler(object Sender, ParameterValueChangedEventArgs e)
         {
-            IParameterInfo parameter = e.Parameter;
-            IConfigurationInfo configuration = e.Configuration;
+            var parameter = e.Parameter.Info;
+            var configuration = e.Parameter.Configuration;
 
             // Parameter proxies are keyed as "parameter@feature". For example, D1 on Boss gives
             // "D1@Boss". The indexer is expected to return an entry for this key, because
             // showParameter is used without a null check.
-            string key = string.Format("{0}@{1}", parameter.Name, parameter.ParentFeature.Name);
+            string key = string.Format("{0}@{1}", parameter.Name, parameter.Feature.Name);
             ParameterProxy showParameter = _parameters[key];
 
 
@@ -489,7 +489,7 @@ namespace SolbeLia.Cad.Proxies
         {
             try
             {
-                SelectionType type = SelectionType.Invalid;
+                SelectionType type = SelectionType.Unknown;
                 foreach (ISelection selection in Selections.ToList())
                 {
                     SelectionType selectionType = selection.Info.Type;
@@ -522,17 +522,17 @@ namespace SolbeLia.Cad.Proxies
                 // example, Manual, Manual gives Manual, Manual, Other gives Automatic, and an
                 // empty selection gives Automatic. A selection whose own value is Automatic,
                 // coming after others, is treated as a fresh start.
-                ConfigurationBehavior newBehavior = ConfigurationBehavior.Automatic;
+                ConfigurationBehavior newBehavior = ConfigurationBehavior.Unspecified;
                 foreach (ISelection selection in Selections.ToList())
                 {
                     ConfigurationBehavior selectionBehavior = selection.Behavior;
-                    if (newBehavior == ConfigurationBehavior.Automatic)
+                    if (newBehavior == ConfigurationBehavior.Unspecified)
                     {
                         newBehavior = selectionBehavior;
                     }
                     else if (newBehavior != selectionBehavior)
                     {
-                        newBehavior = ConfigurationBehavior.Automatic;
+                        newBehavior = ConfigurationBehavior.Unspecified;
                         break;
                     }
                 }
@@ -697,14 +697,14 @@ namespace SolbeLia.Cad.Proxies
             }
         }
 
-        IParameter ISelection.get_Parameter(string parameterPath, string configurationName)
+        IParameter ISelection.this[string parameterPath, string configurationName]
         {
-            throw new NotSupportedException();
+            get { throw new NotSupportedException(); }
         }
 
-        IParameter ISelection.get_Parameter(string parameterPath)
+        IParameter ISelection.this[string parameterPath]
         {
-            throw new NotSupportedException();
+            get { throw new NotSupportedException(); }
         }
 
         IConfigurationInfo ISelection.ReferencedConfiguration

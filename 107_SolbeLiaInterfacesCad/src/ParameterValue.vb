@@ -34,6 +34,9 @@ Public Structure ParameterValue : Implements IComparable, IComparable(Of Paramet
 		End Set
 	End Property
 
+	''' <summary>The picked item a value came from (a list row or a tree item); not part of equality.</summary>
+	Public Property RawData As Object
+
 	Public Shared Operator <>(value1 As ParameterValue, value2 As ParameterValue) As Boolean
 		Return Not (value1.Equals(value2))
 	End Operator

@@ -26,7 +26,7 @@ Partial Public Class ActiveDocumentService
     ''' Starts False, so changes are only recorded until RaiseEvents is set to True.
     ''' </summary>
     Private _raiseEvents As Boolean
-    Public Property RaiseEvents As Boolean
+    Public Property RaiseEvents As Boolean Implements IActiveDocumentService.RaiseEvents
         Get
             Return _raiseEvents
         End Get
@@ -128,7 +128,7 @@ Partial Public Class ActiveDocumentService
 
     Private Function _solidWorks_ActiveModelDocChangeNotify() As Integer
         If _raiseEvents Then
-            Dispatcher.CurrentDispatcher.Invoke(New Action(AddressOf HandleActiveModelChanged), DispatcherPriority.ApplicationIdle)
+            Dispatcher.CurrentDispatcher.Invoke(DispatcherPriority.ApplicationIdle, New Action(AddressOf HandleActiveModelChanged))
         Else
             ' Remember that a change was held back so it is sent once when RaiseEvents becomes
             ' True.

@@ -294,7 +294,7 @@ Public Class DocumentOperationService
 
     Public Function CanActivateFeature(ByVal document As IDocumentInfo, ByVal feature As IFeatureInfo) As Boolean Implements IDocumentOperationService.CanActivateFeature
         ' Only drawing sheets in drawing documents can be activated.
-        If document.Type = DocumentType.swDrawingDocument AndAlso feature.Type = FeatureType.swDrawingSheet Then
+        If document.Type = DocumentType.Drawing AndAlso feature.Type = FeatureType.Sheet Then
             Return True
         End If
         Return False
@@ -611,7 +611,7 @@ Public Class DocumentOperationService
     End Function
 
     Public Function ReplaceComponents(document As IDocumentInfo, oldName As String, newPath As String, config As String, allInstances As Boolean, reAttachMates As Boolean) As Boolean Implements IDocumentOperationService.ReplaceComponents
-        If document.Type = DocumentType.swAssemblyDocument Then
+        If document.Type = DocumentType.Assembly Then
 
             Dim model As ModelDoc2 = _solidWorks.GetOpenDocument(document.FullPath)
 
@@ -665,12 +665,12 @@ Public Class DocumentOperationService
         Return visibleDocs
     End Function
 
-    Public Sub CloseAllDocuments() Implements IDocumentOperationService.CloseAllDocuments
+    Public Sub CloseAllDocuments()
 
     End Sub
 
     Function GetLightweightCount(document As IDocumentInfo) As Integer Implements IDocumentOperationService.GetLightweightCount
-        If document.Type = DocumentType.swAssemblyDocument Then
+        If document.Type = DocumentType.Assembly Then
 
             Dim model As ModelDoc2 = _solidWorks.GetOpenDocument(document.FullPath)
 

@@ -43,12 +43,12 @@ Friend Class SelectionInfoProvider
         _filters.Add(SelectionType.Document, New DocumentSelectionFilter())
         _filters.Add(SelectionType.Component, New ComponentSelectionFilter())
         _filters.Add(SelectionType.CutListItem, New CutListItemSelectionFilter())
-        _filters.Add(SelectionType.Entity, New GeometricEntitySelectionFilter())
-        _filters.Add(SelectionType.ModelParameter, New ParamaterSelectionFilter())
+        _filters.Add(SelectionType.GeometricEntity, New GeometricEntitySelectionFilter())
+        _filters.Add(SelectionType.Parameter, New ParamaterSelectionFilter())
 
         'Specific order of filtering matters here!
-        _filteringOrder.Add(SelectionType.Entity)
-        _filteringOrder.Add(SelectionType.ModelParameter)
+        _filteringOrder.Add(SelectionType.GeometricEntity)
+        _filteringOrder.Add(SelectionType.Parameter)
         _filteringOrder.Add(SelectionType.CutListItem)
         _filteringOrder.Add(SelectionType.Component)
         _filteringOrder.Add(SelectionType.Document)
@@ -73,7 +73,7 @@ Friend Class SelectionInfoProvider
                 ' Item throws if a type in the order list has no registered filter, so both
                 ' lists must be kept in step.
                 selectionInfo = _filters.Item(filterType).CreateSelectionInfo(filterType, params)
-                If selectionInfo Is Nothing = False AndAlso selectionInfo.Type <> SelectionType.NoSelection Then
+                If selectionInfo Is Nothing = False AndAlso selectionInfo.Type <> SelectionType.Unknown Then
                     Trace.WriteLine("Created selection info.")
                     Exit For
                 Else
@@ -229,7 +229,7 @@ Friend Class DocumentSelectionFilter
         Dim groupName As String = String.Empty
         Dim nativeId As String = String.Empty
 
-        Dim resultType As SelectionType = SelectionType.NoSelection
+        Dim resultType As SelectionType = SelectionType.Unknown
 
         featureName = GetModelName(params.ModelDoc)
         If String.IsNullOrEmpty(featureName) = False Then
@@ -299,7 +299,7 @@ Friend Class ComponentSelectionFilter
         Dim groupName As String = String.Empty
         Dim nativeId As String = String.Empty
 
-        Dim resultType As SelectionType = SelectionType.NoSelection
+        Dim resultType As SelectionType = SelectionType.Unknown
 
         Select Case params.SwSelectionType
             Case swSelectType_e.swSelCOMPONENTS
@@ -397,7 +397,7 @@ Friend Class CutListItemSelectionFilter
             nativeId = params.NativeIdentifier.ToString()
         End If
 
-        Dim resultType As SelectionType = SelectionType.NoSelection
+        Dim resultType As SelectionType = SelectionType.Unknown
 
         Select Case params.SwSelectionType
             Case swSelectType_e.swSelSUBWELDFOLDER
@@ -429,7 +429,7 @@ Friend Class ParamaterSelectionFilter
     Inherits SelectionFilterDefinition
 
     Sub New()
-        MyBase.New(SelectionType.ModelParameter)
+        MyBase.New(SelectionType.Parameter)
         ValidSourceTypes.Add(swSelectType_e.swSelDIMENSIONS)
     End Sub
 
@@ -447,11 +447,11 @@ Friend Class ParamaterSelectionFilter
             nativeId = params.NativeIdentifier.ToString()
         End If
 
-        Dim resultType As SelectionType = SelectionType.NoSelection
+        Dim resultType As SelectionType = SelectionType.Unknown
 
         Select Case params.SwSelectionType
             Case swSelectType_e.swSelDIMENSIONS
-                resultType = SelectionType.ModelParameter
+                resultType = SelectionType.Parameter
                 Dim selectedDisplayDimension As DisplayDimension = CType(params.SelectedObject, DisplayDimension)
                 Dim selectedDimension As Dimension = selectedDisplayDimension.GetDimension()
                 parameterName = selectedDimension.FullName
@@ -477,7 +477,7 @@ Friend Class GeometricEntitySelectionFilter
     Inherits SelectionFilterDefinition
 
     Sub New()
-        MyBase.New(SelectionType.Entity)
+        MyBase.New(SelectionType.GeometricEntity)
         ValidSourceTypes.Add(swSelectType_e.swSelEDGES)
         ValidSourceTypes.Add(swSelectType_e.swSelFACES)
         ValidSourceTypes.Add(swSelectType_e.swSelVERTICES)
@@ -494,17 +494,17 @@ Friend Class GeometricEntitySelectionFilter
         Dim groupName As String = String.Empty
         Dim nativeId As String = String.Empty
 
-        Dim resultType As SelectionType = SelectionType.NoSelection
+        Dim resultType As SelectionType = SelectionType.Unknown
 
         Select Case params.SwSelectionType
             Case swSelectType_e.swSelEDGES
-                resultType = SelectionType.Entity
+                resultType = SelectionType.GeometricEntity
                 entityName = "Edge"
             Case swSelectType_e.swSelFACES
-                resultType = SelectionType.Entity
+                resultType = SelectionType.GeometricEntity
                 entityName = "Face"
             Case swSelectType_e.swSelVERTICES
-                resultType = SelectionType.Entity
+                resultType = SelectionType.GeometricEntity
                 entityName = "Vertex"
         End Select
         featureName = GetModelName(params.ModelDoc)

@@ -315,7 +315,7 @@ Imports SolidWorks.Interop.swconst
 #End Region
 
 #Region "ISaveWindowListener Implementation"
-    Public Property TimeOutSeconds As Integer Implements SolbeLia.Interfaces.ISaveAsWindowListener.TimeOutSeconds
+    Public Property TimeOutSeconds As Integer
         Get
             Return _timeOutSeconds
         End Get
@@ -334,13 +334,13 @@ Imports SolidWorks.Interop.swconst
     End Property
 
 
-    Public ReadOnly Property OriginalFileName As String Implements SolbeLia.Interfaces.ISaveAsWindowListener.OriginalFileName
+    Public ReadOnly Property OriginalFileName As String
         Get
             Return _originalFileName
         End Get
     End Property
 
-    Public ReadOnly Property NewFileName As String Implements SolbeLia.Interfaces.ISaveAsWindowListener.NewFileName
+    Public ReadOnly Property NewFileName As String
         Get
             Return _newFileName
         End Get

@@ -27,7 +27,7 @@ Partial Public Class SolidWorksSelectionProvider
     Private WithEvents _updateTimer As System.Timers.Timer
     Private WithEvents _clearTimer As System.Timers.Timer
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
-    Public Event SelectionsChanged As EventHandler
+    Public Event SelectionsChanged As EventHandler Implements ISelectionProvider.SelectionsChanged
     Private _delaySelection As Boolean
     Private _selectionDelay As Integer = 125 'ms
     Private _selectTopLevelDocumentIfNothingIsSelected As Boolean
@@ -356,7 +356,7 @@ Partial Public Class SolidWorksSelectionProvider
         Trace.WriteLine("Selections Collection updated successfully", Me.GetType.Name)
     End Sub
 
-    Public Sub Uninitialize()
+    Public Sub Uninitialize() Implements ISelectionProvider.Uninitialize
         RemoveHandlers()
         _modelDoc = Nothing
         _part = Nothing
@@ -436,7 +436,7 @@ Partial Public Class SolidWorksSelectionProvider
                 ' Only these types are re-applied. Any other type leaves selectionResult False and
                 ' is traced as a failed selection.
                 Select Case selection.Type
-                    Case SelectionType.swSelDRAWINGDIMENSION
+                    Case SelectionType.Parameter
                         Dim selectedDimension As DisplayDimension = TryCast(selObject, DisplayDimension)
                         If Not selectedDimension Is Nothing Then
                             Dim swAnno As Annotation = selectedDimension.GetAnnotation
@@ -447,7 +447,7 @@ Partial Public Class SolidWorksSelectionProvider
                                 selectionResult = swAnno.DeSelect
                             End If
                         End If
-                    Case SelectionType.swSelEDGES
+                    Case SelectionType.GeometricEntity
 
                         Dim selectedEntity As Entity = TryCast(selObject, Entity)
                         If Not selectedEntity Is Nothing Then
@@ -458,7 +458,7 @@ Partial Public Class SolidWorksSelectionProvider
                             End If
                         End If
 
-                    Case SelectionType.swSelCOMPONENTS
+                    Case SelectionType.Component
                         Dim selectedComponent As Global.SolidWorks.Interop.sldworks.Component = TryCast(selObject, Global.SolidWorks.Interop.sldworks.Component)
                         If Not selectedComponent Is Nothing Then
                             If selectionValue Then
@@ -468,8 +468,7 @@ Partial Public Class SolidWorksSelectionProvider
                             End If
                         End If
 
-                    Case SelectionType.swSelDRAGGINGCOMPONENTS,
-                        SelectionType.swSelREFERENCEPLANES
+                    Case SelectionType.Feature
                         Dim selectedFeature As Feature = TryCast(selObject, Feature)
                         If Not selectedFeature Is Nothing Then
                             If selectionValue Then

@@ -35,8 +35,20 @@ namespace SolidWorks.Interop.sldworks
     public delegate int DPartDocEvents_FileSavePostCancelNotifyEventHandler();
     public delegate int DPartDocEvents_NewSelectionNotifyEventHandler();
     public delegate int DPartDocEvents_ClearSelectionsNotifyEventHandler();
+    public delegate int DPartDocEvents_RegenPostNotifyEventHandler();
+    public delegate int DPartDocEvents_ActiveConfigChangePostNotifyEventHandler();
+    public delegate int DPartDocEvents_RenameItemNotifyEventHandler(int entityType, string oldName, string newName);
+    public delegate int DPartDocEvents_AddCustomPropertyNotifyEventHandler(string propName, string Configuration, string Value, int valueType);
+    public delegate int DPartDocEvents_ChangeCustomPropertyNotifyEventHandler(string propName, string Configuration, string oldValue, string NewValue, int valueType);
+    public delegate int DPartDocEvents_DeleteCustomPropertyNotifyEventHandler(string propName, string Configuration, string Value, int valueType);
     public interface DPartDocEvents_Event
     {
+        event DPartDocEvents_DeleteCustomPropertyNotifyEventHandler DeleteCustomPropertyNotify;
+        event DPartDocEvents_ChangeCustomPropertyNotifyEventHandler ChangeCustomPropertyNotify;
+        event DPartDocEvents_AddCustomPropertyNotifyEventHandler AddCustomPropertyNotify;
+        event DPartDocEvents_RenameItemNotifyEventHandler RenameItemNotify;
+        event DPartDocEvents_ActiveConfigChangePostNotifyEventHandler ActiveConfigChangePostNotify;
+        event DPartDocEvents_RegenPostNotifyEventHandler RegenPostNotify;
         event DPartDocEvents_DestroyNotifyEventHandler DestroyNotify;
         event DPartDocEvents_DestroyNotify2EventHandler DestroyNotify2;
         event DPartDocEvents_FileSaveAsNotify2EventHandler FileSaveAsNotify2;
@@ -53,8 +65,20 @@ namespace SolidWorks.Interop.sldworks
     public delegate int DAssemblyDocEvents_FileSavePostCancelNotifyEventHandler();
     public delegate int DAssemblyDocEvents_NewSelectionNotifyEventHandler();
     public delegate int DAssemblyDocEvents_ClearSelectionsNotifyEventHandler();
+    public delegate int DAssemblyDocEvents_RegenPostNotifyEventHandler();
+    public delegate int DAssemblyDocEvents_ActiveConfigChangePostNotifyEventHandler();
+    public delegate int DAssemblyDocEvents_RenameItemNotifyEventHandler(int entityType, string oldName, string newName);
+    public delegate int DAssemblyDocEvents_AddCustomPropertyNotifyEventHandler(string propName, string Configuration, string Value, int valueType);
+    public delegate int DAssemblyDocEvents_ChangeCustomPropertyNotifyEventHandler(string propName, string Configuration, string oldValue, string NewValue, int valueType);
+    public delegate int DAssemblyDocEvents_DeleteCustomPropertyNotifyEventHandler(string propName, string Configuration, string Value, int valueType);
     public interface DAssemblyDocEvents_Event
     {
+        event DAssemblyDocEvents_DeleteCustomPropertyNotifyEventHandler DeleteCustomPropertyNotify;
+        event DAssemblyDocEvents_ChangeCustomPropertyNotifyEventHandler ChangeCustomPropertyNotify;
+        event DAssemblyDocEvents_AddCustomPropertyNotifyEventHandler AddCustomPropertyNotify;
+        event DAssemblyDocEvents_RenameItemNotifyEventHandler RenameItemNotify;
+        event DAssemblyDocEvents_ActiveConfigChangePostNotifyEventHandler ActiveConfigChangePostNotify;
+        event DAssemblyDocEvents_RegenPostNotifyEventHandler RegenPostNotify;
         event DAssemblyDocEvents_DestroyNotifyEventHandler DestroyNotify;
         event DAssemblyDocEvents_DestroyNotify2EventHandler DestroyNotify2;
         event DAssemblyDocEvents_FileSaveAsNotify2EventHandler FileSaveAsNotify2;
@@ -71,8 +95,18 @@ namespace SolidWorks.Interop.sldworks
     public delegate int DDrawingDocEvents_FileSavePostCancelNotifyEventHandler();
     public delegate int DDrawingDocEvents_NewSelectionNotifyEventHandler();
     public delegate int DDrawingDocEvents_ClearSelectionsNotifyEventHandler();
+    public delegate int DDrawingDocEvents_RegenPostNotifyEventHandler();
+    public delegate int DDrawingDocEvents_RenameItemNotifyEventHandler(int entityType, string oldName, string newName);
+    public delegate int DDrawingDocEvents_AddCustomPropertyNotifyEventHandler(string propName, string Configuration, string Value, int valueType);
+    public delegate int DDrawingDocEvents_ChangeCustomPropertyNotifyEventHandler(string propName, string Configuration, string oldValue, string NewValue, int valueType);
+    public delegate int DDrawingDocEvents_DeleteCustomPropertyNotifyEventHandler(string propName, string Configuration, string Value, int valueType);
     public interface DDrawingDocEvents_Event
     {
+        event DDrawingDocEvents_DeleteCustomPropertyNotifyEventHandler DeleteCustomPropertyNotify;
+        event DDrawingDocEvents_ChangeCustomPropertyNotifyEventHandler ChangeCustomPropertyNotify;
+        event DDrawingDocEvents_AddCustomPropertyNotifyEventHandler AddCustomPropertyNotify;
+        event DDrawingDocEvents_RenameItemNotifyEventHandler RenameItemNotify;
+        event DDrawingDocEvents_RegenPostNotifyEventHandler RegenPostNotify;
         event DDrawingDocEvents_DestroyNotifyEventHandler DestroyNotify;
         event DDrawingDocEvents_DestroyNotify2EventHandler DestroyNotify2;
         event DDrawingDocEvents_FileSaveAsNotify2EventHandler FileSaveAsNotify2;
@@ -178,5 +212,45 @@ namespace SolidWorks.Interop.sldworks.StandIn
         private DDrawingDocEvents_ClearSelectionsNotifyEventHandler _DrawingDocClearSelectionsNotify;
         event DDrawingDocEvents_ClearSelectionsNotifyEventHandler DDrawingDocEvents_Event.ClearSelectionsNotify { add { _DrawingDocClearSelectionsNotify += value; } remove { _DrawingDocClearSelectionsNotify -= value; } }
         protected internal void RaiseClearSelectionsNotify() { _PartDocClearSelectionsNotify?.Invoke(); _AssemblyDocClearSelectionsNotify?.Invoke(); _DrawingDocClearSelectionsNotify?.Invoke(); }
+        private DPartDocEvents_DeleteCustomPropertyNotifyEventHandler _PartDocDeleteCustomPropertyNotify;
+        event DPartDocEvents_DeleteCustomPropertyNotifyEventHandler DPartDocEvents_Event.DeleteCustomPropertyNotify { add { _PartDocDeleteCustomPropertyNotify += value; } remove { _PartDocDeleteCustomPropertyNotify -= value; } }
+        private DAssemblyDocEvents_DeleteCustomPropertyNotifyEventHandler _AssemblyDocDeleteCustomPropertyNotify;
+        event DAssemblyDocEvents_DeleteCustomPropertyNotifyEventHandler DAssemblyDocEvents_Event.DeleteCustomPropertyNotify { add { _AssemblyDocDeleteCustomPropertyNotify += value; } remove { _AssemblyDocDeleteCustomPropertyNotify -= value; } }
+        private DDrawingDocEvents_DeleteCustomPropertyNotifyEventHandler _DrawingDocDeleteCustomPropertyNotify;
+        event DDrawingDocEvents_DeleteCustomPropertyNotifyEventHandler DDrawingDocEvents_Event.DeleteCustomPropertyNotify { add { _DrawingDocDeleteCustomPropertyNotify += value; } remove { _DrawingDocDeleteCustomPropertyNotify -= value; } }
+        protected internal void RaiseDeleteCustomPropertyNotify(string propName, string Configuration, string Value, int valueType) { _PartDocDeleteCustomPropertyNotify?.Invoke(propName, Configuration, Value, valueType); _AssemblyDocDeleteCustomPropertyNotify?.Invoke(propName, Configuration, Value, valueType); _DrawingDocDeleteCustomPropertyNotify?.Invoke(propName, Configuration, Value, valueType); }
+        private DPartDocEvents_ChangeCustomPropertyNotifyEventHandler _PartDocChangeCustomPropertyNotify;
+        event DPartDocEvents_ChangeCustomPropertyNotifyEventHandler DPartDocEvents_Event.ChangeCustomPropertyNotify { add { _PartDocChangeCustomPropertyNotify += value; } remove { _PartDocChangeCustomPropertyNotify -= value; } }
+        private DAssemblyDocEvents_ChangeCustomPropertyNotifyEventHandler _AssemblyDocChangeCustomPropertyNotify;
+        event DAssemblyDocEvents_ChangeCustomPropertyNotifyEventHandler DAssemblyDocEvents_Event.ChangeCustomPropertyNotify { add { _AssemblyDocChangeCustomPropertyNotify += value; } remove { _AssemblyDocChangeCustomPropertyNotify -= value; } }
+        private DDrawingDocEvents_ChangeCustomPropertyNotifyEventHandler _DrawingDocChangeCustomPropertyNotify;
+        event DDrawingDocEvents_ChangeCustomPropertyNotifyEventHandler DDrawingDocEvents_Event.ChangeCustomPropertyNotify { add { _DrawingDocChangeCustomPropertyNotify += value; } remove { _DrawingDocChangeCustomPropertyNotify -= value; } }
+        protected internal void RaiseChangeCustomPropertyNotify(string propName, string Configuration, string oldValue, string NewValue, int valueType) { _PartDocChangeCustomPropertyNotify?.Invoke(propName, Configuration, oldValue, NewValue, valueType); _AssemblyDocChangeCustomPropertyNotify?.Invoke(propName, Configuration, oldValue, NewValue, valueType); _DrawingDocChangeCustomPropertyNotify?.Invoke(propName, Configuration, oldValue, NewValue, valueType); }
+        private DPartDocEvents_AddCustomPropertyNotifyEventHandler _PartDocAddCustomPropertyNotify;
+        event DPartDocEvents_AddCustomPropertyNotifyEventHandler DPartDocEvents_Event.AddCustomPropertyNotify { add { _PartDocAddCustomPropertyNotify += value; } remove { _PartDocAddCustomPropertyNotify -= value; } }
+        private DAssemblyDocEvents_AddCustomPropertyNotifyEventHandler _AssemblyDocAddCustomPropertyNotify;
+        event DAssemblyDocEvents_AddCustomPropertyNotifyEventHandler DAssemblyDocEvents_Event.AddCustomPropertyNotify { add { _AssemblyDocAddCustomPropertyNotify += value; } remove { _AssemblyDocAddCustomPropertyNotify -= value; } }
+        private DDrawingDocEvents_AddCustomPropertyNotifyEventHandler _DrawingDocAddCustomPropertyNotify;
+        event DDrawingDocEvents_AddCustomPropertyNotifyEventHandler DDrawingDocEvents_Event.AddCustomPropertyNotify { add { _DrawingDocAddCustomPropertyNotify += value; } remove { _DrawingDocAddCustomPropertyNotify -= value; } }
+        protected internal void RaiseAddCustomPropertyNotify(string propName, string Configuration, string Value, int valueType) { _PartDocAddCustomPropertyNotify?.Invoke(propName, Configuration, Value, valueType); _AssemblyDocAddCustomPropertyNotify?.Invoke(propName, Configuration, Value, valueType); _DrawingDocAddCustomPropertyNotify?.Invoke(propName, Configuration, Value, valueType); }
+        private DPartDocEvents_RenameItemNotifyEventHandler _PartDocRenameItemNotify;
+        event DPartDocEvents_RenameItemNotifyEventHandler DPartDocEvents_Event.RenameItemNotify { add { _PartDocRenameItemNotify += value; } remove { _PartDocRenameItemNotify -= value; } }
+        private DAssemblyDocEvents_RenameItemNotifyEventHandler _AssemblyDocRenameItemNotify;
+        event DAssemblyDocEvents_RenameItemNotifyEventHandler DAssemblyDocEvents_Event.RenameItemNotify { add { _AssemblyDocRenameItemNotify += value; } remove { _AssemblyDocRenameItemNotify -= value; } }
+        private DDrawingDocEvents_RenameItemNotifyEventHandler _DrawingDocRenameItemNotify;
+        event DDrawingDocEvents_RenameItemNotifyEventHandler DDrawingDocEvents_Event.RenameItemNotify { add { _DrawingDocRenameItemNotify += value; } remove { _DrawingDocRenameItemNotify -= value; } }
+        protected internal void RaiseRenameItemNotify(int entityType, string oldName, string newName) { _PartDocRenameItemNotify?.Invoke(entityType, oldName, newName); _AssemblyDocRenameItemNotify?.Invoke(entityType, oldName, newName); _DrawingDocRenameItemNotify?.Invoke(entityType, oldName, newName); }
+        private DPartDocEvents_ActiveConfigChangePostNotifyEventHandler _PartDocActiveConfigChangePostNotify;
+        event DPartDocEvents_ActiveConfigChangePostNotifyEventHandler DPartDocEvents_Event.ActiveConfigChangePostNotify { add { _PartDocActiveConfigChangePostNotify += value; } remove { _PartDocActiveConfigChangePostNotify -= value; } }
+        private DAssemblyDocEvents_ActiveConfigChangePostNotifyEventHandler _AssemblyDocActiveConfigChangePostNotify;
+        event DAssemblyDocEvents_ActiveConfigChangePostNotifyEventHandler DAssemblyDocEvents_Event.ActiveConfigChangePostNotify { add { _AssemblyDocActiveConfigChangePostNotify += value; } remove { _AssemblyDocActiveConfigChangePostNotify -= value; } }
+        protected internal void RaiseActiveConfigChangePostNotify() { _PartDocActiveConfigChangePostNotify?.Invoke(); _AssemblyDocActiveConfigChangePostNotify?.Invoke(); }
+        private DPartDocEvents_RegenPostNotifyEventHandler _PartDocRegenPostNotify;
+        event DPartDocEvents_RegenPostNotifyEventHandler DPartDocEvents_Event.RegenPostNotify { add { _PartDocRegenPostNotify += value; } remove { _PartDocRegenPostNotify -= value; } }
+        private DAssemblyDocEvents_RegenPostNotifyEventHandler _AssemblyDocRegenPostNotify;
+        event DAssemblyDocEvents_RegenPostNotifyEventHandler DAssemblyDocEvents_Event.RegenPostNotify { add { _AssemblyDocRegenPostNotify += value; } remove { _AssemblyDocRegenPostNotify -= value; } }
+        private DDrawingDocEvents_RegenPostNotifyEventHandler _DrawingDocRegenPostNotify;
+        event DDrawingDocEvents_RegenPostNotifyEventHandler DDrawingDocEvents_Event.RegenPostNotify { add { _DrawingDocRegenPostNotify += value; } remove { _DrawingDocRegenPostNotify -= value; } }
+        protected internal void RaiseRegenPostNotify() { _PartDocRegenPostNotify?.Invoke(); _AssemblyDocRegenPostNotify?.Invoke(); _DrawingDocRegenPostNotify?.Invoke(); }
     }
 }

@@ -18,6 +18,7 @@ Namespace SolidWorks.Interop.sldworks
         Function IsSuppressed2(Config_opt As Integer, Config_names As Object) As Object
         Property Name As String
         Function Select2(Append As Boolean, Mark As Integer) As Boolean
+        Function DeSelect() As Boolean
         Function SetSuppression2(SuppressionState As Integer, Config_opt As Integer, Config_names As Object) As Boolean
     End Interface
 
@@ -53,6 +54,9 @@ Namespace SolidWorks.Interop.sldworks
 
     Public Interface IEntity
         Function FindAttribute(AttributeDef As Object, WhichOne As Integer) As Object
+        Function Select4(Append As Boolean, Data As SelectData) As Boolean
+        Shadows Function [GetType]() As Integer
+        Function DeSelect() As Boolean
     End Interface
 
     Public Interface Entity : Inherits IEntity
@@ -67,7 +71,7 @@ Namespace SolidWorks.Interop.sldworks
 
     Public Interface IAttributeDef
         Function AddParameter(NameIn As String, Type As Integer, DefaultValue As Double, Options As Integer) As Boolean
-        Function CreateInstance5(OwnerDoc As Object, OwnerObj As Object, NameIn As String, Options As Integer, ConfigurationOption As Integer) As Object
+        Function CreateInstance5(OwnerDoc As Object, OwnerObj As Object, NameIn As String, Options As Integer, ConfigurationOption As Integer) As Attribute
         Function Register() As Boolean
     End Interface
 
@@ -112,6 +116,7 @@ Namespace SolidWorks.Interop.sldworks
 
     Public Interface IDisplayDimension
         Function GetDimension() As Object
+        Function GetAnnotation() As Object
     End Interface
 
     Public Interface DisplayDimension : Inherits IDisplayDimension
@@ -119,6 +124,8 @@ Namespace SolidWorks.Interop.sldworks
 
     Public Interface IAnnotation
         Function GetNext3() As Object
+        Function Select3(AllowMultiSelect As Boolean, Data As SelectData) As Boolean
+        Function DeSelect() As Boolean
         Function GetSpecificAnnotation() As Object
         Function IsDangling() As Boolean
         Property Layer As String
@@ -126,6 +133,14 @@ Namespace SolidWorks.Interop.sldworks
     End Interface
 
     Public Interface Annotation : Inherits IAnnotation
+    End Interface
+
+    Public Interface IComponent
+        Function [Select](AppendFlag As Boolean) As Boolean
+        Function DeSelect() As Boolean
+    End Interface
+
+    Public Interface Component : Inherits IComponent
     End Interface
 
     Public Interface IMate2

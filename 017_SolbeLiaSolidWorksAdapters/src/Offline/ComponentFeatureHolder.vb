@@ -52,11 +52,11 @@ Public Class ComponentFeatureHolder
 
         ' These parameter names must stay equal to the Case labels in GetParameterValue, or
         ' lookups return Empty.
-        Dim referencedDocument As New ParameterInfo("ReferencedDocumentName", "ReferencedDocument@" & Me.Info.Name, ParameterType.String)
+        Dim referencedDocument As New ParameterInfo("ReferencedDocumentName", "ReferencedDocument@" & Me.Info.Name, ParameterType.String, Nothing, Nothing, False)
 
         parameters.Add(referencedDocument)
 
-        Dim referencedConfiguration As New ParameterInfo("ReferencedConfigurationName", "ReferencedConfiguration@" & Me.Info.Name, ParameterType.String)
+        Dim referencedConfiguration As New ParameterInfo("ReferencedConfigurationName", "ReferencedConfiguration@" & Me.Info.Name, ParameterType.String, Nothing, Nothing, False)
 
         parameters.Add(referencedConfiguration)
 

@@ -132,7 +132,7 @@ Public Class OfflineDocumentHolder
             newFeatureInfo = New FeatureInfo( _
                 "ObveVikMaterialData", _
                 Nothing, _
-                FeatureType.ObveVikMaterialData, _
+                FeatureType.Material, _
                 Nothing, _
                 docInfo, _
                 False)

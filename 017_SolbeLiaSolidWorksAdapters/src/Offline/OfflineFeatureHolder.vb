@@ -48,7 +48,7 @@ Public Class OfflineFeatureHolder
                 Return New PropertiesFeatureHolder(featureInfo, _
                                                    parentDocument, _
                                                    parentFeature)
-            Case FeatureType.ObveVikMaterialData
+            Case FeatureType.Material
                 Return New MaterialFeatureHolder(featureInfo, _
                                                  parentDocument, _
                                                  parentFeature)
@@ -59,8 +59,6 @@ Public Class OfflineFeatureHolder
             ' Callers create ComponentFeatureHolder themselves, because it needs the component
             ' object.
             Case FeatureType.Component
-                Return Nothing
-            Case FeatureType.Block, FeatureType.AllFacesFromConfig, FeatureType.Project
                 Return Nothing
 
             Case Else

@@ -39,12 +39,12 @@ Namespace Online
         ''' <summary>
         ''' Always returns an empty collection; the selection argument is not used.
         ''' </summary>
-        Public Function GetParameters(ByVal selection As ISelectionInfo) As ParameterInfoCollection
+        Public Function GetParameters(ByVal selection As ISelectionInfo) As ParameterInfoCollection Implements IParameterLinkAdapter.GetParameters
 
             Return New ParameterInfoCollection
         End Function
 
-        Public Function GetValue(ByVal item As ParameterLinkItem) As ParameterValue
+        Public Function GetValue(ByVal item As ParameterLinkItem) As ParameterValue Implements IParameterLinkAdapter.GetValue
             Dim value As ParameterValue = ParameterValue.Empty
             Dim expression As New StringBuilder
             Dim evaluatedValue As New StringBuilder

@@ -67,7 +67,7 @@ Namespace Online
                         Dim partDocument As SW.PartDoc = CType(CType(ParentDocument, OnlineDocumentHolder).Document, SW.PartDoc)
                         ' Under a solid parent feature the material is read from a body; otherwise
                         ' the part-level material is read.
-                        If Not ParentFeature Is Nothing AndAlso ParentFeature.Info.Type = FeatureType.Solid Then
+                        If Not ParentFeature Is Nothing AndAlso ParentFeature.Info.Type = FeatureType.BodyFeature Then
                             Dim parentSWFeature As SW.Feature = CType(partDocument.FeatureByName(ParentFeature.Info.Name), SW.Feature)
                             Dim parentFeatureType As String = parentSWFeature.GetTypeName2
 
@@ -193,7 +193,7 @@ Namespace Online
 
                         ' Get body2 attributes from feature
                         Dim partDocument As SW.PartDoc = CType(CType(ParentDocument, OnlineDocumentHolder).Document, SW.PartDoc)
-                        If Not ParentFeature Is Nothing AndAlso ParentFeature.Info.Type = FeatureType.Solid Then
+                        If Not ParentFeature Is Nothing AndAlso ParentFeature.Info.Type = FeatureType.BodyFeature Then
                             Dim parentSWFeature As SW.Feature = CType(partDocument.FeatureByName(ParentFeature.Info.Name), SW.Feature)
                             Dim parentFeatureType As String = parentSWFeature.GetTypeName2
 
@@ -300,7 +300,7 @@ Namespace Online
         ''' </summary>
         Private Function StringToDoubleArray(ByVal value As String, ByVal originalValues As ArrayList) As Double()
             Dim destinationValues As New List(Of Double)
-            Dim components As String() = New List(Of String).ToArray
+            Dim components As String() = New List(Of String)().ToArray
             If Not String.IsNullOrEmpty(value) Then
                 Dim separator() As Char = {","c}
                 components = value.Split(separator)

@@ -48,7 +48,7 @@ Namespace Online
       If CType(notifyEntityType, swNotifyEntityType_e) = swNotifyEntityType_e.swNotifyConfiguration Then
 
         Dim value As New ConfigurationInfo(oldName)
-        OnEntityRenamed(New EntityRenamedEventArgs(Me.Info, EntityType.ConfigurationInfo, value, oldName, newName))
+        OnEntityRenamed(New EntityRenamedEventArgs(Me.Info, EntityType.Configuration, value, oldName, newName))
       End If
 
     End Function
@@ -157,11 +157,59 @@ Namespace Online
       Dim userCookie As Integer
 
       'Do not add a SaveNotify or a ClosePreNotify that alters anything!
+      If _document Is Nothing OrElse HandlersAttached Then Return
+      Select Case _document.GetType
+        Case swDocumentTypes_e.swDocPART
+          Dim part As PartDoc = DirectCast(_document, PartDoc)
+          AddHandler part.DestroyNotify, AddressOf DocumentDestroyNotifyHandler
+          AddHandler part.RegenPostNotify, AddressOf DocumentRebuildPostNotifyHandler
+          AddHandler part.ActiveConfigChangePostNotify, AddressOf ActiveConfigurationChangePostNotifyHandler
+          AddHandler part.FileSavePostNotify, AddressOf FileSavePostNotifyHandler
+          AddHandler part.RenameItemNotify, AddressOf EntityRenamedHandler
+        Case swDocumentTypes_e.swDocASSEMBLY
+          Dim assembly As AssemblyDoc = DirectCast(_document, AssemblyDoc)
+          AddHandler assembly.DestroyNotify, AddressOf DocumentDestroyNotifyHandler
+          AddHandler assembly.RegenPostNotify, AddressOf DocumentRebuildPostNotifyHandler
+          AddHandler assembly.ActiveConfigChangePostNotify, AddressOf ActiveConfigurationChangePostNotifyHandler
+          AddHandler assembly.FileSavePostNotify, AddressOf FileSavePostNotifyHandler
+          AddHandler assembly.RenameItemNotify, AddressOf EntityRenamedHandler
+        Case swDocumentTypes_e.swDocDRAWING
+          Dim drawing As DrawingDoc = DirectCast(_document, DrawingDoc)
+          AddHandler drawing.DestroyNotify, AddressOf DocumentDestroyNotifyHandler
+          AddHandler drawing.RegenPostNotify, AddressOf DocumentRebuildPostNotifyHandler
+          AddHandler drawing.FileSavePostNotify, AddressOf FileSavePostNotifyHandler
+          AddHandler drawing.RenameItemNotify, AddressOf EntityRenamedHandler
+      End Select
+      MyBase.AddHandlers()
 
     End Sub
 
     Protected Friend Overrides Sub RemoveHandlers()
       Dim userCookie As Integer
+      If _document Is Nothing OrElse Not HandlersAttached Then Return
+      Select Case _document.GetType
+        Case swDocumentTypes_e.swDocPART
+          Dim part As PartDoc = DirectCast(_document, PartDoc)
+          RemoveHandler part.DestroyNotify, AddressOf DocumentDestroyNotifyHandler
+          RemoveHandler part.RegenPostNotify, AddressOf DocumentRebuildPostNotifyHandler
+          RemoveHandler part.ActiveConfigChangePostNotify, AddressOf ActiveConfigurationChangePostNotifyHandler
+          RemoveHandler part.FileSavePostNotify, AddressOf FileSavePostNotifyHandler
+          RemoveHandler part.RenameItemNotify, AddressOf EntityRenamedHandler
+        Case swDocumentTypes_e.swDocASSEMBLY
+          Dim assembly As AssemblyDoc = DirectCast(_document, AssemblyDoc)
+          RemoveHandler assembly.DestroyNotify, AddressOf DocumentDestroyNotifyHandler
+          RemoveHandler assembly.RegenPostNotify, AddressOf DocumentRebuildPostNotifyHandler
+          RemoveHandler assembly.ActiveConfigChangePostNotify, AddressOf ActiveConfigurationChangePostNotifyHandler
+          RemoveHandler assembly.FileSavePostNotify, AddressOf FileSavePostNotifyHandler
+          RemoveHandler assembly.RenameItemNotify, AddressOf EntityRenamedHandler
+        Case swDocumentTypes_e.swDocDRAWING
+          Dim drawing As DrawingDoc = DirectCast(_document, DrawingDoc)
+          RemoveHandler drawing.DestroyNotify, AddressOf DocumentDestroyNotifyHandler
+          RemoveHandler drawing.RegenPostNotify, AddressOf DocumentRebuildPostNotifyHandler
+          RemoveHandler drawing.FileSavePostNotify, AddressOf FileSavePostNotifyHandler
+          RemoveHandler drawing.RenameItemNotify, AddressOf EntityRenamedHandler
+      End Select
+      MyBase.RemoveHandlers()
 
     End Sub
 
@@ -237,7 +285,7 @@ Namespace Online
       newFeatureHolder = Nothing
 
       ' -- This is a special object for custom properties --
-      newFeatureInfo = New FeatureInfo("CustomProperties", Nothing, FeatureType.Properties, Nothing, documentInfo, False)
+      newFeatureInfo = New FeatureInfo("CustomProperties", Nothing, FeatureType.CustomProperties, Nothing, documentInfo, False)
       If _customPropertiesFeatureHolder Is Nothing OrElse _
          (_customPropertiesFeatureHolder.IsDisposed) Then
         _customPropertiesFeatureHolder = OnlineFeatureHolder.CreateFeatureInfo(newFeatureInfo, Me, Nothing, Nothing)
@@ -421,7 +469,7 @@ Namespace Online
         rootComponent = configuration.GetRootComponent3(True)
 
         Try
-          _components = New ArrayList(rootComponent.GetChildren())
+          _components = New ArrayList(CType(rootComponent.GetChildren(), ICollection))
 
           Debug.Print("*** Doing Events for " & componentFeature.Info.Name & "@" & Me.FileName & " ***")
           ' Pumps pending Windows Forms messages before the list is searched.

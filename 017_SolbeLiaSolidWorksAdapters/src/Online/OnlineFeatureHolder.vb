@@ -67,7 +67,7 @@ Namespace Online
       newFeatureHolder = Nothing
 
       ' -- This is a special object for custom properties --
-      newFeatureInfo = New FeatureInfo("CustomProperties", Nothing, FeatureType.Properties, featureInfo, documentInfo, False)
+      newFeatureInfo = New FeatureInfo("CustomProperties", Nothing, FeatureType.CustomProperties, featureInfo, documentInfo, False)
       ' The custom-properties child is reused across updates unless disposed, so its state
       ' survives a refresh.
       If _customPropertiesFeatureHolder Is Nothing OrElse _
@@ -162,7 +162,7 @@ Namespace Online
       StructuredTraceSource.Instance.TraceInformation(String.Format("Creating FeatureInfo for {0} ""{1}""", featureInfo.Type, newFeatureName))
 
       Select Case featureInfo.Type
-        Case FeatureType.Properties
+        Case FeatureType.CustomProperties
           newFeatureHolder = New PropertiesFeatureHolder(featureInfo, parentDocument, parentFeature, feature)
         Case FeatureType.Material
           newFeatureHolder = New MaterialFeatureHolder(featureInfo, parentDocument, parentFeature, feature)

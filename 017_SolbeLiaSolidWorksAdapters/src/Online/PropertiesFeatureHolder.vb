@@ -124,7 +124,7 @@ Namespace Online
       Return value
     End Function 'GetParameterValue 
 
-    Public Overrides Function SetParameterValue(ByVal parameter As Interfaces.IParameterInfo, ByVal configuration As Interfaces.IConfigurationInfo, ByVal newValue As Interfaces.ParameterValue) As Boolean
+    Public Overrides Function SetParameterValue(ByVal parameter As Interfaces.IParameterInfo, ByVal configuration As Interfaces.IConfigurationInfo, ByVal newValue As Interfaces.Cad.ParameterValue) As Boolean
 
       ' Returns before the busy flags are touched, so no cleanup is needed.
       If Info Is Nothing Then Return False

@@ -229,7 +229,7 @@ Namespace Online
                         ' adds the configuration part. Every other case uses the plain three-part
                         ' reference.
                         If TargetSelection IsNot Nothing _
-                         AndAlso TargetSelection.Behavior = ConfigurationBehavior.UseConfigurationsFormulas _
+                         AndAlso TargetSelection.Behavior = ConfigurationBehavior.ConfigurationSpecific _
                          AndAlso TargetSelection.Configurations.Count() > 0 Then
                             formatString = """{0}@{1}@@{2}@{3}"""
                             ' Only the first configuration of the target selection is used.

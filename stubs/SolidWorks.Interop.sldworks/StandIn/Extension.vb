@@ -267,6 +267,12 @@ Namespace SolidWorks.Interop.sldworks
             Return True
         End Function
 
+        Friend Function Remove(item As Object) As Boolean
+            Dim removed = _entries.RemoveAll(Function(e) e.Item Is item) > 0
+            If removed Then _document.RaiseSelectionChanged(_entries.Count = 0)
+            Return removed
+        End Function
+
         Friend Sub Clear()
             If _entries.Count = 0 Then Return
             _entries.Clear()

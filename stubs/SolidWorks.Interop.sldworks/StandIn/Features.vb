@@ -162,6 +162,18 @@ Namespace SolidWorks.Interop.sldworks
             Return True
         End Function
 
+        Public Function GetEntityType() As Integer Implements IEntity.GetType
+            Return SelectionManagerItem.TypeOf(Me)
+        End Function
+
+        Public Function Select4(Append As Boolean, Data As SelectData) As Boolean Implements IEntity.Select4
+            Return Select2(Append, 0)
+        End Function
+
+        Public Function DeSelect() As Boolean Implements IFeature.DeSelect, IEntity.DeSelect
+            Return _document.Selection.Remove(Me)
+        End Function
+
         Public Function FindAttribute(AttributeDef As Object, WhichOne As Integer) As Object Implements IEntity.FindAttribute
             Dim matches = _attributes.Where(Function(a) a.Definition Is AttributeDef).ToList()
             Return If(WhichOne >= 0 AndAlso WhichOne < matches.Count, matches(WhichOne), Nothing)
@@ -360,6 +372,18 @@ Namespace SolidWorks.Interop.sldworks
 
         Public Function FindAttribute(AttributeDef As Object, WhichOne As Integer) As Object Implements IEntity.FindAttribute
             Return Nothing
+        End Function
+
+        Public Function GetEntityType() As Integer Implements IEntity.GetType
+            Return 20
+        End Function
+
+        Public Function Select4(Append As Boolean, Data As SelectData) As Boolean Implements IEntity.Select4
+            Return _assembly.Selection.Add(Me, 20, 0, Append)
+        End Function
+
+        Public Function DeSelect() As Boolean Implements IEntity.DeSelect
+            Return _assembly.Selection.Remove(Me)
         End Function
     End Class
 

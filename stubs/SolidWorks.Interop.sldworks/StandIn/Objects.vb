@@ -266,7 +266,7 @@ Namespace SolidWorks.Interop.sldworks
         End Function
 
         ''' <summary>An attribute instance on a feature of the document; Nothing before Register.</summary>
-        Public Function CreateInstance5(OwnerDoc As Object, OwnerObj As Object, NameIn As String, Options As Integer, ConfigurationOption As Integer) As Object Implements IAttributeDef.CreateInstance5
+        Public Function CreateInstance5(OwnerDoc As Object, OwnerObj As Object, NameIn As String, Options As Integer, ConfigurationOption As Integer) As Attribute Implements IAttributeDef.CreateInstance5
             If Not Registered Then Return Nothing
             Dim attribute As New AttributeItem(Me, NameIn)
             Dim feature = TryCast(OwnerObj, FeatureItem)
