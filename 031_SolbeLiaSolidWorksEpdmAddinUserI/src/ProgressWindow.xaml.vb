@@ -103,7 +103,7 @@ Public Class ProgressWindow
         Dim token = _tokenSource.Token
 
         ' Passing the token means a delegate that was cancelled before it started never runs.
-        Dim workTask = Threading.Tasks.Task.Factory.StartNew(Sub()
+        Dim workTask = Task.Factory.StartNew(Sub()
 
                                                                  For Each item In Tasks
 

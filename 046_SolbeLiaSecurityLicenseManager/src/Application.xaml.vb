@@ -15,7 +15,7 @@ Partial Public Class Application
     ''' disposed on exit.
     ''' </summary>
     Dim _logListener As LogTraceListener
-    Dim _traceSource As Diagnostics.TraceSource
+    Dim _traceSource As System.Diagnostics.TraceSource
 
     ''' <summary>
     ''' The listener is removed before it is disposed, so no later Trace call writes to a
@@ -25,7 +25,7 @@ Partial Public Class Application
 
         My.Settings.Save()
         If _logListener IsNot Nothing Then
-            Diagnostics.Trace.Listeners.Remove(_logListener)
+            System.Diagnostics.Trace.Listeners.Remove(_logListener)
             _logListener.Dispose()
             _logListener = Nothing
         End If
@@ -39,9 +39,9 @@ Partial Public Class Application
         AddHandler Dispatcher.UnhandledException, AddressOf UnhandledException
 
         _logListener = New LogTraceListener()
-        _traceSource = New Diagnostics.TraceSource("Network License Manager", Diagnostics.SourceLevels.All)
+        _traceSource = New System.Diagnostics.TraceSource("Network License Manager", System.Diagnostics.SourceLevels.All)
 
-        Diagnostics.Trace.Listeners.Add(_logListener)
+        System.Diagnostics.Trace.Listeners.Add(_logListener)
         _traceSource.Listeners.Add(_logListener)
 
 

@@ -4,7 +4,7 @@ Imports SolbeLia.Library.Application
 Public Class ChangeLicenseDirectoryCommand : Inherits BrowseForDirectoryCommand
 
     Public Sub New(localizationPath As String)
-        MyBase.New(localizationPath)
+        MyBase.New(Nothing, localizationPath)
     End Sub
 
     ''' <summary>

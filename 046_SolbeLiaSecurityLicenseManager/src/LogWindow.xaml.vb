@@ -20,7 +20,7 @@ Partial Public Class LogWindow
     ''' DataContext must be a TraceListener; otherwise the cast or the Flush call throws.
     ''' </summary>
     Private Sub MenuItem_Click_1(sender As Object, e As RoutedEventArgs)
-        CType(DataContext, Diagnostics.TraceListener).Flush()
+        CType(DataContext, System.Diagnostics.TraceListener).Flush()
     End Sub
 
 End Class

@@ -15,7 +15,6 @@ Imports SolbeLia.Security.ServiceManager.LicenseController
 Imports Microsoft.Win32
 Imports SolbeLia.Interfaces.Security
 Imports SolbeLia.Security
-Imports Action = System.Action
 Imports SolbeLia.Security.Licenses
 Imports SolbeLia.Security.Common
 Imports System.IO
@@ -81,7 +80,7 @@ Public Class ServicePresenter
     Private Const _timeout As Integer = 3600
 
     Private _rlmServiceName As String = "GarneRia Software Network License Manager"
-    Private _refreshServiceName As String = "GarneRia Software License Refresh Service"
+    Private _refreshServiceName As String = "SolbeLia License Refresh Service"
 
     Private _licenseFileControllerStatus As String
 
@@ -192,6 +191,13 @@ Public Class ServicePresenter
 
     <CLSCompliant(False)>
     Public ReadOnly Property KeyWrappers As ObservableCollection(Of LicenseFileWrapper)
+        Get
+            Return _keyWrappers
+        End Get
+    End Property
+
+    <CLSCompliant(False)>
+    Public ReadOnly Property LicenseFileWrappers As ObservableCollection(Of LicenseFileWrapper)
         Get
             Return _keyWrappers
         End Get
@@ -527,7 +533,7 @@ Public Class ServicePresenter
         End Get
     End Property
 
-    Public ReadOnly Property BrowseForLicenseFileDirectory As ICommand
+    Public ReadOnly Property BrowseForLicenseFileDirectory As Windows.Input.ICommand
         Get
             Return _broseForLicenseFileDirectory
         End Get
@@ -664,8 +670,8 @@ Public Class ServicePresenter
 
         ' A trailing backslash is added only when missing, e.g. "C:\Licenses" and "C:\Licenses\"
         ' both give "C:\Licenses\garneria.opt".
-        If Not fileName.EndsWith("\") Then
-            fileName = fileName + "\"
+        If Not fileName.EndsWith(Path.DirectorySeparatorChar) Then
+            fileName = fileName + Path.DirectorySeparatorChar
         End If
 
         fileName = fileName + "garneria.opt"
@@ -984,7 +990,7 @@ Public Class ServicePresenter
 
         Using _licenseManager As New SolbeLia.Security.RepriseImplementation.LicenseManager
 
-            _licenseManager.Initialize(Me.LicenseFileDirectoryName, "")
+            _licenseManager.Initialize(Me.LicenseFileDirectoryName, Nothing)
 
             ' Only reading HostId is guarded, and it yields an empty string on failure. Errors
             ' from Initialize propagate.
@@ -1039,7 +1045,7 @@ Public Class ServicePresenter
     End Sub
 
     Private Sub RereadService()
-        Dim t = New Task(Sub()
+        Dim t = New Tasks.Task(Sub()
                              Try
                                  LicenseFileController.RereadISV()
                              Catch ex As Exception
@@ -1409,7 +1415,7 @@ Public Class ServicePresenter
 
         Using _licenseManager As New SolbeLia.Security.RepriseImplementation.LicenseManager
 
-            _licenseManager.Initialize(Me.LicenseFileDirectoryName, "")
+            _licenseManager.Initialize(Me.LicenseFileDirectoryName, Nothing)
 
             Me.AvailableProducts = _licenseManager.GetAvailableProducts
 

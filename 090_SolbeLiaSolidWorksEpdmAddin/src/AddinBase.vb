@@ -253,7 +253,7 @@ Public MustInherit Class AddinBase
                 If ServiceHelper.IsPingable(Log, ServicePort) Then
                     ' This token is never cancelled, so the inline path cannot be interrupted. An
                     ' exception from any operation skips the remaining ones.
-                    Dim token As New Threading.CancellationToken(False)
+                    Dim token As New CancellationToken(False)
                     For Each op In pp.Operations
                         op.Work(token)
                     Next
@@ -519,7 +519,7 @@ Public MustInherit Class AddinBase
             _progressReady = New AutoResetEvent(False)
 
 
-            Dim pt As New Threading.Thread(AddressOf ShowProgressSTA)
+            Dim pt As New Thread(AddressOf ShowProgressSTA)
             pt.SetApartmentState(ApartmentState.STA)
             pt.Start(params)
 
@@ -1006,7 +1006,7 @@ Public MustInherit Class AddinBase
     ''' remaining hooks.
     ''' </summary>
     Private Sub OnHook(hookType As EdmCmdType, datas As IEnumerable(Of CommandData), profilePath As String,
-                    operation As RunActionOperation, token As Threading.CancellationToken, vault As IEdmVault15)
+                    operation As RunActionOperation, token As CancellationToken, vault As IEdmVault15)
         Log.AppendLineSeparator()
         Log.AppendLine("Running hooks...")
 
@@ -1648,7 +1648,7 @@ Public MustInherit Class AddinBase
         parameters.GenerateInMemory = False
         ' The output file name is fixed, so a second generation into the same targetPath replaces
         ' the earlier assembly.
-        parameters.OutputAssembly = targetPath & "\" & "SolbeLia.SolidWorks.GeneratedAddIn.dll"
+        parameters.OutputAssembly = IO.Path.Combine(targetPath, "SolbeLia.SolidWorks.GeneratedAddIn.dll")
 
         Dim results = provider.CompileAssemblyFromDom(parameters, unit)
         ' CompilerResults.Errors also holds warnings, so a warning alone also skips copying the
@@ -1656,11 +1656,11 @@ Public MustInherit Class AddinBase
         If results.Errors.Count = 0 Then
             Dim f As IO.FileInfo = New IO.FileInfo(GetType(AddinBase).Assembly.Location)
 
-            f.CopyTo(targetPath & "\" & f.Name, True)
+            f.CopyTo(IO.Path.Combine(targetPath, f.Name), True)
 
             f = New IO.FileInfo(GetType(AddinSettingsWindow).Assembly.Location)
 
-            f.CopyTo(targetPath & "\" & f.Name, True)
+            f.CopyTo(IO.Path.Combine(targetPath, f.Name), True)
 
         End If
 

@@ -1,5 +1,5 @@
 ' Stands in for the members of WPF's PresentationFramework that the Excel add-in's ribbon names, where the runtime
-' has no WPF (Mono): System.Windows.MessageBox, which writes its notification to the console (the only answer is
+' has no WPF (Mono); the License Manager's tests use it too: System.Windows.MessageBox, which writes its notification to the console (the only answer is
 ' OK), and System.Windows.Window as a type only, so a WPF window itself still can't be shown.
 Namespace System.Windows
 
@@ -23,6 +23,11 @@ Namespace System.Windows
 
         Public Shared Function Show(messageBoxText As String, caption As String, button As MessageBoxButton, icon As MessageBoxImage) As MessageBoxResult
             Console.Error.WriteLine("[{0}] {1}: {2}", icon, caption, messageBoxText)
+            Return MessageBoxResult.OK
+        End Function
+
+        Public Shared Function Show(messageBoxText As String) As MessageBoxResult
+            Console.Error.WriteLine(messageBoxText)
             Return MessageBoxResult.OK
         End Function
 
