@@ -9,7 +9,7 @@ Namespace SolbeLia.ObveVik
   ''' <summary>
   ''' Adds the numbers written by its inner activities and appends the sum to the enclosing builder.
   ''' </summary>
-  <Designer(GetType(Activities.AddDesigner))>
+  <Designer("SolbeLia.ObveVik.Activities.AddDesigner, SolbeLia.ObveVik.Activities")>
   Public NotInheritable Class Add
     Inherits ActivityBase
 

@@ -7,7 +7,7 @@ Namespace SolbeLia.ObveVik
 ''' Runs its children in order, and they all write into one shared Condition. It stops at the first
 ''' child that leaves the value false.
 ''' </summary>
-<Designer(GetType(Activities.OrDesigner))>
+<Designer("SolbeLia.ObveVik.Activities.OrDesigner, SolbeLia.ObveVik.Activities")>
 Public Class [And]
     Inherits ActivityBase
 

@@ -19,7 +19,7 @@ Namespace SolbeLia.ObveVik
       ''' Loads the active profile, or the default one when no active profile is set. Load failures
       ''' are logged and shown to the user, not rethrown.
       ''' </summary>
-      Protected Overrides Async Function LoadProfile() As System.Threading.Tasks.Task
+      Protected Overridable Async Function LoadProfile() As System.Threading.Tasks.Task
 
          Dim translator As Interfaces.Application.ITranslationProvider = Me.GetService(Of Interfaces.Application.ITranslationProvider)()
          ' Declared outside the Try so the catch blocks can compare it. It stays Nothing if
@@ -113,7 +113,7 @@ Namespace SolbeLia.ObveVik
       ''' Async Sub, so callers cannot await it. Failures during activation are reported here
       ''' instead.
       ''' </summary>
-      Public Overrides Async Sub OpenProfile()
+      Public Overridable Async Sub OpenProfile()
 
          UsageProxy.ObveVik6.Application.OpenProfile()
 
@@ -195,14 +195,14 @@ Namespace SolbeLia.ObveVik
       End Sub
 
 
-      Public Overrides Function SendUsageToServer() As System.Threading.Tasks.Task
-         Return MyBase.SendUsageToServer()
+      Public Overridable Function SendUsageToServer() As System.Threading.Tasks.Task
+         Return SendReportToServerAsync()
       End Function
 
       ''' <summary>
       ''' Send failures are logged and never rethrown. A False result logs nothing.
       ''' </summary>
-      Protected Overrides Async Function SendReportToServerAsync() As Threading.Tasks.Task
+      Protected Overridable Async Function SendReportToServerAsync() As Threading.Tasks.Task
          Try
             Trace.TraceInformation("Sending usage data...", GetType(Application).Name)
 

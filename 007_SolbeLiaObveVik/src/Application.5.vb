@@ -70,7 +70,7 @@ Namespace SolbeLia.ObveVik
 
         End Sub
 
-        Protected Overrides Async Sub SendUsageData()
+        Protected Overridable Async Sub SendUsageData()
             ' As an Async Sub, no caller can observe an exception, so errors are caught and logged
             ' here.
             Try

@@ -9,7 +9,7 @@ Imports System.Drawing
 Imports System.Windows.Markup
 
 Namespace SolbeLia.ObveVik
-    <System.ComponentModel.Designer(GetType(AssignToVariableDesigner))>
+    <System.ComponentModel.Designer("SolbeLia.ObveVik.Activities.AssignToVariableDesigner, SolbeLia.ObveVik.Activities")>
     <ToolboxBitmap(GetType(AssignToVariable), "Properties_32x32")>
     Public NotInheritable Class AssignToVariable
         Inherits VariableBase

@@ -265,7 +265,7 @@ Namespace SolbeLia.ObveVik
 
         End Sub
 
-        Public ReadOnly Property SelectionType As Interfaces.Cad.SelectionType Implements ActivitiesApi.IBomRow.SelectionType
+        Public ReadOnly Property SelectionType As Interfaces.Cad.SelectionType
 
             Get
 
@@ -275,7 +275,7 @@ Namespace SolbeLia.ObveVik
 
         End Property
 
-        Public ReadOnly Property Index As Integer Implements ActivitiesApi.IBomRow.Index
+        Public ReadOnly Property Index As Integer
 
             Get
 
@@ -285,7 +285,7 @@ Namespace SolbeLia.ObveVik
 
         End Property
 
-        Public ReadOnly Property RowNumber As Integer Implements ActivitiesApi.IBomRow.RowNumber
+        Public ReadOnly Property RowNumber As Integer
 
             Get
 
@@ -403,7 +403,7 @@ Namespace SolbeLia.ObveVik
 
         End Sub
 
-        Public Property MassProperties As IMassProperties Implements ActivitiesApi.IBomRow.MassProperties
+        Public Property MassProperties As IMassProperties
 
             Get
 
@@ -418,7 +418,7 @@ Namespace SolbeLia.ObveVik
 
         End Property
 
-        Public ReadOnly Property Name As String Implements ActivitiesApi.IBomRow.Name
+        Public ReadOnly Property Name As String
 
             Get
 
@@ -438,7 +438,7 @@ Namespace SolbeLia.ObveVik
 
         End Property
 
-        Public ReadOnly Property ConfigurationName As String Implements ActivitiesApi.IBomRow.ConfigurationName
+        Public ReadOnly Property ConfigurationName As String
 
             Get
 
@@ -448,7 +448,7 @@ Namespace SolbeLia.ObveVik
 
         End Property
 
-        Public Overrides ReadOnly Property DocumentType As DocumentType Implements ActivitiesApi.IBomRow.DocumentType
+        Public Overrides ReadOnly Property DocumentType As DocumentType
 
             Get
 
@@ -478,7 +478,7 @@ Namespace SolbeLia.ObveVik
 
         End Function
 
-        Public ReadOnly Property GlobalCache As Cache Implements ActivitiesApi.IBomRow.GlobalCache
+        Public ReadOnly Property GlobalCache As Cache
 
             Get
 
@@ -488,7 +488,7 @@ Namespace SolbeLia.ObveVik
 
         End Property
 
-        Public ReadOnly Property ComponentReference As String Implements ActivitiesApi.IBomRow.ComponentReference
+        Public ReadOnly Property ComponentReference As String
 
             Get
 
@@ -508,7 +508,7 @@ Namespace SolbeLia.ObveVik
 
         End Property
 
-        Public ReadOnly Property ComponentDisplayState As ComponentDisplayState Implements ActivitiesApi.IBomRow.ComponentDisplayState
+        Public ReadOnly Property ComponentDisplayState As ComponentDisplayState
 
             Get
 
@@ -518,7 +518,7 @@ Namespace SolbeLia.ObveVik
 
         End Property
 
-        Public ReadOnly Property IsEnvelope As Boolean Implements ActivitiesApi.IBomRow.IsEnvelope
+        Public ReadOnly Property IsEnvelope As Boolean
 
             Get
 
@@ -538,7 +538,7 @@ Namespace SolbeLia.ObveVik
 
         End Property
 
-        Public ReadOnly Property IsVirtual As Boolean Implements ActivitiesApi.IBomRow.IsVirtual
+        Public ReadOnly Property IsVirtual As Boolean
 
             Get
 
@@ -548,9 +548,9 @@ Namespace SolbeLia.ObveVik
 
         End Property
 
-        Public Property HasBeenRead As Boolean = False Implements ActivitiesApi.IBomRow.HasBeenRead
+        Public Property HasBeenRead As Boolean = False
 
-        Public ReadOnly Property ConfigurationCache As Cache Implements ActivitiesApi.IBomRow.ConfigurationCache
+        Public ReadOnly Property ConfigurationCache As Cache
 
             Get
 
@@ -571,7 +571,7 @@ Namespace SolbeLia.ObveVik
             End Get
         End Property
 
-        Public ReadOnly Property AllConfigurationsCaches As IEnumerable(Of Cache) Implements ActivitiesApi.IBomRow.AllConfigurationsCaches
+        Public ReadOnly Property AllConfigurationsCaches As IEnumerable(Of Cache)
 
             Get
 
@@ -580,7 +580,7 @@ Namespace SolbeLia.ObveVik
             End Get
         End Property
 
-        Public ReadOnly Property DerivedConfigurationCaches As IEnumerable(Of Cache) Implements ActivitiesApi.IBomRow.DerivedConfigurationCaches
+        Public ReadOnly Property DerivedConfigurationCaches As IEnumerable(Of Cache)
 
             Get
 
@@ -604,7 +604,7 @@ Namespace SolbeLia.ObveVik
             End Get
         End Property
 
-        Public ReadOnly Property ModelCache As Cache Implements ActivitiesApi.IBomRow.ModelCache
+        Public ReadOnly Property ModelCache As Cache
 
             Get
 
@@ -670,7 +670,7 @@ Namespace SolbeLia.ObveVik
 
         End Property
 
-        Public ReadOnly Property BomQuantity As Double Implements ActivitiesApi.IBomRow.BomQuantity
+        Public ReadOnly Property BomQuantity As Double
 
             Get
 
@@ -680,7 +680,7 @@ Namespace SolbeLia.ObveVik
 
         End Property
 
-        Public ReadOnly Property HasBomQuantity As Boolean Implements ActivitiesApi.IBomRow.HasBomQuantity
+        Public ReadOnly Property HasBomQuantity As Boolean
 
             Get
 
@@ -793,7 +793,7 @@ Namespace SolbeLia.ObveVik
 
         End Function
 
-        Public Overrides ReadOnly Property ReferencedConfiguration As DocumentReference Implements ActivitiesApi.IBomRow.ReferencedConfiguration
+        Public Overrides ReadOnly Property ReferencedConfiguration As DocumentReference
 
             Get
 
@@ -803,7 +803,7 @@ Namespace SolbeLia.ObveVik
 
         End Property
 
-        Public Overrides ReadOnly Property ReferencedDocument As DocumentReference Implements ActivitiesApi.IBomRow.ReferencedDocument
+        Public Overrides ReadOnly Property ReferencedDocument As DocumentReference
 
             Get
 
@@ -1204,13 +1204,13 @@ Namespace SolbeLia.ObveVik
 
         End Property
 
-        Private ReadOnly Property IBomRow_FileName As String Implements ActivitiesApi.IBomRow.FileName
+        Private ReadOnly Property IBomRow_FileName As String
             Get
                 Return _fileName
             End Get
         End Property
 
-        Private ReadOnly Property IBomRow_FullPath As String Implements ActivitiesApi.IBomRow.FullPath
+        Private ReadOnly Property IBomRow_FullPath As String
             Get
                 Return _fullPath
             End Get

@@ -10,7 +10,7 @@ Imports SolbeLia.Library.Common
 Namespace SolbeLia.ObveVik
 
   <ToolboxBitmap(GetType(CreateXmlDocument), "Notify_32x32.png")>
-  <Designer(GetType(CallSubroutineDesigner))>
+  <Designer("SolbeLia.ObveVik.Activities.CallSubroutineDesigner, SolbeLia.ObveVik.Activities")>
   Public Class CallSubroutine
     Inherits ActivityBase
 

@@ -9,7 +9,7 @@ Imports SolbeLia.ObveVik.Api
 Namespace SolbeLia.ObveVik
 
   <ToolboxBitmap(GetType(CreateXmlDocument), "Notify_32x32.png")>
-  <Designer(GetType(Activities.EvaluateClassificationDesigner))>
+  <Designer("SolbeLia.ObveVik.Activities.EvaluateClassificationDesigner, SolbeLia.ObveVik.Activities")>
   Public Class EvaluateClassification
     Inherits CallSubroutine
 
@@ -25,14 +25,14 @@ Namespace SolbeLia.ObveVik
   End Class
 
   <ToolboxBitmap(GetType(CreateXmlDocument), "Notify_32x32.png")>
-  <Designer(GetType(Activities.EvaluateValidationDesigner))>
+  <Designer("SolbeLia.ObveVik.Activities.EvaluateValidationDesigner, SolbeLia.ObveVik.Activities")>
   Public Class EvaluateValidation
     Inherits CallSubroutine
 
   End Class
 
   <ToolboxBitmap(GetType(CreateXmlDocument), "Notify_32x32.png")>
-  <Designer(GetType(Activities.EvaluateValidationDesigner))>
+  <Designer("SolbeLia.ObveVik.Activities.EvaluateValidationDesigner, SolbeLia.ObveVik.Activities")>
   Public Class ValidationMessage
     Inherits CallSubroutine
 

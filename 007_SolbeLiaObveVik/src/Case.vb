@@ -9,7 +9,7 @@ Namespace SolbeLia.ObveVik
 ''' Compares its own evaluated value with the value of the enclosing SelectCase, using an ordinal,
 ''' case-sensitive test. Its body runs only when the two are equal.
 ''' </summary>
-<Designer(GetType(Activities.CaseDesigner))>
+<Designer("SolbeLia.ObveVik.Activities.CaseDesigner, SolbeLia.ObveVik.Activities")>
 Public Class [Case]
     Inherits ActivityBase
 

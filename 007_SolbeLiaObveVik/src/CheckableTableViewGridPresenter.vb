@@ -17,7 +17,7 @@ Public MustInherit Class CheckableTableViewGridPresenter
     Private ReadOnly _uncheckChildrenCommand As SimpleCommand
 
     Private _updateCancellationToken As CancellationTokenSource
-    Private _updateTask As Task
+    Private _updateTask As Global.System.Threading.Tasks.Task
 
     ''' <summary>
     ''' This overload creates neither children command, so the context menu gets no check or uncheck

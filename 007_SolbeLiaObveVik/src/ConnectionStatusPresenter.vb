@@ -13,7 +13,7 @@ Namespace SolbeLia.ObveVik
         Private WithEvents _contextService As IDocumentContextService
         Private _contexts As New Dictionary(Of IDocumentContext, ContextPresenter)
 
-        Friend Sub New(serviceContainer As IServiceContainer)
+        Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer)
             MyBase.New(serviceContainer)
             ' With no service, UpdateContexts leaves Contexts empty.
             Me._contextService = serviceContainer.GetService(Of IDocumentContextService)()

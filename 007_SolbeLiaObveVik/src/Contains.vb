@@ -4,7 +4,7 @@ Imports System.Linq
 Imports System.ComponentModel
 
 Namespace SolbeLia.ObveVik
-<Designer(GetType(Activities.ComparisonDesigner))>
+<Designer("SolbeLia.ObveVik.Activities.ComparisonDesigner, SolbeLia.ObveVik.Activities")>
 Public Class [Contains]
     Inherits Comparison
 

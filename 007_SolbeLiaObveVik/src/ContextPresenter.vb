@@ -16,7 +16,7 @@ Namespace SolbeLia.ObveVik
         Private _contextName As String
         Private _contextType As DocumentContextType
 
-        Friend Sub New(serviceContainer As IServiceContainer, name As String, type As DocumentContextType)
+        Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, name As String, type As DocumentContextType)
             MyBase.New(serviceContainer)
             Me._contextName = name
             Me._contextType = type

@@ -11,7 +11,7 @@ Namespace SolbeLia.ObveVik
     ''' Composes an item id with ComposeItemIdActivities, creates an item for the current BomRow in
     ''' the item table, and runs Activities with that item as the current item and variable source.
     ''' </summary>
-    <Designer(GetType(CreateItemDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.CreateItemDesigner, SolbeLia.ObveVik.Activities")>
     Public Class CreateItem
         Inherits ActivityBase
 

@@ -12,7 +12,7 @@ Namespace SolbeLia.ObveVik
     ''' Registering them in CacheMetadata makes the runtime keep the variables per activity instance
     ''' and lets the sequences be scheduled.
     ''' </summary>
-    <Designer(GetType(CreateItemDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.CreateItemDesigner, SolbeLia.ObveVik.Activities")>
     Public Class CreateItemReference
         Inherits ActivityBase
 

@@ -13,7 +13,7 @@ Namespace SolbeLia.ObveVik
   ''' enclosing builder.
   ''' </summary>
   <ToolboxBitmap(GetType(CurrentVariableValue), "Properties_32x32")>
-  <Designer(GetType(Activities.CurrentVariableDesigner))>
+  <Designer("SolbeLia.ObveVik.Activities.CurrentVariableDesigner, SolbeLia.ObveVik.Activities")>
   Public Class CurrentVariableValue
     Inherits ActivityBase
 
@@ -120,7 +120,7 @@ Namespace SolbeLia.ObveVik
   ''' no enclosing condition it only completes.
   ''' </summary>
   <ToolboxBitmap(GetType(VariableValue), "Properties_32x32")>
-  <Designer(GetType(Activities.CurrentVariableDesigner))>
+  <Designer("SolbeLia.ObveVik.Activities.CurrentVariableDesigner, SolbeLia.ObveVik.Activities")>
   Public NotInheritable Class CurrentVariableIsEmpty
     Inherits ActivityBase
 

@@ -20,7 +20,7 @@ Public Class CustomPropertyPresenter
     ''' propertyTypes must hold at least one entry, because its first entry becomes the default type
     ''' and First throws on an empty list.
     ''' </summary>
-    Friend Sub New(ByVal serviceContainer As IServiceContainer,
+    Friend Sub New(ByVal serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer,
                    ByVal name As String,
                    ByVal propertyTypes As List(Of PropertyTypePresenter))
         MyBase.New(serviceContainer)

@@ -16,7 +16,7 @@ Public Class DocumentPresenter
     Private _documentType As Interfaces.Cad.DocumentType
 
     #Region "Constructor"
-    Friend Sub New(ByVal serviceContainer As IServiceContainer, ByVal document As IDocument)
+    Friend Sub New(ByVal serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, ByVal document As IDocument)
         MyBase.New(serviceContainer)
         _document = document
         ' The file name and type are read once here, and the getters return these stored values.

@@ -10,7 +10,7 @@ Namespace SolbeLia.ObveVik
     ''' <summary>
     ''' Exports the document to the requested file format.
     ''' </summary>
-    <Designer(GetType(Activities.ExportDocumentDesigner)), ToolboxBitmap(GetType(ExportDocument), "SaveAsWebPageHS.png")>
+    <Designer("SolbeLia.ObveVik.Activities.ExportDocumentDesigner, SolbeLia.ObveVik.Activities"), ToolboxBitmap(GetType(ExportDocument), "SaveAsWebPageHS.png")>
     Public Class ExportDocument
         Inherits ActivityBase
 

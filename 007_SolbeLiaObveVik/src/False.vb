@@ -2,7 +2,7 @@ Imports System.Activities
 Imports System.Drawing
 Imports SolbeLia.ObveVik
 Namespace SolbeLia.ObveVik
-<ToolboxBitmap(GetType([If]), "Cancel_32x32.png")>
+<ToolboxBitmap(GetType(System.Activities.Statements.If), "Cancel_32x32.png")>
 Public Class [False]
     Inherits ActivityBase
 

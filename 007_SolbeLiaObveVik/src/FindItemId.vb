@@ -10,7 +10,7 @@ Namespace SolbeLia.ObveVik
   ''' <summary>
   ''' Appends a short id derived from the SHA-1 hash of the text written by its inner activities.
   ''' </summary>
-  <Designer(GetType(Activities.AddDesigner))>
+  <Designer("SolbeLia.ObveVik.Activities.AddDesigner, SolbeLia.ObveVik.Activities")>
   Public Class FindItemId
     Inherits ActivityBase
 

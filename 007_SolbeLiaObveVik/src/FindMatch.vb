@@ -12,7 +12,7 @@ Namespace SolbeLia.ObveVik
   ''' Runs the query parameter activities into a private builder, looks that text up in a list, and
   ''' appends the matched value column to the enclosing builder.
   ''' </summary>
-  <Designer(GetType(Activities.FindMatchDesigner))>
+  <Designer("SolbeLia.ObveVik.Activities.FindMatchDesigner, SolbeLia.ObveVik.Activities")>
   Public Class FindMatch
     Inherits ActivityBase
 

@@ -10,7 +10,7 @@ Namespace SolbeLia.ObveVik
     ''' <summary>
     ''' A ForEachComponent activity visits each BomRow that is returned by its InitialValue expression, executing its Body for each. A BomRow is the current object of the iterator.
     ''' </summary>
-    <Designer(GetType(ForEachComponentDesigner)), ToolboxBitmap(GetType(ForEachComponent), "Refresh_32x32.png")>
+    <Designer("SolbeLia.ObveVik.Activities.ForEachComponentDesigner, SolbeLia.ObveVik.Activities"), ToolboxBitmap(GetType(ForEachComponent), "Refresh_32x32.png")>
     Public Class ForEachComponent
         Inherits ActivityBase
 

@@ -15,7 +15,7 @@ Namespace SolbeLia.ObveVik
     ''' configuration, with a BomRow for that configuration as the current row.
     ''' </summary>
     <ToolboxBitmap(GetType(ForEachComponent), "Refresh_32x32.png")>
-    <Designer(GetType(ForEachSelectionDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.ForEachSelectionDesigner, SolbeLia.ObveVik.Activities")>
     Public Class ForEachConfiguration
         Inherits ActivityBase
 

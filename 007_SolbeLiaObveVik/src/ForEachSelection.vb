@@ -12,7 +12,7 @@ Imports SolbeLia.ObveVik.Activities
 Namespace SolbeLia.ObveVik
 
   <ToolboxBitmap(GetType(ForEachSelection), "Refresh_32x32.png")>
-  <Designer(GetType(SolbeLia.ObveVik.Activities.ForEachSelectionDesigner))>
+  <Designer("SolbeLia.ObveVik.Activities.ForEachSelectionDesigner, SolbeLia.ObveVik.Activities")>
   Public Class ForEachSelection
     Inherits ActivityBase
 

@@ -16,7 +16,7 @@ Namespace SolbeLia.ObveVik
   ''' pushed as the current one. An empty VariableGroupRef takes every variable; otherwise only
   ''' those whose parent id matches.
   ''' </summary>
-  <Designer(GetType(Activities.ForEachVariableDesigner))>
+  <Designer("SolbeLia.ObveVik.Activities.ForEachVariableDesigner, SolbeLia.ObveVik.Activities")>
   <ToolboxBitmap(GetType(ForEachVariable), "Refresh_32x32.png")>
   Public Class ForEachVariable
     Inherits ActivityBase

@@ -9,7 +9,7 @@ Namespace SolbeLia.ObveVik
     ''' Appends a generated directory name to the innermost string builder, using the generator
     ''' named by GeneratorRef.
     ''' </summary>
-    <Designer(GetType(GenerateDirectoryNameDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.GenerateDirectoryNameDesigner, SolbeLia.ObveVik.Activities")>
     Public Class GenerateDirectoryName
         Inherits ActivityBase
 

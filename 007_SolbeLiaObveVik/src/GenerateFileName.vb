@@ -9,7 +9,7 @@ Namespace SolbeLia.ObveVik
     ''' Appends a generated file name for the current BomRow to the innermost string builder, using
     ''' the generator named by GeneratorRef.
     ''' </summary>
-    <Designer(GetType(GenerateFileNameDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.GenerateFileNameDesigner, SolbeLia.ObveVik.Activities")>
     Public Class GenerateFileName
         Inherits ActivityBase
 

@@ -5,7 +5,7 @@ Imports SolbeLia.ObveVik.Activities
 
 Namespace SolbeLia.ObveVik
 
-<Designer(GetType(GenerateNumberDesigner))>
+<Designer("SolbeLia.ObveVik.Activities.GenerateNumberDesigner, SolbeLia.ObveVik.Activities")>
 Public NotInheritable Class GenerateNumber
     Inherits NativeActivity
     

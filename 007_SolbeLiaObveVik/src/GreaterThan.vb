@@ -3,7 +3,7 @@ Imports System.Activities
 Imports System.ComponentModel
 
 Namespace SolbeLia.ObveVik
-<Designer(GetType(Activities.ComparisonDesigner))>
+<Designer("SolbeLia.ObveVik.Activities.ComparisonDesigner, SolbeLia.ObveVik.Activities")>
 Public Class [GreaterThan]
     Inherits Comparison
 

@@ -5,8 +5,7 @@ Imports System.Windows
 Imports System.Reflection
 
 Namespace SolbeLia.ObveVik
-<Mode()>
-Public Class HomeMode
+Partial Public Class HomeMode
     Inherits ModeBase
 
     ''' <summary>

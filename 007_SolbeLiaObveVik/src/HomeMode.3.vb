@@ -6,7 +6,7 @@ Imports SolbeLia.Library.Xml
 
 Namespace SolbeLia.ObveVik
 
-    <Mode()> Public Class HomeMode
+    Partial Public Class HomeMode
         Inherits ModeBase
 
         ''' <summary>

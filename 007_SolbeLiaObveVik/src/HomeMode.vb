@@ -16,7 +16,7 @@ Namespace SolbeLia.ObveVik
     ''' Default mode at application startup.
     ''' </summary>
     <Mode()>
-    Public Class HomeMode
+    Partial Public Class HomeMode
         Inherits ModeBase
 
         Private _documentContextServiceSubscription As IDisposable

@@ -5,7 +5,7 @@ Imports System.ComponentModel
 Imports SolbeLia.ObveVik
 
 Namespace SolbeLia.ObveVik
-<Designer(GetType(Activities.IsEmptyDesigner))>
+<Designer("SolbeLia.ObveVik.Activities.IsEmptyDesigner, SolbeLia.ObveVik.Activities")>
 Public Class IsEmpty
     Inherits [Equals]
 

@@ -190,7 +190,7 @@ Namespace SolbeLia.ObveVik
             End Set
         End Property
 
-        Private ReadOnly Property IItem_Count As Integer Implements IItem.Count
+        Private ReadOnly Property IItem_Count As Integer
             Get
                 Return Me.Count
             End Get
@@ -268,7 +268,7 @@ Namespace SolbeLia.ObveVik
             End Set
         End Property
 
-        Private ReadOnly Property IItem_TotalCount As Integer Implements IItem.TotalCount
+        Private ReadOnly Property IItem_TotalCount As Integer
             Get
                 Return Me.TotalCount
             End Get
@@ -352,7 +352,7 @@ Namespace SolbeLia.ObveVik
             End Set
         End Property
 
-        Private ReadOnly Property IItem_TotalQuantity As Double Implements IItem.TotalQuantity
+        Private ReadOnly Property IItem_TotalQuantity As Double
             Get
                 Return Me.TotalQuantity
             End Get
@@ -682,7 +682,7 @@ Namespace SolbeLia.ObveVik
             End Get
         End Property
 
-        Public Overridable ReadOnly Property SelectionInfo As ISelectionInfo Implements IItem.SelectionInfo
+        Public Overridable ReadOnly Property SelectionInfo As ISelectionInfo
             Get
                 Return Me._selectionInfo
             End Get
@@ -731,7 +731,7 @@ Namespace SolbeLia.ObveVik
             End Get
         End Property
 
-        Public ReadOnly Property IsImplicitChild As Boolean Implements IItem.IsImplicitChild
+        Public ReadOnly Property IsImplicitChild As Boolean
             Get
                 Dim definition = TryCast(Me.Definition, TableItemDefinitionSection)
                 If definition Is Nothing Then

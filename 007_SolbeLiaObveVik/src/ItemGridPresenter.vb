@@ -423,7 +423,7 @@ Namespace SolbeLia.ObveVik
       Return createItemAndReferenceResult
     End Function
 
-    Public ReadOnly Property ItemTableSection As ItemTableSection Implements IItemTable.ItemTableSection
+    Public ReadOnly Property ItemTableSection As ItemTableSection
       Get
         Return _tableDefinition
       End Get

@@ -8,7 +8,7 @@ Namespace SolbeLia.ObveVik
   ''' Multiplies the numbers written by its inner activities and appends the product to the
   ''' enclosing builder.
   ''' </summary>
-  <Designer(GetType(Activities.AddDesigner))>
+  <Designer("SolbeLia.ObveVik.Activities.AddDesigner, SolbeLia.ObveVik.Activities")>
   Public Class Multiply
     Inherits ActivityBase
 

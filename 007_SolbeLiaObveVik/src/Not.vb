@@ -6,8 +6,8 @@ Namespace SolbeLia.ObveVik
 ''' <summary>
 ''' Negates the result of its single Body activity.
 ''' </summary>
-<ToolboxBitmap(GetType([If]), "Cancel_32x32.png")>
-<Designer(GetType(Activities.NotDesigner))>
+<ToolboxBitmap(GetType(System.Activities.Statements.If), "Cancel_32x32.png")>
+<Designer("SolbeLia.ObveVik.Activities.NotDesigner, SolbeLia.ObveVik.Activities")>
 Public Class [Not]
     Inherits ActivityBase
 

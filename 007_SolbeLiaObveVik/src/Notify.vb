@@ -12,7 +12,7 @@ Imports SolbeLia.Library.Common
 Namespace SolbeLia.ObveVik
 
   <ToolboxBitmap(GetType(CreateXmlDocument), "Notify_32x32.png")>
-  <Designer(GetType(Activities.NotifyDesigner))>
+  <Designer("SolbeLia.ObveVik.Activities.NotifyDesigner, SolbeLia.ObveVik.Activities")>
   Public Class Notify
     Inherits ActivityBase
 
@@ -113,7 +113,7 @@ Namespace SolbeLia.ObveVik
   End Class
 
   <ToolboxBitmap(GetType(CreateXmlDocument), "Notify_32x32.png")>
-  <Designer(GetType(Activities.NotifyDesigner))>
+  <Designer("SolbeLia.ObveVik.Activities.NotifyDesigner, SolbeLia.ObveVik.Activities")>
   Public Class WriteTrace
     Inherits ActivityBase
 

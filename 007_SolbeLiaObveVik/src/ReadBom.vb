@@ -13,7 +13,7 @@ Namespace SolbeLia.ObveVik
     ''' and end of the main assembly, start and end of each subassembly, and each component.
     ''' TopLevelOnly is handed to DocumentEnumerator.
     ''' </summary>
-    <Designer(GetType(ReadBomDesigner)), ToolboxBitmap(GetType(ReadBomDesigner), "Refresh_32x32.png")>
+    <Designer("SolbeLia.ObveVik.Activities.ReadBomDesigner, SolbeLia.ObveVik.Activities"), ToolboxBitmap(GetType(ReadBom), "Refresh_32x32.png")>
     Public Class ReadBom
         Inherits ActivityBase
 
@@ -28,8 +28,8 @@ Namespace SolbeLia.ObveVik
         ''' Enumerator, iterator and root row are kept in workflow variables because the walk
         ''' resumes from a callback after each child sequence finishes.
         ''' </summary>
-        Private ReadOnly _enumerator As New Variable(Of DocumentEnumerator)
-        Private ReadOnly _iterator As New Variable(Of IEnumerator(Of DocumentEnumerator.DocumentEnumeratorResult))
+        Private ReadOnly _enumerator As New Variable(Of Global.SolbeLia.ObveVik.Activities.DocumentEnumerator)
+        Private ReadOnly _iterator As New Variable(Of IEnumerator(Of Global.SolbeLia.ObveVik.Activities.DocumentEnumerator.DocumentEnumeratorResult))
         Private ReadOnly _bom As New Variable(Of BomRow)
 
         Public ReadOnly Property ForEachComponent As Collection(Of Activity)

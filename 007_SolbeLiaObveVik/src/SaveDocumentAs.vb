@@ -16,7 +16,7 @@ Namespace SolbeLia.ObveVik
     ''' Saves the current document under a name composed by ComposeFileNameActivities, keeping its
     ''' extension. With IncludeDrawing, the drawing beside it is also saved under the same name.
     ''' </summary>
-    <ToolboxBitmap(GetType(SaveDocumentAs), "saveHS.png"), Designer(GetType(SaveDocumentAsDesigner))>
+    <ToolboxBitmap(GetType(SaveDocumentAs), "saveHS.png"), Designer("SolbeLia.ObveVik.Activities.SaveDocumentAsDesigner, SolbeLia.ObveVik.Activities")>
     Public Class SaveDocumentAs
         Inherits ActivityBase
 

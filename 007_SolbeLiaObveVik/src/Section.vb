@@ -18,7 +18,7 @@ Namespace SolbeLia.ObveVik
   ''' whose text activities target the open writer.
   ''' </summary>
   <ToolboxBitmap(GetType(CreateTextFile), "TextDocument_32x32.png")>
-  <DesignerAttribute(GetType(CreateTextFileDesigner))>
+  <DesignerAttribute("SolbeLia.ObveVik.Activities.CreateTextFileDesigner, SolbeLia.ObveVik.Activities")>
   Public Class CreateTextFile
     Inherits ActivityBase
 
@@ -102,7 +102,7 @@ Namespace SolbeLia.ObveVik
   ''' when they finish.
   ''' </summary>
   <ToolboxBitmap(GetType(CreateXmlDocument), "EditHTMLSource.png")>
-  <DesignerAttribute(GetType(CreateXmlDocumentDesigner))>
+  <DesignerAttribute("SolbeLia.ObveVik.Activities.CreateXmlDocumentDesigner, SolbeLia.ObveVik.Activities")>
   Public Class CreateXmlDocument
     Inherits ActivityBase
     Private _composeFileName As Sequence = New Sequence
@@ -163,7 +163,7 @@ Namespace SolbeLia.ObveVik
       MyBase.OnCompleted(context, activity)
     End Sub
   End Class
-  <DesignerAttribute(GetType(CreateXmlElementDesigner))>
+  <DesignerAttribute("SolbeLia.ObveVik.Activities.CreateXmlElementDesigner, SolbeLia.ObveVik.Activities")>
   Public Class CreateXmlElement
     Inherits ActivityBase
     Public Property Name As String
@@ -222,7 +222,7 @@ Namespace SolbeLia.ObveVik
       MyBase.OnCompleted(context, activity)
     End Sub
   End Class
-  <DesignerAttribute(GetType(CreateXmlElementDesigner))>
+  <DesignerAttribute("SolbeLia.ObveVik.Activities.CreateXmlElementDesigner, SolbeLia.ObveVik.Activities")>
   Public Class CreateXmlAttribute
     Inherits ActivityBase
     Public Property Name As String
@@ -278,7 +278,7 @@ Namespace SolbeLia.ObveVik
   ''' Saves the document on top of the stack to a temp file and transforms it with an XSLT into the
   ''' composed file name. The result is then loaded as a new document for the child activities.
   ''' </summary>
-  <DesignerAttribute(GetType(CreateXmlDocumentDesigner))>
+  <DesignerAttribute("SolbeLia.ObveVik.Activities.CreateXmlDocumentDesigner, SolbeLia.ObveVik.Activities")>
   Public Class TransformXmlDocument
     Inherits ActivityBase
     Public Property XsltFileName As String

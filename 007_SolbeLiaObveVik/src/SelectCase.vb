@@ -9,7 +9,7 @@ Namespace SolbeLia.ObveVik
 ''' Evaluates one value into a buffer on the string-builder stack, then runs its Case children,
 ''' which compare against that value.
 ''' </summary>
-<Designer(GetType(Activities.SelectCaseDesigner))>
+<Designer("SolbeLia.ObveVik.Activities.SelectCaseDesigner, SolbeLia.ObveVik.Activities")>
 Public Class SelectCase
     Inherits ActivityBase
 

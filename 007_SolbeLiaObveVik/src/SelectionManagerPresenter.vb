@@ -21,7 +21,7 @@ Public Class SelectionManagerPresenter
 
     Private _header As String
     Private _details As String
-    Private _selectionType As SelectionType
+    Private _selectionType As Global.SolbeLia.Interfaces.Cad.SelectionType
     Private _documentManagerPresenter As DocumentManagerModePresenter
     Private _pendingChangesCount As Integer = 0
     Private _selectionManagerSubscription As IDisposable
@@ -58,11 +58,11 @@ Public Class SelectionManagerPresenter
         End Set
     End Property
 
-    Public Property SelectionType As SelectionType
+    Public Property SelectionType As Global.SolbeLia.Interfaces.Cad.SelectionType
         Get
             Return _selectionType
         End Get
-        Private Set(ByVal value As SelectionType)
+        Private Set(ByVal value As Global.SolbeLia.Interfaces.Cad.SelectionType)
             If value <> _selectionType Then
                 _selectionType = value
                 OnPropertyChanged(New PropertyChangedEventArgs("SelectionType"))

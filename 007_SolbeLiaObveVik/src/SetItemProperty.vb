@@ -12,7 +12,7 @@ Namespace SolbeLia.ObveVik
     ''' variable name, then Activities produce its value. For example, if the first phase appends
     ''' "Mass" and the second appends "12", the item variable "Mass" becomes "12".
     ''' </summary>
-    <Designer(GetType(CreateItemDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.CreateItemDesigner, SolbeLia.ObveVik.Activities")>
     Public Class SetItemProperty
         Inherits ActivityBase
         Private ReadOnly _composeId As New Sequence()

@@ -8,7 +8,7 @@ Imports System.ComponentModel
 Imports System.Windows.Markup
 
 Namespace SolbeLia.ObveVik
-    <System.ComponentModel.Designer(GetType(SetUiElementVisibilityDesigner))>
+    <System.ComponentModel.Designer("SolbeLia.ObveVik.Activities.SetUiElementVisibilityDesigner, SolbeLia.ObveVik.Activities")>
     Public Class SetUiElementVisibility
         Inherits ActivityBase
 

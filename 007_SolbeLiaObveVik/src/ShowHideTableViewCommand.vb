@@ -6,7 +6,7 @@ Public Class ShowHideTableViewCommand
     Inherits CommandPresenterBase
 
 #Region "Constructors"
-    Public Sub New(ByVal serviceContainer As IServiceContainer)
+    Public Sub New(ByVal serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer)
         MyBase.New(serviceContainer)
     End Sub
 #End Region

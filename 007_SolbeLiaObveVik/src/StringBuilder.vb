@@ -14,7 +14,7 @@ Namespace SolbeLia.ObveVik
   ''' Collects the text written by its inner activities and, when they finish, appends it to the
   ''' enclosing builder, so builders can nest.
   ''' </summary>
-  <Designer(GetType(Activities.StringBuilderDesigner))>
+  <Designer("SolbeLia.ObveVik.Activities.StringBuilderDesigner, SolbeLia.ObveVik.Activities")>
   <ToolboxBitmap(GetType(StringBuilder), "Rename_32x32.png")>
   Public NotInheritable Class StringBuilder
     Inherits ActivityBase

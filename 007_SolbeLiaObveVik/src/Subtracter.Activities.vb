@@ -8,7 +8,7 @@ Namespace SolbeLia.ObveVik
   ''' Subtracts the numbers written by its inner activities in order and appends the result to the
   ''' enclosing builder.
   ''' </summary>
-  <Designer(GetType(Activities.AddDesigner))>
+  <Designer("SolbeLia.ObveVik.Activities.AddDesigner, SolbeLia.ObveVik.Activities")>
   Public NotInheritable Class Subtract
     Inherits ActivityBase
 

@@ -10,7 +10,7 @@ Namespace SolbeLia.ObveVik
 ''' </summary>
 Public Class SuppressableMessagePresenter : Inherits PresenterBase
 
-  Private Sub New(serviceContainer As IServiceContainer, message As String, onClosed As Action(Of Boolean))
+  Private Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, message As String, onClosed As Action(Of Boolean))
     MyBase.New(serviceContainer)
     _message = message
 
@@ -24,7 +24,7 @@ Public Class SuppressableMessagePresenter : Inherits PresenterBase
     _closeDialogCommand.CanExecute = True
   End Sub
 
-  Public Shared Function ShowAsDialog(serviceContainer As IServiceContainer, message As String, Optional onClosed As Action(Of Boolean) = Nothing) As Boolean
+  Public Shared Function ShowAsDialog(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, message As String, Optional onClosed As Action(Of Boolean) = Nothing) As Boolean
     Dim userInterfaceFactory = serviceContainer.GetService(Of IUserInterfaceFactory)()
     Dim viewFactory = serviceContainer.GetService(Of IViewFactory)()
 

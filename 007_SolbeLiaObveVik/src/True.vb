@@ -2,7 +2,7 @@ Imports System.Activities
 Imports System.Drawing
 Imports SolbeLia.ObveVik
 Namespace SolbeLia.ObveVik
-<ToolboxBitmap(GetType([If]), "Help_32x32.png")>
+<ToolboxBitmap(GetType(System.Activities.Statements.If), "Help_32x32.png")>
 Public Class [True]
     Inherits ActivityBase
 

@@ -8,7 +8,7 @@ Imports System.Activities.DynamicUpdate
 
 Namespace SolbeLia.ObveVik
 ''' <summary>  Provides a way to interact with the profiles user interface. </summary>
-<Designer(GetType(UpdateUserInterfaceDesigner))>
+<Designer("SolbeLia.ObveVik.Activities.UpdateUserInterfaceDesigner, SolbeLia.ObveVik.Activities")>
 Partial Public Class UpdateUserInterface
     Inherits ActivityBase
 

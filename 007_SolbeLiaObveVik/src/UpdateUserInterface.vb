@@ -8,7 +8,7 @@ Imports System.ComponentModel
 Imports System.Windows.Markup
 
 Namespace SolbeLia.ObveVik
-    <System.ComponentModel.Designer(GetType(UpdateUserInterfaceDesigner))>
+    <System.ComponentModel.Designer("SolbeLia.ObveVik.Activities.UpdateUserInterfaceDesigner, SolbeLia.ObveVik.Activities")>
     Public Class UpdateUserInterface
         Inherits ActivityBase
 

@@ -15,7 +15,7 @@ Namespace SolbeLia.ObveVik
     ''' Configures an <see cref="Api.ObveVik" /> application object to be used within
     ''' the current workflow.
     ''' </summary>
-    <Designer(GetType(SolbeLia.ObveVik.Activities.UsingObveVikDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.UsingObveVikDesigner, SolbeLia.ObveVik.Activities")>
   Public Class UsingObveVik
     Inherits ActivityBase
 

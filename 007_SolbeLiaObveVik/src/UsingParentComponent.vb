@@ -10,7 +10,7 @@ Namespace SolbeLia.ObveVik
     ''' Runs its child activities with the parent of the current BomRow as both the current row and
     ''' the variable source.
     ''' </summary>
-    <Designer(GetType(UsingParentComponentDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.UsingParentComponentDesigner, SolbeLia.ObveVik.Activities")>
     Public Class UsingParentComponent
         Inherits ActivityBase
 

@@ -379,7 +379,7 @@ Namespace SolbeLia.ObveVik
         ''' The value is recomputed on every call by walking all sections, and nothing is cached
         ''' here.
         ''' </summary>
-        Public Overloads Function get_HasChanges() As Boolean Implements IVariable.HasChanges
+        Public Overloads Function get_HasChanges() As Boolean
             Return GetFlag(Function(caches, vs) caches.HasChanges(vs))
         End Function
 

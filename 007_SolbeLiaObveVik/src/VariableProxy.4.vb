@@ -169,7 +169,7 @@ Namespace SolbeLia.ObveVik
             ''' from GetDefaultValue with this proxy as the provider.
             ''' </summary>
             Public Overridable ReadOnly Property DefaultValue As String _
-                Implements IDefaultValueProvider.DefaultValue, IDocumentExpressionDefaultValueProvider.DefaultValue
+
                 Get
                     Dim definition = _variable.Definition
 

@@ -5,7 +5,7 @@ Imports System.Drawing
 Imports SolbeLia.ObveVik.Activities
 
 Namespace SolbeLia.ObveVik
-<Designer(GetType(WriteLineDesigner))>
+<Designer("SolbeLia.ObveVik.Activities.WriteLineDesigner, SolbeLia.ObveVik.Activities")>
 <ToolboxBitmap(GetType(Write), "Rename_32x32.png")>
 Public NotInheritable Class Write
     Inherits ActivityBase

@@ -6,7 +6,7 @@ Imports SolbeLia.ObveVik.Activities
 
 Namespace SolbeLia.ObveVik
 <ToolboxBitmap(GetType(WriteLine), "Rename_32x32.png")>
-<Designer(GetType(WriteLineDesigner))>
+<Designer("SolbeLia.ObveVik.Activities.WriteLineDesigner, SolbeLia.ObveVik.Activities")>
 Public NotInheritable Class WriteLine
     Inherits ActivityBase
    

@@ -69,7 +69,7 @@ Namespace SolbeLia.ObveVik
         End Function
 
 
-        Public Overrides Function AppliesTo(selection As Cad.ISelection, logger As Application.ILogger) As Boolean
+        Public Overrides Function AppliesTo(selection As Interfaces.Cad.ISelection, logger As Interfaces.Application.ILogger) As Boolean
             ' A missing selection is logged as a warning and the rule does not apply; no exception
             ' is raised.
             If selection Is Nothing Then
@@ -137,7 +137,7 @@ Namespace SolbeLia.ObveVik
         End Function
 
 
-        Public Overrides Function AppliesTo(selection As Cad.ISelection, logger As Application.ILogger) As Boolean
+        Public Overrides Function AppliesTo(selection As Interfaces.Cad.ISelection, logger As Interfaces.Application.ILogger) As Boolean
             If selection Is Nothing Then
                 Using New SolbeLia.Library.TraceCategory
 
@@ -219,7 +219,7 @@ Namespace SolbeLia.ObveVik
         End Function
 
 
-        Public Overrides Function AppliesTo(selection As Cad.ISelection, logger As Application.ILogger) As Boolean
+        Public Overrides Function AppliesTo(selection As Interfaces.Cad.ISelection, logger As Interfaces.Application.ILogger) As Boolean
             If selection Is Nothing Then
                 Using New SolbeLia.Library.TraceCategory
 

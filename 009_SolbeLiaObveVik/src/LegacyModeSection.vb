@@ -15,9 +15,9 @@ Namespace SolbeLia.ObveVik
             ''' </summary>
             Public Sub New(
                                                        section As XElement,
-                                                       msg As Application.IUserMessage)
+                                                       msg As Interfaces.Application.IUserMessage)
                 MyBase.new(section)
-                Dim op As Application.IUserMessage.OptionButtons
+                Dim op As Interfaces.Application.IUserMessage.OptionButtons
                 ' Any exception while building or showing the message is swallowed, so the rename
                 ' below still runs.
                 Try
@@ -31,7 +31,7 @@ Namespace SolbeLia.ObveVik
                         
                         The definitions must be converted to make use of new features." & vbCrLf & vbCrLf & "Contact SolbeLia with questions."
                         Dim cap As String = "Legacy item and timber definitions are obsolete"
-                        Dim img As Application.IUserMessage.Images = msg.getImageType("Exclamation")
+                        Dim img As Interfaces.Application.IUserMessage.Images = msg.getImageType("Exclamation")
                         op = msg.getOptionButtonType("OkOnly")
                         msg.Show(msgZ, cap, img, op)
                     Else
@@ -39,7 +39,7 @@ Namespace SolbeLia.ObveVik
                         
                         Contact SolbeLia with questions."
                         Dim cap As String = "Legacy profile"
-                        Dim img As Application.IUserMessage.Images = msg.getImageType("Exclamation")
+                        Dim img As Interfaces.Application.IUserMessage.Images = msg.getImageType("Exclamation")
                         op = msg.getOptionButtonType("OkOnly")
                         msg.Show(msgZ, cap, img, op)
                     End If

@@ -127,7 +127,7 @@ Namespace SolbeLia.ObveVik
         ''' databases give "a;b;". On any exception the partial text is discarded and an empty
         ''' string is returned.
         ''' </summary>
-        Public Overrides Function GetSynchronizationData(serviceContainer As IServiceContainer) As String
+        Public Overrides Function GetSynchronizationData(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer) As String
             Dim result As String = String.Empty
             Dim builder As New Text.StringBuilder
             Try
@@ -147,7 +147,7 @@ Namespace SolbeLia.ObveVik
             Return result
         End Function
 
-        Private Function GetDatabases(serviceContainer As IServiceContainer) As IEnumerable(Of MaterialDataBase)
+        Private Function GetDatabases(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer) As IEnumerable(Of MaterialDataBase)
             Dim dictionary As Dictionary(Of String, MaterialDataBase)
             Dim materialDatabaseSources = SolidWorksRegistryHelper.GetMaterialDatabases(serviceContainer)
             ' Files that do not exist on disk are dropped here.
@@ -184,7 +184,7 @@ Namespace SolbeLia.ObveVik
             Return command.Parameters(columnIndex)
         End Function
 
-        Public Overrides Sub SynchronizeTable(cancellationToken As Threading.CancellationToken, serviceContainer As IServiceContainer)
+        Public Overrides Sub SynchronizeTable(cancellationToken As Threading.CancellationToken, serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer)
             If cancellationToken.IsCancellationRequested Then
                 Return
             End If
@@ -645,7 +645,7 @@ Namespace SolbeLia.ObveVik
         ''' string, as does any exception, including a parent that is not a
         ''' DatabaseConnectionSection.
         ''' </summary>
-        Public Overrides Function GetSynchronizationData(serviceContainer As IServiceContainer) As String
+        Public Overrides Function GetSynchronizationData(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer) As String
             Dim result As String = String.Empty
             Try
 
@@ -676,7 +676,7 @@ Namespace SolbeLia.ObveVik
         ''' <summary>
         ''' Execute the query to update the database table.
         ''' </summary>
-        Public Overrides Sub SynchronizeTable(cancellationToken As Threading.CancellationToken, serviceContainer As IServiceContainer)
+        Public Overrides Sub SynchronizeTable(cancellationToken As Threading.CancellationToken, serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer)
             ' The parent must be a DatabaseConnectionSection. Here a cast failure propagates to
             ' the caller, unlike in GetSynchronizationData.
             Dim dbConnectionSection = CType(Parent, DatabaseConnectionSection)

@@ -12,7 +12,7 @@ Namespace SolbeLia.ObveVik
         ''' </summary>
         Public Shared Function FromXml( _
                                         ByVal e As XElement, _
-                                        ByVal msg As Application.IUserMessage) As ModeSection
+                                        ByVal msg As Interfaces.Application.IUserMessage) As ModeSection
             If e Is Nothing Then
                 Throw New NullReferenceException("e")
             End If

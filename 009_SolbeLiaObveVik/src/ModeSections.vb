@@ -234,7 +234,7 @@ Partial Public Class SaveAsModeSection
         Return classificationsSection
     End Function
 
-    Public Overrides Function IsValidFor(documentType As Nullable(Of DocumentType)) As Boolean
+    Public Overrides Function IsValidFor(documentType As Nullable(Of Global.SolbeLia.Interfaces.Cad.DocumentType)) As Boolean
         ' Nothing means no document is open.
         If documentType Is Nothing Then
             Return Me.VisibleInNoDocument

@@ -388,7 +388,7 @@ Public MustInherit Class TableItemDefinitionSectionBase
 
     Private _cachedAssignmentDefinitions As IEnumerable(Of AssignVariableValueSection)
 
-    Public ReadOnly Property CachedAssignmentDefinitions() As IEnumerable(Of AssignVariableValueSection) Implements IItemDefinition.AssignmentDefinitions
+    Public ReadOnly Property CachedAssignmentDefinitions() As IEnumerable(Of AssignVariableValueSection)
         Get
             ' Built on first read and then kept; later changes to child assignments or to the
             ' inheritance chain do not show through this property.

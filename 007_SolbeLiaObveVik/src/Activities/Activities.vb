@@ -215,7 +215,7 @@ Namespace SolbeLia.ObveVik.Activities
             _streamWriter.Write(value)
         End Sub
 
-        Public Sub AppenLine(value As String) Implements IStringBuilder.AppenLine
+        Public Sub AppenLine(value As String)
             _streamWriter.WriteLine(value)
         End Sub
 

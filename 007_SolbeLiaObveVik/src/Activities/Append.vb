@@ -5,7 +5,7 @@ Imports SolbeLia.ObveVik.Activities.Api
 Namespace SolbeLia.ObveVik.Activities
 
   <ActivityGroup("Strings")>
-  <Designer(GetType(WriteLineDesigner))>
+  <Designer("SolbeLia.ObveVik.Activities.WriteLineDesigner, SolbeLia.ObveVik.Activities")>
   Public Class Append
     Inherits ObveVikActivityBase
 
@@ -40,7 +40,7 @@ Namespace SolbeLia.ObveVik.Activities
   End Class
 
   <ActivityGroup("Strings")>
-  <Designer(GetType(WriteLineDesigner))>
+  <Designer("SolbeLia.ObveVik.Activities.WriteLineDesigner, SolbeLia.ObveVik.Activities")>
   Public Class AppendLine
     Inherits ObveVikActivityBase
 

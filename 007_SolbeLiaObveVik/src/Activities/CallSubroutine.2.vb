@@ -17,7 +17,7 @@ Namespace SolbeLia.ObveVik.Activities
 ''' Runs a stored subroutine in three stages: an optional DefineArguments body fills the input
 ''' dictionary, the subroutine runs, and an optional UseResult body receives its outputs.
 ''' </summary>
-<ActivityGroupAttribute("Program Flow"), Designer(GetType(CallSubroutineDesigner)), ToolboxBitmap(GetType(CallSubroutine), "Notify_32x32.png")>
+<ActivityGroupAttribute("Program Flow"), Designer("SolbeLia.ObveVik.Activities.CallSubroutineDesigner, SolbeLia.ObveVik.Activities"), ToolboxBitmap(GetType(CallSubroutine), "Notify_32x32.png")>
 Public Class CallSubroutine
     Inherits ObveVikActivityBase
 

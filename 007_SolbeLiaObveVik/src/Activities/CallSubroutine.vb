@@ -9,7 +9,7 @@ Namespace SolbeLia.ObveVik.Activities
 
 
     <ActivityGroup("Interact with ObveVik")>
-    <Designer(GetType(ActivateModeDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.ActivateModeDesigner, SolbeLia.ObveVik.Activities")>
     Public Class ActivateMode
         Inherits ActivateModeBase
 
@@ -309,7 +309,7 @@ Namespace SolbeLia.ObveVik.Activities
     End Class
 
     <ActivityGroup("Program Flow")>
-    <Designer(GetType(CallSubroutineDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.CallSubroutineDesigner, SolbeLia.ObveVik.Activities")>
     Public Class SubroutineReference
         Inherits ObveVikActivityBase
         Private _ActivityRef As InArgument(Of String)
@@ -406,7 +406,7 @@ Namespace SolbeLia.ObveVik.Activities
     End Class
 
     <ActivityGroup("Program Flow")>
-    <Designer(GetType(ForEachChildActivityDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.ForEachChildActivityDesigner, SolbeLia.ObveVik.Activities")>
     Public Class [ForEachChildActivity]
         Inherits ObveVikActivityBase
 

@@ -78,7 +78,7 @@ Public Class ClassificationIsCondition
 End Class
 
 <ActivityGroupAttribute("Document Conditions")>
-<Designer(GetType(ClassificationIsDesigner))>
+<Designer("SolbeLia.ObveVik.Activities.ClassificationIsDesigner, SolbeLia.ObveVik.Activities")>
 Public Class ClassificationIs
     Inherits ConditionActivity
 

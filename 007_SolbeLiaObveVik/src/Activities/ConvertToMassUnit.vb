@@ -7,7 +7,7 @@ Namespace SolbeLia.ObveVik.Activities
     ''' <summary> Represents an activity to convert a value into the
     ''' active mass unit. </summary>
     <ActivityGroup("Interact with Documents"),
-     Designer(GetType(ConvertToUnitDesigner))>
+     Designer("SolbeLia.ObveVik.Activities.ConvertToUnitDesigner, SolbeLia.ObveVik.Activities")>
     Public Class ConvertToMassUnit
         Inherits ConvertToUnit
 

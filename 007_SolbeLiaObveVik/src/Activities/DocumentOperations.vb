@@ -174,7 +174,7 @@ Namespace SolbeLia.ObveVik.Activities
     Public Class DocumentDelegate
         Inherits ActivityDelegate
 
-        Public Property Document As DelegateInArgument(Of IDocument)
+        Public Property Document As DelegateInArgument(Of Global.SolbeLia.ObveVik.Activities.Api.IDocument)
     End Class
 
     Public MustInherit Class DocumentActivity
@@ -192,6 +192,6 @@ Namespace SolbeLia.ObveVik.Activities
         <RequiredArgument>
         <Category("Input")>
         <Description("Document on which this operation should be performed.")>
-        Public Property Document As InArgument(Of IDocument)
+        Public Property Document As InArgument(Of Global.SolbeLia.ObveVik.Activities.Api.IDocument)
     End Class
 End Namespace

@@ -14,11 +14,11 @@ Namespace SolbeLia.ObveVik.Activities
 
         Private _sheetFeature As IFeature
 
-        Public Sub Activate() Implements IDrawingSheet.Activate
+        Public Sub Activate() Implements Global.SolbeLia.ObveVik.Activities.Api.IDrawingSheet.Activate
             _sheetFeature.Activate()
         End Sub
 
-        Public ReadOnly Property Name As String Implements IDrawingSheet.Name
+        Public ReadOnly Property Name As String Implements Global.SolbeLia.ObveVik.Activities.Api.IDrawingSheet.Name
             Get
                 Return _sheetFeature.Name
             End Get
@@ -28,13 +28,13 @@ Namespace SolbeLia.ObveVik.Activities
         ''' Counts every child feature, not only views, so a sheet holding other children is not
         ''' empty even when Views yields nothing.
         ''' </summary>
-        Public ReadOnly Property IsEmpty As Boolean Implements IDrawingSheet.IsEmpty
+        Public ReadOnly Property IsEmpty As Boolean Implements Global.SolbeLia.ObveVik.Activities.Api.IDrawingSheet.IsEmpty
             Get
                 Return _sheetFeature.ChildFeatures.Count = 0
             End Get
         End Property
 
-        Public ReadOnly Property Views As IEnumerable(Of IDrawingView) Implements IDrawingSheet.Views
+        Public ReadOnly Property Views As IEnumerable(Of IDrawingView) Implements Global.SolbeLia.ObveVik.Activities.Api.IDrawingSheet.Views
             Get
                 ' Lazy query; each enumeration builds new DrawingView wrappers over the current
                 ' child features.

@@ -17,7 +17,7 @@ Namespace SolbeLia.ObveVik.Activities
    ''' time and in enumeration order.
    ''' </summary>
    <ActivityGroup("Lists")>
-   <Designer(GetType(FindMatchDesigner))>
+   <Designer("SolbeLia.ObveVik.Activities.FindMatchDesigner, SolbeLia.ObveVik.Activities")>
    Public Class FindMatch : Inherits ObveVikActivityBase
 
 #Region "Designer properties"

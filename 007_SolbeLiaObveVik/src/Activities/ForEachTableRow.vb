@@ -14,7 +14,7 @@ Namespace SolbeLia.ObveVik.Activities
    ''' UseResult, one row at a time.
    ''' </summary>
    <ActivityGroup("Lists")>
-   <Designer(GetType(ForEachTableRowDesigner))>
+   <Designer("SolbeLia.ObveVik.Activities.ForEachTableRowDesigner, SolbeLia.ObveVik.Activities")>
    Public Class ForEachTableRow : Inherits ObveVikActivityBase
 
 

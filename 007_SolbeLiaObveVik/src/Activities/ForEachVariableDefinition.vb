@@ -9,7 +9,7 @@ Imports System.Drawing
 Namespace SolbeLia.ObveVik.Activities
 
     <Api.ActivityGroup("Iterate Variables")>
-    <Designer(GetType(ForEachVariableDefinitionDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.ForEachVariableDefinitionDesigner, SolbeLia.ObveVik.Activities")>
     <ToolboxBitmap(GetType(ForEachVariableDefinition), "Refresh_32x32.png")>
     Public Class ForEachVariableDefinition
         Inherits ForEachVariableActivityBase

@@ -9,7 +9,7 @@ Imports Microsoft.VisualBasic.Activities
 Namespace SolbeLia.ObveVik.Activities
 
     <Api.ActivityGroup("Interact with ObveVik")>
-    <Designer(GetType(GenerateNumberDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.GenerateNumberDesigner, SolbeLia.ObveVik.Activities")>
     Public Class GenerateNumber
         Inherits ObveVikActivityBase
 

@@ -56,7 +56,7 @@ Namespace SolbeLia.ObveVik.Activities
   ''' Reads a boolean preference; the other subclasses differ only in value type and designer.
   ''' </summary>
   <ActivityGroup("Interact with Documents")> _
-  <Designer(GetType(UserPreferenceBooleanDesigner))> _
+  <Designer("SolbeLia.ObveVik.Activities.UserPreferenceBooleanDesigner, SolbeLia.ObveVik.Activities")> _
   Public Class GetUserPreferenceBoolean
     Inherits GetUserPreferenceBase(Of Boolean)
     Protected Overrides Function GetUserPreference(doc As DocumentReference, pref As Integer, opt As Integer) As Boolean
@@ -65,7 +65,7 @@ Namespace SolbeLia.ObveVik.Activities
   End Class
 
   <ActivityGroup("Interact with Documents")> _
-  <Designer(GetType(UserPreferenceIntegerDesigner))> _
+  <Designer("SolbeLia.ObveVik.Activities.UserPreferenceIntegerDesigner, SolbeLia.ObveVik.Activities")> _
   Public Class GetUserPreferenceInteger
     Inherits GetUserPreferenceBase(Of Integer)
     Protected Overrides Function GetUserPreference(doc As DocumentReference, pref As Integer, opt As Integer) As Integer
@@ -74,7 +74,7 @@ Namespace SolbeLia.ObveVik.Activities
   End Class
 
   <ActivityGroup("Interact with Documents")> _
-  <Designer(GetType(UserPreferenceDoubleDesigner))> _
+  <Designer("SolbeLia.ObveVik.Activities.UserPreferenceDoubleDesigner, SolbeLia.ObveVik.Activities")> _
   Public Class GetUserPreferenceDouble
     Inherits GetUserPreferenceBase(Of Double)
     Protected Overrides Function GetUserPreference(doc As DocumentReference, pref As Integer, opt As Integer) As Double
@@ -83,7 +83,7 @@ Namespace SolbeLia.ObveVik.Activities
   End Class
 
   <ActivityGroup("Interact with Documents")> _
-  <Designer(GetType(UserPreferenceStringDesigner))> _
+  <Designer("SolbeLia.ObveVik.Activities.UserPreferenceStringDesigner, SolbeLia.ObveVik.Activities")> _
   Public Class GetUserPreferenceString
     Inherits GetUserPreferenceBase(Of String)
     Protected Overrides Function GetUserPreference(doc As DocumentReference, pref As Integer, opt As Integer) As String

@@ -9,7 +9,7 @@ Namespace SolbeLia.ObveVik.Activities
 ''' and has no delegate.
 ''' </summary>
 <ActivityGroupAttribute("Variables")>
-<Designer(GetType(SetClassificationDesigner))>
+<Designer("SolbeLia.ObveVik.Activities.SetClassificationDesigner, SolbeLia.ObveVik.Activities")>
 Public Class ClassificationVariableReferences
     Inherits ObveVikActivityBase
 
@@ -71,7 +71,7 @@ End Class
 ''' Variables root.
 ''' </summary>
 <ActivityGroupAttribute("Variables")>
-<Designer(GetType(UsingVariableGroupDesigner))>
+<Designer("SolbeLia.ObveVik.Activities.UsingVariableGroupDesigner, SolbeLia.ObveVik.Activities")>
 Public Class VariableGroupVariableReferences
     Inherits ObveVikActivityBase
 

@@ -66,7 +66,7 @@ Namespace SolbeLia.ObveVik.Activities
     End Class
 
     <ActivityGroup("Interact with ObveVik")>
-    <System.ComponentModel.Designer(GetType(GlobalUserPreferenceBooleanDesigner))>
+    <System.ComponentModel.Designer("SolbeLia.ObveVik.Activities.GlobalUserPreferenceBooleanDesigner, SolbeLia.ObveVik.Activities")>
     Public Class GetGlobalUserPreferenceBoolean
         Inherits GetGlobalUserPreference(Of Boolean)
 
@@ -79,7 +79,7 @@ Namespace SolbeLia.ObveVik.Activities
     End Class
 
     <ActivityGroup("Interact with ObveVik")>
-    <System.ComponentModel.Designer(GetType(GlobalUserPreferenceIntegerDesigner))>
+    <System.ComponentModel.Designer("SolbeLia.ObveVik.Activities.GlobalUserPreferenceIntegerDesigner, SolbeLia.ObveVik.Activities")>
     Public Class GetGlobalUserPreferenceInteger
         Inherits GetGlobalUserPreference(Of Integer)
 
@@ -92,7 +92,7 @@ Namespace SolbeLia.ObveVik.Activities
     End Class
 
     <ActivityGroup("Interact with ObveVik")>
-    <System.ComponentModel.Designer(GetType(GlobalUserPreferenceDoubleDesigner))>
+    <System.ComponentModel.Designer("SolbeLia.ObveVik.Activities.GlobalUserPreferenceDoubleDesigner, SolbeLia.ObveVik.Activities")>
     Public Class GetGlobalUserPreferenceDouble
         Inherits GetGlobalUserPreference(Of Double)
 
@@ -105,7 +105,7 @@ Namespace SolbeLia.ObveVik.Activities
     End Class
 
     <ActivityGroup("Interact with ObveVik")>
-    <System.ComponentModel.Designer(GetType(GlobalUserPreferenceStringDesigner))>
+    <System.ComponentModel.Designer("SolbeLia.ObveVik.Activities.GlobalUserPreferenceStringDesigner, SolbeLia.ObveVik.Activities")>
     Public Class GetGlobalUserPreferenceString
         Inherits GetGlobalUserPreference(Of String)
 

@@ -9,7 +9,7 @@ Namespace SolbeLia.ObveVik.Activities
 	''' once the inner sequence finishes.
 	''' </summary>
 	<ActivityGroup("Interact with ObveVik")>
-	<System.ComponentModel.Designer(GetType(IgnoreDocumentEventsDesigner))>
+	<System.ComponentModel.Designer("SolbeLia.ObveVik.Activities.IgnoreDocumentEventsDesigner, SolbeLia.ObveVik.Activities")>
 	Public Class IgnoreDocumentEvents
 		Inherits ObveVikActivityBase
 

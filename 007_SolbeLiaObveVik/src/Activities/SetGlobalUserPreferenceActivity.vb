@@ -65,7 +65,7 @@ Namespace SolbeLia.ObveVik.Activities
     ''' different activity group.
     ''' </summary>
     <ActivityGroup("Interact with Documents")>
-    <System.ComponentModel.Designer(GetType(GlobalUserPreferenceBooleanDesigner))>
+    <System.ComponentModel.Designer("SolbeLia.ObveVik.Activities.GlobalUserPreferenceBooleanDesigner, SolbeLia.ObveVik.Activities")>
     Public Class SetGlobalUserPreferenceBoolean
         Inherits SetGlobalUserPreference(Of Boolean)
 
@@ -78,7 +78,7 @@ Namespace SolbeLia.ObveVik.Activities
     End Class
 
     <ActivityGroup("Interact with Documents")>
-    <System.ComponentModel.Designer(GetType(GlobalUserPreferenceIntegerDesigner))>
+    <System.ComponentModel.Designer("SolbeLia.ObveVik.Activities.GlobalUserPreferenceIntegerDesigner, SolbeLia.ObveVik.Activities")>
     Public Class SetGlobalUserPreferenceInteger
         Inherits SetGlobalUserPreference(Of Integer)
 
@@ -91,7 +91,7 @@ Namespace SolbeLia.ObveVik.Activities
     End Class
 
     <ActivityGroup("Interact with Documents")>
-    <System.ComponentModel.Designer(GetType(GlobalUserPreferenceDoubleDesigner))>
+    <System.ComponentModel.Designer("SolbeLia.ObveVik.Activities.GlobalUserPreferenceDoubleDesigner, SolbeLia.ObveVik.Activities")>
     Public Class SetGlobalUserPreferenceDouble
         Inherits SetGlobalUserPreference(Of Double)
 
@@ -104,7 +104,7 @@ Namespace SolbeLia.ObveVik.Activities
     End Class
 
     <ActivityGroup("Interact with Documents")>
-    <System.ComponentModel.Designer(GetType(GlobalUserPreferenceStringDesigner))>
+    <System.ComponentModel.Designer("SolbeLia.ObveVik.Activities.GlobalUserPreferenceStringDesigner, SolbeLia.ObveVik.Activities")>
     Public Class SetGlobalUserPreferenceString
         Inherits SetGlobalUserPreference(Of String)
 

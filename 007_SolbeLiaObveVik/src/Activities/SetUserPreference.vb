@@ -73,7 +73,7 @@ Namespace SolbeLia.ObveVik.Activities
     ''' shown for them.
     ''' </summary>
     <Activities.Api.ActivityGroup("Interact with Documents")>
-    <Designer(GetType(UserPreferenceBooleanDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.UserPreferenceBooleanDesigner, SolbeLia.ObveVik.Activities")>
     Public Class SetUserPreferenceBoolean
         Inherits SetUserPreferenceBase(Of Boolean)
 
@@ -85,7 +85,7 @@ Namespace SolbeLia.ObveVik.Activities
     End Class
 
     <Activities.Api.ActivityGroup("Interact with Documents")>
-    <Designer(GetType(UserPreferenceIntegerDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.UserPreferenceIntegerDesigner, SolbeLia.ObveVik.Activities")>
     Public Class SetUserPreferenceInteger
         Inherits SetUserPreferenceBase(Of Integer)
 
@@ -96,7 +96,7 @@ Namespace SolbeLia.ObveVik.Activities
     End Class
 
     <Activities.Api.ActivityGroup("Interact with Documents")>
-    <Designer(GetType(UserPreferenceDoubleDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.UserPreferenceDoubleDesigner, SolbeLia.ObveVik.Activities")>
     Public Class SetUserPreferenceDouble
         Inherits SetUserPreferenceBase(Of Double)
 
@@ -107,7 +107,7 @@ Namespace SolbeLia.ObveVik.Activities
     End Class
 
     <Activities.Api.ActivityGroup("Interact with Documents")>
-    <Designer(GetType(UserPreferenceStringDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.UserPreferenceStringDesigner, SolbeLia.ObveVik.Activities")>
     Public Class SetUserPreferenceString
         Inherits SetUserPreferenceBase(Of String)
 

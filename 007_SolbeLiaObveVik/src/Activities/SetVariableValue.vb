@@ -8,7 +8,7 @@ Namespace SolbeLia.ObveVik.Activities
 ''' All behaviour comes from SetVariableValueBase; this adds the designer attribute.
 ''' </summary>
 <ActivityGroup("Variables")>
-<Designer(GetType(UsingVariableDesigner))>
+<Designer("SolbeLia.ObveVik.Activities.UsingVariableDesigner, SolbeLia.ObveVik.Activities")>
 Public Class SetVariableValue
     Inherits SetVariableValueBase
 

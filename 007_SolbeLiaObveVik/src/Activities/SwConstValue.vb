@@ -13,7 +13,7 @@ Namespace SolbeLia.ObveVik.Activities
     ''' Value.
     ''' </summary>
     <ActivityGroup("SOLIDWORKS Native")>
-    <Designer(GetType(SwConstValueDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.SwConstValueDesigner, SolbeLia.ObveVik.Activities")>
     Public Class SwConstValue
         Inherits ObveVikActivityBase
 

@@ -10,7 +10,7 @@ Namespace SolbeLia.ObveVik.Activities
     ''' string Value output.
     ''' </summary>
     <ActivityGroup("SOLIDWORKS Native")>
-    <Designer(GetType(SwInvokerDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.SwInvokerDesigner, SolbeLia.ObveVik.Activities")>
     Public Class SwInvoker
         Inherits ObveVikActivityBase
 

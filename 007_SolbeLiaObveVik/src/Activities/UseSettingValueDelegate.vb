@@ -35,7 +35,7 @@ Namespace SolbeLia.ObveVik.Activities
 
 	''' <summary>Defines base class for feature setting activities</summary>
 	<ActivityGroup("Interact with ObveVik")>
-	<System.ComponentModel.Designer(GetType(GetFeatureSettingDesigner))>
+	<System.ComponentModel.Designer("SolbeLia.ObveVik.Activities.GetFeatureSettingDesigner, SolbeLia.ObveVik.Activities")>
 	Public Class GetFeatureSettingActivity(Of T)
 		Inherits ObveVikActivityBase
 

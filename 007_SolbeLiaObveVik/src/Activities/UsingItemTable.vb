@@ -11,7 +11,7 @@ Namespace SolbeLia.ObveVik.Activities
     ''' Looks up an item table by its profile id and passes it to the UseItemTable body as
     ''' ItemTable.
     ''' </summary>
-    <Designer(GetType(UsingItemTableDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.UsingItemTableDesigner, SolbeLia.ObveVik.Activities")>
     <ActivityGroup("Table Items")>
     Public Class UsingItemTable
         Inherits ObveVikActivityBase

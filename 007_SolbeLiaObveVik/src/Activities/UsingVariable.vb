@@ -8,7 +8,7 @@ Namespace SolbeLia.ObveVik.Activities
 ''' All behaviour comes from UsingVariableBase; this adds the designer attribute.
 ''' </summary>
 <ActivityGroup("Variables")>
-<Designer(GetType(UsingVariableDesigner))>
+<Designer("SolbeLia.ObveVik.Activities.UsingVariableDesigner, SolbeLia.ObveVik.Activities")>
 Public Class UsingVariable
     Inherits UsingVariableBase
 

@@ -12,7 +12,7 @@ Namespace SolbeLia.ObveVik.Activities
     ''' with it.
     ''' </summary>
     <Api.ActivityGroup("Variables")>
-    <Designer(GetType(UsingVariableDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.UsingVariableDesigner, SolbeLia.ObveVik.Activities")>
     Public Class UsingVariableDefinition
         Inherits ObveVikActivityBase
 

@@ -9,7 +9,7 @@ Namespace SolbeLia.ObveVik.Activities
 ''' Evaluates if a variable exists in the variable source.
 ''' </summary>
 <ActivityGroup("Variables")>
-<Designer(GetType(UsingVariableDesigner))>
+<Designer("SolbeLia.ObveVik.Activities.UsingVariableDesigner, SolbeLia.ObveVik.Activities")>
 Public Class VariableExists
     Inherits ObveVikActivityBase
 

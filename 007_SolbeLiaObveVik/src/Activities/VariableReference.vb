@@ -9,7 +9,7 @@ Namespace SolbeLia.ObveVik.Activities
 ''' Gets a variable reference.
 ''' </summary>
 <ActivityGroup("Variables")>
-<Designer(GetType(UsingVariableDesigner))>
+<Designer("SolbeLia.ObveVik.Activities.UsingVariableDesigner, SolbeLia.ObveVik.Activities")>
 Public Class VariableReference
     Inherits ObveVikActivityBase
 

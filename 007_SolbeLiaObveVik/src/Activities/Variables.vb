@@ -14,7 +14,7 @@ Namespace SolbeLia.ObveVik.Activities
 #Region "Custom activities"
 
     <ActivityGroup("Variables")>
-    <Designer(GetType(UsingVariableDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.UsingVariableDesigner, SolbeLia.ObveVik.Activities")>
     Public Class GetVariableValue(Of T As Structure)
         Inherits ObveVikActivityBase
 
@@ -133,7 +133,7 @@ Namespace SolbeLia.ObveVik.Activities
     End Class
 
     <ActivityGroup("Variables")>
-    <Designer(GetType(UsingVariableDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.UsingVariableDesigner, SolbeLia.ObveVik.Activities")>
     Public Class SetVariableValue(Of T As Structure)
         Inherits ObveVikActivityBase
 
@@ -240,7 +240,7 @@ Namespace SolbeLia.ObveVik.Activities
     ''' Gets value from variable, lets user update it and sets back to variable.
     ''' </summary>
     <ActivityGroup("Variables")>
-    <Designer(GetType(UsingVariableDesigner))>
+    <Designer("SolbeLia.ObveVik.Activities.UsingVariableDesigner, SolbeLia.ObveVik.Activities")>
     Public Class UpdateVariableValue(Of T As Structure)
         Inherits ObveVikActivityBase
 
