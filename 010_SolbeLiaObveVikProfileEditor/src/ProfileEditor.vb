@@ -67,7 +67,7 @@ Public Class ProfileEditor
         Me.SetValue(ScriptCompilerProperty, compiler)
 
         'Instantiate Number Editor Controller
-        Me.SetValue(ProfileEditor.NumberSeriesEditorProperty, New Controllers.NumberGeneratorController)
+        Me.SetValue(ProfileEditor.NumberSeriesEditorProperty, New NumberGeneratorController)
 
         RegisterCommand(EditorCommands.CreateNewProfile, AddressOf CreateNewProfile, AddressOf CanCreateNewProfile)
 
@@ -407,7 +407,7 @@ Public Class ProfileEditor
             dataSetElement.Add(xml.Elements.ToArray)
 
             ' Only the first data source bound to this data set is written back.
-            Dim dataSources2 As IEnumerable(Of DataSource.DataSource)
+            Dim dataSources2 As IEnumerable(Of Data.DataSource.DataSource)
             dataSources2 = From ds In dataSources.Values
                            Where ds.DataSet Is selectedDataSet
                            Select ds
@@ -477,7 +477,7 @@ Public Class ProfileEditor
         Dim resourceInstallPath = String.Format("{0}\{1}", installDir, resourcePath)
 
         If Not File.Exists(resourceFullPath) Then
-            Dim di = New DirectoryInfo(Path.GetDirectoryName(resourceFullPath))
+            Dim di = New DirectoryInfo(IO.Path.GetDirectoryName(resourceFullPath))
             If Not di.Exists Then di.Create()
             Dim fi = New FileInfo(resourceInstallPath)
             fi.CopyTo(resourceFullPath)
@@ -495,7 +495,9 @@ Public Class ProfileEditor
         Dim language As String
         language = Me.RegistrySettings.Sections("General").Settings("Language").Value
         If String.IsNullOrEmpty(language) Then language = "English"
-        strings.Language = language
+        ' The setting may name the language ("English") or its culture ("en-US").
+        Dim culture = Globalization.CultureInfo.GetCultures(Globalization.CultureTypes.AllCultures).FirstOrDefault(Function(c) c.Name = language OrElse c.EnglishName = language)
+        strings.CurrentLanguage = strings.Languages(If(culture Is Nothing, "en-US", culture.Name))
         Me.SetValue(StringsProperty, strings)
     End Sub
 
@@ -544,10 +546,10 @@ Public Class ProfileEditor
             ' "Parts.v.cwpx".
             Dim conversionResult = newProfile.Load(fileName)
             If conversionResult.ConversionLevel > ConversionLevel.None Then
-                Dim fileNameOnly = Path.GetFileName(fileName)
+                Dim fileNameOnly = IO.Path.GetFileName(fileName)
                 Dim newFileName = String.Format(Globalization.CultureInfo.CurrentCulture, _
-                                                                "{0}.{1}{2}", Path.GetFileNameWithoutExtension(fileNameOnly), _
-                                                                conversionResult.CurrentVersion, Path.GetExtension(fileNameOnly))
+                                                                "{0}.{1}{2}", IO.Path.GetFileNameWithoutExtension(fileNameOnly), _
+                                                                conversionResult.CurrentVersion, IO.Path.GetExtension(fileNameOnly))
                 Dim profileConversionText = String.Format("The profile {0} was converted to the latest profile version during loading. The profile will be saved to a new filename {1} when the profile is saved.", fileNameOnly, newFileName)
                 newProfile.FileName = newFileName
                 MsgBox(profileConversionText)
@@ -1014,7 +1016,7 @@ Public Class ProfileEditor
             ' means the target namespace is taken from the schema file itself.
             If _schemas Is Nothing Then
                 _schemas = New XmlSchemaSet
-                _schemas.Add(Nothing, Path.GetDirectoryName(Assembly.GetExecutingAssembly.Location) & "\Schemas\Profile.5.10.0.xsd")
+                _schemas.Add(Nothing, IO.Path.GetDirectoryName(Assembly.GetExecutingAssembly.Location) & "\Schemas\Profile.5.10.0.xsd")
                 _schemas.Compile()
             End If
             Return _schemas

@@ -38,12 +38,12 @@ Public Class Configuration
 			Dim showChildComponents = CType(CType(CType(Me.Document, Document).NativeDocument.ConfigurationManager.GetConfigurationByName(Name), SwDMConfiguration14).ShowChildComponentsInBOM, swDmShowChildComponentsInBOMResult)
 			Select Case showChildComponents
 				Case 0
-					displayState = Interfaces.Cad.ComponentDisplayState.HideChildsInBom
+					displayState = Interfaces.Cad.ComponentDisplayState.Hide
 				Case swDmShowChildComponentsInBOMResult.swDmShowChildComponentsInBOM_TRUE
-					displayState = Interfaces.Cad.ComponentDisplayState.ShowChildsInBom
+					displayState = Interfaces.Cad.ComponentDisplayState.Show
 				' Every result other than 0 and TRUE promotes children.
 				Case Else
-					displayState = Interfaces.Cad.ComponentDisplayState.PromoteChildsInBom
+					displayState = Interfaces.Cad.ComponentDisplayState.Promote
 			End Select
 			Return displayState
 		End Get

@@ -7,7 +7,7 @@ Imports SolbeLia.Library
 ''' creates is a custom property.
 ''' </summary>
 Public Class CustomProperties
-    Inherits Cad.Feature
+    Inherits Feature
 
 #Region " Construction "
 

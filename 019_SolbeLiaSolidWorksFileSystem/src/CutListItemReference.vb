@@ -173,7 +173,7 @@ Public Class CutListItemReference
 
 	Public Overrides ReadOnly Property ComponentDisplayState As ComponentDisplayState?
 		Get
-			Return Interfaces.Cad.ComponentDisplayState.ShowChildsInBom
+			Return Interfaces.Cad.ComponentDisplayState.Show
 		End Get
 	End Property
 
@@ -185,37 +185,37 @@ Public Class CutListItemReference
 	End Property
 #End Region
 
-	Private Shared Function GetCutListItemType(cutListItem As ISwDMCutListItem4) As CutListItemType
+	Private Shared Function GetCutListItemType(cutListItem As ISwDMCutListItem4) As swDMCutListType_e?
 		Select Case cutListItem.CutlistType
 			Case swDMCutListType_e.swDMCutListType_Sheetmetal
-				Return CutListItemType.SheetMetal
+				Return swDMCutListType_e.swDMCutListType_Sheetmetal
 			Case swDMCutListType_e.swDMCutListType_SolidBody
-				Return CutListItemType.BodyCutList
+				Return swDMCutListType_e.swDMCutListType_SolidBody
 			Case swDMCutListType_e.swDMCutListType_Weldment
-				Return CutListItemType.WeldmentCutList
+				Return swDMCutListType_e.swDMCutListType_Weldment
 			Case Else
-				' Unrecognised cut-list types map to Undefined.
-				Return CutListItemType.Undefined
+				' Unrecognised cut-list types give Nothing.
+				Return Nothing
 		End Select
 	End Function
 
 	''' <summary>
-	''' Starts from the zero enum value. Every item gets Component. The three known types add
-	''' Component_CutListItem plus one type-specific flag. Undefined gets Component only.
+	''' Starts from the zero enum value. Every item gets Item. The three known types add
+	''' CutListItem plus one type-specific flag. Any other type gets Item only.
 	''' </summary>
 	Private Shared Function GetClassificationBitmask(cutListItem As ISwDMCutListItem4) As ClassificationBitmask
 		Dim classification As ClassificationBitmask = Nothing
-		classification = classification Or Interfaces.Cad.ClassificationBitmask.Component
+		classification = classification Or Interfaces.Cad.ClassificationBitmask.Item
 		Select Case GetCutListItemType(cutListItem)
-			Case CutListItemType.SheetMetal
-				classification = classification Or Interfaces.Cad.ClassificationBitmask.Component_CutListItem
-				classification = classification Or Interfaces.Cad.ClassificationBitmask.Component_SheetMetal_CutListItem
-			Case CutListItemType.BodyCutList
-				classification = classification Or Interfaces.Cad.ClassificationBitmask.Component_CutListItem
-				classification = classification Or Interfaces.Cad.ClassificationBitmask.Component_Item_MultiBodyItem
-			Case CutListItemType.WeldmentCutList
-				classification = classification Or Interfaces.Cad.ClassificationBitmask.Component_CutListItem
-				classification = classification Or Interfaces.Cad.ClassificationBitmask.Component_WeldmentCutListItem
+			Case swDMCutListType_e.swDMCutListType_Sheetmetal
+				classification = classification Or Interfaces.Cad.ClassificationBitmask.CutListItem
+				classification = classification Or Interfaces.Cad.ClassificationBitmask.SheetMetalCutListItem
+			Case swDMCutListType_e.swDMCutListType_SolidBody
+				classification = classification Or Interfaces.Cad.ClassificationBitmask.CutListItem
+				classification = classification Or Interfaces.Cad.ClassificationBitmask.BodyCutListItem
+			Case swDMCutListType_e.swDMCutListType_Weldment
+				classification = classification Or Interfaces.Cad.ClassificationBitmask.CutListItem
+				classification = classification Or Interfaces.Cad.ClassificationBitmask.WeldmentCutListItem
 		End Select
 
 		Return classification

@@ -75,28 +75,28 @@ Public Class Document
 
     ''' <summary>
     ''' Returns the type of the first weldment or sheet-metal item; other item types are
-    ''' skipped. An array with neither gives Empty. An item that throws on cast or read makes
+    ''' skipped. An array with neither gives Nothing. An item that throws on cast or read makes
     ''' the whole result Weldment.
     ''' </summary>
-    Private Function GetCutListType(cutlistarr As Array) As CutListItemType
+    Private Function GetCutListType(cutlistarr As Array) As Global.SolidWorks.Interop.swdocumentmgr.swDMCutListType_e?
         For Each o As Object In cutlistarr
             Try
                 Select Case (CType(o, Global.SolidWorks.Interop.swdocumentmgr.ISwDMCutListItem4).CutlistType)
                     Case Global.SolidWorks.Interop.swdocumentmgr.swDMCutListType_e.swDMCutListType_Weldment
-                        Return CutListItemType.Weldment
+                        Return Global.SolidWorks.Interop.swdocumentmgr.swDMCutListType_e.swDMCutListType_Weldment
                     Case Global.SolidWorks.Interop.swdocumentmgr.swDMCutListType_e.swDMCutListType_Sheetmetal
-                        Return CutListItemType.SheetMetal
+                        Return Global.SolidWorks.Interop.swdocumentmgr.swDMCutListType_e.swDMCutListType_Sheetmetal
                     Case Else
 
                 End Select
 
             Catch ex As Exception
                 Trace.WriteLine(ex)
-                Return CutListItemType.Weldment
+                Return Global.SolidWorks.Interop.swdocumentmgr.swDMCutListType_e.swDMCutListType_Weldment
             End Try
 
         Next
-        Return CutListItemType.Empty
+        Return Nothing
     End Function
 
 
@@ -113,11 +113,11 @@ Public Class Document
         Dim features As New List(Of IFeature)
         Dim f As IFeature
 
-        f = CreateFeature(Nothing, FeatureType.CustomProps, Nothing)
+        f = CreateFeature(Nothing, FeatureType.CustomProperties, Nothing)
         If featureCallback IsNot Nothing AndAlso featureCallback(f) Then Return
         f = CreateFeature(f, FeatureType.SummaryInfo, Nothing)
         If featureCallback IsNot Nothing AndAlso featureCallback(f) Then Return
-        f = CreateFeature(f, FeatureType.DocumentSettings, Nothing)
+        f = CreateFeature(f, FeatureType.Settings, Nothing)
         If featureCallback IsNot Nothing AndAlso featureCallback(f) Then Return
 
         If Type = DocumentType.Drawing Then
@@ -137,8 +137,8 @@ Public Class Document
         ElseIf Type = DocumentType.Part Then
             ' The callback is not consulted for the CutLists feature itself, only after
             ' MaterialData.
-            f = CreateFeature(f, FeatureType.CutLists, Nothing)
-            f = CreateFeature(f, FeatureType.MaterialData, Nothing)
+            f = CreateFeature(f, FeatureType.CutListItems, Nothing)
+            f = CreateFeature(f, FeatureType.MassProperties, Nothing)
             If (featureCallback IsNot Nothing AndAlso featureCallback(f)) Then Return
 
             Dim featureCutListItems As IFeature = f
@@ -146,10 +146,10 @@ Public Class Document
             If cutlistArr IsNot Nothing AndAlso cutlistArr.Length > 0 Then
                 ' Only the True side is set here. The other flag stays Nothing, so its getter
                 ' later runs UpdatePartType, which recomputes both.
-                Dim cutlistType As CutListItemType = GetCutListType(cutlistArr)
-                If cutlistType = CutListItemType.Weldment Then
+                Dim cutlistType As Global.SolidWorks.Interop.swdocumentmgr.swDMCutListType_e? = GetCutListType(cutlistArr)
+                If cutlistType = Global.SolidWorks.Interop.swdocumentmgr.swDMCutListType_e.swDMCutListType_Weldment Then
                     _isWeldment = True
-                ElseIf cutlistType = CutListItemType.SheetMetal Then
+                ElseIf cutlistType = Global.SolidWorks.Interop.swdocumentmgr.swDMCutListType_e.swDMCutListType_Sheetmetal Then
                     _isSheetMetal = True
                 End If
                 ' First pass. Each item becomes a child of featureCutListItems, which at this
@@ -167,13 +167,13 @@ Public Class Document
                     f = CreateFeature(Nothing, FeatureType.CutListItem, cutListItem)
                     If featureCallback IsNot Nothing AndAlso featureCallback(f) Then Return
                     featureCutListItems = f
-                    f = CreateChildFeature(f, FeatureType.CustomProps, CType(featureCutListItems, Feature), cutListItem)
+                    f = CreateChildFeature(f, FeatureType.CustomProperties, CType(featureCutListItems, Feature), cutListItem)
                     If featureCallback IsNot Nothing AndAlso featureCallback(f) Then Return
                 Next
             End If
         ElseIf Type = DocumentType.Assembly Then
             ' Assemblies only get MaterialData, and the callback is not called for it.
-            f = CreateFeature(f, FeatureType.MaterialData, Nothing)
+            f = CreateFeature(f, FeatureType.MassProperties, Nothing)
         End If
 
 
@@ -181,29 +181,26 @@ Public Class Document
 
 
     ''' <summary>
-    ''' previousFeature is not read. Kinds without a constructing case, such as BodyItems,
-    ''' Bodies or Body, return Nothing and register nothing.
+    ''' previousFeature is not read. Kinds without a constructing case, such as View,
+    ''' return Nothing and register nothing.
     ''' </summary>
     Private Function CreateFeature(ByVal previousFeature As IFeature, ByVal featureKind As FeatureType, ByVal feature As Object) As IFeature
         Dim f As IFeature = Nothing
         Select Case featureKind
-            Case FeatureType.CustomProps
+            Case FeatureType.CustomProperties
                 f = New CustomProperties(Me)
             Case FeatureType.SummaryInfo
                 f = New SummaryInfo(Me)
-            Case FeatureType.MaterialData
+            Case FeatureType.MassProperties
                 f = New MaterialData(Me)
-            Case FeatureType.DocumentSettings
+            Case FeatureType.Settings
                 f = New DocumentSettings(Me)
             Case FeatureType.Sheet
                 f = New Sheet(Me, CType(feature, Global.SolidWorks.Interop.swdocumentmgr.ISwDMSheet3))
-            Case FeatureType.CutLists
+            Case FeatureType.CutListItems
                 f = New CutListItems(Me)
             Case FeatureType.CutListItem
                 f = New CutListItem(Me, CType(feature, Global.SolidWorks.Interop.swdocumentmgr.ISwDMCutListItem4))
-            Case FeatureType.BodyItems
-            Case FeatureType.Bodies
-            Case FeatureType.Body
         End Select
         If f IsNot Nothing Then MyBase.AddFeature(CType(f, Feature))
         Return f
@@ -217,11 +214,11 @@ Public Class Document
     Private Function CreateChildFeature(ByVal previousFeature As IFeature, ByVal featureKind As FeatureType, ByVal parentFeature As Feature, ByVal feature As Object) As IFeature
         Dim f As Feature = Nothing
         Select Case featureKind
-            Case FeatureType.CustomProps
+            Case FeatureType.CustomProperties
                 f = New CustomProperties(parentFeature)
             Case FeatureType.View
                 f = New View(parentFeature, CType(feature, Global.SolidWorks.Interop.swdocumentmgr.ISwDMView))
-            Case FeatureType.CutLists
+            Case FeatureType.CutListItems
                 f = New CutListItems(parentFeature)
             Case FeatureType.CutListItem
                 f = New CutListItem(parentFeature, CType(feature, Global.SolidWorks.Interop.swdocumentmgr.ISwDMCutListItem4))
@@ -229,8 +226,8 @@ Public Class Document
         If f IsNot Nothing Then
             MyBase.AddFeature(parentFeature, f)
             If featureKind = FeatureType.CutListItem Then
-                Dim customProps As IFeature = CreateChildFeature(Nothing, FeatureType.CustomProps, f, feature)
-                CreateChildFeature(customProps, FeatureType.MaterialData, f, feature)
+                Dim customProps As IFeature = CreateChildFeature(Nothing, FeatureType.CustomProperties, f, feature)
+                CreateChildFeature(customProps, FeatureType.MassProperties, f, feature)
             End If
         End If
         Return f
@@ -865,18 +862,18 @@ Public Class Document
     ''' UseSolidWorksDefault.
     ''' </summary>
     Public Function GetComponentDisplayState(ByVal configurationName As String) As ComponentDisplayState
-        If _document Is Nothing Then Return ComponentDisplayState.UseSolidWorksDefault
+        If _document Is Nothing Then Return ComponentDisplayState.Show
         Dim config As Global.SolidWorks.Interop.swdocumentmgr.ISwDMConfiguration17 = CType(_document.ConfigurationManager.GetConfigurationByName(configurationName), Global.SolidWorks.Interop.swdocumentmgr.ISwDMConfiguration17)
-        If config Is Nothing Then Return ComponentDisplayState.UseSolidWorksDefault
+        If config Is Nothing Then Return ComponentDisplayState.Show
         Select Case CType(config.ShowChildComponentsInBOM2, Global.SolidWorks.Interop.swdocumentmgr.swDmShowChildComponentsInBOMResult)
             Case Global.SolidWorks.Interop.swdocumentmgr.swDmShowChildComponentsInBOMResult.swDmShowChildComponentsInBOM_TRUE
-                Return ComponentDisplayState.UseSolidWorksDefault
+                Return ComponentDisplayState.Show
             Case Global.SolidWorks.Interop.swdocumentmgr.swDmShowChildComponentsInBOMResult.swDmShowChildComponentsInBOM_FALSE
-                Return ComponentDisplayState.DoNotDisplayChildren
+                Return ComponentDisplayState.Hide
             Case Global.SolidWorks.Interop.swdocumentmgr.swDmShowChildComponentsInBOMResult.swDmShowChildComponentsInBOM_Promote
-                Return ComponentDisplayState.ShowChildren
+                Return ComponentDisplayState.Promote
         End Select
-        Return ComponentDisplayState.UseSolidWorksDefault
+        Return ComponentDisplayState.Show
     End Function
 
     Public ReadOnly Property Title() As String

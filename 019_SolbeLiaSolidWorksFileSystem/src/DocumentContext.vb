@@ -42,7 +42,7 @@ Public Class DocumentContext
 
     Public Overrides ReadOnly Property ContextType As DocumentContextType
         Get
-            Return DocumentContextType.FileSystemModel
+            Return DocumentContextType.FileSystem
         End Get
     End Property
 

@@ -85,7 +85,13 @@ Public Class DocumentReference
 	Public Overrides ReadOnly Property ComponentDisplayState As Interfaces.Cad.ComponentDisplayState?
 		Get
 			' Always ShowChildsInBom, whatever the referenced configuration specifies.
-			Return Interfaces.Cad.ComponentDisplayState.ShowChildsInBom
+			Return Interfaces.Cad.ComponentDisplayState.Show
+		End Get
+	End Property
+	Public Overrides ReadOnly Property MassProperties As Interfaces.Cad.IMassProperties
+		Get
+			' As for a SolidWorksDocumentReference read from a component: no mass of its own.
+			Return Nothing
 		End Get
 	End Property
 

@@ -5,7 +5,7 @@ Imports SolidWorks.Interop.swdocumentmgr
 ''' Feature exposing mass properties read from a configuration of a file-system document.
 ''' </summary>
 Public Class MaterialData
-    Inherits SolbeLia.Cad.Feature
+    Inherits Feature
 
     Friend Sub New(parent As Document)
         MyBase.New(parent)
@@ -20,16 +20,16 @@ Public Class MaterialData
         ' Density is listed only for parts; the other entries are listed for every document
         ' type.
         If Document.Type = DocumentType.Part Then
-            parameterInfoDictionary.Add(New SolbeLia.Cad.ParameterInfo(Me, ParameterType.Numerical, "Density"))
+            parameterInfoDictionary.Add(New SolbeLia.Cad.ParameterInfo(Me, ParameterType.MassProperty, "Density"))
         End If
-        parameterInfoDictionary.Add(New SolbeLia.Cad.ParameterInfo(Me, ParameterType.Numerical, "Mass"))
-        parameterInfoDictionary.Add(New SolbeLia.Cad.ParameterInfo(Me, ParameterType.Numerical, "FixedMass"))
-        parameterInfoDictionary.Add(New SolbeLia.Cad.ParameterInfo(Me, ParameterType.Numerical, "MassInDocumentUnit"))
-        parameterInfoDictionary.Add(New SolbeLia.Cad.ParameterInfo(Me, ParameterType.Numerical, "FixedMassInDocumentUnit"))
-        parameterInfoDictionary.Add(New SolbeLia.Cad.ParameterInfo(Me, ParameterType.Numerical, "SurfaceArea"))
-        parameterInfoDictionary.Add(New SolbeLia.Cad.ParameterInfo(Me, ParameterType.Numerical, "SurfaceAreaInDocumentUnit"))
-        parameterInfoDictionary.Add(New SolbeLia.Cad.ParameterInfo(Me, ParameterType.Numerical, "Volume"))
-        parameterInfoDictionary.Add(New SolbeLia.Cad.ParameterInfo(Me, ParameterType.Numerical, "VolumeInDocumentUnit"))
+        parameterInfoDictionary.Add(New SolbeLia.Cad.ParameterInfo(Me, ParameterType.MassProperty, "Mass"))
+        parameterInfoDictionary.Add(New SolbeLia.Cad.ParameterInfo(Me, ParameterType.MassProperty, "FixedMass"))
+        parameterInfoDictionary.Add(New SolbeLia.Cad.ParameterInfo(Me, ParameterType.MassProperty, "MassInDocumentUnit"))
+        parameterInfoDictionary.Add(New SolbeLia.Cad.ParameterInfo(Me, ParameterType.MassProperty, "FixedMassInDocumentUnit"))
+        parameterInfoDictionary.Add(New SolbeLia.Cad.ParameterInfo(Me, ParameterType.MassProperty, "SurfaceArea"))
+        parameterInfoDictionary.Add(New SolbeLia.Cad.ParameterInfo(Me, ParameterType.MassProperty, "SurfaceAreaInDocumentUnit"))
+        parameterInfoDictionary.Add(New SolbeLia.Cad.ParameterInfo(Me, ParameterType.MassProperty, "Volume"))
+        parameterInfoDictionary.Add(New SolbeLia.Cad.ParameterInfo(Me, ParameterType.MassProperty, "VolumeInDocumentUnit"))
         Return New SolbeLia.Library.ReadOnlyDictionary(Of String, IParameterInfo)(parameterInfoDictionary)
     End Function
 
@@ -37,7 +37,7 @@ Public Class MaterialData
         ' Name matching is case-insensitive; any name without a case below, and any
         ' non-numerical parameter, yields Nothing.
         Select Case parameterInfo.ParameterType
-            Case ParameterType.Numerical
+            Case ParameterType.MassProperty
                 Dim parameterName As String = parameterInfo.Name.ToLower()
                 Select Case parameterName
                     Case "mass"
@@ -62,7 +62,7 @@ Public Class MaterialData
 
     Public Overrides ReadOnly Property Type() As FeatureType
         Get
-            Return FeatureType.MaterialData
+            Return FeatureType.MassProperties
         End Get
     End Property
 
@@ -133,7 +133,7 @@ Public Class Volume
                                                                  surfaceAreaValue,
                                                                  MassUnit.Kilogram,
                                                                  LengthUnit.Meter,
-                                                                 VolumeUnit.CubicMeter)
+                                                                 VolumeUnit.Meters3)
         End If
 
         ' Formatted with the current culture, so the decimal separator depends on the
@@ -210,7 +210,7 @@ Public Class SurfaceArea
                                                                  surfaceAreaValue,
                                                                  MassUnit.Kilogram,
                                                                  LengthUnit.Meter,
-                                                                 VolumeUnit.CubicMeter)
+                                                                 VolumeUnit.Meters3)
         End If
         ' Formatted with the current culture, as in Volume.
         result.Expression = properties.SurfaceAreaInDocumentUnit.ToString(Globalization.CultureInfo.CurrentCulture)
@@ -298,7 +298,7 @@ Public Class Mass
                                                                  surfaceAreaValue,
                                                                  MassUnit.Kilogram,
                                                                  LengthUnit.Meter,
-                                                                 VolumeUnit.CubicMeter)
+                                                                 VolumeUnit.Meters3)
         End If
 
         ' Formatted with the current culture, as in Volume.
@@ -318,7 +318,7 @@ End Class
 ''' instances.
 ''' </summary>
 Public Class DocumentSettings
-    Inherits SolbeLia.Cad.Feature
+    Inherits Feature
 
     Private Shared _settingFactory As SolbeLia.SolidWorks.Common.SettingFactory
 
@@ -362,7 +362,7 @@ Public Class DocumentSettings
 
     Public Overrides ReadOnly Property Type() As FeatureType
         Get
-            Return FeatureType.DocumentSettings
+            Return FeatureType.Settings
         End Get
     End Property
 

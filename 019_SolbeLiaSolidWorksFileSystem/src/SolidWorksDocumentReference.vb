@@ -206,7 +206,7 @@ Public Class SolidWorksDocumentReference
     End Sub
 
     ''' <summary>
-    ''' Weldment wins over sheet metal. Xor toggles StandardPart rather than clearing it. A part
+    ''' Weldment wins over sheet metal. Xor toggles RegularPart rather than clearing it. A part
     ''' bitmask loses it, but one without it, such as an assembly, gains it, and a second call
     ''' restores it. Call this once per reference.
     ''' </summary>
@@ -214,31 +214,31 @@ Public Class SolidWorksDocumentReference
         Dim value As ClassificationBitmask = Me._classificationBitmask
 
         If isWeldment Then
-            value = value Or ClassificationBitmask.Weldment
-            value = value Xor ClassificationBitmask.StandardPart
+            value = value Or ClassificationBitmask.WeldmentPart
+            value = value Xor ClassificationBitmask.RegularPart
         ElseIf isSheetMetal Then
-            value = value Or ClassificationBitmask.SheetMetal
-            value = value Xor ClassificationBitmask.StandardPart
+            value = value Or ClassificationBitmask.SheetMetalPart
+            value = value Xor ClassificationBitmask.RegularPart
         End If
 
         Me._classificationBitmask = value
     End Sub
 
     ''' <summary>
-    ''' Component is always set. Part adds Part, Body and StandardPart; Assembly adds Assembly
-    ''' and Body; DrawingPart adds Drawing. Any other type stays Component only.
+    ''' Item is always set. Part adds Part, Model and RegularPart; Assembly adds Assembly
+    ''' and Model; Drawing adds Drawing. Any other type stays Item only.
     ''' </summary>
     Private Shared Function GetClassificationBitmask(fileName As String) As ClassificationBitmask
         Dim returnValue As ClassificationBitmask
 
-        returnValue = returnValue Or ClassificationBitmask.Component
+        returnValue = returnValue Or ClassificationBitmask.Item
 
         Select Case Common.DocumentContext.GetDocumentTypeFromFileName(fileName)
             Case DocumentType.Part
-                returnValue = returnValue Or ClassificationBitmask.Part Or ClassificationBitmask.Body Or ClassificationBitmask.StandardPart
+                returnValue = returnValue Or ClassificationBitmask.Part Or ClassificationBitmask.Model Or ClassificationBitmask.RegularPart
             Case DocumentType.Assembly
-                returnValue = returnValue Or ClassificationBitmask.Assembly Or ClassificationBitmask.Body
-            Case DocumentType.DrawingPart
+                returnValue = returnValue Or ClassificationBitmask.Assembly Or ClassificationBitmask.Model
+            Case DocumentType.Drawing
                 returnValue = returnValue Or ClassificationBitmask.Drawing
         End Select
 

@@ -20,7 +20,7 @@ Public Class SummaryInfo
     ''' </summary>
     Public Overrides Property ConfigurationSpecificity As ConfigurationSpecificity
         Get
-            Return ConfigurationSpecificity.Document
+            Return ConfigurationSpecificity.Generic
         End Get
         Set(value As ConfigurationSpecificity)
         End Set
@@ -34,7 +34,7 @@ Public Class SummaryInfo
 
     Public Overrides Function CreateParameterInfo(name As String) As IParameterInfo
 
-        Return New ParameterInfo(Me, ParameterType.String, name)
+        Return New ParameterInfo(Me, ParameterType.SummaryInfo, name)
 
     End Function
 

@@ -24,7 +24,7 @@ Public Class View
 
     Public Overrides ReadOnly Property Type As FeatureType
         Get
-            Return FeatureType.ViewData
+            Return FeatureType.View
         End Get
     End Property
 
@@ -33,8 +33,8 @@ Public Class View
         ' Only the referenced configuration name and referenced document name are exposed.
         ' These are the two types CreateParameter can build.
         Dim dict = New ParameterInfoDictionary(Me) From {
-            New ParameterInfo(Me, ParameterType.ReferenceConfigurationName),
-            New ParameterInfo(Me, ParameterType.ReferenceDocumentName)
+            New ParameterInfo(Me, ParameterType.ReferencedConfigurationName),
+            New ParameterInfo(Me, ParameterType.ReferencedDocumentName)
         }
         Return New ReadOnlyDictionary(Of String, IParameterInfo)(dict)
     End Function
@@ -46,9 +46,9 @@ Public Class View
         Dim param As IParameter
 
         Select Case parameterInfo.ParameterType
-            Case ParameterType.ReferenceConfigurationName
+            Case ParameterType.ReferencedConfigurationName
                 param = New ReferencedConfigurationName(parameterInfo, configuration)
-            Case ParameterType.ReferenceDocumentName
+            Case ParameterType.ReferencedDocumentName
                 param = New ReferencedDocumentName(parameterInfo, configuration)
             Case Else
                 param = Nothing

@@ -10,7 +10,7 @@ Public Class DocumentContext
     Public Overrides ReadOnly Property ContextType() As SolbeLia.Interfaces.Cad.DocumentContextType
         Get
             ' This always reports PdmEnterprise, whatever the base class reports.
-            Return DocumentContextType.PdmEnterprise
+            Return DocumentContextType.Pdm
         End Get
     End Property
     Public Sub New(ByVal contextService As SolbeLia.Interfaces.Cad.IDocumentContextService)

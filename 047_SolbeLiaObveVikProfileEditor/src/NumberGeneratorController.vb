@@ -181,14 +181,14 @@ Public Class NumberGeneratorController
                 'submit the changes
                 .DataContext.SubmitChanges()
 
-                'make sure that current counter name is the one we just added
-                .CounterName = counter.Name
-
                 ' The generator's CounterName is set first because the Counters change copies
                 ' it back into CounterName.
                 SetValue(CountersProperty, .DataContext.Counters)
                 SetValue(DatabaseExistsProperty, True)
                 SetValue(GeneratorOutputProperty, String.Empty)
+
+                'make sure that current counter name is the one we just added
+                CounterName = counter.Name
 
             Catch ex As Exception
                 ' Steps already done stay done, e.g. the database can exist while these
@@ -354,7 +354,13 @@ Public Class NumberGeneratorController
 
             ' A name chosen while no counters are loaded is not passed to the generator.
             If Not (NumberGenerator Is Nothing) And Not (Counters Is Nothing) Then
-                NumberGenerator.CounterName = CType(e.NewValue, String)
+                If NumberGenerator.CounterName <> CType(e.NewValue, String) Then
+                    ' The generator takes its counter name when it is made, so another name
+                    ' means another generator on the same database, connected afresh.
+                    NumberGenerator.CloseConnection()
+                    SetValue(NumberGeneratorProperty, New SqlNumberGenerator(NumberGenerator.ConnectionString, CType(e.NewValue, String)))
+                    OpenConnection(Nothing)
+                End If
             End If
 
         End If

@@ -328,8 +328,8 @@ Public Class XmlNumberGeneratorController
         Dim dialog As New Form.SaveFileDialog
         ' Starts in the current file's folder when it still exists, otherwise in
         ' DefaultDirectoryName.
-        If Me.NumberGenerator IsNot Nothing AndAlso Directory.Exists(Path.GetDirectoryName(Me.NumberGenerator.ActualFileName)) Then
-            dialog.InitialDirectory = Path.GetDirectoryName(Me.NumberGenerator.ActualFileName)
+        If Me.NumberGenerator IsNot Nothing AndAlso Directory.Exists(IO.Path.GetDirectoryName(Me.NumberGenerator.ActualFileName)) Then
+            dialog.InitialDirectory = IO.Path.GetDirectoryName(Me.NumberGenerator.ActualFileName)
         Else
             dialog.InitialDirectory = DefaultDirectoryName
         End If
@@ -366,8 +366,8 @@ Public Class XmlNumberGeneratorController
     Private Sub BrowseGeneratorFile(ByVal parameter As Object)
 
         Dim dialog As New Form.OpenFileDialog
-        If Me.NumberGenerator IsNot Nothing AndAlso Directory.Exists(Path.GetDirectoryName(Me.NumberGenerator.ActualFileName)) Then
-            dialog.InitialDirectory = Path.GetDirectoryName(Me.NumberGenerator.ActualFileName)
+        If Me.NumberGenerator IsNot Nothing AndAlso Directory.Exists(IO.Path.GetDirectoryName(Me.NumberGenerator.ActualFileName)) Then
+            dialog.InitialDirectory = IO.Path.GetDirectoryName(Me.NumberGenerator.ActualFileName)
         Else
             dialog.InitialDirectory = DefaultDirectoryName
         End If
@@ -489,7 +489,11 @@ Public Class XmlNumberGeneratorController
             If Me.NumberGenerator IsNot Nothing _
                 And Me.Counters IsNot Nothing Then
 
-                Me.NumberGenerator.CounterName = CStr(e.NewValue)
+                ' The generator takes its counter when it is made, so another name means
+                ' another generator on the same file.
+                If Me.NumberGenerator.CounterRef <> CStr(e.NewValue) Then
+                    Me.SetValue(NumberGeneratorProperty, New XmlNumberGenerator(Me.NumberGenerator.FileInfo, CStr(e.NewValue), Me.NumberGenerator.DefaultDirectory))
+                End If
             End If
         End If
 
@@ -500,7 +504,7 @@ Public Class XmlNumberGeneratorController
                     ' NumberGenerator is set before Counters in UpdateNumberGenerator, so it
                     ' is available here; the assignment also sends the same name back to the
                     ' generator through the CounterName branch.
-                    Me.CounterName = Me.NumberGenerator.CounterName
+                    Me.CounterName = Me.NumberGenerator.CounterRef
                 End If
             End If
         End If

@@ -25,6 +25,17 @@ Partial Public Class ParameterRuleDialog
         DialogResult = False
     End Sub
 
+    ''' <summary>
+    ''' Builds the rule from the chosen parameter, the value text and the case option.
+    ''' </summary>
+    Private Sub OkButton_Click(sender As Object, e As RoutedEventArgs) Handles OkButton.Click
+        _rule = New ParameterRuleInfo
+        _rule.ParameterPath = CStr(ControlDataTargetProperties1.ItemComboBox.SelectedValue)
+        _rule.ParameterValue = ParameterValueTextBox.Text
+        _rule.IsCaseInsentive = CaseInsensitiveCheckBox.IsChecked.GetValueOrDefault()
+        DialogResult = True
+    End Sub
+
     Private Sub ParameterRuleWindow_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
 
     End Sub
