@@ -313,7 +313,7 @@ End Function
   ''' picked up.
   ''' </summary>
   Protected Overridable Sub Initialize()
-    Diagnostics.Trace.WriteLine(String.Format("Initializing {0}", Me.GetType().Name))
+    System.Diagnostics.Trace.WriteLine(String.Format("Initializing {0}", Me.GetType().Name))
     InitializeCommands()
     ' host is used without a Nothing check, so the container must hold a ScriptHost under this
     ' key.
@@ -379,7 +379,7 @@ End Function
 #Region "Terminate Method"
 
   Public Overridable Sub Terminate()
-    Diagnostics.Trace.WriteLine(String.Format("Terminating {0}", Me.GetType().Name))
+    System.Diagnostics.Trace.WriteLine(String.Format("Terminating {0}", Me.GetType().Name))
     ' Cleanup failures are only traced, so the references below are always released. Number
     ' generators are rolled back before pending changes are reset.
     Try
@@ -388,8 +388,8 @@ End Function
       ClearSelectedItems()
       ClearDocuments()
     Catch e As Exception
-      Diagnostics.Trace.WriteLine(e.Message)
-      Diagnostics.Trace.WriteLine(e.StackTrace)
+      System.Diagnostics.Trace.WriteLine(e.Message)
+      System.Diagnostics.Trace.WriteLine(e.StackTrace)
     End Try
     ' Setting the WithEvents fields to Nothing detaches their Handles methods.
     _selections = Nothing
@@ -425,7 +425,7 @@ End Function
     If Not _isInitialized Then
       Initialize()
     End If
-    Diagnostics.Trace.WriteLine(String.Format("Activating {0}", Me.GetType().Name))
+    System.Diagnostics.Trace.WriteLine(String.Format("Activating {0}", Me.GetType().Name))
   End Sub
 
 #End Region
@@ -433,7 +433,7 @@ End Function
 #Region "Disactivate Method"
 
   Protected Overridable Sub Disactivate()
-    Diagnostics.Trace.WriteLine(String.Format("Disactivating {0}", Me.GetType().Name))
+    System.Diagnostics.Trace.WriteLine(String.Format("Disactivating {0}", Me.GetType().Name))
   End Sub
 
 #End Region
@@ -442,7 +442,7 @@ End Function
 
   Protected Overridable Sub InitializeCommands()
 
-    Diagnostics.Trace.WriteLine(String.Format("Initializing commands of {0}", Me.GetType().Name))
+    System.Diagnostics.Trace.WriteLine(String.Format("Initializing commands of {0}", Me.GetType().Name))
 
 #Region "Profile Commands"
 
@@ -648,7 +648,7 @@ End Function
     Dim scriptActionDefinitionsName As XName = scriptHostNamespace + "ScriptActionDefinitions"
     Dim scriptActionDefinitionName As XName = scriptHostNamespace + "ScriptActionDefinition"
     Dim parameterDefinitionElements As IEnumerable(Of XElement) = _
-      From parameterDefinitionElement In ResourceContainer.Profile.ParameterDefinitions.Descendants(parameterDefinitionName) _
+      From parameterDefinitionElement In CType(ResourceContainer.Profile.ParameterDefinitions, XElement).Descendants(parameterDefinitionName) _
       Where Not String.IsNullOrEmpty(parameterDefinitionElement.@ScriptActionRef) _
       Select parameterDefinitionElement
 
@@ -660,7 +660,7 @@ End Function
       ' to the parameter. The value of the parameter's ParameterPath attribute is stored in parameterPath.
       Dim scriptActionId As String = parameterDefinitionElement.@ScriptActionRef
       Dim referercedScriptActionDefinitionElements As IEnumerable(Of XElement) = _
-        From scriptActionDefinitionElement As XElement In ResourceContainer.Profile.Script.Elements(scriptActionDefinitionsName).Elements(scriptActionDefinitionName) _
+        From scriptActionDefinitionElement As XElement In CType(ResourceContainer.Profile.Script, XElement).Elements(scriptActionDefinitionsName).Elements(scriptActionDefinitionName) _
         Where scriptActionDefinitionElement.@Id = scriptActionId _
         Select scriptActionDefinitionElement
 
@@ -826,24 +826,24 @@ End Function
     End If
     Dim activeProfile As Profile = ResourceContainer.Profile
     Dim dataSourceDictionary As Data.DataSource.DataSourceDictionary = ResourceContainer.Resources("DataSources")
-    For Each fileName As String In From parameterDefinitionElement In activeProfile.ParameterDefinitions.Descendants("{http://www.solbelia.com/Schemas/Cad/ParameterDefinition.1.1.0.xsd}AutoFill")
+    For Each fileName As String In From parameterDefinitionElement In CType(activeProfile.ParameterDefinitions, XElement).Descendants("{http://www.solbelia.com/Schemas/Cad/ParameterDefinition.1.1.0.xsd}AutoFill")
                                    Let dataFileRefAttribute = parameterDefinitionElement.@DataFileRef
                                    Where Not String.IsNullOrEmpty(dataFileRefAttribute)
                                    Select dataFileRefAttribute
       Dim dataFileFileName As String = String.Empty
-      Dim dataFile = From dataFileElement In activeProfile.DataSources.Descendants("{http://www.solbelia.com/Schemas/Data.1.1.0.xsd}TextFile")
+      Dim dataFile = From dataFileElement In CType(activeProfile.DataSources, XElement).Descendants("{http://www.solbelia.com/Schemas/Data.1.1.0.xsd}TextFile")
                      Where dataFileElement.@Id = fileName
       If dataFile.Count > 0 Then
         dataFileFileName = dataFile(0).@FileName
       End If
       dataSourceDictionary.SetDataFileFileName(fileName, dataFileFileName)
     Next
-    For Each queryParameterName As String In From parameterDefinitionElement In activeProfile.ParameterDefinitions.Descendants("{http://www.solbelia.com/Schemas/Cad/ParameterDefinition.1.1.0.xsd}AutoFill")
+    For Each queryParameterName As String In From parameterDefinitionElement In CType(activeProfile.ParameterDefinitions, XElement).Descendants("{http://www.solbelia.com/Schemas/Cad/ParameterDefinition.1.1.0.xsd}AutoFill")
                                              Let queryParameterRefAttribute = parameterDefinitionElement.@QueryParameterRef
                                              Where Not String.IsNullOrEmpty(queryParameterRefAttribute)
                                              Select queryParameterRefAttribute
       Dim queryParameterValue As String = String.Empty
-      Dim queryParameter = From queryParameterElement In activeProfile.DataSources.Descendants("{http://www.solbelia.com/Schemas/Data.1.1.0.xsd}Parameter")
+      Dim queryParameter = From queryParameterElement In CType(activeProfile.DataSources, XElement).Descendants("{http://www.solbelia.com/Schemas/Data.1.1.0.xsd}Parameter")
                            Where queryParameterElement.@Id = queryParameterName
       If queryParameter.Count > 0 Then
         queryParameterValue = queryParameter(0).@Value
@@ -912,7 +912,7 @@ End Function
     End Get
   End Property
 
-  Private Sub InvokeParameterValueChangeScript(ByVal sender As Object, ByVal e As Interfaces.ParameterValueChangedEventArgs) Handles _documents.DocumentParameterValueChanged
+  Private Sub InvokeParameterValueChangeScript(ByVal sender As Object, ByVal e As Interfaces.Cad.ParameterValueChangedEventArgs) Handles _documents.DocumentParameterValueChanged
     Dim doc As Cad.Document = CType(e.Parameter.ParentFeature.ParentDocument, Cad.Document)
     Dim configuration As Cad.Configuration = CType(e.Configuration, Cad.Configuration)
     Dim parameter As Cad.Parameter = doc.ParameterValues(CType(e.Parameter, Cad.ParameterInfo), CType(e.Configuration, Cad.Configuration))
@@ -939,7 +939,7 @@ End Function
           api.Document.ActualDocument = doc
           api.Document.ReferencedConfiguration = configuration
           Dim invoker As ScriptInvoker = _parameterScriptActions(parameterPath)
-          Dim parameterValue As Interfaces.ParameterValue = invoker.InvokeScript()
+          Dim parameterValue As Interfaces.Cad.ParameterValue = invoker.InvokeScript()
           ' Without a target ParameterPath, the script's result is discarded.
           If Not String.IsNullOrEmpty(invoker.ParameterPath) Then
             doc.Parameter(invoker.ParameterPath, configuration).Value = parameterValue

@@ -380,11 +380,11 @@ Public Class ParameterWrapper
         End Get
     End Property
 
-    Friend Overridable Function GetValue(ByVal parameter As SelectedItemParameterWrapper) As Interfaces.ParameterValue
-        Return Interfaces.ParameterValue.Empty
+    Friend Overridable Function GetValue(ByVal parameter As SelectedItemParameterWrapper) As Interfaces.Cad.ParameterValue
+        Return Interfaces.Cad.ParameterValue.Empty
     End Function
 
-    Friend Overridable Sub SetValue(ByVal parameter As SelectedItemParameterWrapper, ByVal value As Interfaces.ParameterValue)
+    Friend Overridable Sub SetValue(ByVal parameter As SelectedItemParameterWrapper, ByVal value As Interfaces.Cad.ParameterValue)
 
     End Sub
 
@@ -423,8 +423,8 @@ Public Class DocumentWrapper
         End Set
     End Property
 
-    Friend Overrides Function GetValue(ByVal parameter As SelectedItemParameterWrapper) As SolbeLia.Interfaces.ParameterValue
-        Dim v As Interfaces.ParameterValue = Interfaces.ParameterValue.Empty
+    Friend Overrides Function GetValue(ByVal parameter As SelectedItemParameterWrapper) As SolbeLia.Interfaces.Cad.ParameterValue
+        Dim v As Interfaces.Cad.ParameterValue = Interfaces.Cad.ParameterValue.Empty
         If ActualDocument IsNot Nothing Then
             If ReferencedConfiguration Is Nothing Then
                 v = ActualDocument.Parameter(parameter.ParameterPath).Value
@@ -435,7 +435,7 @@ Public Class DocumentWrapper
         Return v
     End Function
 
-    Friend Overrides Sub SetValue(ByVal parameter As SelectedItemParameterWrapper, ByVal value As SolbeLia.Interfaces.ParameterValue)
+    Friend Overrides Sub SetValue(ByVal parameter As SelectedItemParameterWrapper, ByVal value As SolbeLia.Interfaces.Cad.ParameterValue)
         If ActualDocument IsNot Nothing Then
             If ReferencedConfiguration Is Nothing Then
                 ActualDocument.Parameter(parameter.ParameterPath).Value = value
@@ -467,8 +467,8 @@ Public Class SelectedItemWrapper
         End If
     End Function
 
-    Friend Overrides Function GetValue(ByVal parameter As SelectedItemParameterWrapper) As SolbeLia.Interfaces.ParameterValue
-        Dim v As Interfaces.ParameterValue = Interfaces.ParameterValue.Empty
+    Friend Overrides Function GetValue(ByVal parameter As SelectedItemParameterWrapper) As SolbeLia.Interfaces.Cad.ParameterValue
+        Dim v As Interfaces.Cad.ParameterValue = Interfaces.Cad.ParameterValue.Empty
         Dim p As ParameterProxy = GetParameter(parameter)
         If p IsNot Nothing Then
             v.EvaluatedValue = p.Value
@@ -477,7 +477,7 @@ Public Class SelectedItemWrapper
         Return v
     End Function
 
-    Friend Overrides Sub SetValue(ByVal parameter As SelectedItemParameterWrapper, ByVal value As SolbeLia.Interfaces.ParameterValue)
+    Friend Overrides Sub SetValue(ByVal parameter As SelectedItemParameterWrapper, ByVal value As SolbeLia.Interfaces.Cad.ParameterValue)
         Dim p As ParameterProxy = GetParameter(parameter)
         If p IsNot Nothing Then
             ' Both fields are written. A value built by the Expression setter therefore
@@ -569,7 +569,7 @@ Public Class SelectedItemParameterWrapper
 
     Public ReadOnly Property ParameterPath() As String
         Get
-            Dim el As IEnumerable(Of Xml.Linq.XElement) = From ele As Xml.Linq.XElement In _parent.Api.ResourceContainer.Profile.ParameterDefinitions.<pd:ParameterDefinition>
+            Dim el As IEnumerable(Of Xml.Linq.XElement) = From ele As Xml.Linq.XElement In CType(_parent.Api.ResourceContainer.Profile.ParameterDefinitions, Xml.Linq.XElement).<pd:ParameterDefinition>
                                                            Where ele.@Id.Equals(_parameterPath)
                                                            Select ele
 
@@ -591,7 +591,7 @@ Public Class SelectedItemParameterWrapper
         Set(ByVal value As Object)
             ' The object is stored as the evaluated value and its string form as the
             ' expression, so the two stay in step.
-            Dim v As Interfaces.ParameterValue = Interfaces.ParameterValue.Empty
+            Dim v As Interfaces.Cad.ParameterValue = Interfaces.Cad.ParameterValue.Empty
             v.EvaluatedValue = value
             v.Expression = CStr(value)
             _parent.SetValue(Me, v)
@@ -605,7 +605,7 @@ Public Class SelectedItemParameterWrapper
         Set(ByVal value As String)
             ' This starts from ParameterValue.Empty, so the evaluated value sent along with
             ' the expression is the empty one.
-            Dim v As SolbeLia.Interfaces.ParameterValue = SolbeLia.Interfaces.ParameterValue.Empty
+            Dim v As SolbeLia.Interfaces.Cad.ParameterValue = SolbeLia.Interfaces.Cad.ParameterValue.Empty
             v.Expression = value
             _parent.SetValue(Me, v)
         End Set

@@ -3,7 +3,7 @@
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Data
-Imports Microsoft.Windows.Controls
+' Imports Microsoft.Windows.Controls
 Imports SolbeLia.Cad
 
 #End Region

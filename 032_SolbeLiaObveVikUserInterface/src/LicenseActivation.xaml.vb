@@ -82,7 +82,7 @@ Partial Public Class LicenseActivation
         End If
 
         Dim ex As Exception = Nothing
-        Dim result As ValidationResult = Nothing
+        Dim result As SolbeLia.Security.ValidationResult = Nothing
 
         ' Saves pending settings before the provider below may be replaced.
         LicenseActivator.SaveRegistry() 'This ensures all changes are saved before user proceeds again.
@@ -206,7 +206,7 @@ Partial Public Class LicenseActivation
         System.Windows.MessageBox.Show(sb.ToString(), "License release", MessageBoxButton.OK, MessageBoxImage.Asterisk, MessageBoxResult.OK, MessageBoxOptions.None)
     End Sub
 
-    Private Sub ShowActivationResult(ByVal result As ValidationResult)
+    Private Sub ShowActivationResult(ByVal result As SolbeLia.Security.ValidationResult)
         Dim sb As New StringBuilder()
 
         If result.Valid Then

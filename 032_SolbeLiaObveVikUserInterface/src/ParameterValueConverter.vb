@@ -13,7 +13,7 @@ Public Class ParameterValueConverter
         If value Is Nothing Then
             Return Nothing
         End If
-        Dim parameterValue As ParameterValue = DirectCast(value, Interfaces.ParameterValue)
+        Dim parameterValue As ParameterValue = DirectCast(value, Interfaces.Cad.ParameterValue)
         Return parameterValue.EvaluatedValue
     End Function
 

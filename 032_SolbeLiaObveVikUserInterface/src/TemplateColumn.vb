@@ -3,7 +3,7 @@
 Imports System.Windows
 Imports System.Windows.Controls
 
-Imports Microsoft.Windows.Controls
+' Imports Microsoft.Windows.Controls
 
 Imports SolbeLia.Cad
 
@@ -18,7 +18,7 @@ Public Class TemplateColumn
 
 #Region " Methods "
     Protected Overrides Function GenerateElement( _
-            ByVal cell As Microsoft.Windows.Controls.DataGridCell, _
+            ByVal cell As System.Windows.Controls.DataGridCell, _
             ByVal dataItem As Object) _
             As System.Windows.FrameworkElement
 
@@ -49,7 +49,7 @@ Public Class TemplateColumn
     ''' Same lookup as GenerateElement, so display and edit mode show the same Parameter.
     ''' </summary>
     Protected Overrides Function GenerateEditingElement( _
-        ByVal cell As Microsoft.Windows.Controls.DataGridCell, _
+        ByVal cell As System.Windows.Controls.DataGridCell, _
         ByVal dataItem As Object) _
         As System.Windows.FrameworkElement
 
