@@ -128,7 +128,7 @@ Partial Public Class ScriptEditorControl
 
     Private Sub ListBox_SelectionChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs)
         ' when the user selects a compile error, select the corresponding line in the script editor
-        Dim selectedCompileError As SolbeLia.Scripting.CompileError = CType(CType(sender, ListBox).SelectedItem, SolbeLia.Scripting.CompileError)
+        Dim selectedCompileError As SolbeLia.Interfaces.Scripting.CompileError = CType(CType(sender, ListBox).SelectedItem, SolbeLia.Interfaces.Scripting.CompileError)
         If selectedCompileError IsNot Nothing Then
             ' make sure the line number is greater than 0, as the dialog adds extra lines to the start of the script code causing a negative line number
             If selectedCompileError.LineNumber > 0 Then
