@@ -10,16 +10,16 @@ Imports SolbeLia.Library.Resources
 Imports SolbeLia.Wpf.AutomateWorks.Api
 Imports SolbeLia.Interfaces.AutomateWorks
 
-Public Class AutomateWorksApplication
-  Inherits Library.Application.Application
+Partial Public Class AutomateWorksApplication
+  Inherits Application
 
 
   ''' <summary>
   ''' Product, registry, help, server and licensing values match WorkerApplication, so both variants
   ''' share one registry key, data folder and product key.
   ''' </summary>
-  Public Sub New()
-    MyBase.New()
+  Public Sub New(host As SolbeLia.Interfaces.Application.IApplicationHost)
+    MyBase.New(host)
     DataFolderName = "Traffic"
     RegistryProductString = Application_NoLocalize.AutomateWorks
     RegistrySubProductString = Application_NoLocalize.AutomateWorks_SubKey
@@ -44,7 +44,7 @@ Public Class AutomateWorksApplication
     SelectionSettingsManagerObject = New SelectionSettingsManager()
   End Sub
 
-  Protected Overrides Async Function SendUsageAsync() As Task
+  Protected Overrides Async Function SendUsageAsync() As System.Threading.Tasks.Task
     ' Any exception from the upload is traced and swallowed, so it never reaches the caller.
     Try
       Trace.TraceInformation("Sending usage data...", GetType(Library.Application.Application).Name)

@@ -20,6 +20,7 @@ Public Class AvailableModePresenter
         MyBase.New(application)
         ' The command gets the application's license and canAlwaysExecute, which defaults to True
         ' here.
+        _license = application.License
         _activateModeCommand = New ActivateModeCommandPresenter(application, mode, application.License, canAlwaysExecute, Nothing)
         _activateModeCommand.ActivateAsDialog = activateAsDialog
         ' Description and tooltip are read once, so later changes to the descriptor do not reach
@@ -28,7 +29,7 @@ Public Class AvailableModePresenter
         _toolTip = mode.ToolTip
     End Sub
 
-    Public ReadOnly Property License As ILicense Implements IAvailableModePresenter.License
+    Public ReadOnly Property License As ILicense
         Get
             Return _license
         End Get

@@ -7,7 +7,7 @@ Imports SolbeLia.Library
 ''' </summary>
 Public Class LoginDialogPresenter
     Inherits PresenterBase
-    Public Sub New(ByVal serviceContainer As IServiceContainer)
+    Public Sub New(ByVal serviceContainer As Interfaces.Application.IServiceContainer)
         MyBase.New(serviceContainer)
 
     End Sub

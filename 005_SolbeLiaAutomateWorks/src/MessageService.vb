@@ -24,7 +24,7 @@ Public Class MessageService : Inherits PresenterBase : Implements IMessageServic
     Private _selectedMessage As IMessagePresenter
 
 
-    Public Sub New(serviceContainer As IServiceContainer)
+    Public Sub New(serviceContainer As Interfaces.Application.IServiceContainer)
         MyBase.New(serviceContainer)
     End Sub
 
@@ -38,7 +38,7 @@ Public Class MessageService : Inherits PresenterBase : Implements IMessageServic
         Set(ByVal value As Boolean)
             _isExpanded = value
             ' Raised on every set, even when the value is unchanged.
-            OnPropertyChanged(New ComponentModel.PropertyChangedEventArgs(NameOf(IsExpanded)))
+            OnPropertyChanged(New System.ComponentModel.PropertyChangedEventArgs(NameOf(IsExpanded)))
         End Set
 
     End Property
@@ -126,7 +126,7 @@ Public Class MessagePresenter : Inherits PresenterBase : Implements IMessagePres
     Private _hasFocus As Boolean
 
 
-    Friend Sub New(serviceContainer As IServiceContainer, severity As Severity, message As String, source As String, ex As Exception, focusable As IFocusable)
+    Friend Sub New(serviceContainer As Interfaces.Application.IServiceContainer, severity As Severity, message As String, source As String, ex As Exception, focusable As IFocusable)
         MyBase.New(serviceContainer)
         _severity = severity
         _message = message

@@ -10,7 +10,7 @@ Public Class NavigateGroup
         ' Item is looked up by the AutomateWorksHomeMode type, so that mode must be registered in
         ' AvailableModes before this group is built.
         Dim homeModeDescriptor As IApplicationModeDescriptor = applicationPresenter.Application.AvailableModes.Item(GetType(AutomateWorksHomeMode))
-        Children.Add(New ActivateModeMenuItem(Me, applicationPresenter, homeModeDescriptor, Nothing))
+        Children.Add(New ActivateModeMenuItem(Me, applicationPresenter, homeModeDescriptor, CType(Nothing, Object())))
         CanExecute = True
     End Sub
 

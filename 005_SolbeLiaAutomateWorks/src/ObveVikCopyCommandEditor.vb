@@ -8,7 +8,7 @@ Imports SolbeLia.Library.Application
 ''' copy profile name, and offers a browse command for picking the profile file.
 ''' </summary>
 Public Class ObveVikCopyCommandEditor
-    Inherits SolbeLia.Interfaces.TypedCommandEditorPresenter(Of SolbeLia.Interfaces.Cad.ObveVikCopyCommand)
+    Inherits TypedCommandEditorPresenter(Of SolbeLia.Interfaces.Cad.ObveVikCopyCommand)
 
     Private _profilePath As String
 

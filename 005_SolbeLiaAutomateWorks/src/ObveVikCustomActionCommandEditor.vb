@@ -7,7 +7,7 @@ Imports SolbeLia.Library.Application
 ''' name and custom action name, and offers a browse command for picking the profile file.
 ''' </summary>
 Public Class ObveVikCustomActionCommandEditor
-    Inherits SolbeLia.Interfaces.TypedCommandEditorPresenter(Of SolbeLia.Interfaces.Cad.ObveVikCustomActionCommand)
+    Inherits TypedCommandEditorPresenter(Of SolbeLia.Interfaces.Cad.ObveVikCustomActionCommand)
     Private _profilePath As String
 
     Public Property ProfilePath() As String

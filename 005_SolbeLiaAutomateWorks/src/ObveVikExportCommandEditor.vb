@@ -8,7 +8,7 @@ Imports SolbeLia.Library.Application
 ''' export profile name, and offers a browse command for picking the profile file.
 ''' </summary>
 Public Class ObveVikExportCommandEditor
-    Inherits SolbeLia.Interfaces.TypedCommandEditorPresenter(Of SolbeLia.Interfaces.Cad.ObveVikExportCommand)
+    Inherits TypedCommandEditorPresenter(Of SolbeLia.Interfaces.Cad.ObveVikExportCommand)
 
     Private _profilePath As String
 

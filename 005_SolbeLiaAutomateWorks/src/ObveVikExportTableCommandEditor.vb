@@ -7,7 +7,7 @@ Imports SolbeLia.Library.Application
 ''' and export name, and offers a browse command for picking the profile file.
 ''' </summary>
 Public Class ObveVikExportTableCommandEditor
-    Inherits SolbeLia.Interfaces.TypedCommandEditorPresenter(Of SolbeLia.Interfaces.Cad.ObveVikExportTableCommand)
+    Inherits TypedCommandEditorPresenter(Of SolbeLia.Interfaces.Cad.ObveVikExportTableCommand)
     Private _profilePath As String
 
     Public Property ProfilePath() As String

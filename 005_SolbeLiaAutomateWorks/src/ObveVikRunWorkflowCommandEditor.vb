@@ -8,7 +8,7 @@ Imports SolbeLia.Library.Application
 ''' the other ObveVik editors, it has no mode name.
 ''' </summary>
 Public Class ObveVikRunWorkflowCommandEditor
-    Inherits SolbeLia.Interfaces.TypedCommandEditorPresenter(Of SolbeLia.Interfaces.Cad.ObveVikRunWorkflowCommand)
+    Inherits TypedCommandEditorPresenter(Of SolbeLia.Interfaces.Cad.ObveVikRunWorkflowCommand)
 
     Private _profilePath As String
 

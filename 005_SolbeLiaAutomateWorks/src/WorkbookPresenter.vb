@@ -34,13 +34,13 @@ Public Class WorkbookPresenter
         End If
     End Sub
 
-    Friend ReadOnly Property Workbook As IWorkbook
+    Public ReadOnly Property Workbook As IWorkbook Implements IWorkbookPresenter.Workbook
         Get
             Return _workbook
         End Get
     End Property
 
-    Public ReadOnly Property Parent As IPresenter Implements IPresenter.Parent
+    Public ReadOnly Property Parent As IPresenter Implements ICompositePresenter.Parent
         Get
             Return _parent
         End Get
@@ -102,8 +102,15 @@ Public Class WorkbookPresenter
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Runs the command sheet of the given name in this workbook; the run goes on in the
+    ''' background and writes each step's state to its row.
+    ''' </summary>
     Public Sub Run(commandListName As String) Implements IWorkbookPresenter.Run
-        MsgBox($"Running {FileName} sheet {commandListName}")
+        Dim application = ServiceContainer.GetService(Of Application)()
+        Dim settings = TryCast(application.Settings, RegistrySettings)
+        Dim source As New ExcelCommandSource(_workbook, commandListName, Nothing, settings Is Nothing OrElse settings.UpdateExcelStatusColumn)
+        application.CreateEngine(source).RunTasks(Threading.CancellationToken.None)
     End Sub
 
     Public Sub AddChild(child As IPresenter) Implements ICompositePresenter.AddChild

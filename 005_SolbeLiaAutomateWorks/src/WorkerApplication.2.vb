@@ -3,15 +3,15 @@ Imports SolbeLia.AutomateWorks.UsageProxy
 Imports SolbeLia.Library.Application
 Imports SolbeLia.Library.Resources
 
-Public Class WorkerApplication
-  Inherits Library.Application.Application
+Partial Public Class WorkerApplication
+  Inherits Application
 
   ''' <summary>
   ''' The product settings are the same as in AutomateWorksApplication; the validation assembly name
   ''' and the usage recorder differ.
   ''' </summary>
-  Public Sub New()
-    MyBase.New()
+  Public Sub New(host As SolbeLia.Interfaces.Application.IApplicationHost)
+    MyBase.New(host)
     DataFolderName = "Traffic"
     RegistryProductString = Application_NoLocalize.AutomateWorks
     RegistrySubProductString = Application_NoLocalize.AutomateWorks_SubKey
@@ -33,7 +33,7 @@ Public Class WorkerApplication
     ModelessDialogFactoryObject = New ModelessDialogFactory()
   End Sub
 
-  Protected Overrides Async Function SendUsageAsync() As Task
+  Protected Overrides Async Function SendUsageAsync() As System.Threading.Tasks.Task
     ' Any exception from the upload is traced and swallowed; a False result is not logged.
     Try
       Trace.TraceInformation("Sending usage data...", GetType(Library.Application.Application).Name)

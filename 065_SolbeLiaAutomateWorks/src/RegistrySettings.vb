@@ -24,7 +24,7 @@ Partial Public Class RegistrySettings
     ''' Each Security property reads and writes the Security section under a fixed key; renaming a
     ''' key leaves values saved under the old key unread.
     ''' </summary>
-    Public Property LicenseFileDirectoryName() As String
+    Public Property LicenseFileDirectoryName() As String Implements IApplicationSettings.LicenseFileDirectoryName
 
 
         Get
@@ -62,7 +62,7 @@ Partial Public Class RegistrySettings
     ''' <summary>
     ''' Gets or sets the license manager's Host ID.
     ''' </summary>
-    Public Property LicenseManagerHostId() As String
+    Public Property LicenseManagerHostId() As String Implements IApplicationSettings.LicenseManagerHostId
 
 
         Get
@@ -127,7 +127,7 @@ Partial Public Class RegistrySettings
     ''' <summary>
     ''' Gets or sets the license manager's startup port.
     ''' </summary>
-    Public Property LicenseManagerPort() As Int32
+    Public Property LicenseManagerPort() As Int32 Implements IApplicationSettings.LicenseManagerPort
 
         Get
             Dim stringValue As String = _
@@ -161,7 +161,7 @@ Partial Public Class RegistrySettings
     ''' <summary>
     ''' Gets or sets the activation code.
     ''' </summary>
-    Public Property ActivationCode() As String
+    Public Property ActivationCode() As String Implements IApplicationSettings.ActivationCode
 
 
         Get
@@ -343,7 +343,7 @@ Partial Public Class RegistrySettings
 
 #Region "Templates"
 
-    Public Property PreviousTemplateFileName() As String Implements IApplicationSettings.PreviousTemplateFileName
+    Public Property PreviousTemplateFileName() As String
         Get
             Return Me.Sections("General").Settings("PreviousTemplateFileName").Value
         End Get
@@ -352,7 +352,7 @@ Partial Public Class RegistrySettings
             Me.Sections("General").Settings("PreviousTemplateFileName").Value = value
         End Set
     End Property
-    Public Property PreviousConfiguratorFileName As String Implements IApplicationSettings.PreviousConfiguratorFileName
+    Public Property PreviousConfiguratorFileName As String
         Get
             Return Me.Sections("General").Settings("PreviousConfiguratorFileName").Value
         End Get
@@ -457,7 +457,7 @@ Partial Public Class RegistrySettings
 
 #Region "Main"
 #Region "MainUserInterfaceWidth"
-    Public Property MainUserInterfaceWidth() As Double
+    Public Property MainUserInterfaceWidth() As Double Implements IApplicationSettings.MainUserInterfaceWidth
 
 
         Get
@@ -484,7 +484,7 @@ Partial Public Class RegistrySettings
 
 #Region "MainUserInterfaceHeight"
 
-    Public Property MainUserInterfaceHeight() As Double
+    Public Property MainUserInterfaceHeight() As Double Implements IApplicationSettings.MainUserInterfaceHeight
         Get
             Dim stringValue As String = Me.Sections("UserInterface").Settings("Height").Value
 
@@ -506,7 +506,7 @@ Partial Public Class RegistrySettings
 
 #Region "MainUserInterfaceTop"
 
-    Public Property MainUserInterfaceTop() As Double
+    Public Property MainUserInterfaceTop() As Double Implements IApplicationSettings.MainUserInterfaceTop
         Get
             Dim stringValue As String = Me.Sections("UserInterface").Settings("Top").Value
 
@@ -526,7 +526,7 @@ Partial Public Class RegistrySettings
 #End Region
 
 #Region "MainUserInterfaceLeft"
-    Public Property MainUserInterfaceLeft() As Double
+    Public Property MainUserInterfaceLeft() As Double Implements IApplicationSettings.MainUserInterfaceLeft
         Get
             Dim stringValue As String = Me.Sections("UserInterface").Settings("Left").Value
 

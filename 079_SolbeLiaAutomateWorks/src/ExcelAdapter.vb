@@ -13,7 +13,7 @@ Imports System.IO
 ''' <summary>
 ''' Implements <see cref="IDataAdapter" /> to support Excel data.
 ''' </summary>
-Public Class ExcelAdapter
+Partial Public Class ExcelAdapter
     Implements IDataAdapter, IDisposable
 
     ''' <summary>
@@ -883,6 +883,7 @@ Public Class ExcelAdapter
         selectionInfo.Address = Target.[Address]()
 
         Dim args As New WorkbookSelectionChangedEventArgs(nativeWorkbook.FullName, selectionInfo)
+        OnSelectionChanged(args)
     End Sub
 
     Protected Sub OnSelectionChanged(e As WorkbookSelectionChangedEventArgs)

@@ -40,7 +40,7 @@ Public Class ExcelPresenterBase
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property Dispatcher() As Dispatcher Implements IPresenter.Dispatcher
+    Public ReadOnly Property Dispatcher() As Dispatcher
         Get
             Return _dispatcher
         End Get
@@ -112,7 +112,7 @@ Public Class ExcelPresenterBase
             ' Re-enters this method on the dispatcher thread asynchronously: the event fires after
             ' the setter returns and only when that thread pumps messages, so handlers read the
             ' field's value at that time.
-            Dispatcher.BeginInvoke(New Action(Of PropertyChangedEventArgs)(AddressOf OnPropertyChanged), e)
+            Dispatcher.BeginInvoke(DispatcherPriority.Normal, New Action(Of PropertyChangedEventArgs)(AddressOf OnPropertyChanged), e)
         End If
     End Sub
 
@@ -154,7 +154,7 @@ Public Class ExcelPresenterBase
         GC.SuppressFinalize(Me)
     End Sub
 
-    Public ReadOnly Property IsDisposed As Boolean Implements IPresenter.IsDisposed
+    Public ReadOnly Property IsDisposed As Boolean
         Get
             Return _disposedValue
         End Get

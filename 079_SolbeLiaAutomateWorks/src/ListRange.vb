@@ -41,7 +41,7 @@ Friend Class ListRange
         End Get
     End Property
 
-    Public ReadOnly Property Transpose As Boolean
+    Public ReadOnly Property Transpose As Boolean Implements IListRange.Transpose
         Get
             Return _transpose
         End Get

@@ -233,7 +233,7 @@ Friend MustInherit Class RangePresenter
     End Function
 
 #Region "Implements IRange"
-    Public Overridable Sub ClearContents()
+    Public Overridable Sub ClearContents() Implements IRange.ClearContents
         ' Writing Nothing to Value empties the cells. Overrides may add a guard for a missing
         ' native range.
         NativeRange.Value = Nothing
@@ -370,4 +370,8 @@ Friend MustInherit Class RangePresenter
     ''' Tells whether a single cell lies within this range; each range type gives its own rule.
     ''' </summary>
     Friend MustOverride Function Contains(range As Microsoft.Office.Interop.Excel.Range) As Boolean
+
+    Protected MustOverride Sub NotifyValueUpdated() Implements IRange.NotifyValueUpdated
+
+    Protected MustOverride Sub NotifyCalculated() Implements IRange.NotifyCalculated
 End Class

@@ -90,7 +90,7 @@ Partial Public Class Workbook
 
     Private _fileName As String
 
-    Public Event FileNameChanged As EventHandler(Of EventArgs)
+    Public Event FileNameChanged As EventHandler(Of EventArgs) Implements IWorkbook.FileNameChanged
 
     Protected Overridable Sub OnFileNameChanged(e As EventArgs)
         RaiseEvent FileNameChanged(Me, e)
@@ -98,7 +98,7 @@ Partial Public Class Workbook
 
     Private _localPath As String
 
-    Public Sub Activate()
+    Public Sub Activate() Implements IWorkbook.Activate
         Using New ExcelHelper
             If _workbook IsNot Nothing Then
                 _workbook.Activate()
@@ -177,7 +177,7 @@ Partial Public Class Workbook
         End Try
     End Sub
 
-    Public ReadOnly Property FileName As String
+    Public ReadOnly Property FileName As String Implements IWorkbook.FileName
         Get
             Return _fileName
         End Get
@@ -187,7 +187,7 @@ Partial Public Class Workbook
         _fileName = value
     End Sub
 
-    Public ReadOnly Property LocalPath As String
+    Public ReadOnly Property LocalPath As String Implements IWorkbook.LocalPath
         Get
             ' Computed once from _fileName and cached; SetFileName does not reset the cache.
             If _localPath Is Nothing Then
@@ -307,17 +307,18 @@ Partial Public Class Workbook
         Dim cntOfColumns = rows(0).Count
         If cntOfColumns = 0 Then Return
         Dim worksheet As Worksheet = _workbook.Worksheets(worksheetName)
-        Dim values(cntOfRows, cntOfColumns) As Object
-        For i = 0 To cntOfRows
-            For j = 0 To cntOfColumns
-                values(i, j) = "TEST"
+        Dim values(cntOfRows - 1, cntOfColumns - 1) As Object
+        For i = 0 To cntOfRows - 1
+            For j = 0 To cntOfColumns - 1
+                values(i, j) = If(j < rows(i).Length, rows(i)(j), Nothing)
             Next
         Next
 
+        Dim target = worksheet.Range(worksheet.Cells(startRow, startColumn), worksheet.Cells(startRow + cntOfRows - 1, startColumn + cntOfColumns - 1))
+        target.Value = values
+
+        Marshal.ReleaseComObject(target)
         Marshal.ReleaseComObject(worksheet)
-
-        Dim target = worksheet.Range(worksheet.Cells(startRow, startColumn), worksheet.Cells(startRow + cntOfRows, startColumn + cntOfColumns))
-
     End Sub
 
     Public Function GetRange(worksheetName As String, row As Integer, column As Integer) As ISingleCellRange Implements IWorkbook.GetRange
@@ -448,7 +449,7 @@ Partial Public Class Workbook
         GC.SuppressFinalize(Me)
     End Sub
 
-    Public Event SelectionChanged As EventHandler(Of WorkbookSelectionChangedEventArgs)
+    Public Event SelectionChanged As EventHandler(Of WorkbookSelectionChangedEventArgs) Implements IWorkbook.SelectionChanged
 
     Protected Sub OnSelectionChanged(e As WorkbookSelectionChangedEventArgs)
         RaiseEvent SelectionChanged(Me, e)
@@ -517,6 +518,7 @@ Partial Public Class Workbook
 
 End Class
 
+#If False Then
 ''' <summary>
 ''' Pairs a workbook name with its range. RefersTo is Nothing when GetRange returned Nothing, as
 ''' after disposal.
@@ -543,3 +545,4 @@ Public Class NamedRange
     End Property
 
 End Class
+#End If

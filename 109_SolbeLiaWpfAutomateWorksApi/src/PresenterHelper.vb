@@ -25,6 +25,9 @@ Friend Class PresenterHelper
     End If
 
     Dim parentPresenter As IPresenter = PresenterHelper.GetParentPresenter(element)
+    If parentPresenter Is Nothing Then
+      Return Nothing
+    End If
     Dim presenterFactory As IPresenterFactory = parentPresenter.ServiceContainer.GetService(Of IPresenterFactory)()
 
     If presenterFactory Is Nothing Then
@@ -58,6 +61,9 @@ Friend Class PresenterHelper
     End If
 
     Dim parentPresenter As IPresenter = PresenterHelper.GetParentPresenter(element)
+    If parentPresenter Is Nothing Then
+      Return Nothing
+    End If
     Dim presenterFactory As IPresenterFactory = parentPresenter.ServiceContainer.GetService(Of IPresenterFactory)()
 
     If presenterFactory Is Nothing Then
@@ -84,8 +90,8 @@ Friend Class PresenterHelper
     Dim presenter As IPresenter = Nothing
 
     While presenter Is Nothing And frameworkParent IsNot Nothing
-      frameworkParent = TryCast(frameworkParent.Parent, FrameworkElement)
       presenter = TryCast(frameworkParent.DataContext, IPresenter)
+      frameworkParent = TryCast(frameworkParent.Parent, FrameworkElement)
     End While
 
     Return presenter

@@ -84,6 +84,24 @@ Public MustInherit Class Range
     End Get
   End Property
 
+  Friend ReadOnly Property Range As IRange
+    Get
+      Return _range
+    End Get
+  End Property
+
+  Friend ReadOnly Property TargetRange As IRange
+    Get
+      Return _range
+    End Get
+  End Property
+
+  Friend ReadOnly Property ValueRange As IRange
+    Get
+      Return _range
+    End Get
+  End Property
+
   Friend Overridable ReadOnly Property ValidationRules As ValidationRule()
     Get
       Return {}

@@ -162,11 +162,11 @@ Public Class Workbook
   End Function
 
   Public Function CreateDoubleRange(ByVal rangeName As String, ByVal minValue As Double?, ByVal maxValue As Double?) As DoubleRange
-    Return New DoubleRange(Me, rangeName, minValue, Nothing, False)
+    Return New DoubleRange(Me, rangeName, minValue, maxValue, False)
   End Function
 
   Public Function CreateDoubleRange(ByVal rangeName As String, ByVal minValue As Double?, ByVal maxValue As Double?, ByVal indirect As Boolean) As DoubleRange
-    Return New DoubleRange(Me, rangeName, minValue, Nothing, indirect)
+    Return New DoubleRange(Me, rangeName, minValue, maxValue, indirect)
   End Function
 
   Public Function CreateIntegerRange(ByVal rangeName As String) As IntegerRange
@@ -174,11 +174,11 @@ Public Class Workbook
   End Function
 
   Public Function CreateIntegerRange(ByVal rangeName As String, ByVal minValue As Integer?, ByVal maxValue As Integer?) As IntegerRange
-    Return New IntegerRange(Me, rangeName, minValue, Nothing, False, False)
+    Return New IntegerRange(Me, rangeName, minValue, maxValue, False, False)
   End Function
 
   Public Function CreateIntegerRange(ByVal rangeName As String, ByVal minValue As Integer?, ByVal maxValue As Integer?, ByVal indirect As Boolean) As IntegerRange
-    Return New IntegerRange(Me, rangeName, minValue, Nothing, indirect, False)
+    Return New IntegerRange(Me, rangeName, minValue, maxValue, indirect, False)
   End Function
 
   Public Function CreateStringRange(ByVal rangeName As String) As StringRange

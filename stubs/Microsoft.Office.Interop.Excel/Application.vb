@@ -13,7 +13,7 @@ Namespace Microsoft.Office.Interop.Excel
     Public Delegate Sub AppEvents_WorkbookBeforeSaveEventHandler(Wb As Workbook, SaveAsUI As Boolean, ByRef Cancel As Boolean)
     Public Delegate Sub AppEvents_SheetActivateEventHandler(Sh As Object)
 
-    Public Class Application
+    Partial Public Class Application
 
         Private ReadOnly _workbooks As Workbooks
         Private ReadOnly _dialogs As New Dialogs()

@@ -115,7 +115,7 @@ Namespace Microsoft.Office.Interop.Excel
 
     End Module
 
-    Public Class Range
+    Partial Public Class Range
 
         Private ReadOnly _sheet As Worksheet
         Private ReadOnly _areas As Area()
@@ -139,7 +139,7 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        Public ReadOnly Property Address(Optional ReferenceStyle As XlReferenceStyle = XlReferenceStyle.xlA1) As String
+        Public ReadOnly Property Address(Optional RowAbsolute As Object = Nothing, Optional ColumnAbsolute As Object = Nothing, Optional ReferenceStyle As XlReferenceStyle = XlReferenceStyle.xlA1) As String
             Get
                 Return String.Join(",", _areas.Select(AddressOf AddressParser.Format))
             End Get
@@ -291,6 +291,17 @@ Namespace Microsoft.Office.Interop.Excel
         ''' held as Double, anything else as given. Raises the workbook's SheetChange.
         ''' </summary>
         Private Sub Enter(value As Object)
+            Dim values = TryCast(value, Array)
+            If values IsNot Nothing AndAlso values.Rank = 2 Then
+                Dim a = First
+                For r = 0 To Math.Min(a.RowCount, values.GetLength(0)) - 1
+                    For c = 0 To Math.Min(a.ColumnCount, values.GetLength(1)) - 1
+                        Dim one As New Range(_sheet, {New Area(a.Row1 + r, a.Column1 + c, a.Row1 + r, a.Column1 + c)}, RangeKind.Cells)
+                        one.Enter(values.GetValue(r + values.GetLowerBound(0), c + values.GetLowerBound(1)))
+                    Next
+                Next
+                Return
+            End If
             Dim formula As String = Nothing
             Dim held As Object = value
             Dim text = TryCast(value, String)

@@ -11,7 +11,7 @@ Namespace Microsoft.Office.Interop.Excel
     Public Delegate Sub WorkbookEvents_SheetCalculateEventHandler(Sh As Object)
     Public Delegate Sub WorkbookEvents_SheetChangeEventHandler(Sh As Object, Target As Range)
 
-    Public Class Workbook
+    Partial Public Class Workbook
 
         Private ReadOnly _application As Application
         Private ReadOnly _sheets As Sheets
@@ -31,7 +31,7 @@ Namespace Microsoft.Office.Interop.Excel
         Public Event SheetCalculate As WorkbookEvents_SheetCalculateEventHandler
         Public Event SheetChange As WorkbookEvents_SheetChangeEventHandler
 
-        Friend ReadOnly Property Application As Application
+        Public ReadOnly Property Application As Application
             Get
                 Return _application
             End Get
@@ -91,12 +91,12 @@ Namespace Microsoft.Office.Interop.Excel
         Public Sub Save()
             If _application.OnWorkbookBeforeSave(Me, False) Then Return
             If IsReadOnly Then Throw New COMException(String.Format("'{0}' is read-only.", _name), &H800A03EC)
-            WriteTo(If(_fullName, Path.GetFullPath(_name & ".xlsx")))
+            WriteTo(If(_fullName, IO.Path.GetFullPath(_name & ".xlsx")))
         End Sub
 
         Public Sub SaveAs(Filename As Object)
             If _application.OnWorkbookBeforeSave(Me, False) Then Return
-            WriteTo(Path.GetFullPath(CStr(Filename)))
+            WriteTo(IO.Path.GetFullPath(CStr(Filename)))
             IsReadOnly = False
         End Sub
 
@@ -134,7 +134,7 @@ Namespace Microsoft.Office.Interop.Excel
             Next
             root.Save(fileName)
             _fullName = fileName
-            _name = Path.GetFileName(fileName)
+            _name = IO.Path.GetFileName(fileName)
         End Sub
 
         Friend Sub LoadFrom(fileName As String)
@@ -236,7 +236,7 @@ Namespace Microsoft.Office.Interop.Excel
     End Class
 
     ''' <summary>The defined names of a workbook.</summary>
-    Public Class Names
+    Partial Public Class Names
 
         Private ReadOnly _workbook As Workbook
         Private ReadOnly _items As New List(Of Name)

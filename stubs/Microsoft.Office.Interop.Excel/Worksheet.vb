@@ -4,7 +4,7 @@ Imports System.Runtime.InteropServices
 
 Namespace Microsoft.Office.Interop.Excel
 
-    Public Class Worksheet
+    Partial Public Class Worksheet
 
         Friend Const MaxRow As Integer = 1048576
         Friend Const MaxColumn As Integer = 16384
@@ -23,7 +23,7 @@ Namespace Microsoft.Office.Interop.Excel
             _dropDowns = New DropDowns(Me)
         End Sub
 
-        Friend ReadOnly Property Parent As Workbook
+        Public ReadOnly Property Parent As Workbook
             Get
                 Return _workbook
             End Get

@@ -17,9 +17,9 @@ Public Class AutomateWorksWorker
  ''' Created once, when the type is first used, and shared by every nested class. Nested types can
  ''' read this private field.
  ''' </summary>
- Private Shared _usageRecorder As New UsageRecorder
+ Private Shared _usageRecorder As New SolbeLia.Library.UsageRecorder
 
- Public Shared ReadOnly Property UsageRecorder() As UsageRecorder
+ Public Shared ReadOnly Property UsageRecorder() As SolbeLia.Library.UsageRecorder
   Get
    Return _usageRecorder
   End Get

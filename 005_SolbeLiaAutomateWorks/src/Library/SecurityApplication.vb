@@ -1,0 +1,10 @@
+Namespace Global.SolbeLia.Interfaces.Security
+
+    ''' <summary>
+    ''' The licensed applications of the suite, as the licensing identity of an application.
+    ''' </summary>
+    Public Enum Application
+        AutomateWorks
+    End Enum
+
+End Namespace

@@ -1,0 +1,19 @@
+Imports SolbeLia.Library.Application
+
+''' <summary>
+''' Base of the presenters of the worker's modes.
+''' </summary>
+Public MustInherit Class WorkerModePresenterBase
+    Inherits TypedModePresenter(Of Mode)
+
+    Protected Sub New(mode As Mode)
+        MyBase.New(mode)
+    End Sub
+
+    Public ReadOnly Property WorkerApplication As WorkerApplication
+        Get
+            Return DirectCast(Mode.Application, WorkerApplication)
+        End Get
+    End Property
+
+End Class
