@@ -12,7 +12,7 @@ Public Class BrowseForFileCommand
 		Private _allowMultiple As Boolean
 		Private _fileNames As IEnumerable(Of String)
 
-		Public Sub New(serviceContainer As IServiceContainer, localizationPath As String, filter As String, checkIfExists As Boolean, Optional allowMultiple As Boolean = False)
+		Public Sub New(serviceContainer As Interfaces.Application.IServiceContainer, localizationPath As String, filter As String, checkIfExists As Boolean, Optional allowMultiple As Boolean = False)
 			MyBase.New(serviceContainer, localizationPath, filter, checkIfExists)
       
 			_allowMultiple = allowMultiple

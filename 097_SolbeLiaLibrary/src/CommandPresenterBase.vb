@@ -222,7 +222,7 @@ Public Class CommandPresenterBase
         If CheckAccess() Then
             RaiseEvent CanExecuteChanged(Me, e)
         Else
-            Dispatcher.BeginInvoke(New Action(Of EventArgs)(AddressOf Me.OnCanExecuteChanged), e)
+            Dispatcher.BeginInvoke(Windows.Threading.DispatcherPriority.Normal, New Action(Of EventArgs)(AddressOf Me.OnCanExecuteChanged), e)
         End If
     End Sub
 

@@ -85,7 +85,7 @@ Public Class PresenterBase
         If CheckAccess() Then
             RaiseEvent PropertyChanged(Me, e)
         Else
-            _dispatcher.BeginInvoke(New Action(Of PropertyChangedEventArgs)(AddressOf OnPropertyChanged), e)
+            _dispatcher.BeginInvoke(DispatcherPriority.Normal, New Action(Of PropertyChangedEventArgs)(AddressOf OnPropertyChanged), e)
         End If
     End Sub
 
