@@ -19,7 +19,7 @@ Public Class ApplyDisplayStateCommandImplementation
     Public Overrides Sub Execute(token As CancellationToken)
 
         Dim activeModel = CType(GetActiveModel(), IModelDoc2)
-        Dim activeConfiguration = CType(activeModel.GetActiveConfiguration(), IConfiguration)
+        Dim activeConfiguration = CType(activeModel.GetActiveConfiguration(), Global.SolidWorks.Interop.sldworks.IConfiguration)
         activeConfiguration.ApplyDisplayState(Command.StateName)
 
     End Sub

@@ -7,6 +7,8 @@ Imports SolbeLia.SolidWorks.Common
 Imports SolbeLia.SolidWorks.FileSystem
 Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
+Imports Component = SolbeLia.SolidWorks.CadSession.ComponentDocumentReference
+Imports DocumentReference = SolbeLia.Cad.DocumentReference
 
 Namespace SolbeLia.SolidWorks.CadSession
     Public Class AsyncReferenceIterator
@@ -84,7 +86,7 @@ Namespace SolbeLia.SolidWorks.CadSession
             Dim readDocumentPropertiesAsync As Func(Of IDocumentReference, Tuple(Of Object, Object), Tuple(Of Object, Object), String, SummaryInfo, IDictionary(Of String, Object), Action(Of AsyncJobEngine, CancellationToken)) = Nothing
             Dim updateVariablesAsync As Func(Of IDocumentReference, IDictionary(Of String, Object), Action(Of AsyncJobEngine, CancellationToken)) = Nothing
             Dim orderComponentsAsync As Func(Of DocumentReference, IEnumerable(Of String), Action(Of AsyncJobEngine, CancellationToken)) = Nothing
-            Dim onlineContext = Me._configuration.Document.Context.ContextService.GetContext(DocumentContextType.Online)
+            Dim onlineContext = Me._configuration.Document.Context.ContextService.GetContext(DocumentContextType.CadSession)
             Dim parameterPathSet = parameterPaths.ToHashSet
 
             ' Each parameter path must contain "@"; a path without it throws here. Only the part
@@ -278,12 +280,12 @@ Namespace SolbeLia.SolidWorks.CadSession
                                        Else
                                            Dim componentConfiguration = CType(doc.GetConfigurationByName(current.ReferencedConfigurationName), Global.SolidWorks.Interop.sldworks.Configuration)
                                            Select Case partConfigurationGrouping
-                                               Case PartConfigurationGrouping.ByFile
+                                               Case PartConfigurationGrouping.GroupByDocumentName
                                                    Dim partNumber = IO.Path.GetFileName(current.ReferencedDocumentPath)
                                                    current.SetPartNumber(partNumber)
-                                               Case PartConfigurationGrouping.ByConfiguration
+                                               Case PartConfigurationGrouping.GroupByConfigurationName
                                                    current.SetPartNumber(current.ReferencedConfigurationName)
-                                               Case PartConfigurationGrouping.ByPartNumber
+                                               Case PartConfigurationGrouping.GroupByPartNumber
                                                    Dim partNumber = getBomPartNumber(componentConfiguration, doc.GetPathName)
                                                    current.SetPartNumber(partNumber)
                                            End Select
@@ -340,7 +342,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                                                    If features IsNot Nothing Then
                                                        Dim featureArray = TryCast(features, Array)
                                                        If featureArray IsNot Nothing Then
-                                                           Dim featureNames = featureArray.Cast(Of [Feature]).Select(Function(f) f.Name).ToList
+                                                           Dim featureNames = featureArray.Cast(Of Global.SolidWorks.Interop.sldworks.Feature).Select(Function(f) f.Name).ToList
                                                            If featureNames.Count > 0 Then
                                                                e.JobQueue.Enqueue(New AsyncJobEngine.CallbackJob(orderComponentsAsync(current, featureNames), False))
                                                            End If
@@ -454,7 +456,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                             Dim comp = CType(ref, Component).Component
                             ' With OnlyParts, a lightweight part is resolved here so that
                             ' GetModelDoc2 below can return its model.
-                            If Me.ResolveComponents = ResolveComponentType.OnlyParts And ref.ReferencedDocumentPath.EndsWith(".sldprt", StringComparison.InvariantCultureIgnoreCase) Then
+                            If Me.ResolveComponents = ResolveComponentType.PartsOnly And ref.ReferencedDocumentPath.EndsWith(".sldprt", StringComparison.InvariantCultureIgnoreCase) Then
                                 Dim suppressionState = CType(comp.GetSuppression2, swComponentSuppressionState_e)
                                 If suppressionState = swComponentSuppressionState_e.swComponentLightweight OrElse suppressionState = swComponentSuppressionState_e.swComponentFullyLightweight Then
                                     logger.LogInformation("Resolving component {0}", comp.Name2)
@@ -490,7 +492,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                             ' The part is not sheet metal. If we cannot resolve any CutListFolder then bail on this import
                             If Me.ReadSheetMetalBodyCutListItems Then
                                 features = CType(doc.FeatureManager.GetFeatures(False), Array)
-                                Dim featureList As New List(Of [Feature])(features.Cast(Of [Feature]))
+                                Dim featureList As New List(Of Global.SolidWorks.Interop.sldworks.Feature)(features.Cast(Of Global.SolidWorks.Interop.sldworks.Feature))
                                 If featureList.Select(Function(f) f.GetTypeName).Contains("CutListFolder") Then
                                     ' Good continue
                                 Else
@@ -508,16 +510,16 @@ Namespace SolbeLia.SolidWorks.CadSession
 
                         ' Only the sub-features of the first sheet-metal feature are scanned for
                         ' cut-list folders.
-                        Dim firstSheetMetalFeature = features.Cast(Of [Feature]).Where(
+                        Dim firstSheetMetalFeature = features.Cast(Of Global.SolidWorks.Interop.sldworks.Feature).Where(
                                     Function(f)
-                                        Return FeatureTypeConverter.GetFeatureType(f.GetTypeName2) = FeatureType.SheetMetal
+                                        Return FeatureTypeConverter.GetFeatureType(f.GetTypeName2) = FeatureType.CutListItems
                                     End Function).FirstOrDefault()
 
-                        Dim cutListItems As New List(Of [Feature])
+                        Dim cutListItems As New List(Of Global.SolidWorks.Interop.sldworks.Feature)
                         If firstSheetMetalFeature IsNot Nothing Then
-                            Dim subFeature = TryCast(firstSheetMetalFeature.GetFirstSubFeature, [Feature])
+                            Dim subFeature = TryCast(firstSheetMetalFeature.GetFirstSubFeature, Global.SolidWorks.Interop.sldworks.Feature)
                             While subFeature IsNot Nothing
-                                If FeatureTypeConverter.GetFeatureType(subFeature.GetTypeName2) = FeatureType.CutListItemFolder Then
+                                If FeatureTypeConverter.GetFeatureType(subFeature.GetTypeName2) = FeatureType.CutListItem Then
                                     Dim folder = CType(subFeature.GetSpecificFeature2, BodyFolder)
                                     ' Empty folders are skipped, which guarantees that First below
                                     ' finds a body.
@@ -525,7 +527,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                                         cutListItems.Add(subFeature)
                                     End If
                                 End If
-                                subFeature = TryCast(subFeature.GetNextSubFeature, [Feature])
+                                subFeature = TryCast(subFeature.GetNextSubFeature, Global.SolidWorks.Interop.sldworks.Feature)
                             End While
                         End If
 
@@ -645,12 +647,12 @@ Namespace SolbeLia.SolidWorks.CadSession
                                            CType(ref, Component).SetMassProperties(massProps)
                                        End If
                                        Select Case partConfigurationGrouping
-                                           Case PartConfigurationGrouping.ByFile
+                                           Case PartConfigurationGrouping.GroupByDocumentName
                                                Dim partNumber = IO.Path.GetFileName(ref.ReferencedDocumentPath)
                                                CType(ref, Component).SetPartNumber(partNumber)
-                                           Case PartConfigurationGrouping.ByConfiguration
+                                           Case PartConfigurationGrouping.GroupByConfigurationName
                                                CType(ref, Component).SetPartNumber(ref.ReferencedConfigurationName)
-                                           Case PartConfigurationGrouping.ByPartNumber
+                                           Case PartConfigurationGrouping.GroupByPartNumber
                                                Dim partNumber = doc.GetPartNo(ref.ReferencedConfigurationName)
                                                CType(ref, Component).SetPartNumber(partNumber)
                                        End Select
@@ -905,8 +907,8 @@ Namespace SolbeLia.SolidWorks.CadSession
             Dim readChildrenIntoUnresolvedComponents As Action(Of Component2) = Nothing
             readChildrenIntoUnresolvedComponents =
                 Sub(c As Component2)
-                    If Me.ResolveComponents = ResolveComponentType.AllLightweight _
-                    Or (Me.ResolveComponents = ResolveComponentType.OnlyParts And c.GetPathName.EndsWith(".sldprt", StringComparison.InvariantCultureIgnoreCase)) Then
+                    If Me.ResolveComponents = ResolveComponentType.All _
+                    Or (Me.ResolveComponents = ResolveComponentType.PartsOnly And c.GetPathName.EndsWith(".sldprt", StringComparison.InvariantCultureIgnoreCase)) Then
 
                         Dim suppressionState = CType(c.GetSuppression2, swComponentSuppressionState_e)
                         If suppressionState = swComponentSuppressionState_e.swComponentLightweight OrElse suppressionState = swComponentSuppressionState_e.swComponentFullyLightweight Then

@@ -2,6 +2,7 @@ Imports SolbeLia.Interfaces.Cad
 Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
 Imports System.Threading
+Imports SolidWorksAlias = SolidWorks.Interop.sldworks
 
 Namespace SolbeLia.SolidWorks.CadSession
 ''' <summary>
@@ -23,7 +24,7 @@ Public Class ChangeSheetFormatCommandImplementation
             Throw New NoActiveDocumentException()
         End If
 
-        Dim oldSheet As Sheet = CType(drawing.GetCurrentSheet(), Sheet)
+        Dim oldSheet As SolidWorksAlias.Sheet = CType(drawing.GetCurrentSheet(), SolidWorksAlias.Sheet)
         ' Entries 0 and 2 to 6 of the sheet properties are reused below, so only the format file
         ' changes.
         Dim oldProp As Double() = CType(oldSheet.GetProperties2(), Double())

@@ -2,7 +2,9 @@ Imports System.Runtime.InteropServices
 Imports SolidWorks.Interop.swconst
 Imports SolidWorks.Interop.sldworks
 
-Imports Interfaces = SolbeLia.Interfaces.Cad
+Imports InterfacesCad = SolbeLia.Interfaces.Cad
+Imports SolidWorksAlias = SolidWorks.Interop.sldworks
+Imports Parameter = SolbeLia.Cad.Parameter
 Imports SolbeLia.Cad
 Imports SolbeLia.SolidWorks.Common
 
@@ -25,9 +27,9 @@ Namespace SolbeLia.SolidWorks.CadSession
         Private _bomQuantity As Double
         Private _hasBomQuantity As Boolean
         Private _modelKey As String
-        Private _classificationBitmask As Interfaces.ClassificationBitmask
-        Private _componentDisplayState As Interfaces.ComponentDisplayState?
-        Private _massProperties As Interfaces.IMassProperties
+        Private _classificationBitmask As InterfacesCad.ClassificationBitmask
+        Private _componentDisplayState As InterfacesCad.ComponentDisplayState?
+        Private _massProperties As InterfacesCad.IMassProperties
 
         ''' <summary>
         ''' All values are read from the native component once, here. The properties return this
@@ -147,25 +149,25 @@ Namespace SolbeLia.SolidWorks.CadSession
                 Return _modelKey
             End Get
         End Property
-        Public Overrides ReadOnly Property ClassificationBitmask As Interfaces.ClassificationBitmask
+        Public Overrides ReadOnly Property ClassificationBitmask As InterfacesCad.ClassificationBitmask
             Get
                 Return _classificationBitmask
             End Get
         End Property
-        Public Overrides ReadOnly Property ComponentDisplayState As Interfaces.ComponentDisplayState?
+        Public Overrides ReadOnly Property ComponentDisplayState As InterfacesCad.ComponentDisplayState?
             Get
                 Return _componentDisplayState
             End Get
         End Property
-        Public Overrides ReadOnly Property MassProperties As Interfaces.IMassProperties
+        Public Overrides ReadOnly Property MassProperties As InterfacesCad.IMassProperties
             Get
                 Return _massProperties
             End Get
         End Property
-        Friend Sub SetComponentDisplayState(value As Interfaces.ComponentDisplayState)
+        Friend Sub SetComponentDisplayState(value As InterfacesCad.ComponentDisplayState)
             _componentDisplayState = value
         End Sub
-        Friend Sub SetMassProperties(massProps As Interfaces.IMassProperties)
+        Friend Sub SetMassProperties(massProps As InterfacesCad.IMassProperties)
             _massProperties = massProps
         End Sub
         Friend Sub SetPartNumber(value As String)
@@ -186,12 +188,12 @@ Namespace SolbeLia.SolidWorks.CadSession
         Public Sub UpdateClassificationBitmask(isWeldment As Boolean, isSheetMetal As Boolean)
             Dim bitmask = _classificationBitmask
             If isWeldment Then
-                bitmask = bitmask Or Interfaces.ClassificationBitmask.Weldment
-                bitmask = bitmask And Not Interfaces.ClassificationBitmask.NonWeldment
+                bitmask = bitmask Or InterfacesCad.ClassificationBitmask.WeldmentPart
+                bitmask = bitmask And Not InterfacesCad.ClassificationBitmask.RegularPart
             Else
                 If isSheetMetal Then
-                    bitmask = bitmask Or Interfaces.ClassificationBitmask.SheetMetal
-                    bitmask = bitmask And Not Interfaces.ClassificationBitmask.NonWeldment
+                    bitmask = bitmask Or InterfacesCad.ClassificationBitmask.SheetMetalPart
+                    bitmask = bitmask And Not InterfacesCad.ClassificationBitmask.RegularPart
                 End If
             End If
             _classificationBitmask = bitmask
@@ -200,14 +202,14 @@ Namespace SolbeLia.SolidWorks.CadSession
         ''' Compound is always set. A file type that is not part, assembly or drawing yields only
         ''' Compound. The type comes from the file name, not from the loaded model.
         ''' </summary>
-        Private Shared Function GetClassificationBitmask(fileName As String, leComp As Component2) As Interfaces.ClassificationBitmask
-            Dim result As Interfaces.ClassificationBitmask = Nothing
-            result = result Or Interfaces.ClassificationBitmask.Compound
+        Private Shared Function GetClassificationBitmask(fileName As String, leComp As Component2) As InterfacesCad.ClassificationBitmask
+            Dim result As InterfacesCad.ClassificationBitmask = Nothing
+            result = result Or InterfacesCad.ClassificationBitmask.Item
 
             Select Case DocumentContext.GetDocumentTypeFromFileName(fileName)
-                Case Interfaces.DocumentType.SldPrt
+                Case InterfacesCad.DocumentType.Part
                     ' add part attributes
-                    result = result Or Interfaces.ClassificationBitmask.Part Or Interfaces.ClassificationBitmask.CutList Or Interfaces.ClassificationBitmask.NonWeldment
+                    result = result Or InterfacesCad.ClassificationBitmask.Part Or InterfacesCad.ClassificationBitmask.Model Or InterfacesCad.ClassificationBitmask.RegularPart
 
                     ' If the model is not loaded, this is Nothing. The part then keeps NonWeldment
                     ' even if it is a weldment or sheet metal. UpdateClassificationBitmask can add
@@ -217,23 +219,23 @@ Namespace SolbeLia.SolidWorks.CadSession
 
                         ' Add weldment attributes
                         If DirectCast(model, IPartDoc).IsWeldment() Then
-                            result = result Or Interfaces.ClassificationBitmask.Weldment
-                            result = result And Not Interfaces.ClassificationBitmask.NonWeldment
+                            result = result Or InterfacesCad.ClassificationBitmask.WeldmentPart
+                            result = result And Not InterfacesCad.ClassificationBitmask.RegularPart
                         End If
 
                         ' Add sheet metal attributes
                         If model.GetBendState <> swSMBendState_e.swSMBendNotApplicable Then
-                            result = result Or Interfaces.ClassificationBitmask.SheetMetal
-                            result = result And Not Interfaces.ClassificationBitmask.NonWeldment
+                            result = result Or InterfacesCad.ClassificationBitmask.SheetMetalPart
+                            result = result And Not InterfacesCad.ClassificationBitmask.RegularPart
                         End If
 
                     End If
 
-                Case Interfaces.DocumentType.SldAsm
+                Case InterfacesCad.DocumentType.Assembly
                     'add assembly attributes
-                    result = result Or Interfaces.ClassificationBitmask.Assembly Or Interfaces.ClassificationBitmask.CutList
-                Case Interfaces.DocumentType.Drawing
-                    result = result Or Interfaces.ClassificationBitmask.DrawingSheet
+                    result = result Or InterfacesCad.ClassificationBitmask.Assembly Or InterfacesCad.ClassificationBitmask.Model
+                Case InterfacesCad.DocumentType.Drawing
+                    result = result Or InterfacesCad.ClassificationBitmask.Drawing
             End Select
 
             Return result
@@ -255,7 +257,7 @@ Namespace SolbeLia.SolidWorks.CadSession
     ''' envelope, reference and part number have fixed values.
     ''' </summary>
     Public Class CutListItemReference : Inherits DocumentReference
-        Private _feature As Feature
+        Private _feature As SolidWorksAlias.Feature
         Private _isSuppressed As Boolean
         Private _name As String
         Private _configurationName As String
@@ -264,9 +266,9 @@ Namespace SolbeLia.SolidWorks.CadSession
         Private _bomQuantity As Double
         Private _hasBomQuantity As Boolean
         Private _key As String
-        Private _classificationBitmask As Interfaces.ClassificationBitmask
+        Private _classificationBitmask As InterfacesCad.ClassificationBitmask
 
-        Friend Sub New(feature As Feature, modelPath As String, referencedConfigurationName As String, index As Integer)
+        Friend Sub New(feature As SolidWorksAlias.Feature, modelPath As String, referencedConfigurationName As String, index As Integer)
             _feature = feature
             _path = modelPath
             _name = _feature.Name
@@ -282,7 +284,7 @@ Namespace SolbeLia.SolidWorks.CadSession
             _classificationBitmask = GetClassificationBitmask(_feature)
         End Sub
 
-        Friend ReadOnly Property Feature As Feature
+        Friend ReadOnly Property Feature As SolidWorksAlias.Feature
             Get
                 Return _feature
             End Get
@@ -377,7 +379,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 
         End Sub
 
-        Public Overrides ReadOnly Property ClassificationBitmask As Interfaces.ClassificationBitmask
+        Public Overrides ReadOnly Property ClassificationBitmask As InterfacesCad.ClassificationBitmask
             Get
                 Return _classificationBitmask
             End Get
@@ -385,13 +387,13 @@ Namespace SolbeLia.SolidWorks.CadSession
         ''' <summary>
         ''' Cut-list items always report Hidden, whatever the configuration setting.
         ''' </summary>
-        Public Overrides ReadOnly Property ComponentDisplayState As Interfaces.ComponentDisplayState?
+        Public Overrides ReadOnly Property ComponentDisplayState As InterfacesCad.ComponentDisplayState?
             Get
-                Return Interfaces.ComponentDisplayState.Hidden
+                Return InterfacesCad.ComponentDisplayState.Hide
             End Get
         End Property
 
-        Public Overrides ReadOnly Property MassProperties As Interfaces.IMassProperties
+        Public Overrides ReadOnly Property MassProperties As InterfacesCad.IMassProperties
             Get
                 Return Nothing
             End Get
@@ -401,20 +403,20 @@ Namespace SolbeLia.SolidWorks.CadSession
         ''' This returns NotSet when the feature is not a body folder or its cut-list type is not
         ''' one of the three handled.
         ''' </summary>
-        Private Shared Function GetCutListItemType(feature As Feature) As Interfaces.CutListItemType
+        Private Shared Function GetCutListItemType(feature As SolidWorksAlias.Feature) As InterfacesCad.CutListItemType
             Dim specificFeature As BodyFolder = TryCast(feature.GetSpecificFeature2(), BodyFolder)
 
-            If specificFeature Is Nothing Then Return Interfaces.CutListItemType.NotSet
+            If specificFeature Is Nothing Then Return InterfacesCad.CutListItemType.NoCutList
 
             Select Case specificFeature.GetCutListType()
                 Case swCutListType_e.swWeldmentCutlist
-                    Return Interfaces.CutListItemType.Weldment
+                    Return InterfacesCad.CutListItemType.Weldment
                 Case swCutListType_e.swSheetmetalCutlist
-                    Return Interfaces.CutListItemType.SheetMetal
+                    Return InterfacesCad.CutListItemType.SheetMetal
                 Case swCutListType_e.swSolidbodyCutList
-                    Return Interfaces.CutListItemType.Solidbody
+                    Return InterfacesCad.CutListItemType.CutList
                 Case Else
-                    Return Interfaces.CutListItemType.NotSet
+                    Return InterfacesCad.CutListItemType.NoCutList
             End Select
         End Function
 
@@ -422,26 +424,26 @@ Namespace SolbeLia.SolidWorks.CadSession
         ''' NonComponentCutListItem is always set. CutListFolder is added only when the cut-list
         ''' type is recognised, so NotSet items carry NonComponentCutListItem alone.
         ''' </summary>
-        Private Shared Function GetClassificationBitmask(feature As Feature) As Interfaces.ClassificationBitmask
-            Dim result As Interfaces.ClassificationBitmask = Nothing
+        Private Shared Function GetClassificationBitmask(feature As SolidWorksAlias.Feature) As InterfacesCad.ClassificationBitmask
+            Dim result As InterfacesCad.ClassificationBitmask = Nothing
 
-            result = result Or Interfaces.ClassificationBitmask.NonComponentCutListItem
+            result = result Or InterfacesCad.ClassificationBitmask.Item
 
             Select Case GetCutListItemType(feature)
-                Case Interfaces.CutListItemType.Weldment
-                    result = result Or Interfaces.ClassificationBitmask.CutListFolder
+                Case InterfacesCad.CutListItemType.Weldment
+                    result = result Or InterfacesCad.ClassificationBitmask.CutListItem
                     ' add weldment attributes
-                    result = result Or Interfaces.ClassificationBitmask.WeldmentCutList
+                    result = result Or InterfacesCad.ClassificationBitmask.WeldmentCutListItem
 
-                Case Interfaces.CutListItemType.SheetMetal
+                Case InterfacesCad.CutListItemType.SheetMetal
                     ' add sheet metal attributes
-                    result = result Or Interfaces.ClassificationBitmask.CutListFolder
-                    result = result Or Interfaces.ClassificationBitmask.SheetMetalCutList
+                    result = result Or InterfacesCad.ClassificationBitmask.CutListItem
+                    result = result Or InterfacesCad.ClassificationBitmask.SheetMetalCutListItem
 
-                Case Interfaces.CutListItemType.Solidbody
+                Case InterfacesCad.CutListItemType.CutList
                     ' add part attributes
-                    result = result Or Interfaces.ClassificationBitmask.CutListFolder
-                    result = result Or Interfaces.ClassificationBitmask.SolidBodyCutList
+                    result = result Or InterfacesCad.ClassificationBitmask.CutListItem
+                    result = result Or InterfacesCad.ClassificationBitmask.BodyCutListItem
             End Select
 
             Return result
@@ -461,19 +463,19 @@ Namespace SolbeLia.SolidWorks.CadSession
     ''' </summary>
     Public Class ReferencedConfigurationName : Inherits Parameter
 
-        Friend Sub New(info As Interfaces.IParameterInfo, configuration As Interfaces.IConfiguration)
+        Friend Sub New(info As InterfacesCad.IParameterInfo, configuration As InterfacesCad.IConfiguration)
             MyBase.New(info, configuration)
         End Sub
-        Protected Overrides Function ReadValue() As Interfaces.ParameterValue
-            Dim result = Interfaces.ParameterValue.Empty
+        Protected Overrides Function ReadValue() As InterfacesCad.ParameterValue
+            Dim result = InterfacesCad.ParameterValue.Empty
             Select Case Info.Feature.Type
-                Case Interfaces.FeatureType.DetailView
+                Case InterfacesCad.FeatureType.View
                     ' The DetailView type is taken to mean the feature is a View, so the cast
                     ' relies on that pairing.
                     Dim nativeView = CType(Info.Feature, View).NativeView
 
                     result.EvaluatedValue = nativeView.ReferencedConfiguration
-                Case Interfaces.FeatureType.Drawing
+                Case InterfacesCad.FeatureType.Sheet
                     'do nothing
             End Select
             Return result
@@ -483,18 +485,18 @@ Namespace SolbeLia.SolidWorks.CadSession
 
     Public Class ReferencedDocumentName : Inherits Parameter
 
-        Friend Sub New(info As Interfaces.IParameterInfo, configuration As Interfaces.IConfiguration)
+        Friend Sub New(info As InterfacesCad.IParameterInfo, configuration As InterfacesCad.IConfiguration)
             MyBase.New(info, configuration)
         End Sub
-        Protected Overrides Function ReadValue() As Interfaces.ParameterValue
-            Dim result = Interfaces.ParameterValue.Empty
+        Protected Overrides Function ReadValue() As InterfacesCad.ParameterValue
+            Dim result = InterfacesCad.ParameterValue.Empty
             Select Case Info.Feature.Type
-                Case Interfaces.FeatureType.DetailView
+                Case InterfacesCad.FeatureType.View
                     Dim detailView = CType(Info.Feature, View)
                     Dim referencedDoc = detailView.NativeView.ReferencedDocument
                     ' A view with no referenced document leaves the value empty.
                     If referencedDoc IsNot Nothing Then result.EvaluatedValue = referencedDoc.GetPathName()
-                Case Interfaces.FeatureType.Drawing
+                Case InterfacesCad.FeatureType.Sheet
                     'do nothing
             End Select
             Return result

@@ -1,7 +1,7 @@
 Imports SolidWorks.Interop.swconst
 Imports SolidWorks.Interop.sldworks
 
-Imports Interfaces = SolbeLia.Interfaces.Cad
+Imports InterfacesCad = SolbeLia.Interfaces.Cad
 Imports SolbeLia.Cad
 
 Namespace SolbeLia.SolidWorks.CadSession
@@ -16,11 +16,11 @@ Namespace SolbeLia.SolidWorks.CadSession
             ' does not change its state.
             Return CType(Document, Document).NativeDocument.ShowConfiguration2(Me.Name)
         End Function
-        Public Overrides Function CreateReferenceReader() As Interfaces.IDocumentReferenceReader
+        Public Overrides Function CreateReferenceReader() As InterfacesCad.IDocumentReferenceReader
             Return New ReferenceReader(Me)
         End Function
 
-        Public Overrides Function CreateReferenceIterator() As Interfaces.IDocumentReferenceIterator
+        Public Overrides Function CreateReferenceIterator() As InterfacesCad.IDocumentReferenceIterator
             Return New AsyncReferenceIterator(Me)
         End Function
 
@@ -64,7 +64,7 @@ Namespace SolbeLia.SolidWorks.CadSession
         ''' Promote maps to Stub. A missing model or configuration, or an unknown option, falls back
         ''' to Hidden.
         ''' </summary>
-        Public Overrides ReadOnly Property ComponentDisplayState As Interfaces.ComponentDisplayState
+        Public Overrides ReadOnly Property ComponentDisplayState As InterfacesCad.ComponentDisplayState
             Get
                 Dim model = CType(Document, Document).NativeDocument
                 If model IsNot Nothing Then
@@ -72,15 +72,15 @@ Namespace SolbeLia.SolidWorks.CadSession
                     If nativeConfiguration IsNot Nothing Then
                         Select Case nativeConfiguration.ChildComponentDisplayInBOM
                             Case swChildComponentInBOMOption_e.swChildComponentInBOM_Hide
-                                Return Interfaces.ComponentDisplayState.Hidden
+                                Return InterfacesCad.ComponentDisplayState.Hide
                             Case swChildComponentInBOMOption_e.swChildComponentInBOM_Show
-                                Return Interfaces.ComponentDisplayState.Visible
+                                Return InterfacesCad.ComponentDisplayState.Show
                             Case swChildComponentInBOMOption_e.swChildComponentInBOM_Promote
-                                Return Interfaces.ComponentDisplayState.Stub
+                                Return InterfacesCad.ComponentDisplayState.Promote
                         End Select
                     End If
                 End If
-                Return Interfaces.ComponentDisplayState.Hidden
+                Return InterfacesCad.ComponentDisplayState.Hide
             End Get
         End Property
         ''' <summary>

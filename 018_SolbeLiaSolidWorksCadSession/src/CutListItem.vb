@@ -31,14 +31,14 @@ Public Class CutListItem
     ''' The dictionary holds exactly one entry, the instance count.
     ''' </summary>
     Public Overrides Function GetParameters() As System.Collections.Generic.IDictionary(Of String, Interfaces.Cad.IParameterInfo)
-        Return New SolbeLia.Library.ReadOnlyDictionary(Of String, Interfaces.Cad.IParameterInfo)(New Interfaces.Cad.ParameterInfoDictionary(Me) From {New CadLib.ParameterInfo(Me, Interfaces.Cad.ParameterType.CutListInstanceCount)})
+        Return New SolbeLia.Library.ReadOnlyDictionary(Of String, Interfaces.Cad.IParameterInfo)(New Interfaces.Cad.ParameterInfoDictionary(Me) From {New CadLib.ParameterInfo(Me, Interfaces.Cad.ParameterType.InstanceCount)})
 
     End Function
 
 
     Public Overrides Function CreateParameter(parameterInfo As casLib.IParameterInfo, configuration As casLib.IConfiguration) As casLib.IParameter
         Select Case parameterInfo.ParameterType
-            Case Is = Interfaces.Cad.ParameterType.CutListInstanceCount
+            Case Is = Interfaces.Cad.ParameterType.InstanceCount
                 Return New CutlistInstanceCount(parameterInfo, configuration)
             Case Else
                 ' Any other parameter type is left to the base feature.

@@ -2,6 +2,7 @@ Imports SolbeLia.Interfaces.Cad
 
 Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
+Imports SolidWorksAlias = SolidWorks.Interop.sldworks
 
 Namespace SolbeLia.SolidWorks.CadSession
 	''' <summary>
@@ -40,7 +41,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 			End If
 
 			Dim swSelectionMgr As SelectionMgr = doc.SelectionManager
-			Dim feature As Feature = Nothing
+			Dim feature As SolidWorksAlias.Feature = Nothing
 			Dim bomFeature As BomFeature = Nothing
 
 			If SelectById(doc, selectionName, "COMPONENT") And swSelectionMgr.GetSelectedObjectType2(1) = swSelectType_e.swSelCOMPONENTS Then

@@ -1,5 +1,6 @@
 Imports SolbeLia.Interfaces.Cad
 Imports SolidWorks.Interop.sldworks
+Imports SolidWorksAlias = SolidWorks.Interop.sldworks
 
 Namespace SolbeLia.SolidWorks.CadSession
 	''' <summary>
@@ -22,7 +23,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 			ByVal token As System.Threading.CancellationToken)
 
 			Dim doc As ModelDoc2 = Me.GetActiveModel()
-			Dim activeConfiguration As Configuration
+			Dim activeConfiguration As SolidWorksAlias.Configuration
 			Dim deleteAll As Boolean = Command.DeleteAllConfigurations
 			Dim newActiveConfiguration As String = Command.NewActiveConfigurationName
 
@@ -72,8 +73,8 @@ Namespace SolbeLia.SolidWorks.CadSession
 		''' Returns True or throws; it never returns False.
 		''' </summary>
 		Private Function PerformDeletion(ByVal model As ModelDoc2, ByVal configurationName As String,
-									   ByVal activeConfiguration As Configuration) As Boolean
-			Dim sConfigurationToDelete As Configuration = model.GetConfigurationByName(configurationName)
+									   ByVal activeConfiguration As SolidWorksAlias.Configuration) As Boolean
+			Dim sConfigurationToDelete As SolidWorksAlias.Configuration = model.GetConfigurationByName(configurationName)
 			Dim result As Boolean = model.DeleteConfiguration2(configurationName)
 
 			If Not (result) Then

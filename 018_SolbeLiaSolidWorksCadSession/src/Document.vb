@@ -123,22 +123,22 @@ Partial Public Class Document
 			' cancellation state, so cancelling ends the read after the current feature.
 			If Not featureCallback Is Nothing AndAlso featureCallback.Invoke(previousFeature) Then Return
 			' Create parent folder feature for summary info
-			previousFeature = CreateFeature(previousFeature, FeatureType.SummaryInfoFolder, Nothing)
+			previousFeature = CreateFeature(previousFeature, FeatureType.SummaryInfo, Nothing)
 			If Not featureCallback Is Nothing AndAlso featureCallback.Invoke(previousFeature) Then Return
 			If cancellationToken.IsCancellationRequested Then Return
 			' Create parent folder feature for document settings
-			previousFeature = CreateFeature(previousFeature, FeatureType.DocumentSettingsFolder, Nothing)
+			previousFeature = CreateFeature(previousFeature, FeatureType.Settings, Nothing)
 			' Add document type dependent top-level features
 			Select Case Type
 				Case DocumentType.Part
-					previousFeature = CreateFeature(previousFeature, FeatureType.MaterialData, Nothing)
+					previousFeature = CreateFeature(previousFeature, FeatureType.Material, Nothing)
 					If Not featureCallback Is Nothing AndAlso featureCallback.Invoke(previousFeature) Then Return
 					' Part flags are set from the native document before any feature is read; the
 					' cut list check below can only add to them.
 					If NativeDocument.GetBendState() <> 0 Then _isSheetMetal = True
 					If CType(NativeDocument, PartDoc).IsWeldment() Then _isWeldment = True
 				Case DocumentType.Assembly
-					previousFeature = CreateFeature(previousFeature, FeatureType.MaterialData, Nothing)
+					previousFeature = CreateFeature(previousFeature, FeatureType.Material, Nothing)
 				Case DocumentType.Drawing
 					ReadSheets(featureCallback, cancellationToken, previousFeature)
 			End Select
@@ -258,7 +258,7 @@ Partial Public Class Document
 		Select Case parentFeature.Type
 			Case FeatureType.CutListItem
 				previousFeature = CreateChildFeature(previousFeature, FeatureType.CustomProperties, parentFeature, nativeParentFeature)
-				previousFeature = CreateChildFeature(previousFeature, FeatureType.MaterialData, parentFeature, nativeParentFeature)
+				previousFeature = CreateChildFeature(previousFeature, FeatureType.Material, parentFeature, nativeParentFeature)
 		End Select
 		While Not nativeFeature Is Nothing
 			Dim featureTypeName = nativeFeature.GetTypeName2
@@ -272,14 +272,14 @@ Partial Public Class Document
 		Dim featureClass As Feature = Nothing
 		Select Case newFeatureType
 			Case FeatureType.CustomProperties : featureClass = New CustomProperties(Me, nativeFeature)
-			Case FeatureType.BodyFeature, FeatureType.ExternallySavedBodyFolder : featureClass = New BodyFeature(Me, nativeFeature)
+			Case FeatureType.BodyFeature : featureClass = New BodyFeature(Me, nativeFeature)
 			' Children are attached to the new feature before the feature itself is added below.
 			Case FeatureType.CutListItems : featureClass = New CutListItems(Me, nativeFeature) : ReadChildFeatures(featureClass, nativeFeature)
 			Case FeatureType.CutListItem : featureClass = New CutListItem(Me, nativeFeature) : ReadChildFeatures(featureClass, nativeFeature)
-			Case FeatureType.DocumentSettingsFolder : featureClass = New DocumentSettings(Me)
-			Case FeatureType.SummaryInfoFolder : featureClass = New SummaryInfo(Me)
+			Case FeatureType.Settings : featureClass = New DocumentSettings(Me)
+			Case FeatureType.SummaryInfo : featureClass = New SummaryInfo(Me)
 			Case FeatureType.Attributes : featureClass = New Attributes(Me, nativeFeature)
-			Case FeatureType.MaterialData : featureClass = New MaterialData(Me, nativeFeature)
+			Case FeatureType.Material : featureClass = New MaterialData(Me, nativeFeature)
 			Case FeatureType.Sheet : featureClass = New Sheet(Me, nativeFeature) : ReadChildFeatures(featureClass, nativeFeature)
 			Case FeatureType.ExternallySavedBody : featureClass = New ExternallySavedBody(Me, nativeFeature)
 			Case FeatureType.MirroredPart : featureClass = New MirroredPart(Me, nativeFeature)
@@ -297,15 +297,14 @@ Partial Public Class Document
 		Dim childFeature As Feature = Nothing
 		Select Case newFeatureType
 			Case FeatureType.CustomProperties : childFeature = New CustomProperties(parentFeature, nativeFeature)
-			Case FeatureType.BodyFeature, FeatureType.ExternallySavedBodyFolder : childFeature = New BodyFeature(parentFeature, nativeFeature)
+			Case FeatureType.BodyFeature : childFeature = New BodyFeature(parentFeature, nativeFeature)
 			Case FeatureType.CutListItem : childFeature = New CutListItem(parentFeature, nativeFeature)
 			Case FeatureType.CutListItems : childFeature = New CutListItems(Me, nativeFeature)
 			Case FeatureType.Attributes : childFeature = New Attributes(parentFeature, nativeFeature)
-			Case FeatureType.MaterialData : childFeature = New MaterialData(parentFeature, nativeFeature)
+			Case FeatureType.Material : childFeature = New MaterialData(parentFeature, nativeFeature)
 			Case FeatureType.View : childFeature = New View(parentFeature, nativeFeature)
-			Case FeatureType.SummaryInfoFolder,
-				FeatureType.CurrentDocument,
-				FeatureType.DocumentSettingsFolder ' do not read any info from these folders
+			Case FeatureType.SummaryInfo,
+				FeatureType.Settings ' do not read any info from these folders
 		End Select
 		If childFeature Is Nothing Then Return previousFeature
 		' Add child feature and connect the two features
@@ -316,7 +315,7 @@ Partial Public Class Document
 			' MaterialData children, both built on its native feature.
 			Case FeatureType.CutListItem
 				Dim cpfn = CreateChildFeature(Nothing, FeatureType.CustomProperties, childFeature, nativeFeature)
-				CreateChildFeature(cpfn, FeatureType.MaterialData, childFeature, nativeFeature)
+				CreateChildFeature(cpfn, FeatureType.Material, childFeature, nativeFeature)
 		End Select
 		Return childFeature
 	End Function
@@ -366,11 +365,11 @@ Partial Public Class Document
 											If count > 0 Then
 												Dim propertyIdentifier As String = linkText.Substring(dollarPrpIndex, count)
 												Select Case linkSource
-													Case "$PRP" : linkTarget = PropertyLinkTarget.CustomProperty
-													Case "$PRPSHEET" : linkTarget = PropertyLinkTarget.Sheet
-													Case "$PRPVIEW" : linkTarget = PropertyLinkTarget.View
-													Case "$PRPMODEL" : linkTarget = PropertyLinkTarget.Model
-													Case "$PRPWLD" : linkTarget = PropertyLinkTarget.WeldmentCutListProperty
+													Case "$PRP" : linkTarget = PropertyLinkTarget.CurrentDocument
+													Case "$PRPSHEET" : linkTarget = PropertyLinkTarget.ViewSpecifiedInSheetProperties
+													Case "$PRPVIEW" : linkTarget = PropertyLinkTarget.ViewSpecifiedByAnnotation
+													Case "$PRPMODEL" : linkTarget = PropertyLinkTarget.AnnotationTargetComponent
+													Case "$PRPWLD" : linkTarget = PropertyLinkTarget.AnnotationTargetCutListItem
 												End Select
 												Dim link As IPropertyLink = New PropertyLink(propertyIdentifier, linkTarget)
 												_propertyLinks.Add(link)
@@ -393,8 +392,8 @@ Partial Public Class Document
 	Friend Sub New(context As IDocumentContext, document As ModelDoc2)
 		MyBase.New(context, CType(context, DocumentContext).GetPathNameOrTitle(document))
 		_nativeDocument = document
-		_id = Document._nextId
-		Document._nextId += 1
+		_id = _nextId
+		_nextId += 1
 		AddHandlers()
 	End Sub
 #End Region
@@ -454,7 +453,7 @@ Partial Public Class Document
 	''' result is False.
 	''' </summary>
 	Public Overrides Function SavePreviewBitmap(ByVal targetPath As String) As Boolean
-		Dim cadContext As IDocumentContext = Me.Context.ContextService.GetContext(DocumentContextType.Cad)
+		Dim cadContext As IDocumentContext = Me.Context.ContextService.GetContext(DocumentContextType.CadSession)
 		If cadContext Is Nothing Then Return False
 		Using cadDocument As SolbeLia.Interfaces.Cad.IDocument = cadContext.GetDocument(Me.FullPath)
 			cadDocument.Read(CancellationToken.None)
@@ -467,7 +466,7 @@ Partial Public Class Document
 	''' Works like SavePreviewBitmap; without a CAD context the result is Nothing.
 	''' </summary>
 	Public Overrides Function GetPreviewBitmapBytes() As Byte()
-		Dim cadContext As IDocumentContext = Me.Context.ContextService.GetContext(DocumentContextType.Cad)
+		Dim cadContext As IDocumentContext = Me.Context.ContextService.GetContext(DocumentContextType.CadSession)
 		If cadContext Is Nothing Then Return Nothing
 		Using cadDocument As SolbeLia.Interfaces.Cad.IDocument = cadContext.GetDocument(Me.FullPath)
 			cadDocument.Read(CancellationToken.None)
@@ -583,7 +582,7 @@ Partial Public Class Document
 		If f Is Nothing Then Return String.Empty
 		Dim identifier As NativeIdentifier = Nothing
 		Select Case feature.Type
-			Case FeatureType.ComponentFolder
+			Case FeatureType.Component
 				Dim component = TryCast(f.NativeFeature.GetSpecificFeature2, Global.SolidWorks.Interop.sldworks.Component2)
 				If Not component Is Nothing Then
 					Dim e = CType(NativeDocument.Extension.GetPersistReference3(component), Array)
@@ -854,7 +853,7 @@ Partial Public Class Document
 				Case swDocumentTypes_e.swDocPART : Return DocumentType.Part
 				Case swDocumentTypes_e.swDocASSEMBLY : Return DocumentType.Assembly
 				Case swDocumentTypes_e.swDocDRAWING : Return DocumentType.Drawing
-				Case Else : Return DocumentType.None
+				Case Else : Return DocumentType.Unknown
 			End Select
 		End Get
 	End Property
@@ -1238,9 +1237,9 @@ Partial Public Class Document
 				NotifyOnNext(New DocumentSavedAsFeed(Me, previousFileName, newFileName))
 				MyBase.SetFullPath(newFileName)
 			Case swFileSaveTypes_e.swFileSaveAsCopy
-				NotifyOnNext(New DocumentSavedAsCopyFeed(Me, previousFileName, newFileName, SaveAsCopyType.CopiedSetReferencesAndClose))
+				NotifyOnNext(New DocumentSavedAsCopyFeed(Me, previousFileName, newFileName, SaveAsCopyType.SaveCopyAndContinue))
 			Case swFileSaveTypes_e.swFileSaveAsCopyAndOpen
-				NotifyOnNext(New DocumentSavedAsCopyFeed(Me, previousFileName, newFileName, SaveAsCopyType.ReferencesUnchanged))
+				NotifyOnNext(New DocumentSavedAsCopyFeed(Me, previousFileName, newFileName, SaveAsCopyType.SaveCopyAndOpen))
 		End Select
 		Return 0
 	End Function

@@ -1,6 +1,7 @@
 Imports System.IO
 Imports SolbeLia.Cad
 Imports SolbeLia.Interfaces.Cad
+Imports DocumentCommand = SolbeLia.Interfaces.Cad.DocumentCommand
 
 
 Namespace SolbeLia.SolidWorks.CadSession

@@ -5,6 +5,7 @@ Imports SolbeLia.ObveVik.Activities.Api
 Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
 Imports Microsoft.Win32
+Imports IDocument = SolbeLia.Interfaces.Cad.IDocument
 
 Namespace SolbeLia.SolidWorks.CadSession
 
@@ -88,6 +89,8 @@ Namespace SolbeLia.SolidWorks.CadSession
       ' Assigning through the WithEvents property, not the field, is what subscribes this
       ' instance's Handles-bound handlers to the application.
       Me.SolidWorks = solidWorks
+      _processId = solidWorks.GetProcessID()
+      DefineAttribute()
     End Sub
 
     Private Sub New(contextService As SolbeLia.Interfaces.Cad.IDocumentContextService)
@@ -109,7 +112,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 
     Public Overrides ReadOnly Property ContextType As DocumentContextType
       Get
-        Return DocumentContextType.SolidWorks
+        Return DocumentContextType.CadSession
       End Get
     End Property
 
@@ -684,7 +687,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 #Region "Callbacks"
 
     Private Function _solidWorks_FileNewNotify2(newDoc As Object, docType As Integer, _
-       templateName As String) As Integer
+       templateName As String) As Integer Handles SolidWorks.FileNewNotify2
       Return 0
     End Function
 
@@ -692,7 +695,7 @@ Namespace SolbeLia.SolidWorks.CadSession
       MyBase.NotifyOnNext(New DocumentLoadedFeed(fileName, Me))
     End Sub
 
-    Private Function _solidWorks_DocumentLoadNotify(docTitle As String, fileName As String) As Integer
+    Private Function _solidWorks_DocumentLoadNotify(docTitle As String, fileName As String) As Integer Handles SolidWorks.DocumentLoadNotify2
       ' An empty file name produces no loaded feed.
       If String.IsNullOrEmpty(fileName) Then Return 0
       HandleDocumendLoaded(fileName)
@@ -712,7 +715,7 @@ Namespace SolbeLia.SolidWorks.CadSession
     ''' Runs on every idle, so it only publishes on the change from "had an active document" to "has
     ''' none".
     ''' </summary>
-    Private Function _solidWorks_IdleNotify() As Integer
+    Private Function _solidWorks_IdleNotify() As Integer Handles SolidWorks.OnIdleNotify
       If String.IsNullOrWhiteSpace(_previousActiveDocumentPath) = False AndAlso String.IsNullOrWhiteSpace(Me.ActiveDocumentPath) Then
         ' Cleared before publishing, so later idles without a document do not publish again until
         ' another activation sets it.
@@ -722,12 +725,12 @@ Namespace SolbeLia.SolidWorks.CadSession
       Return 0
     End Function
 
-    Private Function _solidWorks_DocumentLoadPreNotify(fileName As String) As Integer
+    Private Function _solidWorks_DocumentLoadPreNotify(fileName As String) As Integer Handles SolidWorks.FileOpenPreNotify
       MyBase.NotifyOnNext(New DocumentLoadingFeed(fileName, Me))
       Return 0
     End Function
 
-    Private Function _solidWorks_ActiveModelDocChangeNotify() As Integer
+    Private Function _solidWorks_ActiveModelDocChangeNotify() As Integer Handles SolidWorks.ActiveModelDocChangeNotify
       ' The change is signalled with empty paths first. The details follow in the feed below.
       MyBase.OnActiveDocumentChanged(New SolbeLia.Interfaces.Cad.ActiveDocChangedEventArgs(String.Empty, String.Empty))
       Dim pathName As String = Nothing
@@ -753,12 +756,12 @@ Namespace SolbeLia.SolidWorks.CadSession
       Return 0
     End Function
 
-    Private Function _solidWorks_FileOpenPostNotify(fileName As String) As Integer
+    Private Function _solidWorks_FileOpenPostNotify(fileName As String) As Integer Handles SolidWorks.FileOpenPostNotify
       MyBase.NotifyOnNext(New SolbeLia.Cad.DocumentOpenedFeed(fileName, Me))
       Return 0
     End Function
 
-    Private Function _solidWorks_FileCloseNotify(fileName As String, reason As Integer) As Integer
+    Private Function _solidWorks_FileCloseNotify(fileName As String, reason As Integer) As Integer Handles SolidWorks.FileCloseNotify
       ' The close reason is passed through unchanged.
       MyBase.NotifyOnNext(New SolbeLia.Cad.DocumentClosedFeed(fileName, reason, Me))
       Return 0

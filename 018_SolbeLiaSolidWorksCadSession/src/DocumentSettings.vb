@@ -52,7 +52,7 @@ Namespace SolbeLia.SolidWorks.CadSession
         End Function
         Public Overrides ReadOnly Property Type As FeatureType
             Get
-                Return FeatureType.DocumentSettings
+                Return FeatureType.Settings
             End Get
         End Property
     End Class

@@ -28,7 +28,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 
         Public Overrides ReadOnly Property Type() As FeatureType
             Get
-                Return FeatureType.SolidWorksSaveBodyFeature
+                Return FeatureType.ExternallySavedBody
             End Get
         End Property
 

@@ -91,36 +91,36 @@ Namespace SolbeLia.SolidWorks.CadSession
         Public Overrides ReadOnly Property CutListItemType As ICad.CutListItemType
             Get
                 If NativeFeature Is Nothing Then
-                    Return ICad.CutListItemType.None
+                    Return ICad.CutListItemType.NoCutList
                 End If
 
                 ' Only body-folder features carry a cut-list type. Every other feature type
                 ' reports None.
-                If Type = ICad.FeatureType.BodyFolderItem Then
+                If Type = ICad.FeatureType.CutListItem Then
                     Dim bodyFolder As SW.BodyFolder
                     bodyFolder = TryCast(NativeFeature.GetSpecificFeature2(), SW.BodyFolder)
 
                     ' GetSpecificFeature2 may return something other than a BodyFolder, and
                     ' TryCast then gives Nothing.
                     If bodyFolder Is Nothing Then
-                        Return ICad.CutListItemType.None
+                        Return ICad.CutListItemType.NoCutList
                     End If
 
                     ' Each cut-list type code maps to one item kind. Any other code reports None
                     ' instead of failing.
                     Select Case CType(bodyFolder.GetCutListType(), SWspconst.swCutListType_e)
-                        Case CType(2, SWspconst.swCutListType_e)
-                            Return ICad.CutListItemType.WeldmentMember
-                        Case CType(1, SWspconst.swCutListType_e)
-                            Return ICad.CutListItemType.CutListItem
-                        Case CType(3, SWspconst.swCutListType_e)
+                        Case SWspconst.swCutListType_e.swWeldmentCutlist
+                            Return ICad.CutListItemType.Weldment
+                        Case SWspconst.swCutListType_e.swSolidbodyCutList
+                            Return ICad.CutListItemType.CutList
+                        Case SWspconst.swCutListType_e.swSheetmetalCutlist
                             Return ICad.CutListItemType.SheetMetal
                         Case Else
-                            Return ICad.CutListItemType.None
+                            Return ICad.CutListItemType.NoCutList
                     End Select
                 End If
 
-                Return ICad.CutListItemType.None
+                Return ICad.CutListItemType.NoCutList
             End Get
         End Property
     End Class
@@ -160,24 +160,24 @@ Namespace SolbeLia.SolidWorks.CadSession
 
             ' Register the default filter defs
             _filters.Add(CType(-1, ICad.SelectionType), New WhatEverSelectionFilter())
-            _filters.Add(ICad.SelectionType.DocumentFilter, New DocumentSelectionFilter())
-            _filters.Add(ICad.SelectionType.ComponentFilter, New ComponentSelectionFilter())
-            _filters.Add(ICad.SelectionType.CutListItemFilter, New CutListItemSelectionFilter())
-            _filters.Add(ICad.SelectionType.FeatureFilter, New FeatureSelectionFilter())
-            _filters.Add(ICad.SelectionType.GeometricEntityFilter, New GeometricEntitySelectionFilter())
-            _filters.Add(ICad.SelectionType.ParameterFilter, New ParamaterSelectionFilter())
-            _filters.Add(ICad.SelectionType.DrawingViewFilter, New DrawingViewSelectionFilter())
-            _filters.Add(ICad.SelectionType.SheetFilter, New DrawingSheetSelectionFilter())
+            _filters.Add(ICad.SelectionType.Document, New DocumentSelectionFilter())
+            _filters.Add(ICad.SelectionType.Component, New ComponentSelectionFilter())
+            _filters.Add(ICad.SelectionType.CutListItem, New CutListItemSelectionFilter())
+            _filters.Add(ICad.SelectionType.Feature, New FeatureSelectionFilter())
+            _filters.Add(ICad.SelectionType.GeometricEntity, New GeometricEntitySelectionFilter())
+            _filters.Add(ICad.SelectionType.Parameter, New ParamaterSelectionFilter())
+            _filters.Add(ICad.SelectionType.DrawingView, New DrawingViewSelectionFilter())
+            _filters.Add(ICad.SelectionType.DrawingSheet, New DrawingSheetSelectionFilter())
 
             ' The most distant subtypes wins
-            _filteringOrder.Add(ICad.SelectionType.SheetFilter)
-            _filteringOrder.Add(ICad.SelectionType.DrawingViewFilter)
-            _filteringOrder.Add(ICad.SelectionType.GeometricEntityFilter)
-            _filteringOrder.Add(ICad.SelectionType.ParameterFilter)
-            _filteringOrder.Add(ICad.SelectionType.FeatureFilter)
-            _filteringOrder.Add(ICad.SelectionType.CutListItemFilter)
-            _filteringOrder.Add(ICad.SelectionType.ComponentFilter)
-            _filteringOrder.Add(ICad.SelectionType.DocumentFilter)
+            _filteringOrder.Add(ICad.SelectionType.DrawingSheet)
+            _filteringOrder.Add(ICad.SelectionType.DrawingView)
+            _filteringOrder.Add(ICad.SelectionType.GeometricEntity)
+            _filteringOrder.Add(ICad.SelectionType.Parameter)
+            _filteringOrder.Add(ICad.SelectionType.Feature)
+            _filteringOrder.Add(ICad.SelectionType.CutListItem)
+            _filteringOrder.Add(ICad.SelectionType.Component)
+            _filteringOrder.Add(ICad.SelectionType.Document)
 
             ' The most abstract type must be the last one
             _filteringOrder.Add(CType(-1, ICad.SelectionType))
@@ -199,7 +199,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                     ' The loop stops at the first result that is not Nothing and whose Type is not
                     ' None. If nothing qualifies, the method returns whatever the last tried
                     ' filter produced, which may be Nothing or a None-typed info.
-                    If selectionInfo IsNot Nothing AndAlso Not selectionInfo.Type = ICad.SelectionType.None Then
+                    If selectionInfo IsNot Nothing AndAlso Not selectionInfo.Type = ICad.SelectionType.Unknown Then
                         Exit For
                     End If
                 End If
@@ -330,7 +330,7 @@ Namespace SolbeLia.SolidWorks.CadSession
         Inherits SelectionFilterDefinition
 
         Public Sub New()
-            MyBase.New(ICad.SelectionType.DocumentFilter)
+            MyBase.New(ICad.SelectionType.Document)
 
             ValidSourceTypes.Add(SWspconst.swSelectType_e.swSelCOMPONENTS)
 
@@ -354,7 +354,7 @@ Namespace SolbeLia.SolidWorks.CadSession
             ' The DocumentFilter bit is set only when a model name was found. The document-type
             ' bit below is added either way.
             If Not String.IsNullOrEmpty(modelPath) Then
-                filterType = ICad.SelectionType.DocumentFilter
+                filterType = ICad.SelectionType.Document
                 ' The host field carries the document title, not its full path.
                 hostModelPath = params.ModelDoc.GetTitle()
                 Dim config = CType(params.ModelDoc.GetActiveConfiguration(), SW.Configuration)
@@ -386,7 +386,7 @@ Namespace SolbeLia.SolidWorks.CadSession
         Inherits SelectionFilterDefinition
 
         Public Sub New()
-            MyBase.New(ICad.SelectionType.ComponentFilter)
+            MyBase.New(ICad.SelectionType.Component)
 
             ValidSourceTypes.Add(SWspconst.swSelectType_e.swSelCOMPONENTS)
             ValidSourceTypes.Add(SWspconst.swSelectType_e.swSelDRAWINGVIEWS)
@@ -438,7 +438,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                         If (params.SelectedObject IsNot Nothing) Then
                             Dim dwComponent = TryCast(params.SelectedObject, SW.DrawingComponent)
                             If dwComponent IsNot Nothing Then
-                                filterType = ICad.SelectionType.ComponentFilter
+                                filterType = ICad.SelectionType.Component
                                 name = dwComponent.Name
 
                                 ' Reading dwComponent.Component can throw NullReferenceException.
@@ -469,7 +469,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                         End If
                     Else
                         If (params.SelectedObjectsComponent IsNot Nothing) Then
-                            filterType = ICad.SelectionType.ComponentFilter
+                            filterType = ICad.SelectionType.Component
                             name = params.SelectedObjectsComponent.GetSelectByIDString()
                             owner = params.SelectedObjectsComponent.GetPathName()
                             ' if it has a parent then use the parents name
@@ -498,7 +498,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                         hostModelPath = GetModelName(params.ModelDoc)
                         hostPartsConfig = String.Empty
                         If params.SelectedObjectsDrawingView IsNot Nothing Then
-                            filterType = ICad.SelectionType.ComponentFilter
+                            filterType = ICad.SelectionType.Component
                             name = params.SelectedObjectsDrawingView.GetReferencedModelName()
 
                             If params.SelectedObjectsDrawingView.ReferencedDocument IsNot Nothing Then
@@ -509,7 +509,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                         End If
                     Else
                         ' Use GetSelectByIDString to conform to Symbols feature ID.
-                        filterType = ICad.SelectionType.ComponentFilter
+                        filterType = ICad.SelectionType.Component
                         name = params.SelectedObjectsComponent.GetSelectByIDString()
                         owner = params.SelectedObjectsComponent.GetPathName()
                         Dim parent As SW.Component2 = params.SelectedObjectsComponent.GetParent()
@@ -572,7 +572,7 @@ Namespace SolbeLia.SolidWorks.CadSession
     Friend Class CutListItemSelectionFilter
         Inherits SelectionFilterDefinition
         Public Sub New()
-            MyBase.New(ICad.SelectionType.CutListItemFilter)
+            MyBase.New(ICad.SelectionType.CutListItem)
 
             ValidSourceTypes.Add(CType(107, SWspconst.swSelectType_e))
 
@@ -597,7 +597,7 @@ Namespace SolbeLia.SolidWorks.CadSession
             Select Case params.SwSelectionType
 
                 Case CType(107, SWspconst.swSelectType_e)
-                    filterType = ICad.SelectionType.CutListItemFilter
+                    filterType = ICad.SelectionType.CutListItem
                     ' CType throws if the selected object is not a Feature. The selected feature's
                     ' name and its owner feature's name are both reported.
                     Dim selFeature As SW.Feature = CType(params.SelectedObject, SW.Feature)
@@ -619,7 +619,7 @@ Namespace SolbeLia.SolidWorks.CadSession
         Inherits SelectionFilterDefinition
 
         Public Sub New()
-            MyBase.New(ICad.SelectionType.ParameterFilter)
+            MyBase.New(ICad.SelectionType.Parameter)
 
             ValidSourceTypes.Add(SWspconst.swSelectType_e.swSelDIMENSIONS)
 
@@ -647,7 +647,7 @@ Namespace SolbeLia.SolidWorks.CadSession
             Select Case params.SwSelectionType
 
                 Case SWspconst.swSelectType_e.swSelDIMENSIONS
-                    filterType = ICad.SelectionType.ParameterFilter
+                    filterType = ICad.SelectionType.Parameter
                     ' A dimension selection returns a DisplayDimension, and the actual Dimension
                     ' is taken from it.
                     Dim swDimension As SW.Dimension = CType(CType(params.SelectedObject, SW.DisplayDimension).GetDimension(), SW.Dimension)
@@ -670,7 +670,7 @@ Namespace SolbeLia.SolidWorks.CadSession
         Inherits SelectionFilterDefinition
 
         Public Sub New()
-            MyBase.New(ICad.SelectionType.GeometricEntityFilter)
+            MyBase.New(ICad.SelectionType.GeometricEntity)
 
             ValidSourceTypes.Add(SWspconst.swSelectType_e.swSelEDGES)
             ValidSourceTypes.Add(SWspconst.swSelectType_e.swSelFACES)
@@ -696,15 +696,15 @@ Namespace SolbeLia.SolidWorks.CadSession
             ' edge, face or vertex.
             Select Case params.SwSelectionType
                 Case SWspconst.swSelectType_e.swSelEDGES
-                    filterType = ICad.SelectionType.GeometricEntityFilter
+                    filterType = ICad.SelectionType.GeometricEntity
                     hostPartsConfig = "Edge"
                     Exit Select
                 Case SWspconst.swSelectType_e.swSelFACES
-                    filterType = ICad.SelectionType.GeometricEntityFilter
+                    filterType = ICad.SelectionType.GeometricEntity
                     hostPartsConfig = "Face"
                     Exit Select
                 Case SWspconst.swSelectType_e.swSelVERTICES
-                    filterType = ICad.SelectionType.GeometricEntityFilter
+                    filterType = ICad.SelectionType.GeometricEntity
                     hostPartsConfig = "Vertex"
                     Exit Select
             End Select

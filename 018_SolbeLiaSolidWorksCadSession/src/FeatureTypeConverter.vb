@@ -15,7 +15,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 #Region "Shared Methods"
         ''' <summary>
         ''' The lookup is case-sensitive because the dictionary uses the default comparer. Unknown
-        ''' names give FeatureType.Invalid, and a Nothing name throws ArgumentNullException from
+        ''' names give FeatureType.Unknown, and a Nothing name throws ArgumentNullException from
         ''' ContainsKey.
         ''' </summary>
         Public Shared Function GetFeatureType(ByVal typeName As String) As FeatureType
@@ -28,7 +28,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 
             Else
 
-                result = FeatureType.Invalid
+                result = FeatureType.Unknown
 
             End If
             Return result
@@ -41,22 +41,22 @@ Namespace SolbeLia.SolidWorks.CadSession
             ' throws on a duplicate key, and that would fail the type's initialization.
             _featureTypeData = New Dictionary(Of String, FeatureType)
             With _featureTypeData
-                .Add("DrSheet", FeatureType.SolidWorksDrawingSheet)
-                .Add("AbsoluteView", FeatureType.SolidWorksView)
-                .Add("DetailView", FeatureType.SolidWorksView)
-                .Add("RelativeView", FeatureType.SolidWorksView)
-                .Add("SectionPartView", FeatureType.SolidWorksView)
-                .Add("SectionAssemView", FeatureType.SolidWorksView)
-                .Add("UnfoldedView", FeatureType.SolidWorksView)
-                .Add("AuxiliaryView", FeatureType.SolidWorksView)
-                .Add("Reference", FeatureType.SolidWorksPlane)
-                .Add("SplitReference", FeatureType.SolidWorksPlane)
-                .Add("SolidBodyFolder", FeatureType.SolidWorksBodyFolder)
-                .Add("CutListFolder", FeatureType.SolidWorksCutListFolder)
-                .Add("SubWeldFolder", FeatureType.SolidWorksCutListFolder)
-                .Add("Stock", FeatureType.SolidWorksImportedPart)
-                .Add("MirrorStock", FeatureType.SolidWorksMirrorPart)
-                .Add("SavedExtBody", FeatureType.SolidWorksSaveBodyFeature)
+                .Add("DrSheet", FeatureType.Sheet)
+                .Add("AbsoluteView", FeatureType.View)
+                .Add("DetailView", FeatureType.View)
+                .Add("RelativeView", FeatureType.View)
+                .Add("SectionPartView", FeatureType.View)
+                .Add("SectionAssemView", FeatureType.View)
+                .Add("UnfoldedView", FeatureType.View)
+                .Add("AuxiliaryView", FeatureType.View)
+                .Add("Reference", FeatureType.ReferenceGeometry)
+                .Add("SplitReference", FeatureType.ReferenceGeometry)
+                .Add("SolidBodyFolder", FeatureType.CutListItems)
+                .Add("CutListFolder", FeatureType.CutListItem)
+                .Add("SubWeldFolder", FeatureType.CutListItem)
+                .Add("Stock", FeatureType.ImportedPart)
+                .Add("MirrorStock", FeatureType.MirroredPart)
+                .Add("SavedExtBody", FeatureType.ExternallySavedBody)
 
             End With
 

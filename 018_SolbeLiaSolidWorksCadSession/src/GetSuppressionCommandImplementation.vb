@@ -1,6 +1,7 @@
 Imports SolbeLia.Interfaces.Cad
 Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
+Imports SolidWorksAlias = SolidWorks.Interop.sldworks
 
 Namespace SolbeLia.SolidWorks.CadSession
     ''' <summary>
@@ -74,7 +75,7 @@ Namespace SolbeLia.SolidWorks.CadSession
             ' //7. Folders
             ' //8. Mates
             ' //9. Sketches
-            Dim bodyFeature As Feature
+            Dim bodyFeature As SolidWorksAlias.Feature
 
             ' The first type whose item 1 matches wins. Unlike SuppressCommand, a folder match
             ' here does not stop mates and sketches from being tried.
@@ -106,7 +107,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 
 
             ' Whatever type matched, it is read as a Feature for its IsSuppressed value.
-            bodyFeature = CType(selectionManager.GetSelectedObject6(1, 0), Feature)
+            bodyFeature = CType(selectionManager.GetSelectedObject6(1, 0), SolidWorksAlias.Feature)
 
             If bodyFeature Is Nothing Then
                 Throw New SelectionFailedException("Selection failed.", Command.EffectiveSelectionName)

@@ -1,5 +1,6 @@
 Imports SolbeLia.Interfaces.Cad
 Imports SolidWorks.Interop.sldworks
+Imports SolidWorksAlias = SolidWorks.Interop.sldworks
 
 Namespace SolbeLia.SolidWorks.CadSession
 	''' <summary>
@@ -26,7 +27,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 				Throw New NoActiveDocumentException()
 			End If
 
-			Dim tempView As View
+			Dim tempView As SolidWorksAlias.View
 			Dim tempAnnotations As Object
 
 			' Only drawings are supported; the cast fails for other document types.

@@ -27,7 +27,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 #Region "Overrides"
         Public Overrides ReadOnly Property Type() As Interfaces.Cad.FeatureType
             Get
-                Return FeatureType.SolidWorksImportedPart
+                Return FeatureType.ImportedPart
             End Get
         End Property
 #End Region

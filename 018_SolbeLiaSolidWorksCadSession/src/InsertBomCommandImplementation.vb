@@ -3,6 +3,7 @@ Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
 Imports System.IO
 Imports System.Threading
+Imports SolidWorksAlias = SolidWorks.Interop.sldworks
 
 Namespace SolbeLia.SolidWorks.CadSession
 ''' <summary>
@@ -38,7 +39,7 @@ Public Class InsertBomCommandImplementation
             ' The view is found by selecting it by name. GetSelectedObject6 with mark -1 returns
             ' the first selected object regardless of its mark.
             SelectById(model, Command.EffectiveSelectionName, "DRAWINGVIEW")
-            Dim selectedView As View = CType(model.SelectionManager, SelectionMgr).GetSelectedObject6(1, -1)
+            Dim selectedView As SolidWorksAlias.View = CType(model.SelectionManager, SelectionMgr).GetSelectedObject6(1, -1)
             Dim bomAnchorType As swBOMConfigurationAnchorType_e = swBOMConfigurationAnchorType_e.swBOMConfigurationAnchor_BottomLeft
             ' The table is placed at 0,0 with its bottom-left corner as the anchor.
             bomTableAnnotation = selectedView.InsertBomTable2(True, 0, 0, bomAnchorType, bomType, "", templateFile)

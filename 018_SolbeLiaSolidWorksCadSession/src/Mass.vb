@@ -5,6 +5,8 @@ Imports SolbeLia.Interfaces.Cad
 Imports SolbeLia.Cad
 Imports SolbeLia.Library
 Imports SolbeLia.SolidWorks.Common
+Imports Parameter = SolbeLia.Cad.Parameter
+Imports IConfiguration = SolbeLia.Interfaces.Cad.IConfiguration
 
 Namespace SolbeLia.SolidWorks.CadSession
 
@@ -106,7 +108,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 
             Else
                 ' Metric.
-                properties = New MassProperties(volumeValue, length, area, MassUnit.Kilogram, LengthUnit.Meter, VolumeUnit.Cubicmeter)
+                properties = New MassProperties(volumeValue, length, area, MassUnit.Kilogram, LengthUnit.Meter, VolumeUnit.Meters3)
 
             End If
 
@@ -274,7 +276,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 
             Else
                 ' Metric.
-                properties = New MassProperties(volumeValue, length, area, MassUnit.Kilogram, LengthUnit.Meter, VolumeUnit.Cubicmeter)
+                properties = New MassProperties(volumeValue, length, area, MassUnit.Kilogram, LengthUnit.Meter, VolumeUnit.Meters3)
 
             End If
 
@@ -383,7 +385,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 
             Else
                 ' Metric.
-                properties = New MassProperties(volumeValue, length, area, MassUnit.Kilogram, LengthUnit.Meter, VolumeUnit.Cubicmeter)
+                properties = New MassProperties(volumeValue, length, area, MassUnit.Kilogram, LengthUnit.Meter, VolumeUnit.Meters3)
 
             End If
 

@@ -32,17 +32,17 @@ Namespace SolbeLia.SolidWorks.CadSession
             If (Me.Document.Type = DocumentType.Part) = True Then
 
                 result.Add(New ParameterInfo(Me, ParameterType.Material))
-                result.Add(New ParameterInfo(Me, ParameterType.Text, "Density"))
+                result.Add(New ParameterInfo(Me, ParameterType.MassProperty, "Density"))
 
             End If
             result.Add(New ParameterInfo(Me, ParameterType.Color))
-            result.Add(New ParameterInfo(Me, ParameterType.Text, "Mass"))
-            result.Add(New ParameterInfo(Me, ParameterType.Text, "MassInDocumentUnit"))
-            result.Add(New ParameterInfo(Me, ParameterType.Text, "OverrideMass"))
-            result.Add(New ParameterInfo(Me, ParameterType.Text, "SurfaceArea"))
-            result.Add(New ParameterInfo(Me, ParameterType.Text, "SurfaceAreaInDocumentUnit"))
-            result.Add(New ParameterInfo(Me, ParameterType.Text, "Volume"))
-            result.Add(New ParameterInfo(Me, ParameterType.Text, "VolumeInDocumentUnit"))
+            result.Add(New ParameterInfo(Me, ParameterType.MassProperty, "Mass"))
+            result.Add(New ParameterInfo(Me, ParameterType.MassProperty, "MassInDocumentUnit"))
+            result.Add(New ParameterInfo(Me, ParameterType.MassProperty, "OverrideMass"))
+            result.Add(New ParameterInfo(Me, ParameterType.MassProperty, "SurfaceArea"))
+            result.Add(New ParameterInfo(Me, ParameterType.MassProperty, "SurfaceAreaInDocumentUnit"))
+            result.Add(New ParameterInfo(Me, ParameterType.MassProperty, "Volume"))
+            result.Add(New ParameterInfo(Me, ParameterType.MassProperty, "VolumeInDocumentUnit"))
 
             Return New ReadOnlyDictionary(Of String, IParameterInfo)(result)
         End Function
@@ -61,7 +61,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                 Case ParameterType.Material
                     Return New Material(paramInfo, paramConfiguration)
 
-                Case ParameterType.Text
+                Case ParameterType.MassProperty
                     Select Case paramInfo.Name.ToLower()
 
                         Case "mass"
@@ -98,7 +98,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 
         Public Overrides ReadOnly Property Type() As FeatureType
             Get
-                Return FeatureType.SolidWorksMaterialData
+                Return FeatureType.Material
             End Get
         End Property
 

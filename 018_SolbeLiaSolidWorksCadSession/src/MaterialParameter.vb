@@ -25,7 +25,7 @@ Public Class Material
         Dim materialReference As String = String.Empty
         ' A parent feature of type Body means the material is held per body in a folder. Otherwise
         ' it is held on the part for the configuration.
-        If (Me.Info.Feature.ParentFeature IsNot Nothing) AndAlso Me.Info.Feature.ParentFeature.Type = FeatureType.Body Then
+        If (Me.Info.Feature.ParentFeature IsNot Nothing) AndAlso Me.Info.Feature.ParentFeature.Type = FeatureType.CutListItem Then
             Dim thePartDoc As SolidWorksAlias.PartDoc = CType(Me.Info.Feature.Document, SolbeLia.SolidWorks.CadSession.Document).NativeDocument
             ' With no configuration, the body material is read from the active configuration.
             If Me.Configuration Is Nothing Then configurationName = Me.Info.Feature.Document.ActiveConfigurationName
@@ -99,7 +99,7 @@ Public Class Material
         If Me.Configuration IsNot Nothing Then strConfig = Me.Configuration.Name
         Try
 
-            If (Me.Info.Feature.ParentFeature IsNot Nothing) AndAlso Me.Info.Feature.ParentFeature.Type = FeatureType.Body Then
+            If (Me.Info.Feature.ParentFeature IsNot Nothing) AndAlso Me.Info.Feature.ParentFeature.Type = FeatureType.CutListItem Then
                 Dim nModDoc As SolidWorksAlias.ModelDoc2 = CType(Me.Info.Feature.Document, SolbeLia.SolidWorks.CadSession.Document).NativeDocument
                 Dim thePartDoc As SolidWorksAlias.PartDoc = CType(Me.Info.Feature.Document, SolbeLia.SolidWorks.CadSession.Document).NativeDocument
                 ' With no configuration, the material goes to the active configuration, as in

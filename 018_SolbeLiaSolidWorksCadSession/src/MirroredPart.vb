@@ -27,7 +27,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 
         Public Overrides ReadOnly Property Type() As FeatureType
             Get
-                Return FeatureType.SolidWorksMirrorPart
+                Return FeatureType.MirroredPart
             End Get
         End Property
 

@@ -8,14 +8,14 @@ Namespace SolbeLia.SolidWorks.CadSession
 ''' </summary>
 Public MustInherit Class ModelingCommandImplementation(Of T As {SolbeLia.Interfaces.Cad.Command})
     Inherits SolbeLia.Interfaces.Cad.TypedCommandImplementation(Of T)
-    Private _context As Cad.DocumentContext
+    Private _context As DocumentContext
 
-    Protected Sub New(info As T, context As Cad.DocumentContext)
+    Protected Sub New(info As T, context As DocumentContext)
         MyBase.New(info)
         _context = context
     End Sub
 
-    Public ReadOnly Property Context As Cad.DocumentContext
+    Public ReadOnly Property Context As DocumentContext
         Get
             Return _context
         End Get

@@ -1,6 +1,7 @@
 Imports System.Threading
 Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
+Imports SolidWorksAlias = SolidWorks.Interop.sldworks
 
 Namespace SolbeLia.SolidWorks.CadSession
   ''' <summary>
@@ -74,9 +75,9 @@ Namespace SolbeLia.SolidWorks.CadSession
     ''' <summary>
     ''' Build a list of suppressed features that are suppressed in all known configurations.
     ''' </summary>
-    Private Function GetSuppressedFeatures(m As ModelDoc2, token As CancellationToken) As IEnumerable(Of Feature)
-      Dim f As Feature = TryCast(m.FirstFeature(), Feature)
-      Dim features = New List(Of Feature)
+    Private Function GetSuppressedFeatures(m As ModelDoc2, token As CancellationToken) As IEnumerable(Of SolidWorksAlias.Feature)
+      Dim f As SolidWorksAlias.Feature = TryCast(m.FirstFeature(), SolidWorksAlias.Feature)
+      Dim features = New List(Of SolidWorksAlias.Feature)
       While f IsNot Nothing
         If token.IsCancellationRequested Then
           ' Cancellation returns the features found so far. The caller checks the token again and
@@ -97,7 +98,7 @@ Namespace SolbeLia.SolidWorks.CadSession
         If suppressedEverywhere Then
           features.Add(f)
         End If
-        f = TryCast(f.GetNextFeature(), Feature)
+        f = TryCast(f.GetNextFeature(), SolidWorksAlias.Feature)
       End While
       Return features.ToArray
     End Function
@@ -150,7 +151,7 @@ Namespace SolbeLia.SolidWorks.CadSession
     Friend Class FeatureSuppression
       Friend property Key As String
       Friend property SelectByIdString As String
-      friend property Feature As Feature
+      friend property Feature As SolidWorksAlias.Feature
       Friend Property IsSuppressed As Boolean
     End Class
 

@@ -1,6 +1,7 @@
 Imports SolbeLia.Interfaces.Cad
 Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
+Imports SolidWorksAlias = SolidWorks.Interop.sldworks
 
 
 Namespace SolbeLia.SolidWorks.CadSession
@@ -35,7 +36,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 					Dim f = CType (doc, AssemblyDoc).FeatureByName (bomName)
 					If f Is Nothing Then GoTo exit_sub
 
-					Dim feature = TryCast (f, Feature)
+					Dim feature = TryCast (f, SolidWorksAlias.Feature)
 					Dim specFeat = feature.GetSpecificFeature2
 					If specFeat Is Nothing Then GoTo exit_sub
 
@@ -51,7 +52,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 					' Rows of all table annotations are appended in order, one string array per
 					' row with one element per column.
 					For i = 0 To count - 1
-						Dim a = CType (annots.GetValue (i), TableAnnotation)
+						Dim a = CType (annots.GetValue (i), SolidWorksAlias.TableAnnotation)
 						For row = 0 To a.RowCount - 1
 							Dim line As New List (Of String)
 							For col = 0 To a.ColumnCount - 1

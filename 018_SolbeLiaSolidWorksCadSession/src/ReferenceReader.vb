@@ -27,7 +27,7 @@ Public Class ReferenceReader
         Dim references As IEnumerable(Of Interfaces.Cad.IDocumentReference)
         ' The read runs on the document context's dispatcher through Invoke, so this call blocks
         ' until ReadReferences has finished on that thread.
-        Dim contextDispatcher As Dispatcher = CType(Configuration.Document.Context, CadLib.DocumentContext).Dispatcher
+        Dim contextDispatcher As Dispatcher = CType(Configuration.Document.Context, DocumentContext).Dispatcher
         If useDispatcher Then
             ' The cast holds because ReadReferences always returns a List.
             references = CType(contextDispatcher.Invoke(Of IEnumerable(Of Interfaces.Cad.IDocumentReference))(
@@ -86,7 +86,7 @@ Public Class ReferenceReader
         Dim childrenArray As New ArrayList(children)
 
         For Each child As SWLib.Component2 In childrenArray
-            Dim documentReference As New DocumentComponentReference(child, Nothing)
+            Dim documentReference As New ComponentDocumentReference(child, Nothing)
             ' Add throws if two children share a name.
             refDictionary.Add(documentReference.Name, documentReference)
             ' A feed is sent for every child, including children the ordering step below drops.

@@ -3,6 +3,7 @@ Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
 Imports System.IO
 Imports System.Threading
+Imports SolidWorksAlias = SolidWorks.Interop.sldworks
 
 Namespace SolbeLia.SolidWorks.CadSession
 ''' <summary>
@@ -100,13 +101,13 @@ Public Class RenameFeatureCommandImplementation
 
         ' Views, sheets and BOM features are tested before Feature, and each has its own rename
         ' call.
-        Dim selView As View = TryCast(selectedObj, View)
+        Dim selView As SolidWorksAlias.View = TryCast(selectedObj, SolidWorksAlias.View)
         If selView IsNot Nothing Then
             selView.SetName2(Command.NewFeatureName)
             Return
         End If
 
-        Dim selSheet As Sheet = TryCast(selectedObj, Sheet)
+        Dim selSheet As SolidWorksAlias.Sheet = TryCast(selectedObj, SolidWorksAlias.Sheet)
         If selSheet IsNot Nothing Then
             selSheet.SetName(Command.NewFeatureName)
             Return
@@ -119,7 +120,7 @@ Public Class RenameFeatureCommandImplementation
         End If
 
         ' Any other object must be a Feature, and its Name setter performs the rename.
-        Dim selFeat As Feature = TryCast(selectedObj, Feature)
+        Dim selFeat As SolidWorksAlias.Feature = TryCast(selectedObj, SolidWorksAlias.Feature)
         If selFeat Is Nothing Then
             Throw New RenameCommandFailedException("Renaming feature failed: selected object is not a feature.", Command.EffectiveSelectionName)
         End If

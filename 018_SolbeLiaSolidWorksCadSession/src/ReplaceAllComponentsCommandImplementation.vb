@@ -38,6 +38,35 @@ Namespace SolbeLia.SolidWorks.CadSession
 		End Property
 
 		''' <summary>
+		''' Selects the first component of the active assembly that comes from the file the command names
+		''' and replaces all its instances with the new component file.
+		''' </summary>
+		Public Overrides Sub Execute(token As System.Threading.CancellationToken)
+			Dim activeDocument As ModelDoc2 = GetActiveModel()
+			If activeDocument Is Nothing Then
+				Throw New NoActiveDocumentException()
+			End If
+			If activeDocument.GetType <> CInt(Global.SolidWorks.Interop.swconst.swDocumentTypes_e.swDocASSEMBLY) Then
+				Throw New InvalidDocumentTypeException("Failed to replace components: active document is not assembly document.")
+			End If
+
+			Dim assembly As AssemblyDoc = CType(activeDocument, AssemblyDoc)
+			Dim commandObjectName As String = Command.ObjectName
+			Dim component As Component2 = Nothing
+			activeDocument.ClearSelection2(True)
+			PerformSelection(activeDocument, commandObjectName, component, assembly.GetComponents(False))
+			If component Is Nothing Then
+				Throw New SelectionFailedException("Failed to replace components: no component of " & commandObjectName, commandObjectName)
+			End If
+			If Command.DoSelectionOnly Then Return
+
+			Dim componentFileName As String = EffectiveFileName
+			If Not assembly.ReplaceComponents(componentFileName, String.Empty, Command.ReplaceAllInstances, Command.ReAttachMates) Then
+				Throw New ReplacingAllComponentsFailedException("Failed to replace all components " & commandObjectName & " with " & componentFileName, commandObjectName, componentFileName)
+			End If
+		End Sub
+
+		''' <summary>
 		''' Selects the first component whose name starts with the file name of
 		''' commandObjectName.
 		''' </summary>

@@ -30,6 +30,32 @@ Namespace SolbeLia.SolidWorks.CadSession
       End Get
     End Property
 
+    ''' <summary>
+    ''' Selects the component named by the command in the active assembly and replaces it, or all its
+    ''' instances, with the new component file.
+    ''' </summary>
+    Public Overrides Sub Execute(token As System.Threading.CancellationToken)
+      Dim document As Global.SolidWorks.Interop.sldworks.ModelDoc2 = GetActiveModel()
+      If document Is Nothing Then
+        Throw New NoActiveDocumentException()
+      End If
+      If document.GetType <> CInt(Global.SolidWorks.Interop.swconst.swDocumentTypes_e.swDocASSEMBLY) Then
+        Throw New InvalidDocumentTypeException("Failed to replace component: active document is not assembly document.")
+      End If
+      Dim selectionName As String = Command.EffectiveSelectionName
+      If InStr(selectionName, "@") = 0 Then
+        selectionName += "@" + IO.Path.GetFileNameWithoutExtension(document.GetTitle())
+      End If
+      If Not SelectById(document, selectionName, "COMPONENT") Then
+        Throw New SelectionFailedException("Failed to replace component: selection failed: " & selectionName, selectionName)
+      End If
+      If Command.DoSelectionOnly Then Return
+      Dim componentFileName As String = EffectiveFileName
+      If Not CType(document, Global.SolidWorks.Interop.sldworks.AssemblyDoc).ReplaceComponents(componentFileName, String.Empty, Command.ReplaceAllInstances, Command.ReAttachMates) Then
+        Throw New ReplacingComponentFailedException("Failed to replace component " & selectionName & " with " & componentFileName, selectionName, componentFileName)
+      End If
+    End Sub
+
   End Class
 
 

@@ -76,7 +76,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 				)
 
 				Using doc = Context.ContextService.
-						GetContext (DocumentContextType.Document).
+						GetContext (DocumentContextType.FileSystem).
 						GetDocument (newDrwPath)
 
 					doc.OpenConnection (False)

@@ -86,23 +86,23 @@ Public Class SetViewPositionCommandImplementation
         Dim rightVector As New Vector2(diagonal.X, 0)
         Dim upVector As New Vector2(0, diagonal.Y)
         Select Case anchor
-            Case SheetOrigin.TOP_LEFT_CORNER
+            Case SheetOrigin.TopLeft
                 position += rightUpVector / 2
-            Case SheetOrigin.CENTER_LEFT_SIDE
+            Case SheetOrigin.MiddleLeft
                 position += rightVector / 2
-            Case SheetOrigin.BOTTOM_LEFT_CORNER
+            Case SheetOrigin.BottomLeft
                 position += diagonal / 2
-            Case SheetOrigin.CENTER_TOP_SIDE
+            Case SheetOrigin.TopCenter
                 position -= upVector / 2
-            Case SheetOrigin.TOP_RIGHT_CORNER
+            Case SheetOrigin.TopRight
                 position -= diagonal / 2
-            Case SheetOrigin.CENTER_RIGHT_SIDE
+            Case SheetOrigin.MiddleRight
                 position -= rightVector / 2
-            Case SheetOrigin.BOTTOM_RIGHT_CORNER
+            Case SheetOrigin.BottomRight
                 position -= rightUpVector / 2
-            Case SheetOrigin.CENTER_BOTTOM_SIDE
+            Case SheetOrigin.BottomCenter
                 position += upVector / 2
-            Case SheetOrigin.CENTER_OF_VIEW
+            Case SheetOrigin.MiddleCenter
                 ' Nothing
         End Select
         Return position
@@ -116,23 +116,23 @@ Public Class SetViewPositionCommandImplementation
         Dim rightVector As New Vector2(diagonal.X, 0)
         Dim upVector As New Vector2(0, diagonal.Y)
         Select Case origin
-            Case SheetOrigin.BOTTOM_LEFT_CORNER
+            Case SheetOrigin.BottomLeft
                 'nothing
-            Case SheetOrigin.BOTTOM_RIGHT_CORNER
+            Case SheetOrigin.BottomRight
                 position += rightVector
-            Case SheetOrigin.TOP_LEFT_CORNER
+            Case SheetOrigin.TopLeft
                 position += upVector
-            Case SheetOrigin.TOP_RIGHT_CORNER
+            Case SheetOrigin.TopRight
                 position += diagonal
-            Case SheetOrigin.CENTER_BOTTOM_SIDE
+            Case SheetOrigin.BottomCenter
                 position += rightVector / 2
-            Case SheetOrigin.CENTER_TOP_SIDE
+            Case SheetOrigin.TopCenter
                 position += rightVector / 2 + upVector
-            Case SheetOrigin.CENTER_LEFT_SIDE
+            Case SheetOrigin.MiddleLeft
                 position += upVector / 2
-            Case SheetOrigin.CENTER_OF_VIEW
+            Case SheetOrigin.MiddleCenter
                 position += diagonal / 2
-            Case SheetOrigin.CENTER_RIGHT_SIDE
+            Case SheetOrigin.MiddleRight
                 position += rightVector + upVector / 2
         End Select
         Return position
@@ -145,10 +145,10 @@ Public Class SetViewPositionCommandImplementation
 
         ' Origins containing the BOTTOM_RIGHT_CORNER or TOP_LEFT_CORNER bits flip that axis, so
         ' positive entries run inward from the right or top edge.
-        If Command.SheetOrigin.HasFlag(SheetOrigin.BOTTOM_RIGHT_CORNER) Then
+        If Command.SheetOrigin.HasFlag(SheetOrigin.BottomRight) Then
             p.X *= -1
         End If
-        If Command.SheetOrigin.HasFlag(SheetOrigin.TOP_LEFT_CORNER) Then
+        If Command.SheetOrigin.HasFlag(SheetOrigin.TopLeft) Then
             p.Y *= -1
         End If
         ' Only the entered distances are scaled, not the view's own size. For example, 100 mm at
@@ -185,10 +185,10 @@ Public Class SetViewPositionCommandImplementation
         Dim numericalValues = positionValues.Select(Function(s) CSng(s))
         Dim bl As Vector2 = New Vector2(numericalValues(0), numericalValues(1)) / 1000
         'handle sheet origin
-        If Command.SheetOrigin.HasFlag(SheetOrigin.BOTTOM_RIGHT_CORNER) Then
+        If Command.SheetOrigin.HasFlag(SheetOrigin.BottomRight) Then
             bl.X *= -1
         End If
-        If Command.SheetOrigin.HasFlag(SheetOrigin.TOP_LEFT_CORNER) Then
+        If Command.SheetOrigin.HasFlag(SheetOrigin.TopLeft) Then
             bl.Y *= -1
         End If
 

@@ -1,6 +1,7 @@
 Imports SolbeLia.Interfaces.Cad
 Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
+Imports SolidWorksAlias = SolidWorks.Interop.sldworks
 
 Namespace SolbeLia.SolidWorks.CadSession
     ''' <summary>
@@ -38,12 +39,12 @@ Namespace SolbeLia.SolidWorks.CadSession
                         SelectById(solidWorksModelDocument, Command.ObjectName, "DRAWINGVIEW")
 
                         Dim selectionManager = CType(solidWorksModelDocument.SelectionManager, SelectionMgr)
-                        Dim drawingView = CType(selectionManager.GetSelectedObject6(1, -1), View)
+                        Dim drawingView = CType(selectionManager.GetSelectedObject6(1, -1), SolidWorksAlias.View)
 
                         If drawingView Is Nothing Then
                             SelectById(solidWorksModelDocument, Command.ObjectName, "SHEET")
 
-                            Dim drawingSheet = CType(selectionManager.GetSelectedObject6(1, -1), Sheet)
+                            Dim drawingSheet = CType(selectionManager.GetSelectedObject6(1, -1), SolidWorksAlias.Sheet)
                             If drawingSheet Is Nothing Then
                                 Throw New SelectionFailedException("Failed to select view or sheet by id: " & Command.ObjectName, Command.ObjectName)
                             Else

@@ -28,7 +28,7 @@ Namespace SolbeLia.SolidWorks.CadSession
             End Get
         End Property
 
-        Public Overrides Function Activate() As Boolean
+        Public Overrides Function Activate() As Boolean Implements IDrawingSheet.Activate
             Dim swDoc As SW.ModelDoc2 = CType(Document, Document).NativeDocument
             ' GetType here is the native document-type query, not Object.GetType. Only drawings
             ' have sheets, so other documents return False.

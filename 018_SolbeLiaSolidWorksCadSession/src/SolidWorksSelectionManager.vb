@@ -11,6 +11,8 @@ Imports SolidWorks.Interop.swconst
 Imports SolbeLia.Cad.Document
 Imports SolbeLia.Library.Common
 Imports System.Timers
+Imports SelectionType = SolbeLia.Interfaces.Cad.SelectionType
+Imports ISelectionInfo = SolbeLia.Interfaces.Cad.ISelectionInfo
 
 Namespace SolbeLia.SolidWorks.CadSession
 
@@ -392,7 +394,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 				Dim appliedSelectionType As SelectionType = &H1E2 ' 482   NOTE SelectionType.DrawingView = &H400   Is not a SW defined selection type
 
 				Select Case (selection.Type And appliedSelectionType)
-					Case SelectionType.DimensionName
+					Case SelectionType.Parameter
 						' Bug 61188: This is for the case where WCS (or CS) selection fails and we default to dimension text.
 						Dim dimension As DisplayDimension = TryCast(referencedObject, DisplayDimension)
 						If dimension IsNot Nothing Then
@@ -405,7 +407,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 								annotation.DeSelect()
 							End If
 						End If
-					Case SelectionType.FaceOrPlaneOrAxis
+					Case SelectionType.GeometricEntity
 						Dim modelEntity As SW.Entity = TryCast(referencedObject, SW.Entity)
 						If modelEntity IsNot Nothing Then
 							If selectionValue Then
@@ -414,7 +416,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 								modelEntity.DeSelect()
 							End If
 						End If
-					Case SelectionType.ComponentSubAssembly
+					Case SelectionType.Component
 						Dim component As SW.Component = TryCast(referencedObject, SW.Component)
 						If component IsNot Nothing Then
 							If selectionValue Then
@@ -423,7 +425,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 								component.DeSelect()
 							End If
 						End If
-					Case SelectionType.Solid, SelectionType.SolidRefFeature
+					Case SelectionType.Feature
 						Dim feature As SW.Feature = TryCast(referencedObject, SW.Feature)
 						If feature IsNot Nothing Then
 							If selectionValue Then
@@ -525,7 +527,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 			Dim selectedObjectPath As Object = _selectionManager.GetSelectedObject6(index, -1)
 			Dim selectedObjectType As SwConst.swSelectType_e = CType(_selectionManager.GetSelectedObjectType(index), SwConst.swSelectType_e)
 			Dim selectedObjectsComponent As Component2 = Nothing
-			Dim selectedObjectsDrawingView As View = _selectionManager.GetSelectedObjectsDrawingView2(index, -1)
+			Dim selectedObjectsDrawingView As SW.View = _selectionManager.GetSelectedObjectsDrawingView2(index, -1)
 
 			If _modelDoc.GetType = CInt(SwConst.swDocumentTypes_e.swDocDRAWING) Then
 				'==============================================================================

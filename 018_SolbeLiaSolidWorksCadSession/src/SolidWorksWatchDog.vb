@@ -66,7 +66,7 @@ Namespace SolbeLia.SolidWorks.CadSession
             End Set
         End Property
 
-        Public ReadOnly Property Dispatcher As System.Windows.Threading.Dispatcher Implements ICadWatchdog.Dispatcher
+        Public ReadOnly Property Dispatcher As System.Windows.Threading.Dispatcher
             Get
                 Return _dispatcher
             End Get
@@ -162,7 +162,7 @@ Namespace SolbeLia.SolidWorks.CadSession
         ''' Drops any previous connection and creates a fresh timer, so the first tick starts a new
         ''' connection attempt.
         ''' </summary>
-        Public Sub Start() Implements ICadWatchdog.Start
+        Public Sub Start()
             _solidWorks = Nothing
             _timer = New System.Timers.Timer(_interval.Value)
             _timer.Enabled = True
@@ -176,7 +176,7 @@ Namespace SolbeLia.SolidWorks.CadSession
             End Get
         End Property
 
-        Public Event SolidWorksChanged As EventHandler Implements ICadWatchdog.SessionChanged
+        Public Event SolidWorksChanged As EventHandler
 
         ''' <summary>
         ''' Raises the event on the dispatcher thread. Calls from other threads block in Invoke

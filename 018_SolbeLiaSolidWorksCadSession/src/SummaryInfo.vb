@@ -3,6 +3,11 @@ Imports SolbeLia.Interfaces
 Imports SolbeLia.Interfaces.Cad
 Imports SolbeLia.Library
 Imports SolidWorks.Interop.swconst
+Imports IParameter = SolbeLia.Interfaces.Cad.IParameter
+Imports IParameterInfo = SolbeLia.Interfaces.Cad.IParameterInfo
+Imports FeatureType = SolbeLia.Interfaces.Cad.FeatureType
+Imports ParameterInfo = SolbeLia.Cad.ParameterInfo
+Imports ParameterType = SolbeLia.Interfaces.Cad.ParameterType
 
 Namespace SolbeLia.SolidWorks.CadSession
     ''' <summary>

@@ -3,6 +3,7 @@ Imports System.Threading
 Imports SolbeLia.Interfaces.Cad
 Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
+Imports SolidWorksAlias = SolidWorks.Interop.sldworks
 
 Namespace SolbeLia.SolidWorks.CadSession
     ''' <summary>
@@ -129,7 +130,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                 ' 7. Folders
                 ' 8. Mates
                 ' 9. Sketches
-                Dim bodyFeature As Feature
+                Dim bodyFeature As SolidWorksAlias.Feature
 
                 ' Each type is tried in turn, and the first one whose item 1 has the expected type
                 ' wins. A name that matches several types resolves to the earliest in this chain.
@@ -147,11 +148,11 @@ Namespace SolbeLia.SolidWorks.CadSession
                                     ' A folder match ends the probe, so mates and sketches are
                                     ' tried only when the name does not select as a folder.
                                     If selectionManager.GetSelectedObjectType3(1, -1) = swSelectType_e.swSelFTRFOLDER Then
-                                        bodyFeature = CType(selectionManager.GetSelectedObject6(1, 0), Feature)
+                                        bodyFeature = CType(selectionManager.GetSelectedObject6(1, 0), SolidWorksAlias.Feature)
                                         ' The next feature is read only to test for "Reference",
                                         ' which marks the folder as top-level. The object acted on
                                         ' is re-read from the selection below.
-                                        bodyFeature = CType(bodyFeature.GetNextFeature(), Feature)
+                                        bodyFeature = CType(bodyFeature.GetNextFeature(), SolidWorksAlias.Feature)
                                         If bodyFeature IsNot Nothing AndAlso bodyFeature.GetTypeName2() = "Reference" Then
                                             isTopLevel = True
                                         End If
@@ -175,7 +176,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                 If Command.DoSelectionOnly = False Then
                     ' This is the object that was actually selected, which in the folder case is
                     ' the folder itself.
-                    bodyFeature = CType(selectionManager.GetSelectedObject6(1, 0), Feature)
+                    bodyFeature = CType(selectionManager.GetSelectedObject6(1, 0), SolidWorksAlias.Feature)
 
 
                     If bodyFeature Is Nothing Then

@@ -18,9 +18,9 @@ Public Class TableAnnotationEnumerator
         _tableType = tableType
         ' Kinds not listed leave _matchingTableType empty, and then MoveNext always returns False.
         Select Case _tableType
-            Case TableAnnotationType.BillOfMaterials : _matchingTableType = swTableAnnotationType_e.swTableAnnotation_BillOfMaterials
-            Case TableAnnotationType.Revision : _matchingTableType = swTableAnnotationType_e.swTableAnnotation_WeldmentCutList
-            Case TableAnnotationType.General : _matchingTableType = swTableAnnotationType_e.swTableAnnotation_General
+            Case TableAnnotationType.Bom : _matchingTableType = swTableAnnotationType_e.swTableAnnotation_BillOfMaterials
+            Case TableAnnotationType.CutList : _matchingTableType = swTableAnnotationType_e.swTableAnnotation_WeldmentCutList
+            Case TableAnnotationType.Generic : _matchingTableType = swTableAnnotationType_e.swTableAnnotation_General
         End Select
     End Sub
 

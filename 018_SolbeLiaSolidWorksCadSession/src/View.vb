@@ -2,6 +2,11 @@ Imports SolbeLia.Cad
 Imports SolbeLia.Interfaces
 Imports SolbeLia.Interfaces.Cad
 Imports SolbeLia.Library
+Imports IParameter = SolbeLia.Interfaces.Cad.IParameter
+Imports IParameterInfo = SolbeLia.Interfaces.Cad.IParameterInfo
+Imports FeatureType = SolbeLia.Interfaces.Cad.FeatureType
+Imports ParameterInfo = SolbeLia.Cad.ParameterInfo
+Imports ParameterType = SolbeLia.Interfaces.Cad.ParameterType
 
 Namespace SolbeLia.SolidWorks.CadSession
     <CLSCompliant(False)>
@@ -12,7 +17,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 
         Public Overrides ReadOnly Property Type As FeatureType
             Get
-                Return FeatureType.ViewFolder
+                Return FeatureType.View
             End Get
         End Property
 
@@ -21,17 +26,17 @@ Namespace SolbeLia.SolidWorks.CadSession
         ''' </summary>
         Public Overrides Function GetParameters() As IDictionary(Of String, IParameterInfo)
             Return New ReadOnlyDictionary(Of String, IParameterInfo)(New ParameterInfoDictionary(Me) From {
-                New ParameterInfo(Me, ParameterType.ReferencedConfiguration),
-                New ParameterInfo(Me, ParameterType.ReferencedDocument)
+                New ParameterInfo(Me, ParameterType.ReferencedConfigurationName),
+                New ParameterInfo(Me, ParameterType.ReferencedDocumentName)
             })
         End Function
 
         Public Overrides Function CreateParameter(parameterInfo As IParameterInfo, configuration As IConfiguration) As IParameter
             Dim result As IParameter
             Select Case parameterInfo.ParameterType
-                Case ParameterType.ReferencedConfiguration
+                Case ParameterType.ReferencedConfigurationName
                     result = New ReferencedConfigurationName(parameterInfo, configuration)
-                Case ParameterType.ReferencedDocument
+                Case ParameterType.ReferencedDocumentName
                     result = New ReferencedDocumentName(parameterInfo, configuration)
                 ' Any other parameter type yields Nothing.
                 Case Else

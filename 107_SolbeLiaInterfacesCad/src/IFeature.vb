@@ -61,4 +61,6 @@ Public Enum CutListItemType
     [NoCutList] = 0
     [ConfiguredBody] = 1
     [CutList] = 2
+    [Weldment] = 3
+    [SheetMetal] = 4
 End Enum

@@ -26,10 +26,10 @@ Namespace SolidWorks.Interop.sldworks
         Function InsertBomTable2(UseAnchorPoint As Boolean, X As Double, Y As Double, AnchorType As Integer, BomType As Integer, Configuration As String, TableTemplate As String) As BomTableAnnotation
         ReadOnly Property Name As String
         Property Position As Object
-        ReadOnly Property ReferencedConfiguration As String
+        Property ReferencedConfiguration As String
         ReadOnly Property ReferencedDocument As ModelDoc2
         ReadOnly Property RootDrawingComponent As DrawingComponent
-        ReadOnly Property ScaleDecimal As Double
+        Property ScaleDecimal As Double
         Property ScaleRatio As Object
         Function SetName2(NewName As String) As Boolean
         Sub SetVisible(Visible As Boolean, Dependents As Boolean)

@@ -14,6 +14,7 @@ Namespace SolidWorks.Interop.sldworks
         Function GetSpecificFeature2() As Object
         Function GetTypeName() As String
         Function GetTypeName2() As String
+        Sub ListExternalFileReferences2(ByRef ModelPathName As Object, ByRef ComponentPathName As Object, ByRef Feature As Object, ByRef DataType As Object, ByRef Status As Object, ByRef RefEntity As Object, ByRef FeatComp As Object, ByRef ConfigOption As Integer, ByRef ConfigName As String)
         Function IsSuppressed() As Boolean
         Function IsSuppressed2(Config_opt As Integer, Config_names As Object) As Object
         Property Name As String
@@ -106,6 +107,7 @@ Namespace SolidWorks.Interop.sldworks
 
     Public Interface IDimension
         ReadOnly Property FullName As String
+        Function [GetType]() As Integer
         Function GetUserValueIn(Doc As Object) As Double
         Property SystemValue As Double
         Property Value As Double
@@ -127,6 +129,7 @@ Namespace SolidWorks.Interop.sldworks
         Function Select3(AllowMultiSelect As Boolean, Data As SelectData) As Boolean
         Function DeSelect() As Boolean
         Function GetSpecificAnnotation() As Object
+        Function [GetType]() As Integer
         Function IsDangling() As Boolean
         Property Layer As String
         Property Visible As Integer

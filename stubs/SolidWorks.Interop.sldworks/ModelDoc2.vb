@@ -24,6 +24,7 @@ Namespace SolidWorks.Interop.sldworks
         Function GetEquationMgr() As EquationMgr
         Function GetFirstAnnotation2() As Object
         Function GetFirstModelView() As Object
+        Function GetLayerManager() As Object
         Function GetModelViewNames() As Object
         Function GetNext() As Object
         Function GetPathName() As String

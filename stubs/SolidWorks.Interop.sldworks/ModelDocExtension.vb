@@ -94,6 +94,18 @@ Namespace SolidWorks.Interop.sldworks
     End Interface
 
     Public Interface IPackAndGo
+        Property AddPrefix As String
+        Property AddSuffix As String
+        Property FlattenToSingleFolder As Boolean
+        Property IncludeDrawings As Boolean
+        Property IncludeSimulationResults As Boolean
+        Property IncludeToolboxComponents As Boolean
+        Property IncludeSuppressed As Boolean
+        Function SetSaveToName(UseDefault As Boolean, SaveToName As String) As Boolean
+        Function GetDocumentNamesCount() As Integer
+        Function GetDocumentNames(ByRef DocumentNames As Object) As Boolean
+        Function GetDocumentSaveToNames(ByRef SaveToNames As Object, ByRef Statuses As Object) As Boolean
+        Function SetDocumentSaveToNames(SaveToNames As Object) As Boolean
     End Interface
 
     Public Interface PackAndGo : Inherits IPackAndGo

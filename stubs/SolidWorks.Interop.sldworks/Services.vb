@@ -116,6 +116,9 @@ Namespace SolidWorks.Interop.sldworks
 
     Public Interface IMassProperty2
         Function GetOverrideOptions() As Object
+        ReadOnly Property Mass As Double
+        ReadOnly Property Volume As Double
+        ReadOnly Property SurfaceArea As Double
         Function SetOverrideOptions(OverrideOptions As Object, Config_opt As Integer, Config_names As Object) As Boolean
     End Interface
 
@@ -133,6 +136,7 @@ Namespace SolidWorks.Interop.sldworks
     Public Interface IModelView
         Sub AddPerspective()
         Property EnableGraphicsUpdate As Boolean
+        Property FrameState As Integer
         Function GetNext() As Object
         Sub RemovePerspective()
         Function SetCameraByName(CameraName As String) As Boolean

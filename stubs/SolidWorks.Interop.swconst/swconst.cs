@@ -446,6 +446,13 @@ namespace SolidWorks.Interop.swconst
         swExportToDWG_ExportAnnotationViews = 3,
     }
 
+    public enum swWindowState_e
+    {
+        swWindowNormal = 0,
+        swWindowMinimized = 1,
+        swWindowMaximized = 2,
+    }
+
     public enum swFileLoadError_e
     {
         swGenericError = 1,

@@ -178,10 +178,14 @@ Namespace SolidWorks.Interop.sldworks
             End Set
         End Property
 
-        Public ReadOnly Property ReferencedConfiguration As String Implements IView.ReferencedConfiguration
+        Public Property ReferencedConfiguration As String Implements IView.ReferencedConfiguration
             Get
                 Return ModelConfiguration
             End Get
+            Set(value As String)
+                ModelConfiguration = If(value, String.Empty)
+                _drawing.MarkDirty()
+            End Set
         End Property
 
         Public ReadOnly Property ReferencedDocument As ModelDoc2 Implements IView.ReferencedDocument
@@ -199,11 +203,14 @@ Namespace SolidWorks.Interop.sldworks
             End Get
         End Property
 
-        Public ReadOnly Property ScaleDecimal As Double Implements IView.ScaleDecimal
+        Public Property ScaleDecimal As Double Implements IView.ScaleDecimal
             Get
                 If _isSheet Then Return _sheet.Scale
                 Return If(_scale(1) = 0, 1, _scale(0) / _scale(1))
             End Get
+            Set(value As Double)
+                ScaleRatio = New Double() {value, 1}
+            End Set
         End Property
 
         Public Property ScaleRatio As Object Implements IView.ScaleRatio

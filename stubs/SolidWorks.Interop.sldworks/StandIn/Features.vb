@@ -245,7 +245,7 @@ Namespace SolidWorks.Interop.sldworks
 
         ''' <summary>The root component of an assembly configuration: its children are the top-level components.</summary>
         Friend Shared Function Root(assembly As AssemblyDocument, configuration As String) As ComponentItem
-            Return New ComponentItem(assembly, Nothing) With {.PathName = assembly.GetPathName(), .ReferencedConfiguration = configuration, ._rootConfiguration = configuration}
+            Return New ComponentItem(assembly, Nothing) With {.PathName = assembly.GetPathName(), .ReferencedConfiguration = configuration, ._rootConfiguration = configuration, .Name2 = String.Empty}
         End Function
 
         Friend Shared Function FromXml(assembly As AssemblyDocument, parent As ComponentItem, e As XElement) As ComponentItem

@@ -1,0 +1,108 @@
+Imports System.IO
+Imports System.Threading
+Imports SolbeLia.Interfaces.Cad
+Imports SolbeLia.SolidWorks.CadSession
+Imports SolidWorks.Interop.sldworks
+Imports Xunit
+
+Public Class CommandTests
+
+    Private Shared Function NewFolder() As String
+        Dim folder = Path.Combine(Path.GetTempPath(), "cad-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Return folder
+    End Function
+
+    Private Shared Function NewFile(folder As String, name As String) As String
+        Dim file = Path.Combine(folder, name)
+        IO.File.WriteAllText(file, String.Empty)
+        Return file
+    End Function
+
+    Private Shared Function NewSession(sw As SldWorks) As DocumentContext
+        Dim service As New SolbeLia.Cad.DocumentContextService()
+        Dim context As New DocumentContext(sw, service)
+        service.AddContext(context)
+        Return context
+    End Function
+
+    Private Shared Sub Run(context As DocumentContext, command As Command)
+        Using implementation = context.CreateCommand(command)
+            implementation.Execute(CancellationToken.None)
+        End Using
+    End Sub
+
+    ' Open a part, write a custom property, read it back and save the part under a new name.
+    <Fact>
+    Public Sub OpenWriteReadAndSaveAs()
+        Dim folder = NewFolder()
+        Dim part = NewFile(folder, "Bracket.SLDPRT")
+        Dim copy = Path.Combine(folder, "Bracket-2.SLDPRT")
+        Dim session = NewSession(New SldWorks())
+
+        Run(session, New OpenDocumentCommand(part))
+        Run(session, New SetCustomPropertyCommand With {.PropertyName = "PartNo", .PropertyValue = "4711"})
+        Dim read As New ReadCustomPropertyCommand With {.SelectionName = String.Empty, .PropertyName = "PartNo"}
+        Run(session, read)
+        Run(session, New SaveDocumentAsCommand(copy))
+
+        Assert.Equal("4711", read.PropertyValue)
+        Assert.Contains("4711", File.ReadAllText(copy))
+    End Sub
+
+    ' In an assembly: insert a component, suppress it, then replace it with another part.
+    <Fact>
+    Public Sub InsertSuppressAndReplaceAComponent()
+        Dim folder = NewFolder()
+        Dim shaft = NewFile(folder, "Shaft.SLDPRT")
+        Dim longShaft = NewFile(folder, "LongShaft.SLDPRT")
+        Dim assembly = NewFile(folder, "Drive.SLDASM")
+        Dim sw As New SldWorks()
+        Dim session = NewSession(sw)
+
+        Run(session, New OpenDocumentCommand(assembly))
+        Run(session, New InsertComponentCommand(shaft, "S1"))
+        Dim component = DirectCast(DirectCast(DirectCast(sw.GetOpenDocument(assembly), AssemblyDoc).GetComponents(True), Object())(0), Component2)
+        Run(session, New SuppressComponentCommand(component.Name2, True))
+        Assert.True(component.IsSuppressed())
+
+        Run(session, New SuppressComponentCommand(component.Name2, False))
+        Run(session, New ReplaceComponentCommand With {.SelectionName = component.Name2, .NewComponentFileName = longShaft})
+
+        Assert.Equal(longShaft, component.GetPathName(), ignoreCase:=True)
+        Assert.Equal("S1", component.ComponentReference)
+    End Sub
+
+    ' Give a component's part a material; running a macro reports the host's failure (the stand-in has no macro engine).
+    <Fact>
+    Public Sub SetMaterialAndRunAMacro()
+        Dim folder = NewFolder()
+        Dim plate = NewFile(folder, "Plate.SLDPRT")
+        Dim assembly = NewFile(folder, "Frame.SLDASM")
+        Dim macro = NewFile(folder, "Export.swp")
+        Dim sw As New SldWorks()
+        Dim session = NewSession(sw)
+        Run(session, New OpenDocumentCommand(assembly))
+        Run(session, New InsertComponentCommand(plate, "P1"))
+        Dim component = DirectCast(DirectCast(DirectCast(sw.GetOpenDocument(assembly), AssemblyDoc).GetComponents(True), Object())(0), Component2)
+
+        Run(session, New SetMaterialCommand(component.Name2, "SolidWorks Materials", "AISI 304"))
+
+        Dim database As String = Nothing
+        Assert.Equal("AISI 304", DirectCast(sw.GetOpenDocument(plate), PartDoc).GetMaterialPropertyName(database))
+        Assert.Equal("SolidWorks Materials", database)
+        Assert.Throws(Of RunningMacroFailedException)(Sub() Run(session, New RunSolidWorksMacroCommand(macro, "Module1.Main")))
+    End Sub
+
+    ' A command on a document that isn't there fails with the missing file's name.
+    <Fact>
+    Public Sub OpeningAMissingDocumentFails()
+        Dim missing = Path.Combine(NewFolder(), "Missing.SLDPRT")
+        Dim session = NewSession(New SldWorks())
+
+        Dim failure = Assert.Throws(Of FileNotFoundException)(Sub() Run(session, New OpenDocumentCommand(missing)))
+
+        Assert.Equal(missing, failure.FileName)
+    End Sub
+
+End Class
