@@ -9,10 +9,10 @@ Imports SolbeLia.Library
 Public Class ActivityVariableTargetTypePresenter
     Inherits VariableTargetTypePresenter(Of ActivityVariableTargetSection)
 
-    Friend Sub New(serviceContainer As IServiceContainer)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer)
         MyBase.New(serviceContainer)
     End Sub
-    Friend Sub New(serviceContainer As IServiceContainer, targetType As ActivityVariableTargetSection)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, targetType As ActivityVariableTargetSection)
         MyBase.New(serviceContainer, targetType)
     End Sub
     Friend Overrides Function CreatePresenter(parent As PresenterBase) As IPresenter

@@ -8,7 +8,7 @@ Imports SolbeLia.Library
 Public Class AssignmentPresenter
   Inherits PresenterBase
 
-  Friend Sub New(serviceContainer As IServiceContainer, definition As ObveVik.AssignVariableValueSection)
+  Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, definition As ObveVik.AssignVariableValueSection)
     MyBase.New(serviceContainer)
     _definition = definition
   End Sub

@@ -12,7 +12,7 @@ Public Class ColorVariableTypePresenter
     Friend Sub New(s As VariableSectionPresenter)
         MyBase.New(s.ServiceContainer, New ColorVariableTypeSection)
     End Sub
-    Friend Sub New(serviceContainer As IServiceContainer, type As ColorVariableTypeSection)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, type As ColorVariableTypeSection)
         MyBase.New(serviceContainer, type)
     End Sub
 

@@ -17,7 +17,7 @@ Public Class ColumnPresenter
     ''' <param name="serviceContainer">An IServiceContainer object.</param>
     ''' <param name="name">The name of the column.</param>
     ''' <param name="columnRef">The variable name of the column.</param>
-    Friend Sub New(serviceContainer As IServiceContainer, name As String, columnRef As String)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, name As String, columnRef As String)
         MyBase.New(serviceContainer)
         ' Name and column ref are set only here; both properties are read-only, so a presenter
         ' never changes after creation.

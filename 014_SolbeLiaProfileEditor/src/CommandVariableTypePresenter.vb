@@ -8,7 +8,7 @@ Public Class CommandVariableTypePresenter
     Friend Sub New(s As VariableSectionPresenter)
         MyBase.New(s.ServiceContainer, New CommandVariableTypeSection)
     End Sub
-    Friend Sub New(serviceContainer As IServiceContainer, type As CommandVariableTypeSection)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, type As CommandVariableTypeSection)
         MyBase.New(serviceContainer, type)
     End Sub
 

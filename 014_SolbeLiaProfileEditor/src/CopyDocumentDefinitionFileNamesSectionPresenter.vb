@@ -13,7 +13,7 @@ Public Class CopyDocumentDefinitionFileNamesSectionPresenter
   ''' <summary>
   ''' hideAdvancedSettings is ignored by this presenter.
   ''' </summary>
-  Friend Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As EditorPresenter
+  Public Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As EditorPresenter
     Return New CopyDocumentDefinitionFileNamesEditorPresenter(Me, editorClosed)
   End Function
 

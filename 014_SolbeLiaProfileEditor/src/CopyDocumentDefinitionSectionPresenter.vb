@@ -20,7 +20,7 @@ Public Class CopyDocumentDefinitionSectionPresenter
   ''' <summary>
   ''' hideAdvancedSettings is ignored. The editor gets the close callback.
   ''' </summary>
-  Friend Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As EditorPresenter
+  Public Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As EditorPresenter
     Return New CopyDocumentDefinitionEditorPresenter(Me, editorClosed)
   End Function
 

@@ -17,7 +17,7 @@ Public Class CopyDocumentDefinitionsSectionPresenter
     Return _contextMenu
   End Function
 
-  Friend Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As EditorPresenter
+  Public Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As EditorPresenter
     ' Neither editorClosed nor hideAdvancedSettings reaches this editor.
     Return New CopyDocumentDefinitionsEditorPresenter(Me)
   End Function

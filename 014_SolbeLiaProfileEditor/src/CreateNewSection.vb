@@ -21,4 +21,9 @@ Public Class CreateNewSection
 
   End Sub
 
+  ''' <summary>
+  ''' The section type of the last section made through this entry.
+  ''' </summary>
+  Public Property NewSectionType As Type
+
 End Class

@@ -9,7 +9,7 @@ Public Class DateVariableTypePresenter
     Friend Sub New(s As VariableSectionPresenter)
         MyBase.New(s.ServiceContainer, New DateVariableTypeSection)
     End Sub
-    Friend Sub New(serviceContainer As IServiceContainer, type As DateVariableTypeSection)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, type As DateVariableTypeSection)
         MyBase.New(serviceContainer, type)
     End Sub
 

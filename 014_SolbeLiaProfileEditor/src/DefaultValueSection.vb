@@ -320,7 +320,7 @@ Public MustInherit Class DefaultValueTypePresenter
 
     Private _defaultValueType As DefaultValueType
 
-    Protected Sub New(serviceContainer As IServiceContainer, localizationPath As String, type As ObveVik.DefaultValueType)
+    Protected Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, localizationPath As String, type As ObveVik.DefaultValueType)
         ' For example, the NumberSequenceDefaultValue presenter uses the key
         ' "Modes.ProfileEditorMode.ProfileSections.ByType.VariablesSection.DefaultValueTypes.NumberSequenceDefaultValue",
         ' so renaming a value class changes its localization key.
@@ -338,7 +338,7 @@ Public MustInherit Class DefaultValueTypePresenter
     ''' Wraps an existing value object so edits go to that object. Nothing gives Nothing. Matching
     ''' is on the exact runtime type, so a subclass of a listed type also gives Nothing.
     ''' </summary>
-    Public Shared Function FromDefaultValueType(serviceContainer As IServiceContainer, valueType As DefaultValueType) As DefaultValueTypePresenter
+    Public Shared Function FromDefaultValueType(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, valueType As DefaultValueType) As DefaultValueTypePresenter
         If valueType Is Nothing Then
             Return Nothing
         End If
@@ -367,7 +367,7 @@ Public MustInherit Class DefaultValueTypePresenter
     ''' Every call creates new presenters and new value objects; the array order is the combo box
     ''' order.
     ''' </summary>
-    Public Shared Function GetDefaultValueTypes(sc As IServiceContainer, s As DefaultValueBaseSection) As IEnumerable(Of DefaultValueTypePresenter)
+    Public Shared Function GetDefaultValueTypes(sc As Global.SolbeLia.Interfaces.Application.IServiceContainer, s As DefaultValueBaseSection) As IEnumerable(Of DefaultValueTypePresenter)
         ' Dit is de volgorde waarop in de interface de defaultvalues worden getoont:
 
         Return {New NoneDefaultValuePresenter(sc, s),
@@ -400,7 +400,7 @@ End Class
 Public MustInherit Class DefaultValueTypePresenter(Of T As DefaultValueType)
     Inherits DefaultValueTypePresenter
 
-    Sub New(serviceContainer As IServiceContainer, type As T)
+    Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, type As T)
         MyBase.New(serviceContainer, GetType(T).Name, type)
     End Sub
 
@@ -523,11 +523,11 @@ Public Class NumberSequenceDefaultValuePresenter
     ''' The Friend overload builds a blank value for the type list; the Public one wraps an existing
     ''' value.
     ''' </summary>
-    Friend Sub New(serviceContainer As IServiceContainer, section As DefaultValueBaseSection)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, section As DefaultValueBaseSection)
         MyBase.New(serviceContainer, New NumberSequenceDefaultValue(section))
     End Sub
 
-    Public Sub New(serviceContainer As IServiceContainer, type As NumberSequenceDefaultValue)
+    Public Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, type As NumberSequenceDefaultValue)
         MyBase.New(serviceContainer, type)
     End Sub
 
@@ -657,7 +657,7 @@ End Class
 Public Class SelectedNumberGeneratorPresenter
     Inherits SelectedSection(Of NumberGeneratorSectionBase)
 
-    Friend Sub New(serviceContainer As IServiceContainer, section As NumberGeneratorSectionBase)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, section As NumberGeneratorSectionBase)
         MyBase.New(serviceContainer, section)
     End Sub
 
@@ -680,11 +680,11 @@ Public Class GuidDefaultValuePresenter
     ''' Builds a blank GUID value bound to the section for the type list; the Public overload wraps
     ''' an existing value.
     ''' </summary>
-    Friend Sub New(serviceContainer As IServiceContainer, section As DefaultValueBaseSection)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, section As DefaultValueBaseSection)
         MyBase.New(serviceContainer, New GuidDefaultValue(section))
     End Sub
 
-    Public Sub New(serviceContainer As IServiceContainer, type As GuidDefaultValue)
+    Public Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, type As GuidDefaultValue)
         MyBase.New(serviceContainer, type)
     End Sub
 

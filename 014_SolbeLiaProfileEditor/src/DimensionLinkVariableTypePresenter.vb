@@ -12,7 +12,7 @@ Public Class DimensionLinkVariableTypePresenter
     Friend Sub New(s As VariableSectionPresenter)
         MyBase.New(s.ServiceContainer, New DimensionLinkVariableTypeSection)
     End Sub
-    Friend Sub New(serviceContainer As IServiceContainer, type As DimensionLinkVariableTypeSection)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, type As DimensionLinkVariableTypeSection)
         MyBase.New(serviceContainer, type)
     End Sub
 

@@ -33,7 +33,7 @@ Public Class EditorPresenter
         _HideAdvancedSettings = hideAdvancedSettings
         _ShowReferencesHelpCommand = New ShowHelpTopicCommand(ServiceContainer, "Profile_Sections", "ExternalReferences")
         ' SectionPresenter is read at click time, so the Id copied is that of the current section.
-        _CopySectionIdToClipboardCommand = New SimpleCommand(ServiceContainer, Sub() Clipboard.SetText(SectionPresenter.Section.Id)) With {.CanExecute = True}
+        _CopySectionIdToClipboardCommand = New Global.SolbeLia.Library.SimpleCommand(ServiceContainer, Sub() Clipboard.SetText(SectionPresenter.Section.Id)) With {.CanExecute = True}
     End Sub
 
     ''' <summary>
@@ -46,7 +46,7 @@ Public Class EditorPresenter
         _Header = section.Header
         _Section = section
         _ShowReferencesHelpCommand = New ShowHelpTopicCommand(ServiceContainer, "Profile_Sections", "ExternalReferences")
-        _CopySectionIdToClipboardCommand = New SimpleCommand(ServiceContainer, Sub() Clipboard.SetText(SectionPresenter.Section.Id)) With {.CanExecute = True}
+        _CopySectionIdToClipboardCommand = New Global.SolbeLia.Library.SimpleCommand(ServiceContainer, Sub() Clipboard.SetText(SectionPresenter.Section.Id)) With {.CanExecute = True}
     End Sub
 
     Public Event Committed As EventHandler(Of EventArgs)
@@ -61,7 +61,7 @@ Public Class EditorPresenter
         End Get
     End Property
 
-    Public ReadOnly Property CopySectionIdToClipboardCommand As SimpleCommand
+    Public ReadOnly Property CopySectionIdToClipboardCommand As Global.SolbeLia.Library.SimpleCommand
 
     Public ReadOnly Property ShowReferencesHelpCommand As ShowHelpTopicCommand
 
@@ -511,12 +511,12 @@ Public Class EditorPresenter
             _FullPath = String.Format("{1}", referencingSection.TypeName, _FullPath)
             _Header = $"({referencingSection.TypeName}) {referencingSection.DisplayName}"
             _ReferencingSection = referencingSection
-            _GoToCommand = New SimpleCommand(serviceContainer, AddressOf GotoSection) With {.CanExecute = True}
+            _GoToCommand = New Global.SolbeLia.Library.SimpleCommand(serviceContainer, AddressOf GotoSection) With {.CanExecute = True}
         End Sub
 
         Private _ReferencingSection As ProfileSection
 
-        Private _GoToCommand As SimpleCommand
+        Private _GoToCommand As Global.SolbeLia.Library.SimpleCommand
 
         Private _Header As String
 
@@ -538,7 +538,7 @@ Public Class EditorPresenter
             End Get
         End Property
 
-        Public ReadOnly Property GotoSectionCommand As SimpleCommand
+        Public ReadOnly Property GotoSectionCommand As Global.SolbeLia.Library.SimpleCommand
             Get
                 Return _GoToCommand
             End Get

@@ -14,7 +14,7 @@ Public Class ExportDefinitionSectionPresenter
   ''' <summary>
   ''' hideAdvancedSettings is ignored by this presenter.
   ''' </summary>
-  Friend Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As EditorPresenter
+  Public Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As EditorPresenter
     Return New ExportDefinitionEditorPresenter(Me, editorClosed)
   End Function
 

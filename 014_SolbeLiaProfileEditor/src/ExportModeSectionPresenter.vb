@@ -9,7 +9,7 @@ Public Class ExportModeSectionPresenter
   ''' <summary>
   ''' hideAdvancedSettings is ignored by this presenter.
   ''' </summary>
-  Friend Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As EditorPresenter
+  Public Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As EditorPresenter
     Return New ExportModeEditorPresenter(Me, editorClosed)
   End Function
 

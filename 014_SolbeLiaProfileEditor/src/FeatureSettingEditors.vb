@@ -384,7 +384,7 @@ Public Class AttributeOverridePresenter
 
     Private _parentEditor As AttributeOverrideGroupEditor
     Private _override As ProfileSectionAttributeOverride
-    Private WithEvents _resetCommand As SimpleCommand
+    Private WithEvents _resetCommand As Global.SolbeLia.Library.SimpleCommand
 
     Friend Sub New(parentEditor As AttributeOverrideGroupEditor, [override] As ProfileSectionAttributeOverride)
         MyBase.New(parentEditor.ServiceContainer)
@@ -392,7 +392,7 @@ Public Class AttributeOverridePresenter
         _parentEditor = parentEditor
         ' The command can always execute. Its Executed event is handled below through
         ' WithEvents.
-        _resetCommand = New SimpleCommand(parentEditor.ServiceContainer, Nothing) With {.CanExecute = True}
+        _resetCommand = New Global.SolbeLia.Library.SimpleCommand(parentEditor.ServiceContainer, Nothing) With {.CanExecute = True}
     End Sub
 
     Public ReadOnly Property ParentEditor As AttributeOverrideGroupEditor
@@ -407,7 +407,7 @@ Public Class AttributeOverridePresenter
         End Get
     End Property
 
-    Public ReadOnly Property ResetCommand As SimpleCommand
+    Public ReadOnly Property ResetCommand As Global.SolbeLia.Library.SimpleCommand
         Get
             Return _resetCommand
         End Get

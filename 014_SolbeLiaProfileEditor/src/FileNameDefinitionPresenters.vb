@@ -114,7 +114,7 @@ Public MustInherit Class FileNameDefinitionEditorPresenterBase
         End If
 
 
-        OnPropertyChanged(New ComponentModel.PropertyChangedEventArgs("SelectedElement"))
+        OnPropertyChanged(New System.ComponentModel.PropertyChangedEventArgs("SelectedElement"))
       End If
     End Set
   End Property
@@ -132,7 +132,7 @@ Public MustInherit Class FileNameDefinitionEditorPresenterBase
     End If
 
     _selectedElement = Nothing
-    OnPropertyChanged(New ComponentModel.PropertyChangedEventArgs("SelectedElement"))
+    OnPropertyChanged(New System.ComponentModel.PropertyChangedEventArgs("SelectedElement"))
 
   End Sub
 
@@ -184,7 +184,7 @@ Public MustInherit Class FileNameDefinitionEditorPresenterBase
       End Select
     Next
 
-    OnPropertyChanged(New ComponentModel.PropertyChangedEventArgs("Elements"))
+    OnPropertyChanged(New System.ComponentModel.PropertyChangedEventArgs("Elements"))
     section = Nothing
 
     ' Like CommitChanges, this resets the selection through the field, so reverting itself never
@@ -195,7 +195,7 @@ Public MustInherit Class FileNameDefinitionEditorPresenterBase
 
     _selectedElement = Nothing
 
-    OnPropertyChanged(New ComponentModel.PropertyChangedEventArgs("SelectedElement"))
+    OnPropertyChanged(New System.ComponentModel.PropertyChangedEventArgs("SelectedElement"))
 
   End Sub
   ''' <summary>

@@ -12,7 +12,7 @@ Public Class FormatValueSourcePresenter
     Private _value As FormatValueSource
     Private _displyaName As String
 
-    Friend Sub New(serviceContainer As IServiceContainer, value As FormatValueSource)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, value As FormatValueSource)
         MyBase.New(serviceContainer)
         _value = value
         Dim textLocalizer = serviceContainer.GetService(Of ITranslationProvider)()

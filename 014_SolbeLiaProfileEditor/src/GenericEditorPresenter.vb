@@ -3,7 +3,7 @@ Imports System.Reflection
 Imports SolbeLia.ObveVik
 Imports SolbeLia.Library
 
-Public Class GenericEditorPresenter(Of T As {ProfileSectionPresenter})
+Partial Public Class GenericEditorPresenter(Of T As {ProfileSectionPresenter})
     Inherits EditorPresenter
 
     ''' <summary>

@@ -13,7 +13,7 @@ Public Class ImageVariableTypePresenter
         MyBase.New(s.ServiceContainer, New ImageVariableTypeSection)
     End Sub
 
-    Friend Sub New(serviceContainer As IServiceContainer, type As ImageVariableTypeSection)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, type As ImageVariableTypeSection)
         MyBase.New(serviceContainer, type)
     End Sub
 

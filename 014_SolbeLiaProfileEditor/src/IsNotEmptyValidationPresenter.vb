@@ -12,14 +12,14 @@ Public Class IsNotEmptyValidationPresenter
   ''' <summary>
   ''' Wraps a newly created rule for the given section and is used to build the list of choices.
   ''' </summary>
-  Friend Sub New(serviceContainer As IServiceContainer, s As VariableValidationSection)
+  Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, s As VariableValidationSection)
     MyBase.New(serviceContainer, New IsNotEmptyValidationType(s))
   End Sub
 
   ''' <summary>
   ''' Wraps a rule that already exists.
   ''' </summary>
-  Public Sub New(serviceContainer As IServiceContainer, v As IsNotEmptyValidationType)
+  Public Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, v As IsNotEmptyValidationType)
     MyBase.New(serviceContainer, v)
   End Sub
 

@@ -12,7 +12,7 @@ Public Class ItemDefinitionPresenter
   ''' <summary>
   ''' The columns are built once here, so assignments added to the definition later do not appear.
   ''' </summary>
-  Friend Sub New(serviceContainer As IServiceContainer, itemDefinition As TableItemDefinitionSection)
+  Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, itemDefinition As TableItemDefinitionSection)
     MyBase.New(serviceContainer)
     _itemDefinition = itemDefinition
     CreateColumns()

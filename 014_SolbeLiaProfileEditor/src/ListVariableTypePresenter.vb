@@ -13,7 +13,7 @@ Public Class ListVariableTypePresenter
         MyBase.New(s.ServiceContainer, New ListVariableTypeSection)
     End Sub
 
-    Friend Sub New(serviceContainer As IServiceContainer, type As ListVariableTypeSection)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, type As ListVariableTypeSection)
         MyBase.New(serviceContainer, type)
     End Sub
 

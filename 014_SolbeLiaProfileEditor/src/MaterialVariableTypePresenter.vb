@@ -15,7 +15,7 @@ Public Class MaterialVariableTypePresenter
     Friend Sub New(s As VariableSectionPresenter)
         MyBase.New(s.ServiceContainer, New MaterialVariableTypeSection)
     End Sub
-    Friend Sub New(serviceContainer As IServiceContainer, type As MaterialVariableTypeSection)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, type As MaterialVariableTypeSection)
         MyBase.New(serviceContainer, type)
     End Sub
 

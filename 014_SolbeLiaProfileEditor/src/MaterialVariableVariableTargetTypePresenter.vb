@@ -9,10 +9,10 @@ Imports SolbeLia.Library
 Public Class MaterialVariableVariableTargetTypePresenter
     Inherits VariableTargetTypePresenter(Of SolidWorksMaterialDataVariableTargetSection)
 
-    Friend Sub New(serviceContainer As IServiceContainer)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer)
         MyBase.New(serviceContainer)
     End Sub
-    Friend Sub New(serviceContainer As IServiceContainer, targetType As SolidWorksMaterialDataVariableTargetSection)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, targetType As SolidWorksMaterialDataVariableTargetSection)
         MyBase.New(serviceContainer, targetType)
     End Sub
     Friend Overrides Function CreatePresenter(parent As PresenterBase) As IPresenter

@@ -7,7 +7,7 @@ Public Class ModesSectionPresenter
         MyBase.New(parent, section)
     End Sub
 
-    Friend Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As EditorPresenter
+    Public Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As EditorPresenter
         Return New ModesEditorPresenter(Me, editorClosed)
     End Function
 

@@ -13,7 +13,7 @@ Public Class PrintDefinitionSectionPresenter
   ''' <summary>
   ''' hideAdvancedSettings is ignored by this presenter.
   ''' </summary>
-  Friend Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As EditorPresenter
+  Public Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As EditorPresenter
     Return New PrintDefinitionEditorPresenter(Me, editorClosed)
   End Function
 

@@ -398,7 +398,7 @@ Public Class ActivityEditor
     End Sub
 
     Public Sub InitializeDesigner(callback As Action)
-        Using New TimeMeasure("Creating controls")
+        Using New Global.SolbeLia.Library.Diagnostics.TimeMeasure("Creating controls")
             ' Registered before the designer is created, so the built-in activity designers are
             ' available when the workflow loads.
             Dim rxstaionDesignerMetadata = New DesignerMetadata()
@@ -453,11 +453,11 @@ Public Class ActivityEditor
             ' Text must be set before Load, which reads it.
             _designer.Text = text
 
-            Using New TimeMeasure("Loading workflow")
+            Using New Global.SolbeLia.Library.Diagnostics.TimeMeasure("Loading workflow")
                 _designer.Load()
             End Using
 
-            Using New TimeMeasure("Committing new workflow")
+            Using New Global.SolbeLia.Library.Diagnostics.TimeMeasure("Committing new workflow")
                 ' Marks the generated default as a change, so it is committed into the section
                 ' like a user edit.
                 UserMadeChanges()
@@ -466,7 +466,7 @@ Public Class ActivityEditor
         Else
             _designer.Text = SectionPresenter.Section.Implementation
 
-            Using New TimeMeasure("Loading workflow")
+            Using New Global.SolbeLia.Library.Diagnostics.TimeMeasure("Loading workflow")
                 _designer.Load()
             End Using
         End If

@@ -116,6 +116,54 @@ Public Class SelectedSectionProperty(Of T As ProfileSection)
     _onNewSectionCreated = onNewSectionCreated
   End Sub
 
+  ''' <summary>
+  ''' The current selection is the section whose Id getSelectedSectionRef gives; gotoSection shows
+  ''' the node of the chosen section, and createSection makes a new one for the CreateNew entry.
+  ''' </summary>
+  Friend Sub New(serviceContainer As Interfaces.Application.IServiceContainer,
+                 userMadeChanges As Action,
+                 requestEditor As Action(Of ProfileSection, EditorClosedDelegate),
+                 getSections As Func(Of IEnumerable(Of T)),
+                 createSection As Func(Of CreateNewSection, T),
+                 getSelectedSectionRef As Func(Of String),
+                 gotoSection As Action(Of ProfileSectionPresenter),
+                 removeSection As Action(Of T),
+                 createSectionItem As Func(Of T, SelectedSection(Of T)),
+                 onNewSectionCreated As Action(Of SelectedSection(Of T)),
+                 selectedSectionItemType As Type)
+    Me.New(userMadeChanges, requestEditor, getSections,
+           If(createSection Is Nothing, Nothing, Function() createSection(SelectedSectionItem.CreateNew)),
+           removeSection, createSectionItem, onNewSectionCreated)
+    _serviceContainer = serviceContainer
+    _getSelectedSectionRef = getSelectedSectionRef
+    _gotoSection = gotoSection
+    If selectedSectionItemType IsNot Nothing Then _selectedSectionItemType = selectedSectionItemType
+  End Sub
+
+  Private _serviceContainer As Interfaces.Application.IServiceContainer
+  Private _getSelectedSectionRef As Func(Of String)
+  Private _gotoSection As Action(Of ProfileSectionPresenter)
+
+  ''' <summary>
+  ''' Rebuilds Items with the section whose Id getSelectedSectionRef gives as the value.
+  ''' </summary>
+  Friend Sub CreateSections()
+    CreateSections(If(_getSelectedSectionRef Is Nothing, Nothing, _getSelectedSectionRef()))
+  End Sub
+
+  ''' <summary>
+  ''' Shows the node of the section in the profile tree, when a goto action was given and the
+  ''' node is found.
+  ''' </summary>
+  Friend Function TryGotoSection(section As ProfileSection) As Boolean
+    If _gotoSection Is Nothing OrElse _serviceContainer Is Nothing Then Return False
+    Dim modePresenter = _serviceContainer.GetService(Of ProfileEditorModePresenter)()
+    Dim presenter = If(modePresenter Is Nothing OrElse modePresenter.Root Is Nothing, Nothing, modePresenter.Root.FindPresenter(section))
+    If presenter Is Nothing Then Return False
+    _gotoSection(presenter)
+    Return True
+  End Function
+
   Friend ReadOnly Property RequestEditor As Action(Of ProfileSection, EditorClosedDelegate)
     Get
       Return _requestEditor
@@ -218,6 +266,7 @@ Public Class SelectedSectionProperty(Of T As ProfileSection)
         ' new item, or with the previous value if the edit was cancelled, and raises the change
         ' again.
         If value Is SelectedSectionItem.CreateNew Then
+          SelectedSectionPropertyUsageRecorderCallbacks.CreateNewClicked?.Invoke(GetType(T))
           CreateNewSection(_value, Sub(result)
                                      _value = result
                                      ' This runs on cancel as well, so a cancelled create still
@@ -286,7 +335,7 @@ Public Class SelectedSectionProperty(Of T As ProfileSection)
       _items.Add(SelectedSectionItem.CreateNew)
     End If
 
-    OnPropertyChanged(New ComponentModel.PropertyChangedEventArgs("Value"))
+    OnPropertyChanged(New System.ComponentModel.PropertyChangedEventArgs("Value"))
   End Sub
 
   Private Sub CreateNewSection(originalValue As SelectedSectionItem, finished As Action(Of SelectedSectionItem))
@@ -314,6 +363,8 @@ Public Class SelectedSectionProperty(Of T As ProfileSection)
                                  If _onNewSectionCreated IsNot Nothing Then
                                    _onNewSectionCreated.Invoke(newItem)
                                  End If
+                                 SelectedSectionItem.CreateNew.NewSectionType = GetType(T)
+                                 Global.SolbeLia.ProfileEditor.SelectedSectionProperty.LogOnNewSectionCreated?.Invoke(SelectedSectionItem.CreateNew)
 
                                  finished.Invoke(newItem)
                                End If
@@ -377,6 +428,12 @@ Public Class EditSelectedItemCommand(Of T As ProfileSection)
     ' The cast fails when the value is None or CreateNew. This relies on CanExecute being False
     ' whenever SelectedSectionRef is empty.
     section = CType(_parent.Value, SelectedSection(Of T)).Section
+    SelectedSectionPropertyUsageRecorderCallbacks.EditClicked?.Invoke(section)
+    Global.SolbeLia.ProfileEditor.SelectedSectionProperty.LogGotoReferencedSection?.Invoke(section)
+    If _parent.RequestEditor Is Nothing Then
+      _parent.TryGotoSection(section)
+      Return
+    End If
     ' The close callback does nothing, so editing an existing section here neither calls
     ' UserMadeChanges nor refreshes the item.
     _parent.RequestEditor.Invoke(section, Sub(wasCancelled, result)

@@ -15,7 +15,7 @@ Public Class ProfileSectionContextMenuItem(Of T As ProfileSectionPresenter)
 
     Public Overloads ReadOnly Property Section As T
         Get
-            Return MyBase.Section
+            Return MyBase.SectionPresenter
         End Get
     End Property
 

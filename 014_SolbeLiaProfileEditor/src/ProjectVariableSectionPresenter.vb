@@ -17,7 +17,7 @@ Public Class ProjectVariableSectionPresenter
   ''' <summary>
   ''' Constructor used when only a service container is available.
   ''' </summary>
-  Public Sub New(serviceContainer As IServiceContainer, section As ProjectVariableSection)
+  Public Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, section As ProjectVariableSection)
     MyBase.New(serviceContainer, section)
   End Sub
 

@@ -191,15 +191,15 @@ Public Class RegularListEditorPresenter
     End Get
   End Property
 
-  Private WithEvents _addColumnCommand As New SimpleCommand(ServiceContainer, Nothing) With {.CanExecute = True}
-  Public ReadOnly Property AddColumnCommand As SimpleCommand
+  Private WithEvents _addColumnCommand As New Global.SolbeLia.Library.SimpleCommand(ServiceContainer, Nothing) With {.CanExecute = True}
+  Public ReadOnly Property AddColumnCommand As Global.SolbeLia.Library.SimpleCommand
     Get
       Return _addColumnCommand
     End Get
   End Property
 
-  Private WithEvents _addRowCommand As New SimpleCommand(ServiceContainer, Nothing) With {.CanExecute = True}
-  Public ReadOnly Property AddRowCommand As SimpleCommand
+  Private WithEvents _addRowCommand As New Global.SolbeLia.Library.SimpleCommand(ServiceContainer, Nothing) With {.CanExecute = True}
+  Public ReadOnly Property AddRowCommand As Global.SolbeLia.Library.SimpleCommand
     Get
       Return _addRowCommand
     End Get
@@ -235,13 +235,13 @@ Public Class RegularListEditorPresenter
     Friend Sub New(parent As RegularListEditorPresenter, column As DataColumnSection)
       MyBase.New(parent)
       _column = column
-      _deleteColumnCommand = New SimpleCommand(ServiceContainer, Nothing) With {.CanExecute = True}
+      _deleteColumnCommand = New Global.SolbeLia.Library.SimpleCommand(ServiceContainer, Nothing) With {.CanExecute = True}
       RevertChanges()
       AttachThrottledEvents()
     End Sub
 
-    Private WithEvents _deleteColumnCommand As SimpleCommand
-    Public ReadOnly Property DeleteColumnCommand As SimpleCommand
+    Private WithEvents _deleteColumnCommand As Global.SolbeLia.Library.SimpleCommand
+    Public ReadOnly Property DeleteColumnCommand As Global.SolbeLia.Library.SimpleCommand
       Get
         Return _deleteColumnCommand
       End Get

@@ -81,7 +81,7 @@ Public Class CreateSectionFeatureSectionPresenter
             Dim targetName = If(Me.Section.Target Is Nothing, "?", Me.Section.Target.DisplayName)
             Dim sectionName = Me.Section.SectionTypeName
             Select Case sectionName
-                Case "VariableValidationSection¨"
+                Case "VariableValidationSection"
                     Dim s = CType(createdSection, ClassificationVariableValidationSection)
                     Me.IconResourceKey = s.GetType()
                     Me.Header = $"Create Variable Validation {s.DisplayName} into {targetName}"

@@ -38,9 +38,38 @@ End Class
 Public Class SelectedSection(Of T As ProfileSection)
   Inherits SelectedSection
 
+  Private ReadOnly _serviceContainer As Interfaces.Application.IServiceContainer
+  Private ReadOnly _getHeader As Func(Of T, String)
+
   Public Sub New(section As ProfileSection)
     MyBase.New(section)
   End Sub
+
+  Public Sub New(serviceContainer As Interfaces.Application.IServiceContainer, section As T)
+    MyBase.New(section)
+    _serviceContainer = serviceContainer
+  End Sub
+
+  ''' <summary>
+  ''' The entry's header is what getHeader gives for the section.
+  ''' </summary>
+  Public Sub New(serviceContainer As Interfaces.Application.IServiceContainer, section As T, getHeader As Func(Of T, String))
+    Me.New(serviceContainer, section)
+    _getHeader = getHeader
+  End Sub
+
+  Public ReadOnly Property ServiceContainer As Interfaces.Application.IServiceContainer
+    Get
+      Return _serviceContainer
+    End Get
+  End Property
+
+  Public Overrides ReadOnly Property Header As String
+    Get
+      If _getHeader Is Nothing Then Return MyBase.Header
+      Return _getHeader(Section)
+    End Get
+  End Property
 
   ''' <summary>
   ''' Shadows rather than overrides, so a SelectedSection reference still returns the untyped

@@ -31,7 +31,7 @@ Public Class SelectorDimensionSectionPresenter
         Return menu
     End Function
 
-    Friend Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As SolbeLia.ProfileEditor.EditorPresenter
+    Public Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As SolbeLia.ProfileEditor.EditorPresenter
         Return New SelectorDimensionEditorPresenter(Me, editorClosed)
     End Function
 
@@ -62,7 +62,7 @@ Public Class SelectorTextSectionPresenter
         Return menu
     End Function
 
-    Friend Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As SolbeLia.ProfileEditor.EditorPresenter
+    Public Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As SolbeLia.ProfileEditor.EditorPresenter
         Return New SelectorTextEditorPresenter(Me, editorClosed)
     End Function
 
@@ -82,7 +82,7 @@ Public Class SelectorTypeListSectionPresenter
         Return menu
     End Function
 
-    Friend Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As SolbeLia.ProfileEditor.EditorPresenter
+    Public Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As SolbeLia.ProfileEditor.EditorPresenter
         Return New SelectorTypeListEditorPresenter(Me, editorClosed)
     End Function
 
@@ -127,7 +127,7 @@ Public Class SelectorTypeSectionPresenter
         Return menu
     End Function
 
-    Friend Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As SolbeLia.ProfileEditor.EditorPresenter
+    Public Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As SolbeLia.ProfileEditor.EditorPresenter
         Return New SelectorTypeEditorPresenter(Me, editorClosed)
     End Function
 

@@ -10,12 +10,12 @@ Imports SolbeLia.Library.Application
 ''' </summary>
 Public Class SolidWorksMaterialDatabasePresenter
     Inherits PresenterBase
-    Private _addToListCommand As SimpleCommand
+    Private _addToListCommand As Global.SolbeLia.Library.SimpleCommand
     Private ReadOnly _customPropertyNames As New List(Of String)
     Public Sub New(editor As MaterialListEditorPresenter)
         MyBase.New(editor.ServiceContainer)
         Me._editor = editor
-        _addToListCommand = New SimpleCommand(ServiceContainer, AddressOf AddToList)
+        _addToListCommand = New Global.SolbeLia.Library.SimpleCommand(ServiceContainer, AddressOf AddToList)
         ' The command can always run.
         _addToListCommand.CanExecute = True
     End Sub
@@ -46,7 +46,7 @@ Public Class SolidWorksMaterialDatabasePresenter
         DirectCast(modePresenter.Mode.Application, ApplicationBase).EnqueueTask(Sub(token) modePresenter.Rebuild(token, True), "Rebuild", Nothing, Nothing, False, False)
 
     End Sub
-    Public ReadOnly Property AddToListCommand As SimpleCommand
+    Public ReadOnly Property AddToListCommand As Global.SolbeLia.Library.SimpleCommand
         Get
             Return _addToListCommand
         End Get

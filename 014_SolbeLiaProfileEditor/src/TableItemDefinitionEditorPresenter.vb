@@ -14,8 +14,8 @@ Public Class TableItemDefinitionEditorPresenter
   ''' This is rebuilt on every revert, so bindings must re-read InheritFrom after PropertyChanged
   ''' is raised.
   ''' </summary>
-  Private _inheritFrom As ObveVik.SelectedSectionProperty(Of ObveVik.TableItemDefinitionSection)
-  Public ReadOnly Property InheritFrom As ObveVik.SelectedSectionProperty(Of ObveVik.TableItemDefinitionSection)
+  Private _inheritFrom As SelectedSectionProperty(Of ObveVik.TableItemDefinitionSection)
+  Public ReadOnly Property InheritFrom As SelectedSectionProperty(Of ObveVik.TableItemDefinitionSection)
     Get
       Return _inheritFrom
     End Get
@@ -42,7 +42,7 @@ Public Class TableItemDefinitionEditorPresenter
   ''' <summary>
   ''' Builds the inherit-from choice list from the current section state.
   ''' </summary>
-  Private Function CreateInheritFromProperty() As ObveVik.SelectedSectionProperty(Of ObveVik.TableItemDefinitionSection)
+  Private Function CreateInheritFromProperty() As SelectedSectionProperty(Of ObveVik.TableItemDefinitionSection)
     Dim getAvailableSections = Function() As IEnumerable(Of ObveVik.TableItemDefinitionSection)
                                  Dim result = New List(Of ObveVik.TableItemDefinitionSection)
                                  ' A leading Nothing entry lets the user pick "no inheritance".
@@ -55,7 +55,7 @@ Public Class TableItemDefinitionEditorPresenter
                                  Return result
                                End Function
 
-    Dim selectedSectionAsString = Function(section As ObveVik.TableItemDefinitionSection) New ObveVik.SelectedSection(Of ObveVik.TableItemDefinitionSection)(SectionPresenter.ServiceContainer, section, Function() section.Name)
+    Dim selectedSectionAsString = Function(section As ObveVik.TableItemDefinitionSection) New SelectedSection(Of ObveVik.TableItemDefinitionSection)(SectionPresenter.ServiceContainer, section, Function() section.Name)
 
     ' Gives the Id of the current base definition, or Nothing when the section does not inherit.
     Dim getSelectedSection As Func(Of String) = Function()
@@ -66,7 +66,7 @@ Public Class TableItemDefinitionEditorPresenter
                                                   End If
                                                 End Function
 
-    Dim [property] = New ObveVik.SelectedSectionProperty(Of ObveVik.TableItemDefinitionSection)(ServiceContainer,
+    Dim [property] = New SelectedSectionProperty(Of ObveVik.TableItemDefinitionSection)(ServiceContainer,
                                                                                                       AddressOf UserMadeChanges, Nothing, getAvailableSections, Nothing,
                                                                                                       getSelectedSection, AddressOf ProfileEditorModePresenter.TrySetSelectedProfileSection, Nothing,
                                                                                                       selectedSectionAsString, Nothing, Nothing)

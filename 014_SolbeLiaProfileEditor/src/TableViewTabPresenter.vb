@@ -22,8 +22,8 @@ Public Class TableViewTabPresenter
         _tableSection = tableSection
         _parentCollection = parentCollection
         _isSelected = isSelected
-        _moveLeftCommand = New SimpleCommand(ServiceContainer, Nothing)
-        _moveRightCommand = New SimpleCommand(ServiceContainer, Nothing)
+        _moveLeftCommand = New Global.SolbeLia.Library.SimpleCommand(ServiceContainer, Nothing)
+        _moveRightCommand = New Global.SolbeLia.Library.SimpleCommand(ServiceContainer, Nothing)
     End Sub
 
     Public ReadOnly Property Id As String
@@ -58,17 +58,17 @@ Public Class TableViewTabPresenter
         End Set
     End Property
 
-    Private WithEvents _moveLeftCommand As SimpleCommand
+    Private WithEvents _moveLeftCommand As Global.SolbeLia.Library.SimpleCommand
 
-    Public ReadOnly Property MoveLeftCommand As SimpleCommand
+    Public ReadOnly Property MoveLeftCommand As Global.SolbeLia.Library.SimpleCommand
         Get
             Return _moveLeftCommand
         End Get
     End Property
 
-    Private WithEvents _moveRightCommand As SimpleCommand
+    Private WithEvents _moveRightCommand As Global.SolbeLia.Library.SimpleCommand
 
-    Public ReadOnly Property MoveRightCommand As SimpleCommand
+    Public ReadOnly Property MoveRightCommand As Global.SolbeLia.Library.SimpleCommand
         Get
             Return _moveRightCommand
         End Get

@@ -11,7 +11,7 @@ Public Class UserVariableTypePresenter
     Friend Sub New(s As VariableSectionPresenter)
         MyBase.New(s.ServiceContainer, New ObveVik.UserVariableTypeSection)
     End Sub
-    Friend Sub New(serviceContainer As IServiceContainer, type As ObveVik.UserVariableTypeSection)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, type As ObveVik.UserVariableTypeSection)
         MyBase.New(serviceContainer, type)
     End Sub
     ''' <summary>

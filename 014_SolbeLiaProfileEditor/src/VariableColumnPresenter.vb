@@ -13,15 +13,15 @@ Public Class VariableColumnPresenter
   ''' <summary>
   ''' The parent must be the collection that holds this entry, because moves use its IndexOf.
   ''' </summary>
-  Friend Sub New(serviceContainer As IServiceContainer, parent As ObservableCollection(Of VariableColumnPresenter), variable As VariableSection, isChecked As Boolean,
+  Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, parent As ObservableCollection(Of VariableColumnPresenter), variable As VariableSection, isChecked As Boolean,
                  userMadeChanges As [Action])
     MyBase.New(serviceContainer)
     _parent = parent
     _variable = variable
     _isChecked = isChecked
     _userMadeChanges = userMadeChanges
-    _moveUp = New SimpleCommand(serviceContainer, Nothing)
-    _moveDown = New SimpleCommand(serviceContainer, Nothing)
+    _moveUp = New Global.SolbeLia.Library.SimpleCommand(serviceContainer, Nothing)
+    _moveDown = New Global.SolbeLia.Library.SimpleCommand(serviceContainer, Nothing)
   End Sub
 
   Private WithEvents _parent As ObservableCollection(Of VariableColumnPresenter)
@@ -67,14 +67,14 @@ Public Class VariableColumnPresenter
     End Set
   End Property
 
-  Private WithEvents _moveUp As SimpleCommand
-  Public ReadOnly Property MoveUp As SimpleCommand
+  Private WithEvents _moveUp As Global.SolbeLia.Library.SimpleCommand
+  Public ReadOnly Property MoveUp As Global.SolbeLia.Library.SimpleCommand
     Get
       Return _moveUp
     End Get
   End Property
-  Private WithEvents _moveDown As SimpleCommand
-  Public ReadOnly Property MoveDown As SimpleCommand
+  Private WithEvents _moveDown As Global.SolbeLia.Library.SimpleCommand
+  Public ReadOnly Property MoveDown As Global.SolbeLia.Library.SimpleCommand
     Get
       Return _moveDown
     End Get

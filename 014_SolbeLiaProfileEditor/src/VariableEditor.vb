@@ -387,8 +387,8 @@ Public Class DimensionSelectorPresenter
 #End Region
 
 #Region " Section References "
-	Private _targetVariable As SolbeLia.ObveVik.SelectedSectionProperty(Of SolbeLia.ObveVik.VariableSection)
-	Public ReadOnly Property TargetVariable As SolbeLia.ObveVik.SelectedSectionProperty(Of SolbeLia.ObveVik.VariableSection)
+	Private _targetVariable As SelectedSectionProperty(Of SolbeLia.ObveVik.VariableSection)
+	Public ReadOnly Property TargetVariable As SelectedSectionProperty(Of SolbeLia.ObveVik.VariableSection)
 		Get
 			Return Me._targetVariable
 		End Get
@@ -400,7 +400,7 @@ Public Class DimensionSelectorPresenter
 		Dim presenter As ProfileEditorModePresenter = DirectCast(TryCast(Me.ServiceContainer, Application).ActiveMode, ProfileEditorMode).Presenter
 
 		' Section Reference
-		Me._targetVariable = New SolbeLia.ObveVik.SelectedSectionProperty(Of SolbeLia.ObveVik.VariableSection)(
+		Me._targetVariable = New SelectedSectionProperty(Of SolbeLia.ObveVik.VariableSection)(
 			Me.ServiceContainer,
 			Sub()
 				'-- Update the selected object when the SelectedSection changes.

@@ -13,7 +13,7 @@ Public Class TableCommandPresenter
     ' Editable properties
     Private WithEvents _commands As ObservableCollection(Of TableCommandPresenter)
     Private _parent As EditorPresenter
-    Private WithEvents _deleteCommand As SimpleCommand
+    Private WithEvents _deleteCommand As Global.SolbeLia.Library.SimpleCommand
     Private _commandSection As CommandSection
 
     Public Sub New(ByVal parent As EditorPresenter, ByVal commands As ObservableCollection(Of TableCommandPresenter), ByVal commandSection As CommandSection)
@@ -25,14 +25,14 @@ Public Class TableCommandPresenter
         ' parent's section.
         CreateActivityProperty(commandSection.ActivityRef)
 
-        _deleteCommand = New SimpleCommand
+        _deleteCommand = New Global.SolbeLia.Library.SimpleCommand
 
         ' Delete is always enabled; move up and down are recomputed whenever the shared list
         ' changes.
         _deleteCommand.CanExecute = True
     End Sub
 
-    Public ReadOnly Property DeleteCommand As SimpleCommand
+    Public ReadOnly Property DeleteCommand As Global.SolbeLia.Library.SimpleCommand
         Get
             Return _deleteCommand
         End Get
@@ -44,18 +44,18 @@ Public Class TableCommandPresenter
         End Get
     End Property
 
-    Private WithEvents _moveUp As New SimpleCommand
+    Private WithEvents _moveUp As New Global.SolbeLia.Library.SimpleCommand
 
 
-    Public ReadOnly Property MoveUp As SimpleCommand
+    Public ReadOnly Property MoveUp As Global.SolbeLia.Library.SimpleCommand
         Get
             Return _moveUp
         End Get
     End Property
 
-    Private WithEvents _moveDown As New SimpleCommand
+    Private WithEvents _moveDown As New Global.SolbeLia.Library.SimpleCommand
 
-    Public ReadOnly Property MoveDown As SimpleCommand
+    Public ReadOnly Property MoveDown As Global.SolbeLia.Library.SimpleCommand
         Get
             Return _moveDown
         End Get

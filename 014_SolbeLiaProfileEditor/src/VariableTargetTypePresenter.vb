@@ -26,7 +26,7 @@ Public MustInherit Class VariableTargetTypePresenter
     ''' <param name="serviceContainer">An IServiceContainer object.</param>
     ''' <param name="localizationPath">Row localization path.</param>
     ''' <param name="targetType">Variable target type.</param>
-    Protected Sub New(serviceContainer As IServiceContainer, localizationPath As String, targetType As VariableTargetSection)
+    Protected Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, localizationPath As String, targetType As VariableTargetSection)
         ' The generic subclasses pass the section type name, giving keys such as
         ' "...VariableTargetTypes.AttributeVariableTargetSection".
         MyBase.New(serviceContainer, "Modes.ProfileEditorMode.ProfileSections.ByType.VariablesSection.VariableTargetTypes." & localizationPath)
@@ -50,7 +50,7 @@ Public MustInherit Class VariableTargetTypePresenter
         End Get
     End Property
 
-    Friend Shared Function FromParameterPath(serviceContainer As IServiceContainer, path As String) As VariableTargetTypePresenter
+    Friend Shared Function FromParameterPath(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, path As String) As VariableTargetTypePresenter
         ' A missing path, or one with no "@", is treated as a custom property.
         If String.IsNullOrEmpty(path) OrElse Not path.Contains("@") Then
             Return New CustomPropertyVariableTargetTypePresenter(serviceContainer)
@@ -74,7 +74,7 @@ Public MustInherit Class VariableTargetTypePresenter
     ''' order decides which entry FromParameterPath returns first. The Epdm presenter is not in this
     ''' list, so "x@EpdmVariables" resolves to a custom property.
     ''' </summary>
-    Shared ReadOnly Property AllVariableTargetTypes(serviceContainer As IServiceContainer) As IEnumerable(Of VariableTargetTypePresenter)
+    Shared ReadOnly Property AllVariableTargetTypes(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer) As IEnumerable(Of VariableTargetTypePresenter)
         Get
             Return New VariableTargetTypePresenter() {New CustomPropertyVariableTargetTypePresenter(serviceContainer),
                                                       New SummaryInfoVariableTargetTypePresenter(serviceContainer),
@@ -114,7 +114,7 @@ Public MustInherit Class VariableTargetTypePresenter
         Return TargetType.GetType().GetHashCode()
     End Function
 
-    Friend Shared Function FromTargetType(serviceContainer As IServiceContainer, variableTargetType As VariableTargetSection) As VariableTargetTypePresenter
+    Friend Shared Function FromTargetType(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, variableTargetType As VariableTargetSection) As VariableTargetTypePresenter
         ' Matches the exact runtime type only. A subclass of one of these sections goes to Case
         ' Else, and a null section throws at GetType.
         Select Case variableTargetType.GetType()
@@ -156,12 +156,12 @@ Public MustInherit Class VariableTargetTypePresenter(Of T As VariableTargetSecti
     ''' </summary>
     ''' <param name="serviceContainer">An IServiceContainer object.</param>
     ''' <param name="targetType">The VariableTargetSection for the variable.</param>
-    Protected Sub New(serviceContainer As IServiceContainer, targetType As T)
+    Protected Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, targetType As T)
         ' The section type name becomes the localization path suffix.
         MyBase.New(serviceContainer, GetType(T).Name, targetType)
     End Sub
 
-    Friend Sub New(serviceContainer As IServiceContainer)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer)
         ' Used when no section is given; a default T is built by reflection.
         MyBase.New(serviceContainer, GetType(T).Name, CreateTaget())
     End Sub
@@ -219,7 +219,7 @@ Public Class AttributeVariableTargetTypePresenter
     ''' Creates a new instance of the AttributeVariableTargetTypePresenter class.
     ''' </summary>
     ''' <param name="serviceContainer">An IServiceContainer object.</param>
-    Friend Sub New(serviceContainer As IServiceContainer)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer)
         MyBase.New(serviceContainer)
     End Sub
 
@@ -228,7 +228,7 @@ Public Class AttributeVariableTargetTypePresenter
     ''' </summary>
     ''' <param name="serviceContainer">An IServiceContainer object.</param>
     ''' <param name="targetType">An <c>AttributeVariableTargetSection</c> object.</param>
-    Friend Sub New(serviceContainer As IServiceContainer, targetType As AttributeVariableTargetSection)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, targetType As AttributeVariableTargetSection)
         MyBase.New(serviceContainer, targetType)
     End Sub
 
@@ -265,7 +265,7 @@ Public Class CustomPropertyVariableTargetTypePresenter
     ''' Creates a new instance of the CustomPropertyVariableTargetTypePresenter class.
     ''' </summary>
     ''' <param name="serviceContainer">An IServiceContainer object.</param>
-    Friend Sub New(serviceContainer As IServiceContainer)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer)
         MyBase.New(serviceContainer)
     End Sub
 
@@ -274,7 +274,7 @@ Public Class CustomPropertyVariableTargetTypePresenter
     ''' </summary>
     ''' <param name="serviceContainer">An IServiceContainer object.</param>
     ''' <param name="targetType">A <c>CustomPropertyVariableTargetSection</c> object.</param>
-    Friend Sub New(serviceContainer As IServiceContainer, targetType As CustomPropertyVariableTargetSection)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, targetType As CustomPropertyVariableTargetSection)
         MyBase.New(serviceContainer, targetType)
     End Sub
 
@@ -308,7 +308,7 @@ Public Class EpdmVariableTargetTypePresenter
     ''' Creates a new instance of the EpdmVariableTargetTypePresenter class.
     ''' </summary>
     ''' <param name="serviceContainer">An IServiceContainer object.</param>
-    Friend Sub New(serviceContainer As IServiceContainer)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer)
         MyBase.New(serviceContainer)
     End Sub
 
@@ -317,7 +317,7 @@ Public Class EpdmVariableTargetTypePresenter
     ''' </summary>
     ''' <param name="serviceContainer">An IServiceContainer object.</param>
     ''' <param name="targetType">A <c>EpdmVariableTargetSection</c> object.</param>
-    Friend Sub New(serviceContainer As IServiceContainer, targetType As EpdmVariableTargetSection)
+    Friend Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, targetType As EpdmVariableTargetSection)
         MyBase.New(serviceContainer, targetType)
     End Sub
 

@@ -5,7 +5,7 @@ Imports SolbeLia.Library.Settings
 Public Class VariableTypeSectionPresenter
     Inherits ProfileSectionPresenter(Of SolbeLia.ObveVik.VariableTypeSection)
 
-    Public Sub New(serviceContainer As IServiceContainer, section As SolbeLia.ObveVik.VariableTypeSection)
+    Public Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, section As SolbeLia.ObveVik.VariableTypeSection)
         MyBase.New(serviceContainer, section)
     End Sub
 

@@ -12,7 +12,7 @@ Public MustInherit Class VariableValidationTypePresenter
 
 
   Private _validation As VariableValidationType
-  Protected Sub New(serviceContainer As IServiceContainer, localizationPath As String, v As VariableValidationType)
+  Protected Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, localizationPath As String, v As VariableValidationType)
     ' The localization key is this prefix plus the rule type name. For example,
     ' IsNotEmptyValidationType yields "...ValidationTypes.IsNotEmptyValidationType".
     MyBase.New(serviceContainer, "Modes.ProfileEditorMode.ProfileSections.ByType.VariableValidationSection.ValidationTypes." & localizationPath)
@@ -44,7 +44,7 @@ Public MustInherit Class VariableValidationTypePresenter
   ''' <summary>
   ''' Returns Nothing for a Nothing rule and for any rule type not listed.
   ''' </summary>
-  Public Shared Function FromVariableValidation(serviceContainer As IServiceContainer, validation As VariableValidationType) As VariableValidationTypePresenter
+  Public Shared Function FromVariableValidation(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, validation As VariableValidationType) As VariableValidationTypePresenter
     If (validation Is Nothing) Then
       Return Nothing
     End If
@@ -88,7 +88,7 @@ Public MustInherit Class VariableValidationTypePresenter
   ''' Builds one fresh rule of each kind for the section, in display order. Each call returns new
   ''' instances.
   ''' </summary>
-  Public Shared Function GetValidationTypes(container As IServiceContainer, section As VariableValidationSection) As IEnumerable (Of VariableValidationTypePresenter)
+  Public Shared Function GetValidationTypes(container As Global.SolbeLia.Interfaces.Application.IServiceContainer, section As VariableValidationSection) As IEnumerable (Of VariableValidationTypePresenter)
     Return New VariableValidationTypePresenter() {
         New IsNotEmptyValidationPresenter(container, section),
         New MinLengthValidationPresenter(container, section),
@@ -115,7 +115,7 @@ Public MustInherit Class VariableValidationTypePresenter (Of T As VariableValida
   Inherits VariableValidationTypePresenter
 
 
-  Public Sub New(serviceContainer As IServiceContainer, type As T)
+  Public Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, type As T)
     MyBase.New(serviceContainer, GetType (T).Name, type)
   End Sub
 

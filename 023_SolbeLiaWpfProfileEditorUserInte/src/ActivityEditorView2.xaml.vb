@@ -9,4 +9,13 @@ Partial Public Class ActivityEditorView2
     Inherits UserControl
     Implements IView
 
+    Public Property Presenter As IPresenter Implements IView.Presenter
+        Get
+            Return CType(DataContext, IPresenter)
+        End Get
+        Set(value As IPresenter)
+            DataContext = value
+        End Set
+    End Property
+
 End Class

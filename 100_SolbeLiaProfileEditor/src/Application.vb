@@ -10,7 +10,7 @@ Imports System.Text
 Imports System.Windows
 Imports Microsoft.Win32
 
-Public Class Application
+Partial Public Class Application
     Inherits ApplicationBase
 
     Private _hideUpdates As Boolean = False
@@ -36,7 +36,7 @@ Public Class Application
         MyBase.New(host)
         SettingsProvider.Application = Me
         ' A thread's name can be set only once, so an existing name is left as it is.
-        If String.IsNullOrEmpty(Threading.Thread.CurrentThread.Name) Then
+        If String.IsNullOrEmpty(System.Threading.Thread.CurrentThread.Name) Then
             System.Threading.Thread.CurrentThread.Name = "ProfileEditor Application Thread"
         End If
     End Sub
@@ -150,7 +150,7 @@ Public Class Application
             If Me.ActiveMode Is Nothing Then
                 Return Nothing
             End If
-            Return Me.ActiveMode.GetService(Of T)()
+            Return CType(GetType(IApplicationMode).GetMethod("GetService").MakeGenericMethod(GetType(T)).Invoke(Me.ActiveMode, Nothing), T)
         End If
         Return appService
     End Function

@@ -79,4 +79,20 @@ Public Class EditExistingProfileCommand
 
 #End Region
 
+#Region "Protected: Methods"
+
+  ''' <summary>
+  ''' Asks for a profile file and opens it in the profile editor mode; a cancelled dialog opens
+  ''' nothing.
+  ''' </summary>
+  Protected Overrides Sub DoExecute(parameter As Object)
+    MyBase.DoExecute(parameter)
+    Dim dialog As New Microsoft.Win32.OpenFileDialog With {.Filter = "Profile (*.xml)|*.xml|All files (*.*)|*.*"}
+    If dialog.ShowDialog() <> True Then Return
+    Dim descriptor = (From m In Me._mode.Application.AvailableModes Where m.Key = "SolbeLia.ProfileEditor.ProfileEditorMode" Select m).FirstOrDefault
+    _mode.Application.ActivateMode(descriptor, New Object() {dialog.FileName})
+  End Sub
+
+#End Region
+
 End Class

@@ -8,8 +8,8 @@ Public Class DebugModesGroup
     MyBase.New(parent, applicationPresenter)
     ' If no available mode has this key, the menu item is created with Nothing as its mode.
     Dim mode = (From m In applicationPresenter.Application.AvailableModes
-                Where m.Key = "SolbeLia.ObveVik.ProfileEditor.ProfileEditorMode" Select m).FirstOrDefault
-    Me.Children.Add(New ActivateModeMenuItem(Me, applicationPresenter, mode, Nothing))
+                Where m.Key = "SolbeLia.ProfileEditor.ProfileEditorMode" Select m).FirstOrDefault
+    Me.Children.Add(New ActivateModeMenuItem(Me, applicationPresenter, mode, CType(Nothing, Object())))
     MyBase.CanExecute = True
   End Sub
 

@@ -8,7 +8,7 @@ Public Class ToolsGroup
 
         ' The mode is looked up by its type, so the menu item acts on the registered
         ' ActivationMode instance.
-        Dim layerEditMode = applicationPresenter.Application.AvailableModes.Item(GetType(ActivationMode))
+        Dim layerEditMode = applicationPresenter.Application.AvailableModes.FirstOrDefault(Function(m) m.ModeType Is GetType(ActivationMode))
         Me.Children.Add(New ActivateModeMenuItem(Me, applicationPresenter, layerEditMode, True))
         Me.CanExecute = True
     End Sub

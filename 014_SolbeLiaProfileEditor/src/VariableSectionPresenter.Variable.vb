@@ -1,0 +1,37 @@
+Imports SolbeLia.ObveVik
+
+''' <summary>
+''' A variable of the profile: the header is the variable's name.
+''' </summary>
+Public Class VariableSectionPresenter
+    Inherits ProfileSectionPresenter(Of VariableSection)
+
+    Public Sub New(serviceContainer As Global.SolbeLia.Interfaces.Application.IServiceContainer, section As VariableSection)
+        MyBase.New(serviceContainer, section)
+    End Sub
+
+    Public Sub New(parent As ProfileSectionPresenter, section As VariableSection)
+        MyBase.New(parent, section)
+    End Sub
+
+    Public Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As EditorPresenter
+        Return New VariableEditorPresenter(Me, editorClosed)
+    End Function
+
+    Friend Overrides Sub UpdateHeader()
+        Header = Section.Name
+    End Sub
+
+End Class
+
+''' <summary>
+''' The editor of a variable: its type, targets and validations.
+''' </summary>
+Public Class VariableEditorPresenter
+    Inherits EditorPresenter(Of VariableSectionPresenter)
+
+    Friend Sub New(section As VariableSectionPresenter, editorClosed As EditorClosedDelegate)
+        MyBase.New(section, editorClosed)
+    End Sub
+
+End Class
