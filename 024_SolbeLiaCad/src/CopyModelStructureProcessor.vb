@@ -516,11 +516,11 @@ InvalidValue:
     End Sub
 
     Private Function GetContext(ByVal c As Component) As DocumentInfoContext
-        ' Context is matched ignoring case; any other value maps to None.
-        Select Case c.ReferencedDocument.Context.ToUpper()
-            Case "ONLINE"
+        ' The CAD session is Online and the file system Offline; any other context maps to None.
+        Select Case c.ReferencedDocument.Context.ContextType
+            Case DocumentContextType.CadSession
                 Return DocumentInfoContext.Online
-            Case "OFFLINE"
+            Case DocumentContextType.FileSystem
                 Return DocumentInfoContext.Offline
             Case Else
                 Return DocumentInfoContext.None
@@ -591,11 +591,11 @@ InvalidValue:
         ' model-level values, and GetActualParames relies on that.
         parameters = sourceComponent.ReferencedDocument.UncommittedParameters
         For Each param As Parameter In parameters
-            Dim paramName As String = param.Parameter.Name
-            Dim parameterPath As String = param.Parameter.FullName
+            Dim paramName As String = param.Definition.Name
+            Dim parameterPath As String = param.Definition.FullName
             Dim configurationName As String = String.Empty
             If param.Configuration IsNot Nothing Then configurationName = param.Configuration.Name
-            Dim value As Object = param.Value.EvaluatedValue
+            Dim value As Object = param.Value
             Dim variable As New VariableInfo()
             variable.Configuration = configurationName
             variable.Name = paramName

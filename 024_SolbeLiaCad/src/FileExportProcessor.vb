@@ -89,7 +89,7 @@ Public Class FileExportProcessor
 
                     If blnExportAllSheets = True Then
                         'Get all sheets
-                        For Each sheet As IFeatureInfo In component.ReferencedDocument.Features
+                        For Each sheet As IFeatureInfo In component.ReferencedDocument.FeatureDefinitions
                             ' Each sheet file is named after the sheet, not the drawing, so
                             ' equally named sheets in one target folder write to the same path.
                             strFileNameWithoutExtension = sheet.Name
@@ -97,19 +97,19 @@ Public Class FileExportProcessor
                                 ' success keeps only the last attempted sheet's result. If no
                                 ' sheet is activated or matches the filter, it stays False and the
                                 ' component is marked failed.
-                                success = component.ReferencedDocument.SaveAsCopy(strTargetPath & strFileNameWithoutExtension & strExtension)
+                                success = component.ReferencedDocument.SaveAsCopy(strTargetPath & strFileNameWithoutExtension & strExtension) IsNot Nothing
                             End If
                         Next
                     Else
                         'Only export filtered sheets
                         Dim drawingNameFilter = Settings.Sections("Drawing").Settings("DrawingNameFilter").Value
                         'Get specified sheet
-                        For Each feature As IFeatureInfo In component.ReferencedDocument.Features
+                        For Each feature As IFeatureInfo In component.ReferencedDocument.FeatureDefinitions
                             ' An empty filter matches every sheet.
                             If feature.Name.Contains(drawingNameFilter) Then
                                 strFileNameWithoutExtension = feature.Name
                                 If component.ReferencedDocument.ActivateFeature(feature) Then
-                                    success = component.ReferencedDocument.SaveAsCopy(strTargetPath & strFileNameWithoutExtension & strExtension)
+                                    success = component.ReferencedDocument.SaveAsCopy(strTargetPath & strFileNameWithoutExtension & strExtension) IsNot Nothing
                                 End If
                             End If
 
@@ -117,7 +117,7 @@ Public Class FileExportProcessor
                     End If
                 Else
                     'Handle part and assembly export
-                    success = component.ReferencedDocument.SaveAsCopy(strTargetPath & strFileNameWithoutExtension & strExtension)
+                    success = component.ReferencedDocument.SaveAsCopy(strTargetPath & strFileNameWithoutExtension & strExtension) IsNot Nothing
                 End If
             End If
 

@@ -50,7 +50,7 @@ Public Class ParameterValueOmitRule
                 Dim param As Parameter = component.ReferencedDocument.Parameter(key)
                 ' A non-string evaluated value becomes Nothing, which matches only a Nothing
                 ' compare value.
-                Dim currentValue As String = TryCast(param.Value.EvaluatedValue, String)
+                Dim currentValue As String = TryCast(param.Value, String)
 
                 If String.Equals(currentValue, compareValue, _stringComparison) Then
                     Return True

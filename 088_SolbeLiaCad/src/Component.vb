@@ -9,7 +9,7 @@ Imports SolbeLia.EnterpriseLibrary.ExceptionHandling
 Imports SolbeLia.EnterpriseLibrary
 Imports SolbeLia
 
-Public Class Component
+Partial Public Class Component
 	Implements INotifyPropertyChanged, ISelection, IDisposable
 
 #Region " Classes "
@@ -675,7 +675,7 @@ Public Class Component
 
 		'Set Featuredefiniton object based on document type selection.
 		If _referencedFeature Is Nothing Then
-			featureDefinitions = _referencedDocument.Features 'document
+			featureDefinitions = _referencedDocument.FeatureDefinitions 'document
 		Else
 			featureDefinitions = _referencedFeature.ChildFeatures 'feature
 		End If
@@ -711,14 +711,14 @@ Public Class Component
 														Where f.Type = FeatureType.Component
 														Select f
 
-					Dim paramDefinitionReferencedDocumentName As ParameterDefinition = feature.Parameters("ReferencedDocumentName")
-					Dim paramDefinitionReferencedConfigurationName As ParameterDefinition = feature.Parameters("ReferencedConfigurationName")
+					Dim paramDefinitionReferencedDocumentName As ParameterInfo = feature.Parameters("ReferencedDocumentName")
+					Dim paramDefinitionReferencedConfigurationName As ParameterInfo = feature.Parameters("ReferencedConfigurationName")
 
 					' The names are the evaluated parameter values for this component's
 					' configuration. The feature is skipped unless both the document name and the
 					' configuration name are non-empty.
-					Dim valueReferencedDocumentName As String = CStr(Me.ReferencedDocument.ParameterValues(paramDefinitionReferencedDocumentName, configuration).Value.EvaluatedValue)
-					Dim valueReferencedConfigurationName As String = CStr(Me.ReferencedDocument.ParameterValues(paramDefinitionReferencedConfigurationName, configuration).Value.EvaluatedValue)
+					Dim valueReferencedDocumentName As String = CStr(Me.ReferencedDocument.ParameterValues(paramDefinitionReferencedDocumentName, configuration).Value)
+					Dim valueReferencedConfigurationName As String = CStr(Me.ReferencedDocument.ParameterValues(paramDefinitionReferencedConfigurationName, configuration).Value)
 
 					'We will pick component data either from parameter values or from the model explorer when the parameter is empty...
 					If Not String.IsNullOrEmpty(valueReferencedDocumentName) AndAlso Not String.IsNullOrEmpty(valueReferencedConfigurationName) Then
@@ -743,7 +743,7 @@ Public Class Component
 						'If not an assembly: 
 						If referencedDocument.Type <> DocumentType.Assembly Then
 							'Else ReferencedDocument is nothing and we can display only the information on the user interface depending on it's availability.
-							Dim referencedConfiguration As Configuration = referencedDocument.Configurations(valueReferencedConfigurationName)
+							Dim referencedConfiguration As Configuration = referencedDocument.GetConfiguration(valueReferencedConfigurationName)
 							' Weldment children exclude assemblies, while drawing children below
 							' include only assemblies.
 							Dim c As Component = New Component(referencedDocument, Nothing, referencedConfiguration)
@@ -785,11 +785,11 @@ Public Class Component
 																Where f.Type = FeatureType.Group
 																Select f
 
-						Dim paramDefinitionReferencedDocumentName As ParameterDefinition = fchild.Parameters("ReferencedDocumentName")
-						Dim paramDefinitionReferencedConfigurationName As ParameterDefinition = fchild.Parameters("ReferencedConfigurationName")
+						Dim paramDefinitionReferencedDocumentName As ParameterInfo = fchild.Parameters("ReferencedDocumentName")
+						Dim paramDefinitionReferencedConfigurationName As ParameterInfo = fchild.Parameters("ReferencedConfigurationName")
 
-						Dim valueReferencedDocumentName As String = CStr(Me.ReferencedDocument.ParameterValues(paramDefinitionReferencedDocumentName, configuration).Value.EvaluatedValue)
-						Dim valueReferencedConfigurationName As String = CStr(Me.ReferencedDocument.ParameterValues(paramDefinitionReferencedConfigurationName, configuration).Value.EvaluatedValue)
+						Dim valueReferencedDocumentName As String = CStr(Me.ReferencedDocument.ParameterValues(paramDefinitionReferencedDocumentName, configuration).Value)
+						Dim valueReferencedConfigurationName As String = CStr(Me.ReferencedDocument.ParameterValues(paramDefinitionReferencedConfigurationName, configuration).Value)
 
 						'We will pick component data either from parameter values or from the model explorer when the parameter is empty...
 						If Not String.IsNullOrEmpty(valueReferencedDocumentName) AndAlso Not String.IsNullOrEmpty(valueReferencedConfigurationName) Then
@@ -810,7 +810,7 @@ Public Class Component
 							'If an assembly: 
 							If referencedDocument.Type = DocumentType.Assembly Then
 								'Else ReferencedDocument is nothing and we can display only the information on the user interface depending on it's availability.
-								Dim referencedConfiguration As Configuration = referencedDocument.Configurations(valueReferencedConfigurationName)
+								Dim referencedConfiguration As Configuration = referencedDocument.GetConfiguration(valueReferencedConfigurationName)
 								Dim c As Component = New Component(referencedDocument, Nothing, referencedConfiguration)
 								c.IsSuppressed = fchild.IsSuppressed
 
@@ -865,7 +865,7 @@ Public Class Component
         ' The fallback search starts at the folder of the root component's document.
         searchOptions.RootComponentFolderPath = Path.GetDirectoryName(Root.ReferencedDocument.FullPath)
 
-        If originalDocument.Context.ToUpper() = "NONE" Or originalDocument.Context.ToUpper() = "OFFLINE" Then
+        If originalDocument.Context.ContextType <> DocumentContextType.CadSession Then
             If Not File.Exists(originalDocument.FullPath) Then
                 'If the folder is different and we can try and find the replacement document - then pick it from the same folder. 
                 Logging.LogVerbose("Replacing doc: " + originalDocument.FullPath)
@@ -1087,8 +1087,8 @@ Public Class Component
 
 			' The configuration's value takes priority, and an empty one falls back to the value
 			' that applies to all configurations.
-			If configuration IsNot Nothing Then parameterValue = parameterSource( parameterPath, configuration ).Value
-			If parameterValue.IsNullOrEmpty() Then parameterValue = parameterSource( parameterPath ).Value
+			If configuration IsNot Nothing Then parameterValue = SourceParameter( parameterPath, configuration ).Value
+			If parameterValue.IsNullOrEmpty() Then parameterValue = SourceParameter( parameterPath, Nothing ).Value
 
             Return parameterValue
         End Get
@@ -1102,8 +1102,8 @@ Public Class Component
 
 			' The general value is written and the configuration's override is cleared, so that
 			' the getter, which prefers the override, returns the new value.
-			parameterSource( parameterPath ).Value = value
-			If configuration IsNot Nothing Then parameterSource( parameterPath, configuration ).Value = ParameterValue.Empty
+			SourceParameter( parameterPath, Nothing ).Value = value
+			If configuration IsNot Nothing Then SourceParameter( parameterPath, configuration ).Value = ParameterValue.Empty
 
 		End Set
 	End Property
@@ -1117,10 +1117,10 @@ Public Class Component
 			parameterSource = Me.ParameterSource
 			configuration = Me.ReferencedDocument.GetConfiguration( configurationName )
 
-			parameterValue = parameterSource( parameterPath, configuration ).Value
+			parameterValue = SourceParameter( parameterPath, configuration ).Value
 			' An empty value for the named configuration falls back to the value with no
 			' configuration.
-			If parameterValue.IsNullOrEmpty() Then parameterValue = parameterSource( parameterPath, Nothing ).Value
+			If parameterValue.IsNullOrEmpty() Then parameterValue = SourceParameter( parameterPath, Nothing ).Value
 
             Return parameterValue
 
@@ -1135,7 +1135,7 @@ Public Class Component
 
             ' Only the named configuration's value is written. The general value is left
             ' unchanged.
-            parameterSource(parameterPath, configuration).Value = value
+            SourceParameter(parameterPath, configuration).Value = value
 
         End Set
     End Property
@@ -1145,7 +1145,7 @@ Public Class Component
 			Dim parameterSource As IParameterSource
             Dim parameter As Parameter = Nothing
             parameterSource = Me.ParameterSource
-            parameter = parameterSource( parameterPath )
+            parameter = SourceParameter( parameterPath, Nothing )
             Return parameter
         End Get
     End Property
@@ -1160,7 +1160,7 @@ Public Class Component
 			' An empty configuration name reads the value that has no configuration.
 			If Not String.IsNullOrEmpty( configurationName ) Then configuration = Me.ReferencedDocument.GetConfiguration( configurationName )
 
-			Dim parameter As IParameter = parameterSource( parameterPath, configuration )
+			Dim parameter As IParameter = SourceParameter( parameterPath, configuration )
 			' An empty value falls back to a proxy for the same path on this component.
 			If parameter.Value.IsNullOrEmpty() Then parameter = Me( parameterPath )
 
@@ -1180,13 +1180,13 @@ Public Class Component
 
 	Public ReadOnly Property Configurations() As IConfigurationInfo() Implements ISelection.Configurations
 		Get
-			Return Me.ReferencedDocument.Configurations.ToArray()
+			Return CType(Me.ReferencedDocument, Interfaces.Cad.IDocument).Configurations.Values.OfType(Of IConfigurationInfo)().ToArray()
 		End Get
 	End Property
 
 	Public ReadOnly Property Features() As IFeatureInfo() Implements ISelection.Features
 		Get
-			Return Me.ReferencedDocument.Features.ToArray()
+			Return Me.ReferencedDocument.FeatureDefinitions.ToArray()
 		End Get
 	End Property
 

@@ -7,7 +7,7 @@ Imports SolbeLia.ObveVik.Activities.Api
 Imports IDocument = SolbeLia.Interfaces.Cad.IDocument
 Imports IConfiguration = SolbeLia.Interfaces.Cad.IConfiguration
 
-Public MustInherit Class Document
+Partial Public MustInherit Class Document
     Inherits ObservableBase(Of IDocumentFeed)
     Implements IDocument
 
@@ -456,7 +456,7 @@ Public MustInherit Class Document
     ''' Changes the path and raises NameChanged together with the PropertyChanged notifications
     ''' for it.
     ''' </summary>
-    Protected Sub SetFullPath(ByVal newFullPath As String)
+    Protected Friend Sub SetFullPath(ByVal newFullPath As String)
         _fullPath = newFullPath
         OnNameChanged(EventArgs.Empty)
     End Sub

@@ -23,7 +23,7 @@ Imports EntLib = SolbeLia.EnterpriseLibrary
 ''' </remarks>
 <ComDefaultInterface(GetType(IDocumentCollection)), _
 ClassInterface(ClassInterfaceType.None)> _
-Public Class DocumentCollection
+Partial Public Class DocumentCollection
     Inherits ObservableCollection(Of Document)
     Implements IDocumentCollection
     Implements IDisposable
@@ -311,10 +311,7 @@ Public Class DocumentCollection
 
                 ' Create a document with the specified file
                 ' name.
-                Dim newdoc As New Document(Me)
-                ' The path is stored as given; later lookups still match only its file-name
-                ' part.
-                newdoc.FullPath = fileName
+                Dim newdoc As Document = CreateDocument(fileName)
                 document = newdoc
 
                 ' Invalidate the document
@@ -524,7 +521,7 @@ Public Class DocumentCollection
             Return ConfigurationBehavior.NULL
         End If
 
-        Dim behaviour As ConfigurationBehavior = pv.Definition.Feature.Document.Behavior
+        Dim behaviour As ConfigurationBehavior = CType(pv.Definition.Feature.Document, Document).Behavior
 
         Return behaviour
     End Function
@@ -726,7 +723,7 @@ Public Class DocumentCollection
 
                 ' Feature names are matched exactly, with case, and only the first parent
                 ' match is searched for the child.
-                Dim parentQuery = From f In doc.Features _
+                Dim parentQuery = From f In doc.FeatureDefinitions _
                                   Where f.Name.Equals(parentFeatureName) _
                                   Select f
 
@@ -980,7 +977,7 @@ Public Class DocumentCollection
                     If pName.Length > 2 Then
                         Dim str As New stringHolder()
                         str.str = pName(2)
-                        Dim union = From f As FeatureDefinition In vector.Document.Features _
+                        Dim union = From f As FeatureDefinition In vector.Document.FeatureDefinitions _
                                     Where f.Name.Equals(str.str, StringComparison.InvariantCultureIgnoreCase) _
                                     Select f
                         If Not union Is Nothing AndAlso union.Count > 0 Then
@@ -991,7 +988,7 @@ Public Class DocumentCollection
                     End If
                     ' With no configuration passed, this resolves the document-level
                     ' parameter, so one value covers all configurations.
-                    Dim p As Parameter = vector.Document.Item(parameterPath)
+                    Dim p As IParameter = vector.Document.Parameter(parameterPath)
                     Dim newValue As New ParameterValue()
                     ' The empty configuration selects the "name@file" form of the expression.
                     newValue.Expression = GetSpecialPropertyExpression(key, String.Empty, vector.Document.FileName)
@@ -1031,7 +1028,7 @@ Public Class DocumentCollection
                     If pName.Length > 2 Then
                         Dim str As New stringHolder()
                         str.str = pName(2)
-                        Dim union = From f As FeatureDefinition In vector.Document.Features _
+                        Dim union = From f As FeatureDefinition In vector.Document.FeatureDefinitions _
                                     Where f.Name.Equals(str.str, StringComparison.InvariantCultureIgnoreCase) _
                                     Select f
                         If Not union Is Nothing AndAlso union.Count > 0 Then
@@ -1042,7 +1039,7 @@ Public Class DocumentCollection
                     End If
                     ' Resolves the parameter inside the vector's own configuration, so each
                     ' configuration gets its own value.
-                    Dim p As Parameter = vector.Document.Item(parameterPath, vector.Configuration)
+                    Dim p As IParameter = vector.Document.Parameter(parameterPath, vector.Configuration)
                     Dim newValue As New ParameterValue()
                     ' Passing the configuration name selects the "name@@configuration@file"
                     ' form.
@@ -1280,7 +1277,7 @@ Public Class DocumentCollection
         ' never loaded.
         If Me.ContainsKey(e.OldName) = True Then
             Dim doc As Document = Me.Item(e.OldName)
-            doc.FullPath = e.Document.FullPath
+            doc.SetFullPath(e.Document.FullPath)
 
         End If
 
@@ -1307,7 +1304,7 @@ Public Class DocumentCollection
 
             Case EntityType.Configuration
                 ' An unknown old configuration name is ignored.
-                Dim config As Configuration = doc.Configurations(e.OldName)
+                Dim config As Configuration = doc.GetConfiguration(e.OldName)
                 If config IsNot Nothing Then
                     config.Rename(e.NewName)
                 End If

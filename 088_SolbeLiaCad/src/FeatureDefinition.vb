@@ -1,7 +1,7 @@
 Imports SolbeLia.Interfaces
 Imports System.Collections.Specialized
 
-Public Class FeatureDefinition
+Partial Public Class FeatureDefinition
     Implements IFeatureInfo
     Implements IParameterSource
 
@@ -191,14 +191,14 @@ Public Class FeatureDefinition
         Select Case e.Action
             Case NotifyCollectionChangedAction.Add, NotifyCollectionChangedAction.Replace
                 For Each NewParameter As ParameterInfo In e.NewItems
-                    NewParameter.Feature = Me
+                    NewParameter.FeatureDefinition = Me
                 Next
             Case NotifyCollectionChangedAction.Remove, NotifyCollectionChangedAction.Reset
                 For Each oldParameter As ParameterInfo In e.OldItems
                     ' The deletion is announced while the parameter still points at this
                     ' feature, and only then is the link cleared.
                     OnParameterDeleted(New ParameterDeletedEventArgs(oldParameter))
-                    oldParameter.Feature = Nothing
+                    oldParameter.FeatureDefinition = Nothing
                 Next
         End Select
     End Sub
@@ -261,7 +261,7 @@ Public Class FeatureDefinition
 
         ' Only user parameters match here; a parameter of another type with the same name is
         ' ignored.
-        Dim myParameterDefCollection = FeatureDef.Parameters.Where(Function(p) (p.Name = ParameterName) And (p.ParameterType = ParameterType.UserParameter)).Select(Function(p) (p))
+        Dim myParameterDefCollection = FeatureDef.Parameters.Where(Function(p) (p.Name = ParameterName) And (p.Type = ParameterType.UserParameter)).Select(Function(p) (p))
         If myParameterDefCollection.Count > 0 Then
             Return myParameterDefCollection(0)
         End If

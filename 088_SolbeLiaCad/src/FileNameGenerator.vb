@@ -175,7 +175,7 @@ Public Class FileNameGenerator
                 If parameterDefinitionNodes.Count > 0 Then
                     Dim parameterPath As String = parameterDefinitionNodes.First.@ParameterPath
                     If Not String.IsNullOrEmpty(parameterPath) Then
-                        parameterValue = component.Item(parameterPath).Value
+                        parameterValue = component(parameterPath).Value
                         result = parameterValue.EvaluatedValue
                     End If
                     ' When UseParentValueWhenEmpty is true, an empty own value is replaced by
@@ -187,7 +187,7 @@ Public Class FileNameGenerator
 
                             Dim parent As Component = component.ParentComponent
                             While parent IsNot Nothing
-                                result = parent.Item(parameterPath).Value
+                                result = parent(parameterPath).Value
                                 If result IsNot Nothing AndAlso String.IsNullOrEmpty(result.ToString) Then
                                     result = ParameterValue.Empty
                                 End If

@@ -7,7 +7,7 @@ Imports SolbeLia.Interfaces.Cad
 ''' <summary>
 ''' Base implementation of the <see cref="IParameter"/> interface.
 ''' </summary>
-Public Class Parameter
+Partial Public Class Parameter
 
     Implements IParameter
     Implements IParameterCommit

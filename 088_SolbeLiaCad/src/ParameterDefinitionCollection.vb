@@ -50,7 +50,7 @@ Public Class ParameterDefinitionCollection
     Default Public Overloads ReadOnly Property Item(ByVal ParameterName As String, ByVal ParameterType As ParameterType) As ParameterInfo
         Get
             Dim matches = From pd As ParameterInfo In Me.Items Where pd.Name = ParameterName _
-                                And pd.ParameterType = ParameterType _
+                                And pd.Type = ParameterType _
                             Select pd
 
             If matches.Count > 0 Then

@@ -5,7 +5,7 @@ Imports System.ComponentModel
 ''' Keys are matched by value through ParameterConfigurationVector.Equals and GetHashCode, not
 ''' by instance.
 ''' </summary>
-Public Class ParameterDictionary
+Partial Public Class ParameterDictionary
     Implements Interfaces.Cad.IParameterDictionary
 
     Private _values As Dictionary(Of ParameterConfigurationVector, Interfaces.Cad.IParameter) _
@@ -25,6 +25,7 @@ Public Class ParameterDictionary
                 ' configuration makes a key of its own, separate from any configured one.
                 Dim result As Interfaces.Cad.IParameter = parameterInfo.Feature.CreateParameter(parameterInfo, configuration)
                 _values.Add(key, result)
+                Watch(result)
                 Return result
             End If
 

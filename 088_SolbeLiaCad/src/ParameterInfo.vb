@@ -2,7 +2,7 @@
 ''' Describes one parameter of a feature. Equality uses parameter type, name and feature, so
 ''' separate instances that describe the same parameter act as the same dictionary key.
 ''' </summary>
-Public Class ParameterInfo
+Partial Public Class ParameterInfo
     Implements Interfaces.Cad.IParameterInfo
 
     Private _shortName As String

@@ -42,7 +42,7 @@ Public Class ParameterProxy
         If _changingValueByMyself Then Return
         ' Matches by substring of the full name, so any parameter whose full name contains the
         ' path raises a change for Value.
-        If e.Parameter.FullName.Contains(_parameterPath) Then
+        If e.Parameter.Info.Path.Contains(_parameterPath) Then
             OnPropertyChanged(New PropertyChangedEventArgs("Value"))
         End If
     End Sub

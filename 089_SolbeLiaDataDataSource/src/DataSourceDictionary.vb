@@ -528,6 +528,17 @@ Public Class DataSourceDictionary
     Next
   End Sub
 
+  ''' <summary>
+  ''' Reads the folder of each file system data source with this name again, ignoring case.
+  ''' </summary>
+  Public Sub UpdateFileSystemDataSource(ByVal dataSourceName As String)
+    For Each fileSource As FileSystemDataSource In Values.OfType(Of FileSystemDataSource)()
+      If String.Equals(fileSource.Name, dataSourceName, StringComparison.InvariantCultureIgnoreCase) Then
+        fileSource.FillDataset(True)
+      End If
+    Next
+  End Sub
+
   Private Function GetDataTableSource(ByVal table As System.Data.DataTable) As Interfaces.Data.IDataTableSource Implements Interfaces.Data.IDataSourceDictionary.GetDataTableSource
     ' TryCast passes on Nothing when the table is not of the derived DataTable type.
     Return GetDataTableSource(TryCast(table, DataTable))

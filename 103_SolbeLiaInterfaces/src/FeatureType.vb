@@ -19,4 +19,17 @@ Public Enum FeatureType As Integer
     Sheet
     View
     Material
+    ''' <summary>
+    ''' Kinds the older document model tests as bits (And, HasFlag), so each has a bit of its own
+    ''' above the values before.
+    ''' </summary>
+    FlatPattern = 256
+    TopLevelWeldmentGroup = 512
+    Group = 1024
+    ObveVik = 2048
+    OptionBox = 4096
+    MaterialData = 8192
+    MaterialProperties = 16384
+    FileEquationsState = 32768
+    DefaultSummaryInfoData = 65536
 End Enum

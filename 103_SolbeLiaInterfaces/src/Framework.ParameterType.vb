@@ -16,4 +16,6 @@ Public Enum ParameterType
 
     DimensionInteger = 5
 
+    UserParameter = 6
+
 End Enum

@@ -23,6 +23,36 @@ Public Enum SelectionType
 
     GeometricEntity = 256
 
+    Configuration = 2048
+
+    ''' <summary>
+    ''' Kinds of the older document model. CutLists is CutListItem; the Include bits are options a
+    ''' selection carries besides its kind.
+    ''' </summary>
+    CutLists = CutListItem
+
+    Weldment = 16384
+
+    FlatPattern = 32768
+
+    RootDocumentIndependent = 65536
+
+    RootDocumentDependent = 131072
+
+    ComponentDocument = 262144
+
+    InitialState = 524288
+
+    IncludeChildFeatures = 1048576
+
+    IncludeComponents = 2097152
+
+    IncludeNotes = 4194304
+
+    IncludeSubFeatures = 8388608
+
+    IncludeSubNotes = 16777216
+
     Whatever = -1
 
 End Enum

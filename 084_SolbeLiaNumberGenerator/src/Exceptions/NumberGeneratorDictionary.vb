@@ -85,4 +85,20 @@ Public Class NumberGeneratorDictionary : Inherits Dictionary(Of String, SolbeLia
     Friend Sub New()
         MyBase.New()
     End Sub
+
+    ''' <summary>
+    ''' Commit and Rollback go to the generators that keep the numbers they hand out reserved
+    ''' until one of the two decides (LegacyNumberGenerator); the others need neither.
+    ''' </summary>
+    Public Sub Commit()
+        For Each generator In Me.Values.OfType(Of LegacyNumberGenerator)()
+            generator.Commit()
+        Next
+    End Sub
+
+    Public Sub Rollback()
+        For Each generator In Me.Values.OfType(Of LegacyNumberGenerator)()
+            generator.Rollback()
+        Next
+    End Sub
 End Class

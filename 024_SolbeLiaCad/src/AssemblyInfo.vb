@@ -1,0 +1,2 @@
+' SolbeLia.Cad holds component processors, so ComponentProcessorFactory lists and creates them from it.
+<Assembly: ComponentProcessorAssembly()>
