@@ -343,7 +343,7 @@ Partial Public Class ResourceController
 #Region "SaveDocumentAs"
     Protected Overrides Function SaveDocumentAs(ByVal doc As Cad.Document, ByVal fileName As String) As Boolean
       ' Same flow as SaveDocumentAsCommand. Only the Cad.Document call differs.
-      Return doc.SaveAsCopy(fileName)
+      Return doc.SaveAsCopy(fileName) IsNot Nothing
     End Function
 
 #End Region

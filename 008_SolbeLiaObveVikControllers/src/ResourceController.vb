@@ -726,7 +726,7 @@ End Function
     For Each doc As Cad.Document In Documents
       ' A document counts as changed when its material parameter holds a LocalValue, meaning a
       ' user-set value.
-      If doc.Parameter("Material@ObveVikMaterialData").State = Cad.ParameterValueState.LocalValue Then
+      If CType(doc.Parameter("Material@ObveVikMaterialData"), Cad.Parameter).State = Interfaces.Cad.ParameterValueState.LocalValue Then
         result.Add(doc)
       End If
     Next
@@ -913,13 +913,13 @@ End Function
   End Property
 
   Private Sub InvokeParameterValueChangeScript(ByVal sender As Object, ByVal e As Interfaces.Cad.ParameterValueChangedEventArgs) Handles _documents.DocumentParameterValueChanged
-    Dim doc As Cad.Document = CType(e.Parameter.ParentFeature.ParentDocument, Cad.Document)
-    Dim configuration As Cad.Configuration = CType(e.Configuration, Cad.Configuration)
-    Dim parameter As Cad.Parameter = doc.ParameterValues(CType(e.Parameter, Cad.ParameterInfo), CType(e.Configuration, Cad.Configuration))
+    Dim doc As Cad.Document = CType(e.Parameter.Info.Feature.Document, Cad.Document)
+    Dim configuration As Cad.Configuration = CType(e.Parameter.Configuration, Cad.Configuration)
+    Dim parameter As Cad.Parameter = doc.ParameterValues(CType(e.Parameter.Info, Cad.ParameterInfo), configuration)
     ' Only user-set LocalValue states start a script.
-    If parameter.State = Cad.ParameterValueState.LocalValue Then
+    If parameter.State = Interfaces.Cad.ParameterValueState.LocalValue Then
       ' The value of the parameter has been changed by the user
-      Dim parameterPath As String = e.Parameter.FullName
+      Dim parameterPath As String = e.Parameter.Info.Path
       ' Keys use the first two tokens only. For example, "Length@Sketch1@Default" is looked up
       ' as "Length@Sketch1".
       Dim pathTokens As String() = parameterPath.Split(New Char() {"@"c})

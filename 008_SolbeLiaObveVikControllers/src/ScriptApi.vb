@@ -458,7 +458,7 @@ Public Class SelectedItemWrapper
         MyBase.New(api)
     End Sub
 
-    Private Function GetParameter(ByVal parameter As SelectedItemParameterWrapper) As ParameterProxy
+    Private Function GetParameter(ByVal parameter As SelectedItemParameterWrapper) As Proxies.ParameterProxy
         Dim s As SelectedItemProxy = Api.ResourceContainer.Resources("SelectedItemProxy")
         If s.HasSelections Then
             Return s.Parameters(parameter.ParameterPath)
@@ -469,7 +469,7 @@ Public Class SelectedItemWrapper
 
     Friend Overrides Function GetValue(ByVal parameter As SelectedItemParameterWrapper) As SolbeLia.Interfaces.Cad.ParameterValue
         Dim v As Interfaces.Cad.ParameterValue = Interfaces.Cad.ParameterValue.Empty
-        Dim p As ParameterProxy = GetParameter(parameter)
+        Dim p As Proxies.ParameterProxy = GetParameter(parameter)
         If p IsNot Nothing Then
             v.EvaluatedValue = p.Value
             v.Expression = p.Expression
@@ -478,7 +478,7 @@ Public Class SelectedItemWrapper
     End Function
 
     Friend Overrides Sub SetValue(ByVal parameter As SelectedItemParameterWrapper, ByVal value As SolbeLia.Interfaces.Cad.ParameterValue)
-        Dim p As ParameterProxy = GetParameter(parameter)
+        Dim p As Proxies.ParameterProxy = GetParameter(parameter)
         If p IsNot Nothing Then
             ' Both fields are written. A value built by the Expression setter therefore
             ' carries the evaluated value of ParameterValue.Empty.
@@ -488,7 +488,7 @@ Public Class SelectedItemWrapper
     End Sub
 
     Friend Function GetSelectedConfigurationNames(ByVal parameter As SelectedItemParameterWrapper) As String()
-        Dim p As ParameterProxy = GetParameter(parameter)
+        Dim p As Proxies.ParameterProxy = GetParameter(parameter)
         ' Returns Nothing when there is no selection. Otherwise it returns the item's selected
         ' configuration names, which may be an empty array.
         If p Is Nothing Then Return Nothing
