@@ -16,6 +16,15 @@ Public Class AWServerInfo
         End Get
     End Property
 
+    ''' <summary>
+    ''' The page of the given job, relative to the server's address.
+    ''' </summary>
+    Public ReadOnly Property JobViewPath(jobId As Guid) As String
+        Get
+            Return String.Format("jobs/{0}/", jobId)
+        End Get
+    End Property
+
 End Class
 
 ''' <summary>

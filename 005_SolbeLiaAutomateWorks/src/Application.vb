@@ -20,6 +20,15 @@ Public MustInherit Class Application
     End Sub
 
     ''' <summary>
+    ''' Raised when the settings were changed and saved.
+    ''' </summary>
+    Public Event SettingsChanged As EventHandler
+
+    Protected Friend Sub OnSettingsChanged(e As EventArgs)
+        RaiseEvent SettingsChanged(Me, e)
+    End Sub
+
+    ''' <summary>
     ''' Set when the user chose not to be told about the available update in this session.
     ''' </summary>
     Public Property HideUpdates As Boolean
@@ -55,6 +64,31 @@ Public MustInherit Class Application
     Protected Overrides Function CreatePresenter() As IApplicationPresenter
         Return New ApplicationPresenter(Me)
     End Function
+
+    ''' <summary>
+    ''' Hosted by the CAD system, the application shows itself in a task pane of the host; on its own
+    ''' it has a ribbon window.
+    ''' </summary>
+    Protected Overrides Function CreateMainUserInterface() As IUserInterface
+        If Not IsHostedByCadSystem Then Return MyBase.CreateMainUserInterface()
+        Dim factory = GetService(Of IUserInterfaceFactory)()
+        If factory Is Nothing Then Return Nothing
+        Dim ui = factory.CreateUserInterface(UserInterfaceType.TaskPane)
+        ui.IconResourceKey = "MainUserInterfaceIcon"
+        ui.ToolTip = ProductKeyString
+        If Presenter IsNot Nothing Then ui.View = Presenter.CreateView()
+        ui.Initialize()
+        Return ui
+    End Function
+
+    ''' <summary>
+    ''' True when the application runs inside the CAD system (its add-in).
+    ''' </summary>
+    Private ReadOnly Property IsHostedByCadSystem As Boolean
+        Get
+            Return Host IsNot Nothing AndAlso (Host.HostType = ApplicationHostType.AddIn OrElse Host.HostType = ApplicationHostType.Plugin)
+        End Get
+    End Property
 
     Public Overrides Function CreateSettings() As IApplicationSettings
         Dim settings As New RegistrySettings With {.RegistryKeyName = RegistryKeyName}
@@ -106,7 +140,7 @@ Public MustInherit Class Application
     ''' add-in) or has no host, otherwise through the add-in.
     ''' </summary>
     Public Function CreateEngine(source As CommandSource) As CommandEngine
-        If Host Is Nothing OrElse Host.HostType = ApplicationHostType.AddIn Then
+        If Host Is Nothing OrElse IsHostedByCadSystem Then
             Return New LocalCommandEngine(Me, source, CreateUsageRecorder())
         End If
         Return New RemoteCommandEngine(Me, source, CreateUsageRecorder())

@@ -5,7 +5,7 @@ Imports SolbeLia.Interfaces
 ''' Cad get version command editor
 ''' </summary>
 Public Class GetVersionCommandEditorPresenter
-    Inherits TypedCommandEditorPresenter(Of Cad.GetVersionCommand)
+    Inherits TypedCommandEditorPresenter(Of Interfaces.Cad.GetVersionCommand)
 
 #Region "Private Members"
 

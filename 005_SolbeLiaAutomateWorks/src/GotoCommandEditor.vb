@@ -4,7 +4,7 @@ Imports SolbeLia.Interfaces
 ''' Command editor for the go to command.
 ''' </summary>
 Public Class GotoCommandEditor
-    Inherits TypedCommandEditorPresenter(Of Cad.GotoCommand)
+    Inherits TypedCommandEditorPresenter(Of Interfaces.Cad.GotoCommand)
 
     Private _commandSheetName As String
     ''' <summary>

@@ -5,7 +5,7 @@ Imports SolbeLia.Interfaces
 ''' Editor model for Cad.PdmLoginCommand. All editing behavior comes from the PdmCommandEditor base.
 ''' </summary>
 Public Class PdmLoginCommandEditor
-    Inherits PdmCommandEditor(Of Cad.PdmLoginCommand)
+    Inherits PdmCommandEditor(Of Interfaces.Cad.PdmLoginCommand)
 
 #Region " Constructor "
     ''' <summary>

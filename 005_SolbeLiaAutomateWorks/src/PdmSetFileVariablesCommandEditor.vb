@@ -6,7 +6,7 @@ Imports SolbeLia.Interfaces
 ''' PdmFileCommandEditor base.
 ''' </summary>
 Public Class PdmSetFileVariablesCommandEditor
-    Inherits PdmFileCommandEditor(Of Cad.PdmSetFileVariablesCommand)
+    Inherits PdmFileCommandEditor(Of Interfaces.Cad.PdmSetFileVariablesCommand)
 
 #Region " Constructor "
     ''' <summary>

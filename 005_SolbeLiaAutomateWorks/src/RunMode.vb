@@ -109,7 +109,7 @@ End Class
 ''' Presenter of a run: the steps run so far, in order, and the messages of failed steps.
 ''' </summary>
 Public Class RunModePresenter
-    Inherits TypedModePresenter(Of RunMode)
+    Inherits ConfiguratorModePresenter
 
     Private ReadOnly _commands As New ObjectModel.ObservableCollection(Of ExecutedCommandPresenter)
     Private ReadOnly _messages As MessageService
@@ -146,7 +146,7 @@ Public Class RunModePresenter
     ''' The presenter of the step that follows the given one by offset rows, or of the last step
     ''' when there are fewer; Nothing when the step is not listed.
     ''' </summary>
-    Public Function GetCommandPresenter(info As Command, offset As Integer) As ExecutedCommandPresenter
+    Public Overrides Function GetCommandPresenter(info As Command, offset As Integer) As ExecutedCommandPresenter
         SyncLock _commands
             Dim index = _commands.ToList().FindIndex(Function(p) p.Command Is info)
             If index < 0 Then Return Nothing

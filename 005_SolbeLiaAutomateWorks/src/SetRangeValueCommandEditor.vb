@@ -4,7 +4,7 @@ Imports SolbeLia.Interfaces
 ''' Editor for set range value command.
 ''' </summary>
 Public Class SetRangeValueCommandEditor
-    Inherits TypedCommandEditorPresenter(Of Cad.SetRangeValueCommand)
+    Inherits TypedCommandEditorPresenter(Of Interfaces.Cad.SetRangeValueCommand)
 
     Private _rangeName As String
     ''' <summary>

@@ -78,6 +78,7 @@ Public Class SettingsModePresenter
     Public Overridable Sub ApplyChanges()
         Mode.Application.Settings.Save()
         SetHasChanges(False)
+        TryCast(Mode.Application, Application)?.OnSettingsChanged(EventArgs.Empty)
     End Sub
 
 End Class

@@ -10,6 +10,12 @@ Public MustInherit Class WorkerModePresenterBase
         MyBase.New(mode)
     End Sub
 
+    Public ReadOnly Property Application As Interfaces.Application.IApplication
+        Get
+            Return Mode.Application
+        End Get
+    End Property
+
     Public ReadOnly Property WorkerApplication As WorkerApplication
         Get
             Return DirectCast(Mode.Application, WorkerApplication)

@@ -61,6 +61,9 @@ Public Class SwAddin
     Public Overridable Sub MainUserInterface_SolidWorksHelpMenu_ShowAboutDialogCommand_Invoke()
         CommandManager.InvokeCommand(NameOf(MainUserInterface_SolidWorksHelpMenu_ShowAboutDialogCommand_Invoke))
     End Sub
+    Public Overridable Sub MainUserInterface_SolidWorksHelpMenu_ShowHelpCommand_Invoke()
+        CommandManager.InvokeCommand(NameOf(MainUserInterface_SolidWorksHelpMenu_ShowHelpCommand_Invoke))
+    End Sub
     Public Overridable Sub Modes_ActivationMode_Invoke()
         CommandManager.InvokeCommand(NameOf(Modes_ActivationMode_Invoke))
     End Sub
@@ -110,8 +113,8 @@ Public Class SwAddin
         ' The factories are assigned before the base call, so any GetService lookups made during
         ' base initialization can already reach them.
         _services = New Services(SolidWorks, Application)
-        _viewFactory = New ViewFactory(Me.GetType.Assembly)
-        _viewFactory.Initialize("AddIn")
+        _viewFactory = New ViewFactory(Me.GetType.Assembly, "AddIn")
+        _viewFactory.Initialize(Application.CreateSettings().Theme)
         _modeFactory = New CallingAssemblyModeFactory(Application)
         _modeFactory.Initialize("AddIn")
         MyBase.InitializeServices()
@@ -168,6 +171,12 @@ Public Class SwAddin
     Protected Overrides Function GetSolidWorksMaximumSupportedVersion() As Version
 
         Return Nothing
+
+    End Function
+
+    Protected Overrides Function GetPartnerEntitlement() As String
+
+        Return "YOUR_PARTNER_ENTITLEMENT_KEY"
 
     End Function
 
