@@ -16,7 +16,7 @@ Public Class VariablePresenter
             Dim group As VariableGroupSection
             group = _variableSection.Parent
             ' Compares by reference against the default group object.
-            If group Is _variableSection.Root.Variables.DefaultGroup Then Return String.Format("Uncategorized/{0}", _variableSection.Name)
+            If group Is _variableSection.RootSection.Variables.DefaultGroup Then Return String.Format("Uncategorized/{0}", _variableSection.Name)
             Return String.Format("{0}/{1}", group.Name, _variableSection.Name)
         End Get
     End Property

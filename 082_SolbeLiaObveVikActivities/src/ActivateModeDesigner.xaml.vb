@@ -1,0 +1,5 @@
+Imports System.Activities.Presentation
+
+Partial Public Class ActivateModeDesigner
+    Inherits ActivityDesigner
+End Class

@@ -1,0 +1,5 @@
+Imports System.Activities.Presentation
+
+Partial Public Class ForEachTableRowDesigner
+    Inherits ActivityDesigner
+End Class

@@ -1,0 +1,5 @@
+Imports System.Activities.Presentation
+
+Partial Public Class UserPreferenceIntegerDesigner
+    Inherits ActivityDesigner
+End Class

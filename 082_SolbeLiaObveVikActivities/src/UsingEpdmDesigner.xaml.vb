@@ -1,0 +1,5 @@
+Imports System.Activities.Presentation
+
+Partial Public Class UsingEpdmDesigner
+    Inherits ActivityDesigner
+End Class

@@ -1,0 +1,5 @@
+Imports System.Activities.Presentation
+
+Partial Public Class UsingItemTableDesigner
+    Inherits ActivityDesigner
+End Class
