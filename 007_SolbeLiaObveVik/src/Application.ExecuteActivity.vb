@@ -50,7 +50,7 @@ Partial Public Class Application
                        End Sub
         Dim failed = Sub(ex As Exception)
                          Me.SubmitError(Me, "Unhandled exception occured in activity: " & vbCrLf & ex.ToString())
-                         exceptionOccured = False
+                         exceptionOccured = True
                      End Sub
 
         mode.RunWorkflowActivity(helper, CType(createdByFeature, FeatureSection), parameters,

@@ -182,6 +182,23 @@ Namespace SolbeLia.ObveVik
             RunPendingTasks()
             Me.SubmitInfo(Me, "Pending tasks completed.")
 
+            Dim targetFileName As String = String.Empty
+            If Not System.String.IsNullOrEmpty(resultFileName) Then
+                targetFileName = If(targetDirectory Is Nothing, resultFileName, Path.Combine(targetDirectory.FullName, resultFileName))
+            End If
+            Try
+                exporter.Execute(token, targetFileName)
+                resultEventReceived.Result = True
+            Catch ex As PostProcessException
+                resultEventReceived.Result = False
+                resultEventReceived.Exception = ex
+                Me.SubmitError(Me, "Export {0} failed: {1}", exportDefinition.Name, ex.Message)
+            Catch ex As Exception
+                resultEventReceived.Result = False
+                resultEventReceived.Exception = ex
+                Me.SubmitError(Me, "Export {0} failed: {1}", exportDefinition.Name, ex.Message)
+            End Try
+
             Return resultEventReceived
 
         End Function

@@ -223,7 +223,7 @@ Public MustInherit Class CheckableTableViewGridPresenter
         Trace.WriteLine("Starting to update project variables...")
         _updateCancellationToken = New CancellationTokenSource()
         ' Created unstarted, so the cleanup continuation is attached before it runs.
-        _updateTask = New Task(
+        _updateTask = New Global.System.Threading.Tasks.Task(
             Sub()
                 UpdateProjectVariables(_updateCancellationToken.Token)
             End Sub

@@ -55,7 +55,7 @@ Public MustInherit Class CustomActionBase
 
 End Class
 
-Public MustInherit Class TypedCustomAction(Of T As CustomActionSection)
+Public MustInherit Class TypedCustomAction(Of T As CustomActionSectionBase)
     Inherits CustomActionBase
 
     Protected Sub New(referenceSection As CustomActionReferenceSectionBase)

@@ -16,7 +16,7 @@ Namespace SolbeLia.ObveVik
         ''' Async Sub: callers return before the notification completes, and they cannot catch an
         ''' exception thrown by Notify.
         ''' </summary>
-        Protected Async Sub ShowNotification(notification As Windows.NotificationPresenter)
+        Protected Async Sub ShowNotification(notification As NotificationPresenter)
             Await Me.Application.Presenter.Notifications.Notify(notification)
         End Sub
 

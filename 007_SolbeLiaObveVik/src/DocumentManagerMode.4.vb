@@ -5,7 +5,7 @@ Partial Public MustInherit Class DocumentManagerMode
     ''' <summary>
     ''' Returns a Task, so a mode can await the notice before continuing.
     ''' </summary>
-    Protected Async Function NotifyAsync(ByVal message As String) As Task
+    Protected Async Function NotifyAsync(ByVal message As String) As System.Threading.Tasks.Task
         Await Me.Application.Presenter.Notifications.Notify(message)
     End Function
 

@@ -13,7 +13,7 @@ Namespace SolbeLia.ObveVik
         ''' Loads a dropped file as the active profile. Every failure is traced and shown in a
         ''' message box rather than thrown to the caller.
         ''' </summary>
-        Protected Overrides Async Function OnFileDrop(fileName As String) As Task
+        Protected Overrides Async Function OnFileDrop(fileName As String) As System.Threading.Tasks.Task
 
             ' Empty or missing paths are ignored with no message to the user.
             If String.IsNullOrEmpty(fileName) OrElse Not File.Exists(fileName) Then

@@ -353,33 +353,33 @@ Namespace SolbeLia.ObveVik
     Public Class NoModesDesriptor
         Implements IApplicationModeDescriptor
 
-        Public ReadOnly Property Key As String Implements IApplicationModeMetaData.Key
+        Public ReadOnly Property Key As String Implements IApplicationModeDescriptor.Key
             Get
                 Return Me.GetType.Name
             End Get
         End Property
 
-        Public ReadOnly Property ModeType As Type Implements IApplicationModeMetaData.ModeType
+        Public ReadOnly Property ModeType As Type Implements IApplicationModeDescriptor.ModeType
             Get
                 Return Me.GetType
             End Get
         End Property
 
-        Public ReadOnly Property Name As String Implements IApplicationModeMetaData.Name
+        Public ReadOnly Property Name As String Implements IApplicationModeDescriptor.Name
             Get
                 Return Me.GetType.Name
             End Get
         End Property
 
-        Public ReadOnly Property IconResourceKey As String Implements IApplicationModeMetaData.IconResourceKey
+        Public ReadOnly Property IconResourceKey As String Implements IApplicationModeDescriptor.IconResourceKey
             Get
                 Return Me.GetType.FullName
             End Get
         End Property
 
-        Public ReadOnly Property ModeAttribute As ModeAttribute Implements IApplicationModeMetaData.ModeAttribute
+        Public ReadOnly Property ModeAttribute As Interfaces.Application.ModeAttribute Implements IApplicationModeDescriptor.ModeAttribute
             Get
-                Return New ModeAttribute
+                Return New Interfaces.Application.ModeAttribute
             End Get
         End Property
 

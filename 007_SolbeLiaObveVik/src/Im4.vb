@@ -114,7 +114,7 @@ Namespace SolbeLia.ObveVik
 
 
     Public Class ObveVikDataCacheSource
-        Inherits SolbeLia.Library.References.DataCacheSource
+        Inherits DataCacheSource
 
         Public Overrides ReadOnly Property BaseDirectoryName As String
             Get

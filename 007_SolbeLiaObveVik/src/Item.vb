@@ -75,7 +75,7 @@ Namespace SolbeLia.ObveVik
             End Get
         End Property
 
-        Private ReadOnly Property IItem_Definition As IItemDefinition Implements IItem.Definition
+        Protected Overridable ReadOnly Property IItem_Definition As IItemDefinition Implements IItem.Definition
             Get
                 Return Me._definition
             End Get
@@ -313,7 +313,7 @@ Namespace SolbeLia.ObveVik
             End Set
         End Property
 
-        Public ReadOnly Property UnitOfMeasure As Double?
+        Public ReadOnly Property UnitOfMeasure As Double? Implements IItem.UnitOfMeasure
             Get
                 ' Nothing when there is no internal row. The value is otherwise the row's
                 ' BomQuantity.
@@ -386,7 +386,7 @@ Namespace SolbeLia.ObveVik
             End Set
         End Property
 
-        Public ReadOnly Property Id As String
+        Public ReadOnly Property Id As String Implements IItem.Id
             Get
                 Return Me._id
             End Get
@@ -434,7 +434,7 @@ Namespace SolbeLia.ObveVik
         End Property
 
 
-        Public ReadOnly Property Level As Integer
+        Public ReadOnly Property Level As Integer Implements IItem.Level
             Get
                 ' An item without a bom row is level 0. Otherwise the offset is added, so row
                 ' level 2 with offset 1 gives level 3.
@@ -446,7 +446,7 @@ Namespace SolbeLia.ObveVik
             End Get
         End Property
 
-        Public Property LevelOffset As Integer
+        Public Property LevelOffset As Integer Implements IItem.LevelOffset
             Get
                 Return Me._levelOffset
             End Get

@@ -593,7 +593,7 @@ Namespace SolbeLia.ObveVik
     ''' The first table item definition whose classification applies to the row decides. Definitions
     ''' without a classification are skipped, and the result is False when none applies.
     ''' </summary>
-    Public Function ShouldIncludeComponentsOf(bomRow As IBomRow) As Boolean
+    Public Function ShouldIncludeComponentsOf(bomRow As IBomRow) As Boolean Implements IItemTable.ShouldIncludeComponentsOf
       Dim logger = ClassificationSectionBase.DummyLogger.Instance
       For Each itemDefinition In Me.ItemTableSection.TableItems.Children.AsEnumerable(Of TableItemDefinitionSection)()
 

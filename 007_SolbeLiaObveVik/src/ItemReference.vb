@@ -135,7 +135,7 @@ Public Class ItemReference
 
     Private _referencedItemSubscription As IDisposable
 
-    Public Overrides ReadOnly Property ChildItems() As IEnumerable(Of Api.IItem)
+    Public Overrides ReadOnly Property ChildItems() As IEnumerable(Of Activities.Api.IItem)
         Get
             Return _referencedItem.ChildItems
         End Get
@@ -244,7 +244,7 @@ Public Class ItemReference
         End Set
     End Property
 
-    Protected Overrides ReadOnly Property IItem_Definition As Api.IItemDefinition
+    Protected Overrides ReadOnly Property IItem_Definition As Activities.Api.IItemDefinition
         Get
             Return Me.ReferencedItem.Definition
         End Get

@@ -1,3 +1,4 @@
+Imports System.Threading.Tasks
 Imports System.Windows.Threading
 Imports System.Threading
 Imports System.IO

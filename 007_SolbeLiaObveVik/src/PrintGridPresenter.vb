@@ -17,7 +17,7 @@ Partial Public Class PrintGridPresenter
     ''' <summary>
     ''' The update starts only after printing completes. If printing throws, no update runs.
     ''' </summary>
-    Private Async Function PrintAsync(progressPresenter As IProgressPresenter, itemList As IEnumerable(Of Item)) As Task
+    Private Async Function PrintAsync(progressPresenter As IProgressPresenter, itemList As IEnumerable(Of Item)) As System.Threading.Tasks.Task
         Await PrintItemsAsync(progressPresenter, itemList)
         HardCodedUpdate(progressPresenter, itemList)
     End Function

@@ -9,7 +9,7 @@ Public Class ShowUpdateCheckerOptionsCommand
 
 	Private _host As IApplicationHost
 
-	Public Sub New(serviceContainer As IServiceContainer, host As IApplicationHost)
+	Public Sub New(serviceContainer As Interfaces.Application.IServiceContainer, host As IApplicationHost)
 		MyBase.New(serviceContainer, "Modes.OptionsMode.ShowUpdateCheckerOptionsCommand")
 		_host = host
 		Me.CanExecute = True

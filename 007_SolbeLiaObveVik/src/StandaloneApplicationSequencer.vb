@@ -1,3 +1,4 @@
+Imports System.Threading.Tasks
 Imports System.Threading
 Imports SolbeLia.Interfaces.Application
 Imports SolbeLia.Library.Application
@@ -207,6 +208,9 @@ Namespace SolbeLia.ObveVik
                 End If
 
             End If
+
+            ' The remaining parameters are left to the custom actions and exports.
+            Application.CommandLineArguments = p
 
         End Sub
 

@@ -464,7 +464,7 @@ Partial Public MustInherit Class TableViewItemPresenter
     ''' <summary>
     ''' A non-Nothing entry means a validation request for that column is still in flight.
     ''' </summary>
-    Private ReadOnly _columnValidationTask As Windows.Threading.DispatcherOperation()
+    Private ReadOnly _columnValidationTask As System.Windows.Threading.DispatcherOperation()
     ''' <summary>
     ''' Filled only by the validation callbacks, alongside the level of the same column.
     ''' </summary>

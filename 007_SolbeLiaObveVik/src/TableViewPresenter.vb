@@ -7,6 +7,7 @@ Imports System.ComponentModel
 Namespace SolbeLia.ObveVik
 Public MustInherit Class TableViewPresenter
   Inherits PresenterBase
+  Implements Interfaces.ObveVik.ITableViewPresenter
 
   Friend Sub New(parent As DocumentManagerModePresenter)
     MyBase.New(parent.ServiceContainer)
@@ -64,14 +65,14 @@ Public MustInherit Class TableViewPresenter
   End Property
 
   Private _attachView As ICommandPresenter
-  Public ReadOnly Property AttachViewCommand As ICommandPresenter
+  Public ReadOnly Property AttachViewCommand As ICommandPresenter Implements Interfaces.ObveVik.ITableViewPresenter.AttachViewCommand
     Get
       Return _attachView
     End Get
   End Property
 
   Private _detachView As ICommandPresenter
-  Public ReadOnly Property DetachViewCommand As ICommandPresenter
+  Public ReadOnly Property DetachViewCommand As ICommandPresenter Implements Interfaces.ObveVik.ITableViewPresenter.DetachViewCommand
     Get
       Return _detachView
     End Get

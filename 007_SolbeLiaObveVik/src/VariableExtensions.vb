@@ -8,6 +8,7 @@ Namespace SolbeLia.ObveVik
     ''' </summary>
     Public Module CacheExtensions
 
+        <Extension>
         Public Function ExceptEmpty(values As IEnumerable(Of String)) As IEnumerable(Of String)
             Return values.Where(Function(v) v IsNot Nothing)
         End Function

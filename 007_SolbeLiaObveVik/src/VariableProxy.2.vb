@@ -379,9 +379,11 @@ Namespace SolbeLia.ObveVik
         ''' The value is recomputed on every call by walking all sections, and nothing is cached
         ''' here.
         ''' </summary>
-        Public Overloads Function get_HasChanges() As Boolean
-            Return GetFlag(Function(caches, vs) caches.HasChanges(vs))
-        End Function
+        Public ReadOnly Property HasChanges As Boolean Implements IVariable.HasChanges
+            Get
+                Return GetFlag(Function(caches, vs) caches.HasChanges(vs))
+            End Get
+        End Property
 
         ''' <summary>
         ''' This is also recomputed on each read. No PropertyChanged is raised from here when the

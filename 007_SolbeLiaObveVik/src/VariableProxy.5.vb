@@ -13,7 +13,7 @@ Namespace SolbeLia.ObveVik
 
 
         Partial Public Class ListVariableTypeProxy
-            Inherits TypedVariableTypeProxy(Of VariableTypes.ListVariableTypeSection)
+            Inherits TypedVariableTypeProxy(Of ListVariableTypeSection)
 
 
             ''' <summary>
@@ -152,28 +152,32 @@ Namespace SolbeLia.ObveVik
                 Return hasChange
             End Function
 
-            Public Overrides Function CreateEditorPresenter(documentManagerMode As DocumentManagerMode) As SolbeLia.Library.Application.InputPresenterBase
+            Public Overrides Function CreateEditorPresenter(documentManagerMode As DocumentManagerMode) As InputPresenterBase
                 Return New ListPresenter2(documentManagerMode.Presenter, Variable, False)
             End Function
 
         End Class
 
         Public Class UserVariableTypeProxy
-            Inherits TypedVariableTypeProxy(Of VariableTypes.UserVariableTypeSection)
+            Inherits TypedVariableTypeProxy(Of UserVariableTypeSection)
 
-            Friend Sub New(variable As VariableProxy, definition As VariableTypes.UserVariableTypeSection)
+            Friend Sub New(variable As VariableProxy, definition As UserVariableTypeSection)
                 MyBase.New(variable, definition)
             End Sub
+
+            Public Overrides Function CreateEditorPresenter(documentManagerMode As DocumentManagerMode) As InputPresenterBase
+                Return Nothing
+            End Function
 
         End Class
 
         Public Class ImageVariableTypeProxy
-            Inherits TypedVariableTypeProxy(Of VariableTypes.ImageVariableTypeSection)
-            Friend Sub New(variable As VariableProxy, definition As VariableTypes.ImageVariableTypeSection)
+            Inherits TypedVariableTypeProxy(Of ImageVariableTypeSection)
+            Friend Sub New(variable As VariableProxy, definition As ImageVariableTypeSection)
                 MyBase.New(variable, definition)
             End Sub
 
-            Public Overrides Function CreateEditorPresenter(documentManagerMode As DocumentManagerMode) As SolbeLia.Library.Application.InputPresenterBase
+            Public Overrides Function CreateEditorPresenter(documentManagerMode As DocumentManagerMode) As InputPresenterBase
                 Return New ImageInputPresenter(documentManagerMode.Presenter, Variable, False)
             End Function
 
@@ -216,15 +220,15 @@ Namespace SolbeLia.ObveVik
         End Class
 
         Public Class LabelVariableTypeProxy
-            Inherits TypedVariableTypeProxy(Of VariableTypes.LabelVariableTypeSection)
+            Inherits TypedVariableTypeProxy(Of LabelVariableTypeSection)
 
 
 
-            Friend Sub New(variable As VariableProxy, definition As VariableTypes.LabelVariableTypeSection)
+            Friend Sub New(variable As VariableProxy, definition As LabelVariableTypeSection)
                 MyBase.New(variable, definition)
             End Sub
 
-            Public Overrides Function CreateEditorPresenter(documentManagerMode As DocumentManagerMode) As SolbeLia.Library.Application.InputPresenterBase
+            Public Overrides Function CreateEditorPresenter(documentManagerMode As DocumentManagerMode) As InputPresenterBase
                 Return New LabelInputPresenter(documentManagerMode.Presenter, Variable, False)
             End Function
 
@@ -289,11 +293,11 @@ Namespace SolbeLia.ObveVik
 
             Private _generator As NumberGenerator.NumberGeneratorBase
 
-            Friend Sub New(variable As VariableProxy, definition As VariableTypes.NumberSequenceVariableTypeSection)
+            Friend Sub New(variable As VariableProxy, definition As NumberSequenceVariableTypeSection)
                 MyBase.New(variable, definition)
             End Sub
 
-            Public ReadOnly Property SequenceType As VariableTypes.NumberSequenceVariableTypeSection
+            Public ReadOnly Property SequenceType As NumberSequenceVariableTypeSection
                 Get
                     Return Variable.Definition.Type
                 End Get
@@ -303,7 +307,7 @@ Namespace SolbeLia.ObveVik
                 Variable.Value = SequenceType.GetNextNumber()
             End Sub
 
-            Public Overrides Function CreateEditorPresenter(documentManagerMode As DocumentManagerMode) As SolbeLia.Library.Application.InputPresenterBase
+            Public Overrides Function CreateEditorPresenter(documentManagerMode As DocumentManagerMode) As InputPresenterBase
                 Return New NumberSequencePresenter(documentManagerMode.Presenter, Variable, False)
             End Function
 
@@ -347,9 +351,13 @@ Namespace SolbeLia.ObveVik
         Public Class ColorVariableTypeProxy
             Inherits VariableProxy.VariableTypeProxy
 
-            Friend Sub New(variable As VariableProxy, definition As VariableTypes.ColorVariableTypeSection)
+            Friend Sub New(variable As VariableProxy, definition As ColorVariableTypeSection)
                 MyBase.New(variable, definition)
             End Sub
+
+            Public Overrides Function CreateEditorPresenter(documentManagerMode As DocumentManagerMode) As InputPresenterBase
+                Return Nothing
+            End Function
 
         End Class
 
@@ -358,14 +366,14 @@ Namespace SolbeLia.ObveVik
 
             Private _activity As ActivitySection
 
-            Public Sub New(variable As VariableProxy, definition As VariableTypes.CommandVariableTypeSection)
+            Public Sub New(variable As VariableProxy, definition As CommandVariableTypeSection)
                 MyBase.New(variable, definition)
                 ' The activity is captured once at construction; later changes to
                 ' CommandType.Activity are not reflected by Activity.
                 _activity = CommandType.Activity
             End Sub
 
-            Public ReadOnly Property CommandType As VariableTypes.CommandVariableTypeSection
+            Public ReadOnly Property CommandType As CommandVariableTypeSection
                 Get
                     Return Variable.Definition.Type
                 End Get
@@ -377,16 +385,16 @@ Namespace SolbeLia.ObveVik
                 End Get
             End Property
 
-            Public Overrides Function CreateEditorPresenter(documentManagerMode As DocumentManagerMode) As SolbeLia.Library.Application.InputPresenterBase
+            Public Overrides Function CreateEditorPresenter(documentManagerMode As DocumentManagerMode) As InputPresenterBase
                 Return New CommandVariableTypePresenter(documentManagerMode.Presenter, Variable, False)
             End Function
         End Class
 
         Public Class DateVariableTypeProxy
-            Inherits TypedVariableTypeProxy(Of VariableTypes.DateVariableTypeSection)
+            Inherits TypedVariableTypeProxy(Of DateVariableTypeSection)
             Implements IDateDefaultValueProvider
 
-            Friend Sub New(variable As VariableProxy, definition As VariableTypes.DateVariableTypeSection)
+            Friend Sub New(variable As VariableProxy, definition As DateVariableTypeSection)
                 MyBase.New(variable, definition)
             End Sub
 
@@ -398,7 +406,7 @@ Namespace SolbeLia.ObveVik
                 Return DateType.GetTodayDate()
             End Function
 
-            Public ReadOnly Property DateType As VariableTypes.DateVariableTypeSection
+            Public ReadOnly Property DateType As DateVariableTypeSection
                 Get
                     Return Variable.Definition.Type
                 End Get
@@ -446,7 +454,7 @@ Namespace SolbeLia.ObveVik
                 OnPropertyChanged(New PropertyChangedEventArgs("TypedValue"))
             End Sub
 
-            Public Overrides Function CreateEditorPresenter(documentManagerMode As DocumentManagerMode) As SolbeLia.Library.Application.InputPresenterBase
+            Public Overrides Function CreateEditorPresenter(documentManagerMode As DocumentManagerMode) As InputPresenterBase
                 Return New DatePresenter(documentManagerMode.Presenter, Variable, False)
             End Function
 
@@ -463,7 +471,7 @@ Namespace SolbeLia.ObveVik
                 End Get
             End Property
 
-            Private _expressionType As VariableTypes.FormatVariableTypeSection.ExpressionType
+            Private _expressionType As ExpressionType
             Private _formatVariablePaths As List(Of String)
 
             Public ReadOnly Property FormatVariablePaths As List(Of String)
@@ -484,14 +492,14 @@ Namespace SolbeLia.ObveVik
 
             End Property
 
-            Friend Sub New(variable As VariableProxy, definition As VariableTypes.FormatVariableTypeSection)
+            Friend Sub New(variable As VariableProxy, definition As FormatVariableTypeSection)
                 MyBase.New(variable, definition)
                 ' The format and referenced paths are computed at construction, so cache change
                 ' checks work before any update has run.
                 UpdateFormat()
             End Sub
 
-            Protected ReadOnly Property FormatVariableType As VariableTypes.FormatVariableTypeSection
+            Protected ReadOnly Property FormatVariableType As FormatVariableTypeSection
                 Get
                     Return Variable.Definition.Type
                 End Get
@@ -517,20 +525,20 @@ Namespace SolbeLia.ObveVik
                 ' reference yields an empty format and no referenced variables.
                 If Not String.IsNullOrWhiteSpace(FormatVariableType.CustomExpression) Then
                     _currentFormat = FormatVariableType.CustomExpression
-                    _expressionType = VariableTypes.FormatVariableTypeSection.ExpressionType.CustomExpression
+                    _expressionType = ExpressionType.CustomExpression
                     ParseCustomExpressionVariables(_currentFormat)
                 ElseIf Not String.IsNullOrWhiteSpace(FormatVariableType.CustomExpressionVariableRef) Then
                     _currentFormat = GetVariableValue(FormatVariableType.CustomExpressionVariableRef)
-                    _expressionType = VariableTypes.FormatVariableTypeSection.ExpressionType.CustomExpression
+                    _expressionType = ExpressionType.CustomExpression
                     ParseCustomExpressionVariables(_currentFormat)
                 ElseIf Not String.IsNullOrWhiteSpace(FormatVariableType.FormatExpression) Then
                     _currentFormat = FormatVariableType.FormatExpression
-                    _expressionType = VariableTypes.FormatVariableTypeSection.ExpressionType.FormatExpression
+                    _expressionType = ExpressionType.FormatExpression
                     ParseFormatExpressionVariables(_currentFormat)
                 Else
                     _currentFormat = GetVariableValue(FormatVariableType.FormatVariableRef)
                     ParseFormatExpressionVariables(_currentFormat)
-                    _expressionType = VariableTypes.FormatVariableTypeSection.ExpressionType.FormatExpression
+                    _expressionType = ExpressionType.FormatExpression
                 End If
             End Sub
 
@@ -546,7 +554,7 @@ Namespace SolbeLia.ObveVik
                 End If
             End Function
 
-            Public Overrides Function CreateEditorPresenter(documentManagerMode As DocumentManagerMode) As SolbeLia.Library.Application.InputPresenterBase
+            Public Overrides Function CreateEditorPresenter(documentManagerMode As DocumentManagerMode) As InputPresenterBase
                 Return New FormatPresenter(documentManagerMode.Presenter, Variable, False)
             End Function
 
@@ -565,7 +573,7 @@ Namespace SolbeLia.ObveVik
                 End Get
             End Property
 
-            Protected ReadOnly Property VariableType As VariableTypes.VariableTypeSection
+            Protected ReadOnly Property VariableType As VariableTypeSection
                 Get
                     Return Variable.Definition.Type
                 End Get
@@ -699,7 +707,7 @@ Namespace SolbeLia.ObveVik
             ''' </summary>
             Private Sub UpdateValue()
                 UpdateFormat()
-                If _expressionType = VariableTypes.FormatVariableTypeSection.ExpressionType.FormatExpression Then
+                If _expressionType = ExpressionType.FormatExpression Then
                     Dim expression = VariableType.Variable.RootSection.CreateProfileExpressionService.ConvertToExpression(_currentFormat)
                     Dim values = New List(Of ExpressionValue)
                     Dim previous As ExpressionValue = Nothing
@@ -817,7 +825,7 @@ Namespace SolbeLia.ObveVik
             ''' </summary>
             Public Function GetPreview(previewVals As Dictionary(Of String, String)) As String
                 UpdateFormat()
-                If _expressionType = VariableTypes.FormatVariableTypeSection.ExpressionType.FormatExpression Then
+                If _expressionType = ExpressionType.FormatExpression Then
                     Dim expression = VariableType.Variable.RootSection.CreateProfileExpressionService.ConvertToExpression(_currentFormat)
                     Dim values = New List(Of ExpressionValue)
                     Dim previous As ExpressionValue = Nothing

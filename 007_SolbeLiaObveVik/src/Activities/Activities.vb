@@ -85,7 +85,7 @@ Namespace SolbeLia.ObveVik.Activities
         <Browsable(False)>
         Public Property WriteContents As StringBuilderDelegate
 
-        Private _fileNameBuilder As New Variable(Of StringBuilder)
+        Private _fileNameBuilder As New Variable(Of Api.StringBuilder)
         Private _streamWriter As New Variable(Of StreamWriterWrapper)
 
         Protected Overrides Sub CacheMetadata(metadata As NativeActivityMetadata)
@@ -137,7 +137,7 @@ Namespace SolbeLia.ObveVik.Activities
 
             ' The builder starts with FileName's value so the nested steps can extend it. For
             ' example, FileName "out" plus an appended ".txt" gives "out.txt".
-            Dim builder As New StringBuilder(FileName.Get(context))
+            Dim builder As New Api.StringBuilder(FileName.Get(context))
             ' The key must match the argument name that StringBuilderDelegate exposes to its
             ' nested steps.
             Dim variables As New Dictionary(Of String, Object) From {{"StringBuilder", builder}}
@@ -203,7 +203,7 @@ Namespace SolbeLia.ObveVik.Activities
 
     Public Class StreamWriterWrapper
 
-        Implements IStringBuilder
+        Implements Api.IStringBuilder
 
         Private _streamWriter As StreamWriter
 
@@ -211,11 +211,11 @@ Namespace SolbeLia.ObveVik.Activities
             _streamWriter = New StreamWriter(fileName, append, encoding)
         End Sub
 
-        Public Sub Append(value As String) Implements IStringBuilder.Append
+        Public Sub Append(value As String) Implements Api.IStringBuilder.Append
             _streamWriter.Write(value)
         End Sub
 
-        Public Sub AppenLine(value As String)
+        Public Sub AppenLine(value As String) Implements Api.IStringBuilder.AppenLine
             _streamWriter.WriteLine(value)
         End Sub
 
@@ -276,7 +276,7 @@ Namespace SolbeLia.ObveVik.Activities
         <DescriptionAttribute("Returns the resulting xml document.")>
         Public Property Result As OutArgument(Of XDocument)
 
-        Private _fileNameBuilder As New Variable(Of StringBuilder)
+        Private _fileNameBuilder As New Variable(Of Api.StringBuilder)
 
         Protected Overrides Sub CacheMetadata(metadata As NativeActivityMetadata)
 
@@ -315,7 +315,7 @@ Namespace SolbeLia.ObveVik.Activities
                 Return
             End If
 
-            Dim builder As New StringBuilder(FileName.Get(context))
+            Dim builder As New Api.StringBuilder(FileName.Get(context))
             Dim variables As New Dictionary(Of String, Object) From {{"StringBuilder", builder}}
             _fileNameBuilder.Set(context, builder)
 

@@ -32,7 +32,7 @@ Public Class ActivityUnhandledException
     End Property
 
     Protected Shared Function ComposeMessage(ByVal workflowState As Stack(Of Activity), ByVal ex As Exception) As String
-        Dim sb As New StringBuilder
+        Dim sb As New System.Text.StringBuilder
         ' Building a Stack from a Stack reverses its order, so popping yields the first-pushed
         ' (outermost) activity first.
         Dim reversed As New Stack(Of Activity)(workflowState)

@@ -16,7 +16,7 @@ Namespace SolbeLia.ObveVik.Activities
     <RequiredArgument>
     <Category("Input")>
     <Description("StringBuilder into which the value should be appended.")>
-    Public Property StringBuilder As InArgument(Of IStringBuilder) = New Microsoft.VisualBasic.Activities.VisualBasicValue(Of IStringBuilder)("StringBuilder")
+    Public Property StringBuilder As InArgument(Of Api.IStringBuilder) = New Microsoft.VisualBasic.Activities.VisualBasicValue(Of Api.IStringBuilder)("StringBuilder")
 
     <Category("Input")>
     <Description("Value to append into StringBuilder.")>
@@ -47,7 +47,7 @@ Namespace SolbeLia.ObveVik.Activities
     <RequiredArgument>
     <Category("Input")>
     <Description("StringBuilder into which the line should be appended.")>
-    Public Property StringBuilder As InArgument(Of IStringBuilder) = New Microsoft.VisualBasic.Activities.VisualBasicValue(Of IStringBuilder)("StringBuilder")
+    Public Property StringBuilder As InArgument(Of Api.IStringBuilder) = New Microsoft.VisualBasic.Activities.VisualBasicValue(Of Api.IStringBuilder)("StringBuilder")
 
     <Category("Input")>
     <Description("Value to append into StringBuilder.")>
@@ -80,7 +80,7 @@ Namespace SolbeLia.ObveVik.Activities
     <RequiredArgument>
     <Category("Input")>
     <Description("StringBuilder into which the line feed should be appended.")>
-    Public Property StringBuilder As InArgument(Of IStringBuilder) = New Microsoft.VisualBasic.Activities.VisualBasicValue(Of IStringBuilder)("StringBuilder")
+    Public Property StringBuilder As InArgument(Of Api.IStringBuilder) = New Microsoft.VisualBasic.Activities.VisualBasicValue(Of Api.IStringBuilder)("StringBuilder")
 
     Protected Overrides Sub Execute(context As NativeActivityContext)
       Dim obveVik0 = GetObveVik(context)
@@ -111,7 +111,7 @@ Namespace SolbeLia.ObveVik.Activities
     <RequiredArgument>
     <Category("Input")>
     <Description("StringBuilder into which the guid should be appended.")>
-    Public Property StringBuilder As InArgument(Of IStringBuilder) = New Microsoft.VisualBasic.Activities.VisualBasicValue(Of IStringBuilder)("StringBuilder")
+    Public Property StringBuilder As InArgument(Of Api.IStringBuilder) = New Microsoft.VisualBasic.Activities.VisualBasicValue(Of Api.IStringBuilder)("StringBuilder")
 
     Protected Overrides Sub Execute(context As NativeActivityContext)
       Dim obveVik0 = GetObveVik(context)
@@ -145,7 +145,7 @@ Namespace SolbeLia.ObveVik.Activities
     <RequiredArgument>
     <Category("Input")>
     <Description("StringBuilder into which the timestamp should be appended.")>
-    Public Property StringBuilder As InArgument(Of IStringBuilder) = New Microsoft.VisualBasic.Activities.VisualBasicValue(Of IStringBuilder)("StringBuilder")
+    Public Property StringBuilder As InArgument(Of Api.IStringBuilder) = New Microsoft.VisualBasic.Activities.VisualBasicValue(Of Api.IStringBuilder)("StringBuilder")
 
     Protected Overrides Sub Execute(context As NativeActivityContext)
       Dim obveVik0 = GetObveVik(context)

@@ -230,7 +230,7 @@ Namespace SolbeLia.ObveVik.Activities
             _conditionList = conditionList
         End Sub
 
-        Public Overrides Function AppliesTo(source As IVariableSource) As Boolean
+        Public Overrides Function AppliesTo(source As Api.IVariableSource) As Boolean
             Return _conditionList.AppliesTo(source)
         End Function
 
@@ -324,7 +324,7 @@ Namespace SolbeLia.ObveVik.Activities
         ''' <summary>
         ''' The outcome is the same whatever the source holds.
         ''' </summary>
-        Public Overrides Function AppliesTo(document As IVariableSource) As Boolean
+        Public Overrides Function AppliesTo(document As Api.IVariableSource) As Boolean
             Return True
         End Function
 
@@ -336,7 +336,7 @@ Namespace SolbeLia.ObveVik.Activities
         ''' <summary>
         ''' The outcome is the same whatever the source holds.
         ''' </summary>
-        Public Overrides Function AppliesTo(document As IVariableSource) As Boolean
+        Public Overrides Function AppliesTo(document As Api.IVariableSource) As Boolean
             Return False
         End Function
 

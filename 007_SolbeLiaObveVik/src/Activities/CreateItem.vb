@@ -44,7 +44,7 @@ Public Class CreateItem
     ''' Held in an implementation variable so the builder outlives Execute and can still be read in
     ''' OnIdCompleted after ComposeId has run.
     ''' </summary>
-    Protected ReadOnly Property ItemIdBuilder As New Variable(Of IStringBuilder)
+    Protected ReadOnly Property ItemIdBuilder As New Variable(Of Api.IStringBuilder)
 
     Protected Overrides Sub CacheMetadata(metadata As NativeActivityMetadata)
         MyBase.CacheMetadata(metadata)
@@ -89,7 +89,7 @@ Public Class CreateItem
         Dim initialId As String = Me.ItemId.Get(context)
         ' The builder is seeded with ItemId; ComposeId receives it under the "StringBuilder"
         ' argument name and may edit it before the id is read back.
-        Dim sBuilder As New StringBuilder(initialId)
+        Dim sBuilder As New Api.StringBuilder(initialId)
         ItemIdBuilder.Set(context, sBuilder)
 
         If ComposeId IsNot Nothing AndAlso ComposeId.Handler IsNot Nothing Then

@@ -9,7 +9,7 @@ Namespace SolbeLia.ObveVik.Activities
 ''' False unless a subclass overrides it.
 ''' </summary>
 Public MustInherit Class DocumentCondition
-    Inherits Condition
+    Inherits Api.Condition
 
     Private _classifications As ClassificationsSection
     Protected Sub New(ByVal classifications As ClassificationsSection)
@@ -22,7 +22,7 @@ Public MustInherit Class DocumentCondition
         End Get
     End Property
 
-    Public Overrides Function AppliesTo(source As IVariableSource) As Boolean
+    Public Overrides Function AppliesTo(source As Api.IVariableSource) As Boolean
         If TypeOf source Is ObveVikImplementation Then
             Dim base As ObveVikImplementation = DirectCast(source, ObveVikImplementation)
             Dim result As Boolean = False
@@ -45,15 +45,15 @@ Public MustInherit Class DocumentCondition
         End If
     End Function
 
-    Protected Overridable Function AppliesTo(ByVal item As Item) As Boolean
+    Protected Overridable Overloads Function AppliesTo(ByVal item As Item) As Boolean
         Return False
     End Function
 
-    Protected Overridable Function AppliesTo(ByVal row As BomRow) As Boolean
+    Protected Overridable Overloads Function AppliesTo(ByVal row As BomRow) As Boolean
         Return False
     End Function
 
-    Protected Overridable Function AppliesTo(ByVal document As DocumentReference) As Boolean
+    Protected Overridable Overloads Function AppliesTo(ByVal document As DocumentReference) As Boolean
         Return False
     End Function
 End Class

@@ -9,11 +9,11 @@ Namespace SolbeLia.ObveVik.Activities
 	Public Class FindItemId
 		Inherits StringBuilderActivity
 
-		Public Property StringBuilder() As InArgument(Of IStringBuilder) = New Microsoft.VisualBasic.Activities.VisualBasicValue(Of IStringBuilder)("StringBuilder")
+		Public Property StringBuilder() As InArgument(Of Api.IStringBuilder) = New Microsoft.VisualBasic.Activities.VisualBasicValue(Of Api.IStringBuilder)("StringBuilder")
 
 
 		Protected Overrides Sub OnCompleted(context As System.Activities.NativeActivityContext)
-			Dim builder2 As IStringBuilder = StringBuilder.Get(context)
+			Dim builder2 As Api.IStringBuilder = StringBuilder.Get(context)
 			If Not builder2 Is Nothing Then
 				Dim code As String = Value.Get(context)
 				' A null code is hashed as empty text rather than failing.

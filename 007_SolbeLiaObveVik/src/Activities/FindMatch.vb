@@ -61,7 +61,7 @@ Namespace SolbeLia.ObveVik.Activities
 
       Private _filters As New Variable(Of Dictionary(Of String, String))
       Private _columnMap As New Variable(Of Dictionary(Of String, String))
-      Private _valueBuilder As New Variable(Of IStringBuilder)
+      Private _valueBuilder As New Variable(Of Api.IStringBuilder)
       Private _results As New Variable(Of IEnumerator(Of DataRow))
       Private _index As New Variable(Of Integer)
       Private _parameter As New Variable(Of String)

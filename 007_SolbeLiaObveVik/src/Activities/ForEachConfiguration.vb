@@ -29,6 +29,8 @@ Namespace SolbeLia.ObveVik.Activities
             End Get
         End Property
 
+        Public Property ValueSource As VariableValueSource Implements Api.IVariableSource.ValueSource
+
     End Class
 
     <Api.ActivityGroup("Interact with Documents")>

@@ -10,7 +10,7 @@ Namespace SolbeLia.ObveVik.Activities
   <ActivityGroup("Interact with Documents")> _
   <ToolboxBitmap(GetType(ForEachTableAnnotation), "Refresh_32x32.png")> _
   Public Class ForEachTableAnnotationRow
-    Inherits ActivityBase
+    Inherits Api.ActivityBase
 
     ''' <summary> Table whose rows should be enumerated. </summary>
     <RequiredArgument()> _

@@ -69,7 +69,7 @@ Namespace SolbeLia.ObveVik.Activities
     Inherits GenerateFileName
     <Category("Input"), RequiredArgument()> _
     <Description("StringBuilder into which the value should be appended.")> _
-    Public Property StringBuilder As New InArgument(Of IStringBuilder)(New VisualBasicValue(Of IStringBuilder)("StringBuilder"))
+    Public Property StringBuilder As New InArgument(Of Api.IStringBuilder)(New VisualBasicValue(Of Api.IStringBuilder)("StringBuilder"))
 
     Protected Overrides Sub Execute(context As System.Activities.NativeActivityContext)
       Dim cw As ObveVikImplementation = GetObveVik(context)
@@ -78,7 +78,7 @@ Namespace SolbeLia.ObveVik.Activities
         ' call.
         MyBase.Execute(context)
 
-        Dim sb As IStringBuilder = Me.StringBuilder.Get(context)
+        Dim sb As Api.IStringBuilder = Me.StringBuilder.Get(context)
 
         ' A missing StringBuilder skips the append without raising an error.
         If sb IsNot Nothing Then
@@ -152,14 +152,14 @@ Namespace SolbeLia.ObveVik.Activities
     Inherits GenerateFullPath
     <Category("Input"), RequiredArgument()> _
     <Description("StringBuilder into which the value should be appended.")> _
-    Public Property StringBuilder As New InArgument(Of IStringBuilder)(New VisualBasicValue(Of IStringBuilder)("StringBuilder"))
+    Public Property StringBuilder As New InArgument(Of Api.IStringBuilder)(New VisualBasicValue(Of Api.IStringBuilder)("StringBuilder"))
 
     Protected Overrides Sub Execute(context As System.Activities.NativeActivityContext)
       Dim cw As ObveVikImplementation = GetObveVik(context)
       If cw Is Nothing OrElse Not cw.IsCancellationRequested Then
         MyBase.Execute(context)
 
-        Dim sb As IStringBuilder = Me.StringBuilder.Get(context)
+        Dim sb As Api.IStringBuilder = Me.StringBuilder.Get(context)
 
         If sb IsNot Nothing Then
           sb.Append(Result.Get(context))
@@ -218,14 +218,14 @@ Namespace SolbeLia.ObveVik.Activities
   <ActivityGroup("Interact with Documents")> _
   Public Class AppendDirectoryName
     Inherits GenerateDirectoryName
-    Public Property StringBuilder As New InArgument(Of IStringBuilder)(New VisualBasicValue(Of IStringBuilder)("StringBuilder"))
+    Public Property StringBuilder As New InArgument(Of Api.IStringBuilder)(New VisualBasicValue(Of Api.IStringBuilder)("StringBuilder"))
 
     Protected Overrides Sub Execute(context As System.Activities.NativeActivityContext)
       Dim cw As ObveVikImplementation = GetObveVik(context)
       If cw Is Nothing OrElse Not cw.IsCancellationRequested Then
         MyBase.Execute(context)
 
-        Dim sb As IStringBuilder = Me.StringBuilder.Get(context)
+        Dim sb As Api.IStringBuilder = Me.StringBuilder.Get(context)
 
         If sb IsNot Nothing Then
           sb.Append(Result.Get(context))

@@ -76,7 +76,7 @@ Namespace SolbeLia.ObveVik.Activities
 			' The hash input is the UTF-16 bytes of the string, so paths that differ only in
 			' letter case give different hashes.
 			Dim bytes As Byte() = System.Text.Encoding.Unicode.GetBytes(input)
-			Dim hash As New StringBuilder()
+			Dim hash As New System.Text.StringBuilder()
 
 			Using Fn = New SHA1Managed()
 				For Each b As Byte In Fn.ComputeHash(bytes)

@@ -7,7 +7,7 @@ Namespace SolbeLia.ObveVik.Activities
     ''' Base for the collection blocks. Execute is skipped when cancellation is requested.
     ''' </summary>
     Public MustInherit Class ObveVikActivityBase
-        Inherits ActivityBase
+        Inherits Api.ActivityBase
 
         Protected Function GetObveVik(context As NativeActivityContext) As ObveVikImplementation
             ' DirectCast throws InvalidCastException when ObveVik holds another type. Nothing

@@ -21,7 +21,7 @@ Public Class ReadTextFile
     ''' State for one run lives in implementation variables so that it survives between the
     ''' scheduled callbacks.
     ''' </summary>
-    Private _fileNameBuilder As New Variable(Of StringBuilder)
+    Private _fileNameBuilder As New Variable(Of Api.StringBuilder)
     Private _enumerator As New Variable(Of IEnumerator(Of String))
     Private _reader As New Variable(Of FileReader)
 
@@ -68,7 +68,7 @@ Public Class ReadTextFile
         End If
         ' The builder starts with the FileName value so that ComposeFileName can edit or extend
         ' it.
-        Dim sb As New StringBuilder(FileName.Get(context))
+        Dim sb As New Api.StringBuilder(FileName.Get(context))
         Dim arguments = New Dictionary(Of String, Object)
         arguments.Add("StringBuilder", sb)
         ' Kept in a variable because the completion callback receives only the delegate outputs,

@@ -20,7 +20,7 @@ Public Class ReadTextFileSettings
     ''' State for one run lives in implementation variables so that it survives the ComposeFileName
     ''' callback.
     ''' </summary>
-    Private _fileNameBuilder As New Variable(Of StringBuilder)
+    Private _fileNameBuilder As New Variable(Of Api.StringBuilder)
     Private _enumerator As New Variable(Of IEnumerator(Of String))
     Private _reader As New Variable(Of FileReader)
 
@@ -71,7 +71,7 @@ Public Class ReadTextFileSettings
         End If
         ' The builder starts with the FileName value so that ComposeFileName can edit or extend
         ' it.
-        Dim sb As New StringBuilder(FileName.Get(context))
+        Dim sb As New Api.StringBuilder(FileName.Get(context))
         Dim arguments = New Dictionary(Of String, Object)
         arguments.Add("StringBuilder", sb)
         _fileNameBuilder.Set(context, sb)

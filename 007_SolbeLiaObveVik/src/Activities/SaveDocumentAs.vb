@@ -53,7 +53,7 @@ Namespace SolbeLia.ObveVik.Activities
         ''' Keeps the builder between Execute and FileNameComposed, because ComposeFilename runs as
         ''' a scheduled delegate and may edit it before the callback.
         ''' </summary>
-        Private _fileNameBuilder As New Variable(Of StringBuilder)
+        Private _fileNameBuilder As New Variable(Of Api.StringBuilder)
 
         Protected Overrides Sub CacheMetadata(metadata As NativeActivityMetadata)
             MyBase.CacheMetadata(metadata)
@@ -94,7 +94,7 @@ Namespace SolbeLia.ObveVik.Activities
 
             'Determine target filename.
             Dim target_filename As String = Me.FileName.Get(context)
-            Dim file_name_builder As New StringBuilder(target_filename)
+            Dim file_name_builder As New Api.StringBuilder(target_filename)
             Me._fileNameBuilder.Set(context, file_name_builder)
 
             'User must either specify FileName property or provide ComposeFilename implementation.

@@ -24,7 +24,7 @@ Namespace SolbeLia.ObveVik.Activities
         ''' Kept across the delegate callback so that edits made by the handler are present when the
         ''' text is shown.
         ''' </summary>
-        Private _builder As Variable(Of StringBuilder) = New Variable(Of StringBuilder)
+        Private _builder As Variable(Of Api.StringBuilder) = New Variable(Of Api.StringBuilder)
 
         Protected Overrides Sub CacheMetadata(metadata As NativeActivityMetadata)
             MyBase.CacheMetadata(metadata)
@@ -42,7 +42,7 @@ Namespace SolbeLia.ObveVik.Activities
 
             Dim message As String = Me.Message.Get(context)
             ' A Nothing message gives an empty builder.
-            Dim builder As StringBuilder = New StringBuilder(message)
+            Dim builder As Api.StringBuilder = New Api.StringBuilder(message)
             _builder.Set(context, builder)
 
             ' Every branch ends in OnCompleted, which is where the notification is shown.
@@ -64,7 +64,7 @@ Namespace SolbeLia.ObveVik.Activities
         Private Sub StringBuilderCompleted(context As NativeActivityContext,
                                            instance As ActivityInstance,
                                            result As IDictionary(Of String, Object))
-            Dim builder As StringBuilder = _builder.Get(context)
+            Dim builder As Api.StringBuilder = _builder.Get(context)
             Dim obveVik = MyBase.ObveVik.Get(context)
 
             OnCompleted(context)
@@ -80,7 +80,7 @@ Namespace SolbeLia.ObveVik.Activities
                 Return
             End If
 
-            Dim builder As StringBuilder = _builder.Get(context)
+            Dim builder As Api.StringBuilder = _builder.Get(context)
             Dim obveVik As IObveVik = MyBase.ObveVik.Get(context)
             If Not obveVik.IsCancellationRequested Then
                 obveVik.ShowNotification(builder.ToString())

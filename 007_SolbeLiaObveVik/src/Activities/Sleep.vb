@@ -32,7 +32,7 @@ Namespace SolbeLia.ObveVik.Activities
                 ' Sleeping in 100 ms slices lets DoEvents run between them, so the total wait can
                 ' overrun by up to one slice.
                 Threading.Thread.Sleep(100)
-                ActivityBase.DoEvents()
+                Api.ActivityBase.DoEvents()
             End While
 
             OnCompleted(context)

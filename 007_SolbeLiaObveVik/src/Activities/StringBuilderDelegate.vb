@@ -9,7 +9,7 @@ Namespace SolbeLia.ObveVik.Activities
 		''' This name must stay "StringBuilder", because the activity passes the builder under that
 		''' key.
 		''' </summary>
-		Public Property StringBuilder As DelegateInArgument(Of IStringBuilder)
+		Public Property StringBuilder As DelegateInArgument(Of Api.IStringBuilder)
 
 	End Class
 End Namespace

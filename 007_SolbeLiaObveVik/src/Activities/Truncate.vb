@@ -15,7 +15,7 @@ Namespace SolbeLia.ObveVik.Activities
 
     <Category("Input")>
     <Description("String Builder into which the result should be appended.")>
-    Public Property StringBuilder As InArgument(Of IStringBuilder) = New Microsoft.VisualBasic.Activities.VisualBasicValue(Of IStringBuilder)("StringBuilder")
+    Public Property StringBuilder As InArgument(Of Api.IStringBuilder) = New Microsoft.VisualBasic.Activities.VisualBasicValue(Of Api.IStringBuilder)("StringBuilder")
 
     ''' <summary>
     ''' After the base completes, Value is appended to the builder when one is bound. With no

@@ -17,7 +17,7 @@ Public Class VariableValueBase
     Public Property Source As InArgument(Of Api.IVariableSource) = New VisualBasicValue(Of Api.IVariableSource)("ObveVik")
 
     <Category("Input"), Description("String builder into which the variable value should be appended.")>
-    Public Property StringBuilder As InArgument(Of IStringBuilder) = New VisualBasicValue(Of IStringBuilder)("StringBuilder")
+    Public Property StringBuilder As InArgument(Of Api.IStringBuilder) = New VisualBasicValue(Of Api.IStringBuilder)("StringBuilder")
 
     <Browsable(False)>
     Public Property UseValue As VariableValueDelegate

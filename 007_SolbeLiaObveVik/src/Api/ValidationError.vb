@@ -12,7 +12,7 @@ Namespace SolbeLia.ObveVik.Api
         Public Sub New(ByVal section As ActivitySection)
             _name = section.Name
             _description = section.Description
-            _id = CType(section, XmlElementSection).Id
+            _id = CType(section, XmlElementSectionBase).Id
         End Sub
 
         Public ReadOnly Property Id As String

@@ -7,8 +7,8 @@ Namespace SolbeLia.ObveVik.UsageProxy
 ''' </summary>
 Public Class Library
 
-    Private Shared _usageRecorder As New UsageRecorder
-    Public Shared ReadOnly Property UsageRecorder As UsageRecorder
+    Private Shared _usageRecorder As New SolbeLia.Library.UsageRecorder
+    Public Shared ReadOnly Property UsageRecorder As SolbeLia.Library.UsageRecorder
         Get
             Return _usageRecorder
         End Get

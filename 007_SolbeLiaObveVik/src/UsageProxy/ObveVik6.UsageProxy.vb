@@ -61,7 +61,7 @@ Public Class ObveVik6
 		Public Sub New()
 			' Both constructors must use the same id string. If they differ, the overload with a
 			' message reports as a different state from the one without.
-			_state = _usageRecorder.EnterState("cf54d8cc-13bb-4c7d-9868-87090b4d6aef")
+			_state = _usageRecorder.EnterState("cf54d8cc-13bb-4c7d-9868-87090b4d6aef", Nothing)
 		End Sub
 
 		''' <summary>
@@ -232,7 +232,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("a1fc9f0c-50d2-4697-9480-daf043b6a9e0")
+			_state = _usageRecorder.EnterState("a1fc9f0c-50d2-4697-9480-daf043b6a9e0", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -331,7 +331,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("3b9ea53d-e2f8-4435-bd28-e0f93e6a3dd4")
+			_state = _usageRecorder.EnterState("3b9ea53d-e2f8-4435-bd28-e0f93e6a3dd4", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -434,7 +434,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("4f153c86-e15e-4747-be0e-f04689cd38b3")
+			_state = _usageRecorder.EnterState("4f153c86-e15e-4747-be0e-f04689cd38b3", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -544,7 +544,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("5649d5d9-a6ad-405e-af3d-4aa50c1f085d")
+			_state = _usageRecorder.EnterState("5649d5d9-a6ad-405e-af3d-4aa50c1f085d", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -646,7 +646,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("fd45d153-e668-41ba-a428-09606fb02f04")
+			_state = _usageRecorder.EnterState("fd45d153-e668-41ba-a428-09606fb02f04", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -668,7 +668,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("82677f40-10a7-4935-9711-972e2819342e")
+			_state = _usageRecorder.EnterState("82677f40-10a7-4935-9711-972e2819342e", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -685,7 +685,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("752fe2c6-bc68-4013-9e1c-faa5ed2cab5a")
+			_state = _usageRecorder.EnterState("752fe2c6-bc68-4013-9e1c-faa5ed2cab5a", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -702,7 +702,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("81cb2c8f-f954-446c-a1ac-8dc838312e50")
+			_state = _usageRecorder.EnterState("81cb2c8f-f954-446c-a1ac-8dc838312e50", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -719,7 +719,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("c95bab94-b614-4b5d-b963-9b52e91fe571")
+			_state = _usageRecorder.EnterState("c95bab94-b614-4b5d-b963-9b52e91fe571", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -740,7 +740,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("2753ac60-13d6-43a4-9358-9fbcc92cd443")
+			_state = _usageRecorder.EnterState("2753ac60-13d6-43a4-9358-9fbcc92cd443", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -820,7 +820,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("49340eb5-2f66-48cc-8937-5783ca7e5378")
+			_state = _usageRecorder.EnterState("49340eb5-2f66-48cc-8937-5783ca7e5378", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -881,7 +881,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("e9b5e58f-22dc-441c-a1d8-62041d8d8898")
+			_state = _usageRecorder.EnterState("e9b5e58f-22dc-441c-a1d8-62041d8d8898", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -898,7 +898,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("19804aab-50cd-4629-8822-b24afb397f09")
+			_state = _usageRecorder.EnterState("19804aab-50cd-4629-8822-b24afb397f09", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -937,7 +937,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("d1a8b1af-6fb8-42bd-8a55-913902258ca5")
+			_state = _usageRecorder.EnterState("d1a8b1af-6fb8-42bd-8a55-913902258ca5", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -976,7 +976,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("93071abb-b8bf-4480-8e74-61e59ceb36c6")
+			_state = _usageRecorder.EnterState("93071abb-b8bf-4480-8e74-61e59ceb36c6", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -997,7 +997,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("57103740-7fb6-4469-bade-ae5f4996a35e")
+			_state = _usageRecorder.EnterState("57103740-7fb6-4469-bade-ae5f4996a35e", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -1014,7 +1014,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("dfd03162-2109-4651-aee1-b2b43757036e")
+			_state = _usageRecorder.EnterState("dfd03162-2109-4651-aee1-b2b43757036e", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -1031,7 +1031,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("6ef189a0-24e9-462d-beb5-6418bf9f9929")
+			_state = _usageRecorder.EnterState("6ef189a0-24e9-462d-beb5-6418bf9f9929", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -1048,7 +1048,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("d31e5c58-c3bc-4198-90c4-7f464a522d26")
+			_state = _usageRecorder.EnterState("d31e5c58-c3bc-4198-90c4-7f464a522d26", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -1065,7 +1065,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("ecda9cce-7e33-4ce8-b7b3-5f3d99a21876")
+			_state = _usageRecorder.EnterState("ecda9cce-7e33-4ce8-b7b3-5f3d99a21876", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -1082,7 +1082,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("df0b42b2-498f-4fa4-a0fa-9adfb3357b83")
+			_state = _usageRecorder.EnterState("df0b42b2-498f-4fa4-a0fa-9adfb3357b83", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -1099,7 +1099,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("ddd3dfa6-beaa-48f0-969a-1bd7df8fd13a")
+			_state = _usageRecorder.EnterState("ddd3dfa6-beaa-48f0-969a-1bd7df8fd13a", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -1164,7 +1164,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("22d608b5-8d65-45b2-8bb6-0d78c81e8823")
+			_state = _usageRecorder.EnterState("22d608b5-8d65-45b2-8bb6-0d78c81e8823", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -1200,7 +1200,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("1a45a4e7-7431-4c95-9038-cb15517e40ee")
+			_state = _usageRecorder.EnterState("1a45a4e7-7431-4c95-9038-cb15517e40ee", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -1254,7 +1254,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("1f2153a0-470d-4adf-b030-bce0a28b31d4")
+			_state = _usageRecorder.EnterState("1f2153a0-470d-4adf-b030-bce0a28b31d4", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -1271,7 +1271,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("f488887f-99fa-44ae-99b1-17f2422c9a3c")
+			_state = _usageRecorder.EnterState("f488887f-99fa-44ae-99b1-17f2422c9a3c", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
@@ -1288,7 +1288,7 @@ Public Class ObveVik6
 		Private _state As IDisposable
 
 		Public Sub New()
-			_state = _usageRecorder.EnterState("b6f89e86-c521-46de-98e5-a498b1ddf996")
+			_state = _usageRecorder.EnterState("b6f89e86-c521-46de-98e5-a498b1ddf996", Nothing)
 		End Sub
 
 		Public Sub New(message As String)
