@@ -22,7 +22,7 @@ Namespace SolbeLia.Library.Application
       Private ReadOnly _toolTip As String
 
 
-      Friend Sub New(ByVal application As IApplication, ByVal mode As IApplicationModeDescriptor)
+      Public Sub New(ByVal application As IApplication, ByVal mode As IApplicationModeDescriptor)
 
          MyBase.New(application)
 

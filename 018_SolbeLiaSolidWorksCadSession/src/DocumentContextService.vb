@@ -6,14 +6,14 @@ Namespace SolbeLia.SolidWorks.CadSession
     ''' The document context service of a session that the watchdog started: a request to create or
     ''' destroy a context goes to the callbacks it was made with.
     ''' </summary>
-    Friend Class DocumentContextService
+    Public Class DocumentContextService
         Inherits SolbeLia.Cad.DocumentContextService
         Implements IDocumentContextService
 
         Private ReadOnly _requestCreateContext As Func(Of DocumentContextType, Boolean)
         Private ReadOnly _requestDestroyContext As Func(Of DocumentContextType, Boolean)
 
-        Friend Sub New(requestCreateContext As Func(Of DocumentContextType, Boolean), requestDestroyContext As Func(Of DocumentContextType, Boolean))
+        Public Sub New(requestCreateContext As Func(Of DocumentContextType, Boolean), requestDestroyContext As Func(Of DocumentContextType, Boolean))
             _requestCreateContext = requestCreateContext
             _requestDestroyContext = requestDestroyContext
         End Sub

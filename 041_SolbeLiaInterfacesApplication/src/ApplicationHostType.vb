@@ -47,4 +47,9 @@ Public Enum ApplicationHostType
     ''' Application runs as a plug-in of a CAD program.
     ''' </summary>
     Plugin
+
+    ''' <summary>
+    ''' Application runs in a native (non-.NET) client.
+    ''' </summary>
+    NativeClient
 End Enum

@@ -8,4 +8,5 @@ Public Enum LicenseSource
     ActivationServer = 0
     LicenseManager = 1
     LicenseFile = 2
+    DigitalRightsManagement = 3
 End Enum

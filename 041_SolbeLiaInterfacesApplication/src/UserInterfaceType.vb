@@ -14,4 +14,6 @@ Public Enum UserInterfaceType
     ModelView = 6
     UiElement = 7
     TaskPane = 8
+    Modeless = 9
+    FixedSize = 10
 End Enum

@@ -1,5 +1,4 @@
 Imports SolbeLia.Library
-
 Namespace Global.SolbeLia.SolidWorks.Common
 
     ''' <summary>
