@@ -1,7 +1,7 @@
 Imports System.ComponentModel.Design
 Imports System.Windows
 Imports System.Windows.Controls
-Imports Microsoft.Windows.Controls
+' Imports Microsoft.Windows.Controls
 Imports System.Windows.Data
 
 ''' <summary>
@@ -9,13 +9,13 @@ Imports System.Windows.Data
 '''</summary>
 
 Public Class ComboBoxColumn
-    Inherits Microsoft.Windows.Controls.DataGridComboBoxColumn
+    Inherits System.Windows.Controls.DataGridComboBoxColumn
 
     ''' <summary>
     ''' The editing cell binds both Text and CurrentValue. Typed text not in the list still reaches
     ''' the source, not only picked items.
     ''' </summary>
-    Protected Overrides Function GenerateEditingElement(ByVal cell As Microsoft.Windows.Controls.DataGridCell, ByVal dataItem As Object) As System.Windows.FrameworkElement
+    Protected Overrides Function GenerateEditingElement(ByVal cell As System.Windows.Controls.DataGridCell, ByVal dataItem As Object) As System.Windows.FrameworkElement
         Dim comboBox As TextBlockComboBox = New TextBlockComboBox()
         ' Setup template and binding.
         Me.ApplyStyle(True, False, comboBox)
@@ -25,15 +25,15 @@ Public Class ComboBoxColumn
         comboBox.SelectedItemBindingExpression = Me.ApplyBinding(Me.SelectedItemBinding, comboBox, TextBlockComboBox.CurrentValueProperty)
         ' Column values are copied only when set on the column. Otherwise the local value is
         ' cleared so a style value can apply.
-        SyncColumnProperty(Me, comboBox, System.Windows.Controls.ItemsControl.ItemsSourceProperty, Microsoft.Windows.Controls.DataGridComboBoxColumn.ItemsSourceProperty)
-        SyncColumnProperty(Me, comboBox, System.Windows.Controls.ItemsControl.DisplayMemberPathProperty, Microsoft.Windows.Controls.DataGridComboBoxColumn.DisplayMemberPathProperty)
+        SyncColumnProperty(Me, comboBox, System.Windows.Controls.ItemsControl.ItemsSourceProperty, System.Windows.Controls.DataGridComboBoxColumn.ItemsSourceProperty)
+        SyncColumnProperty(Me, comboBox, System.Windows.Controls.ItemsControl.DisplayMemberPathProperty, System.Windows.Controls.DataGridComboBoxColumn.DisplayMemberPathProperty)
         Return comboBox
     End Function
 
     ''' <summary>
     ''' The display cell gets only the Text binding and no items source.
     ''' </summary>
-    Protected Overrides Function GenerateElement(ByVal cell As Microsoft.Windows.Controls.DataGridCell, ByVal dataItem As Object) As System.Windows.FrameworkElement
+    Protected Overrides Function GenerateElement(ByVal cell As System.Windows.Controls.DataGridCell, ByVal dataItem As Object) As System.Windows.FrameworkElement
         Dim comboBox As TextBlockComboBox = New TextBlockComboBox()
         ' Setup template and binding.
         Me.ApplyStyle(False, True, comboBox)

@@ -14,7 +14,7 @@ Public Class ComponentToTreeViewItemsSourceConverter
         Dim result As New ArrayList
         Dim col As ComponentCollection = TryCast(value, ComponentCollection)
         If col IsNot Nothing Then
-            Dim cmp As Component = col.ParentComponent
+            Dim cmp As Component = col.Owner
             If cmp IsNot Nothing Then
                 ' Only a root-level assembly lists its subcomponents; a nested assembly lists
                 ' none.

@@ -313,7 +313,7 @@ Partial Public Class CopyController
         Dim xScriptActionDefinitionElementName = XName.Get(ScriptActionDefinitionString, ScriptNamespace)
         Dim xScriptActionRefAttributeName = XName.Get(scriptActionRefString, DefaultNamespace)
         ' Get the modes element.
-        Dim modesElements = ResourceContainer.Profile.DocumentElement.Elements(xModesElementName)
+        Dim modesElements As IEnumerable(Of XElement) = ResourceContainer.Profile.DocumentElement.Elements(xModesElementName)
         Dim modeElement = modesElements.First
         Dim documentManagerModeElements = modeElement.Elements(xDocumentManagerModesElementName)
         Dim copyModeElements = From mode As XElement In documentManagerModeElements
@@ -322,7 +322,7 @@ Partial Public Class CopyController
         If copyModeElements.Count > 0 Then
             Dim copyModeElement = copyModeElements.First
             ' read the script actions from the profile
-            Dim scriptActionDefinitionElements = ResourceContainer.Profile.Script.Elements(xScriptActionDefinitionsElementName)
+            Dim scriptActionDefinitionElements As IEnumerable(Of XElement) = ResourceContainer.Profile.Script.Elements(xScriptActionDefinitionsElementName)
             Dim scriptActionsElementsQuery = copyModeElement.Elements(xScriptActionsElementName)
             Dim scriptActionsElements = scriptActionsElementsQuery.Elements(xScriptActionElementName)
             ' do we have script actions?
@@ -382,7 +382,7 @@ Partial Public Class CopyController
 
         Dim parameterPaths = New List(Of FindAndReplaceParameterName)
         ' Get the modes element.
-        Dim modesElements = ResourceContainer.Profile.DocumentElement.Elements(xModesElementName)
+        Dim modesElements As IEnumerable(Of XElement) = ResourceContainer.Profile.DocumentElement.Elements(xModesElementName)
         Dim modeElement = modesElements.First
         Dim documentManagerModeElements = modeElement.Elements(xDocumentManagerModesElementName)
         Dim copyModeElement = From mode As XElement In documentManagerModeElements
@@ -390,7 +390,7 @@ Partial Public Class CopyController
                               Select mode
         ' Definitions are searched at any depth below ParameterDefinitions, not only as direct
         ' children.
-        Dim parameterDefinitionElements = ResourceContainer.Profile.DocumentElement.Elements(xParameterDefinitionsElementName).Descendants(xParameterDefinitionElementName)
+        Dim parameterDefinitionElements As IEnumerable(Of XElement) = ResourceContainer.Profile.DocumentElement.Elements(xParameterDefinitionsElementName).Descendants(xParameterDefinitionElementName)
 
         If copyModeElement.Count > 0 Then
             Dim element = copyModeElement.First
@@ -448,7 +448,7 @@ Partial Public Class CopyController
         Dim xComponentProcessorElementName = XName.Get(ComponentProcessorString, profileNamespace)
         Dim xComponentProcessorRefAttributeName = XName.Get(ComponentProcessorRefString, DefaultNamespace)
         ' Get the modes element.
-        Dim modesElements = ResourceContainer.Profile.DocumentElement.Elements(xModesElementName)
+        Dim modesElements As IEnumerable(Of XElement) = ResourceContainer.Profile.DocumentElement.Elements(xModesElementName)
         Dim modeElement = modesElements.First
         Dim documentManagerModeElements = modeElement.Elements(xDocumentManagerModesElementName)
         Dim copyModeElement = From mode As XElement In documentManagerModeElements
@@ -461,7 +461,7 @@ Partial Public Class CopyController
             Dim componentProcessorElements = copyModeElementSet.Elements(xComponentProcessorsElementName).Elements(xComponentProcessorElementName)
             If componentProcessorElements.Count > 0 Then
                 For Each componentProcessorElement In componentProcessorElements
-                    Dim processorDefinitionElements = From m As XElement In ResourceContainer.Profile.DocumentElement.Elements(xDefinitionsElementName).Elements(xDefinitionElementName)
+                    Dim processorDefinitionElements = From m As XElement In CType(ResourceContainer.Profile.DocumentElement, XElement).Elements(xDefinitionsElementName).Elements(xDefinitionElementName)
                                                       Where CStr(m.Attribute(xIdAttributeName)) = CStr(componentProcessorElement.Attribute(xComponentProcessorRefAttributeName))
                     If processorDefinitionElements.Count > 0 Then
                         Dim processor = ComponentProcessorFactory.CreateProcessor(processorDefinitionElements.First)
@@ -890,7 +890,7 @@ Partial Public Class CopyController
             GetAllChildComponents(c, allChildComponents)
 
             ' Update the components in the list.
-            For Each item In allChildComponents
+            For Each item As Component In allChildComponents
                 UpdateProposedFileNameAndPath(item)
             Next
         End If

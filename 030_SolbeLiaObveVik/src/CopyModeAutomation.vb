@@ -86,13 +86,13 @@ End Class
 Namespace CopyModeAutomation
 
     Public Class FileNameTask : Inherits DocumentPresenterTask
-        Dim _profile As SolbeLia.ObveVik.Profiles.Profile
+        Dim _profile As SolbeLia.ObveVik.Profile
         Private _copyMode As CopyMode
         Private _rootDocumentPresenter As DocumentPresenter
 
         Public Sub New(ByVal documentPresenter As DocumentPresenter,
                        ByVal rootDocumentPresenter As DocumentPresenter,
-                       ByVal profile As SolbeLia.ObveVik.Profiles.Profile,
+                       ByVal profile As SolbeLia.ObveVik.Profile,
                        ByRef copyMode As CopyMode)
             MyBase.New(documentPresenter)
             _rootDocumentPresenter = rootDocumentPresenter
@@ -251,9 +251,9 @@ Namespace CopyModeAutomation
 
     Public Class GenerateSingleValueNumbersTask : Inherits SolbeLia.Library.Task
 
-        Private _numberGenerators As SolbeLia.ObveVik.CopySettings.NumberGeneratorsSection
+        Private _numberGenerators As SolbeLia.ObveVik.NumberGeneratorsSection
 
-        Friend Sub New(ByVal numberGenerators As SolbeLia.ObveVik.CopySettings.NumberGeneratorsSection)
+        Friend Sub New(ByVal numberGenerators As SolbeLia.ObveVik.NumberGeneratorsSection)
             _numberGenerators = numberGenerators
         End Sub
 
@@ -282,7 +282,7 @@ Namespace CopyModeAutomation
                 Try
                     isLibraryComponent = rule.IsLibraryComponent(Me.DocumentPresenter)
                 Catch ex As System.Collections.Generic.KeyNotFoundException
-                    Diagnostics.Trace.WriteLine(ex.ToString)
+                    System.Diagnostics.Trace.WriteLine(ex.ToString)
                 End Try
                 If isLibraryComponent Then Exit For
             Next
@@ -360,7 +360,7 @@ Namespace CopyModeAutomation
             ' this task.
             If cadDocument Is Nothing Then Throw New InvalidOperationException("Cannot update references: copiedDocument == NULL")
             If cadDocument.Context.ContextType <> DocumentContextType.Base Then Throw New InvalidOperationException(String.Format("Failed to update references: document is in {0} context", cadDocument.Context.ContextType))
-            If Not cadDocument.ConnectionIsOpen Then Me.DocumentPresenter.CopiedDocument.OpenConnection()
+            If Not cadDocument.ConnectionIsOpen Then Me.DocumentPresenter.CopiedDocument.OpenConnection(False)
             ' References of type CalculatedFromDrawingNumber, Original and ReferenceCollection are
             ' never rewritten. The query is lazy, so Count and the loop below each enumerate
             ' ReferencedDocuments.
@@ -494,7 +494,7 @@ Namespace CopyModeAutomation
                 For j As Integer = i + 1 To _allDocuments.Count - 1
                     ' Cancellation is checked only in this uniqueness loop. It returns without
                     ' sending a feed.
-                    If IsCancelled Then Exit Sub
+                    If IsCanceled Then Exit Sub
                     Dim secondPresenter As DocumentPresenter = _allDocuments(j)
                     Try
                         ' Every pair is compared, and both documents of a duplicate pair get a

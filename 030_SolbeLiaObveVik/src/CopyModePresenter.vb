@@ -21,6 +21,31 @@ Public Class CopyModePresenter
     Private ReadOnly _selectionThrottle As TimeSpan = New TimeSpan(0, 0, 0, 0, 200)
     Private ReadOnly _parameterThrottle As TimeSpan = New TimeSpan(0, 0, 0, 0, 500)
 
+    ''' <summary>
+    ''' The open commands act on the selected documents, the browse command picks the target
+    ''' directory. The mode is the presenter's service container.
+    ''' </summary>
+    Friend Sub New(mode As CopyMode)
+        MyBase.New(mode)
+        _mode = mode
+        _documents = New DocumentPresenterCollection
+        _selectedDocuments = New DocumentPresenterCollection
+        _documentParameters = New DocumentParameterPresenterCollection
+        _documentParameterSubscriptions = New List(Of IDisposable)
+        _reloadCommand = New ReloadCommand(Me)
+        _showTasksCommand = New ShowTasksCommand(mode)
+        _copyCommand = New CopyCommand(mode)
+        _cancelCommand = New CancelCommand(mode)
+        _checkChildrenCommand = New CheckChildrenCommand(_selectedDocuments)
+        _browseForTargetDirectoryCommand = New BrowseForDirectoryCommand(mode, "Modes.CopyMode.BrowseForTargetDirectoryCommand")
+        _browseForTargetDirectoryCommand.SelectedDirectoryName = mode.TargetDirectoryName
+        _generateNumbersCommand = New GenerateNewNumbersCommand(mode)
+        _openCopiedDocumentCommand = New OpenDocumentCommand(_selectedDocuments, False)
+        _openOriginalDocumentCommand = New OpenDocumentCommand(_selectedDocuments, True)
+        UpdateCommandState()
+        AttachSelectionEventHandler()
+    End Sub
+
     Private _progress As Double
     ''' <summary>
     ''' There is no setter. Only ResetProgress and IncrementProgress change this value, and both
@@ -179,6 +204,17 @@ Public Class CopyModePresenter
         End Get
     End Property
 
+    ''' <summary>
+    ''' A folder picked in the dialog becomes the target directory; a cancelled dialog changes
+    ''' nothing.
+    ''' </summary>
+    Private Sub _browseForTargetDirectoryCommand_Executed(sender As Object, e As EventArgs) Handles _browseForTargetDirectoryCommand.Executed
+        Dim result = TryCast(e, BrowseForDirectoryCommandExecutedEventArgs)
+        If result IsNot Nothing AndAlso result.Result = System.Windows.Forms.DialogResult.OK Then
+            TargetDirectoryName = _browseForTargetDirectoryCommand.SelectedDirectoryName
+        End If
+    End Sub
+
     Private _generateNumbersCommand As GenerateNewNumbersCommand
     Public ReadOnly Property GenerateNewNumbersCommand As ICommandPresenter Implements ICopyModePresenter.GenerateNewNumbersCommand
         Get
@@ -261,7 +297,7 @@ Public Class CopyModePresenter
             For Each document In _selectedDocuments
                 Try
                     document.Parameter(parameterPresenter.ParameterPath) = parameterPresenter.Value
-                Catch ex As Collections.Generic.KeyNotFoundException
+                Catch ex As System.Collections.Generic.KeyNotFoundException
                     'Not a valid key for the document, ignore.
                     Continue For
                 End Try
@@ -291,7 +327,7 @@ Public Class CopyModePresenter
                 Dim docValue As Object
                 Try
                     docValue = document.Parameter(parameter.ParameterPath)
-                Catch ex As Collections.Generic.KeyNotFoundException
+                Catch ex As System.Collections.Generic.KeyNotFoundException
                     'Not a valid key for the document, ignore.
                     Continue For
                 End Try

@@ -79,7 +79,7 @@ Public Class CopyModeSequencer
         Return parameters.ToArray
     End Function
 
-    Public Overrides Sub Initialize(parameters As System.Collections.Generic.Dictionary(Of String, String))
+    Public Overrides Sub Initialize(parameters As System.Collections.Generic.Dictionary(Of String, Object))
         ' Each value is read with the dictionary indexer, which throws KeyNotFoundException
         ' for a missing key. The converted dictionary therefore has to hold an entry for every
         ' declared name, including parameters that were not given.

@@ -7,7 +7,7 @@ Imports System.Windows.Markup
 
 <ContentProperty("Content")> _
 Public Class DataGridColumnCollection
-    Inherits ObservableCollection(Of Microsoft.Windows.Controls.DataGridColumn)
+    Inherits ObservableCollection(Of System.Windows.Controls.DataGridColumn)
 
     Public Property Content() As System.Collections.IList
         Get
@@ -16,11 +16,11 @@ Public Class DataGridColumnCollection
             Return Items.ToList()
         End Get
         Set(ByVal value As System.Collections.IList)
-            Dim column As Microsoft.Windows.Controls.DataGridColumn
+            Dim column As System.Windows.Controls.DataGridColumn
             ' Setting appends without clearing first, and silently drops entries that are not data
             ' grid columns.
             For Each obj As Object In value
-                column = TryCast(obj, Microsoft.Windows.Controls.DataGridColumn)
+                column = TryCast(obj, System.Windows.Controls.DataGridColumn)
                 If column IsNot Nothing Then
                     Me.Add(column)
                 End If

@@ -9,7 +9,7 @@ Imports SolbeLia.Interfaces
 ''' <summary>
 ''' This is used by modes which uses DocumentManagers like ToolingMode.
 ''' </summary>
-Public Class DocumentManagerController
+Partial Public Class DocumentManagerController
     Inherits SolbeLia.ObveVik.Controllers.ResourceController
 
 
@@ -425,7 +425,7 @@ Public Class DocumentManagerController
         Dim scriptActionDefinitionName As XName = scriptHostNamespace.GetName("ScriptActionDefinition")
         Dim scriptActionRefAttributeName As XName = attributeNamespace.GetName("ScriptActionRef")
 
-        Dim scriptActionElements As IEnumerable(Of XElement) = (From e In ResourceContainer.Profile.DocumentElement.Elements(modesName).First.Elements(modeName)
+        Dim scriptActionElements As IEnumerable(Of XElement) = (From e In CType(ResourceContainer.Profile.DocumentElement, XElement).Elements(modesName).First.Elements(modeName)
                                                                 Where CStr(e.Attribute(idAttributeName)) = ModeId
                                                                 Select e)
         If scriptActionElements.Count > 0 Then
@@ -436,7 +436,7 @@ Public Class DocumentManagerController
                     ' Each ScriptActionRef is resolved against the definitions in Profile.Script.
                     ' A reference with no matching definition is skipped without any message. When
                     ' Ids repeat, the first definition wins.
-                    Dim scriptActionDefinitionElements As IEnumerable(Of XElement) = (From definitionElement In ResourceContainer.Profile.Script.Elements(scriptActionDefinitionsName).Elements(scriptActionDefinitionName)
+                    Dim scriptActionDefinitionElements As IEnumerable(Of XElement) = (From definitionElement In CType(ResourceContainer.Profile.Script, XElement).Elements(scriptActionDefinitionsName).Elements(scriptActionDefinitionName)
                                                                                      Where CStr(definitionElement.Attribute(attributeNamespace.GetName("Id"))) = CStr(e.Attribute(scriptActionRefAttributeName))
                                                                                      Select definitionElement)
                     If scriptActionDefinitionElements.Count > 0 Then
@@ -469,7 +469,7 @@ Public Class DocumentManagerController
         Dim processorDefinitionName As XName = processorNamespace.GetName("ComponentProcessorDefinition")
         Dim processorRefAttributeName As XName = attributeNamespace.GetName("ComponentProcessorRef")
 
-        Dim processorElements As IEnumerable(Of XElement) = (From e In ResourceContainer.Profile.DocumentElement.Elements(modesName).First.Elements(modeName)
+        Dim processorElements As IEnumerable(Of XElement) = (From e In CType(ResourceContainer.Profile.DocumentElement, XElement).Elements(modesName).First.Elements(modeName)
                                                              Where CStr(e.Attribute(idAttributeName)) = ModeId
                                                              Select e)
 
@@ -479,7 +479,7 @@ Public Class DocumentManagerController
             Dim processorElement As IEnumerable(Of XElement) = processorsElement.Elements(processorsName).Elements(processorName)
             If processorElement.Count > 0 Then
                 For Each e In processorElement
-                    Dim pdes As IEnumerable(Of XElement) = (From definitionElement In ResourceContainer.Profile.DocumentElement.Elements(processorDefinitionsName).Elements(processorDefinitionName)
+                    Dim pdes As IEnumerable(Of XElement) = (From definitionElement In CType(ResourceContainer.Profile.DocumentElement, XElement).Elements(processorDefinitionsName).Elements(processorDefinitionName)
                                                             Where CStr(definitionElement.Attribute(idAttributeName)) = CStr(e.Attribute(processorRefAttributeName))
                                                             Select definitionElement)
                     If pdes.Count > 0 Then

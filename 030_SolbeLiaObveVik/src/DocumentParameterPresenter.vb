@@ -123,7 +123,7 @@ Public Class DocumentParameterPresenter
 
 #Region " Value "
 
-    Public Event ValueChanged As EventHandler(Of EventArgs) Implements IDocumentParameterPresenter.ValueChanged
+    Public Event ValueChanged As EventHandler(Of EventArgs)
 
 #End Region
 

@@ -17,7 +17,7 @@ Imports SolbeLia.Interfaces
 Imports SolbeLia.Library.Xml
 Imports SolbeLia.Library.Settings
 Imports SolbeLia.Wpf
-Imports Microsoft.Windows.Controls
+Imports System.Windows.Controls
 Imports <xmlns:dm="http://www.solbelia.com/Schemas/ObveVik/DocumentManagerColumns.2009.0.0.xsd">
 
 
@@ -104,9 +104,9 @@ Partial Public Class DocumentTree
 #Region " Components property "
 
     Public Shared ReadOnly ComponentsProperty As DependencyProperty = _
-        DependencyProperty.Register("Components", GetType(ComponentCollection), GetType(DocumentTree), New FrameworkPropertyMetadata())
+        DependencyProperty.Register("Components", GetType(Cad.ComponentCollection), GetType(DocumentTree), New FrameworkPropertyMetadata())
 
-    Public ReadOnly Property Components As ComponentCollection
+    Public ReadOnly Property Components As Cad.ComponentCollection
         Get
             Return GetValue(ComponentsProperty)
         End Get

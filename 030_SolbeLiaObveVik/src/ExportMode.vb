@@ -108,7 +108,7 @@ Partial Public Class ExportMode
         If _currentWorker IsNot Nothing AndAlso _currentWorker.IsWorking Then
             _currentWorker.Cancel()
             ' Blocks until the cancelled worker's sequence ends.
-            _currentWorker.LastOrDefault(Of IFeed)()
+            _currentWorker.LastOrDefault()
             _currentWorker = Nothing
         End If
 
@@ -130,12 +130,12 @@ Partial Public Class ExportMode
     ''' </summary>
     Friend Sub LoadProfile(path As String)
         If Not File.Exists(path) Then
-            Throw New FileNotFoundException(path)
+            Throw New System.IO.FileNotFoundException(path)
         End If
         _profile = New Profile
         _profile.Load(path)
         Dim documentContextService = EnterpriseLibraryContainer.Current.GetInstance(Of IDocumentContextService)()
-        DirectCast(Me.Presenter, CopyModePresenter).CreateParameters()
+        TryCast(Me.Presenter, CopyModePresenter)?.CreateParameters()
     End Sub
 
     Friend Sub DocumentParametersChangedHandler(e As System.Reactive.EventPattern(Of System.EventArgs))
@@ -205,7 +205,7 @@ Partial Public Class ExportMode
     ''' </summary>
     Public Overrides ReadOnly Property IsCancelled() As Boolean
         Get
-            Return _currentWorker IsNot Nothing AndAlso _currentWorker.IsCancelled
+            Return _currentWorker IsNot Nothing AndAlso _currentWorker.IsCanceled
         End Get
     End Property
 

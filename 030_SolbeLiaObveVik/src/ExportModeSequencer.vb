@@ -67,7 +67,7 @@ Public Class ExportModeSequencer
         Return parameters.ToArray
     End Function
 
-    Public Overrides Sub Initialize(parameters As System.Collections.Generic.Dictionary(Of String, String))
+    Public Overrides Sub Initialize(parameters As System.Collections.Generic.Dictionary(Of String, Object))
 
         ' Convert parameters.
         Dim param As Dictionary(Of String, Object) = ConvertParameters(parameters)
@@ -81,7 +81,7 @@ Public Class ExportModeSequencer
 
     Public Overrides Sub Start()
 
-        NotifyOnNext(New ApplicationSequencerFeed("Activating Export Mode...", Me.GetType.Name, Diagnostics.TraceLevel.Verbose))
+        NotifyOnNext(New ApplicationSequencerFeed("Activating Export Mode...", Me.GetType.Name, System.Diagnostics.TraceLevel.Verbose))
 
         ' Activate the Export Mode.
         Dim exportModeDescriptor As IApplicationModeDescriptor = Application.AvailableModes.Item(GetType(ExportMode))
@@ -122,7 +122,7 @@ Public Class ExportModeSequencer
         _documentContextSubscription = documentContext.Subscribe(AddressOf OnNext, AddressOf OnError, AddressOf OnCompleted)
 
         'Export.
-        NotifyOnNext(New ApplicationSequencerFeed("Starting export sequence...", Me.GetType.Name, Diagnostics.TraceLevel.Verbose))
+        NotifyOnNext(New ApplicationSequencerFeed("Starting export sequence...", Me.GetType.Name, System.Diagnostics.TraceLevel.Verbose))
         _exportModeSubscription = _exportMode.Subscribe(AddressOf OnNext, AddressOf OnError, AddressOf OnCompleted)
         ' This stays Nothing when SourceDocument was not supplied.
         _exportMode.RootDocumentPath = _sourceDocumentPath

@@ -31,7 +31,7 @@ Public Class OpenDocumentCommand
     Protected Overrides Sub DoExecute(parameter As Object)
         MyBase.DoExecute(parameter)
 
-        Dim document As Cad.IDocument
+        Dim document As Interfaces.Cad.IDocument
         ' Each item is cast to DocumentPresenter, so any other IDocumentPresenter type throws
         ' InvalidCastException.
         For Each presenter As DocumentPresenter In _documents

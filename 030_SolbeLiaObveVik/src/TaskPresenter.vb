@@ -15,7 +15,7 @@ Public Class TaskPresenter
 
 #Region " Constructor "
 
-    Friend Sub New(ByVal task As ITask)
+    Friend Sub New(ByVal task As Interfaces.Application.ITask)
         _task = task
 
         _executeCommand = New ExecuteTaskCommand(task)
@@ -25,7 +25,7 @@ Public Class TaskPresenter
 
 #Region " Properties "
 
-    Private _task As ITask
+    Private _task As Interfaces.Application.ITask
     Private _executeCommand As ExecuteTaskCommand
 
     Public ReadOnly Property Name() As String Implements ITaskPresenter.Name
@@ -57,7 +57,7 @@ Public Class ExecuteTaskCommand
 
 #Region " Constructor "
 
-    Friend Sub New(ByVal task As ITask)
+    Friend Sub New(ByVal task As Interfaces.Application.ITask)
         _task = task
         Me.CanExecute = True
     End Sub
@@ -66,7 +66,7 @@ Public Class ExecuteTaskCommand
 
 #Region " Properties "
 
-    Private _task As ITask
+    Private _task As Interfaces.Application.ITask
 
 #End Region
 

@@ -2,14 +2,14 @@ Imports System.ComponentModel
 Imports System.ComponentModel.Design
 Imports System.Windows
 Imports System.Windows.Controls
-Imports Microsoft.Windows.Controls
+' Imports Microsoft.Windows.Controls
 
 ''' <summary>
 ''' Data grid template column.
 '''</summary>
 
 Public Class TemplateColumn
-    Inherits Microsoft.Windows.Controls.DataGridTemplateColumn
+    Inherits System.Windows.Controls.DataGridTemplateColumn
 End Class
 #Region "Column: Header"
 

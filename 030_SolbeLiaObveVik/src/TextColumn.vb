@@ -1,12 +1,12 @@
 Imports System.ComponentModel.Design
 Imports System.Windows
 Imports System.Windows.Controls
-Imports Microsoft.Windows.Controls
+' Imports Microsoft.Windows.Controls
 
 ''' <summary>
 ''' Data grid text column.
 '''</summary>
 
 Public Class TextColumn
-    Inherits Microsoft.Windows.Controls.DataGridTextColumn
+    Inherits System.Windows.Controls.DataGridTextColumn
 End Class

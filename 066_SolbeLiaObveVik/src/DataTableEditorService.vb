@@ -157,7 +157,7 @@ Public Class DataTableEditorService
 
 #Region " Events "
 
-  Public Event RequestEditorUserInterface As EventHandler(Of RequestEditorUserInterfaceEventArgs) Implements IDataTableEditorService.RequestEditorUserInterface
+  Public Event RequestEditorUserInterface As EventHandler(Of RequestEditorUserInterfaceEventArgs)
 
   ''' <summary>
   ''' Handlers set Handled to True when they show the editor. LaunchEditor reads the flag only after

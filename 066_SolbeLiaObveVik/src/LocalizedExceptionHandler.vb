@@ -4,7 +4,7 @@ Imports SolbeLia.Library.Common
 Imports SolbeLia.Interfaces.Cad.DataTypes
 
 Public Class LocalizedExceptionHandler
-       Inherits Library.UnhandledExceptionHandler
+       Inherits Wpf.UnhandledExceptionHandler
 
        Public Event RequestUserInterface As RequestUserInterfaceEventHandler
 

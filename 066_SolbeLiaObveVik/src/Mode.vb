@@ -31,7 +31,7 @@ End Class
 ''' <summary>
 ''' Tracks the active drawing document and raises its change events on the dispatcher thread.
 ''' </summary>
-Public Class Mode
+Partial Public Class Mode
     Inherits SolbeLia.Library.Application.Mode
 
     Private WithEvents _documentContextService As IDocumentContextService

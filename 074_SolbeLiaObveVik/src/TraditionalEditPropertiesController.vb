@@ -225,7 +225,7 @@ Public Class TraditionalEditPropertiesController
 			End If
 
 			' Update selection box display 
-			Dim ui As UserInterface = Me.Controller.ResourceContainer.UserInterface
+			Dim ui As TraditionalEditPropertiesUserInterface = Me.Controller.ResourceContainer.UserInterface
 			AddHandler ui.MainSelectionBoxActivated, AddressOf Me.MainSelectionBox_Activated
 			AddHandler ui.MainSelectionBoxDeactivated, AddressOf Me.MainSelectionBox_Deactivated
 		End Sub
@@ -236,7 +236,7 @@ Public Class TraditionalEditPropertiesController
 				RemoveHandler Me._selectedItemProxy.Selections.CollectionChanged, AddressOf Me.SelectionsChangedHandler
 			End If
 
-			Dim ui As UserInterface = Me.Controller.ResourceContainer.UserInterface
+			Dim ui As TraditionalEditPropertiesUserInterface = Me.Controller.ResourceContainer.UserInterface
 			RemoveHandler ui.MainSelectionBoxActivated, AddressOf Me.MainSelectionBox_Activated
 			RemoveHandler ui.MainSelectionBoxDeactivated, AddressOf Me.MainSelectionBox_Deactivated
 		End Sub

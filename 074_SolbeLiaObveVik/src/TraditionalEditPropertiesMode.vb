@@ -19,7 +19,7 @@ Imports System.Windows.Controls
 ''' <remarks></remarks>
 <ModeAttribute()> _
 	Public Class TraditionalEditPropertiesMode
-	Inherits SolbeLia.ObveVik.Mode.Mode
+	Inherits SolbeLia.ObveVik.Mode
 
 	Public Overrides ReadOnly Property Name() As String
 		Get
@@ -64,7 +64,7 @@ Imports System.Windows.Controls
 	End Function
 
 	Public Overrides Function CreateUserInterface(ByVal container As ResourceContainer) As UIElement
-		Dim ui As New UserInterface
+		Dim ui As New TraditionalEditPropertiesUserInterface
 
 		Try
 			' The profile must be a VersionedXmlDocument; CType throws for any other profile

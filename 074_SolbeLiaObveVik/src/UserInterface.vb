@@ -9,7 +9,7 @@ Imports SolbeLia.Interfaces
 ''' Hosts the selection boxes and passes the active box's selections and filter to the shared
 ''' selection provider.
 ''' </summary>
-Public Class UserInterface
+Public Class TraditionalEditPropertiesUserInterface
     Inherits ContentControl
 
 

@@ -8,6 +8,8 @@ Imports System.Globalization
 Imports Microsoft.Win32
 Imports System.IO
 
+Namespace Global.SolbeLia.ObveVik
+
 ''' <summary>
 ''' Typed view over the Sections and Settings tree from SettingResource. Every value is kept as
 ''' text. Each getter turns missing text into its own default, and the parse method it uses
@@ -1089,8 +1091,10 @@ Public Class RegistrySettings : Inherits SettingResource : Implements IApplicati
     ''' Writes the settings through the base class's WriteToRegistry. EnableObveVikAddIn
     ''' writes to the registry directly and does not need this call.
     ''' </summary>
-    Public Overloads Sub Save()
+    Public Overloads Sub Save() Implements IApplicationSettings.Save
         MyBase.WriteToRegistry()
     End Sub
 
 End Class
+
+End Namespace

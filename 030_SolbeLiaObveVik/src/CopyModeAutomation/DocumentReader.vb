@@ -155,7 +155,7 @@ Public Class DocumentReader
 
     Dim references As IEnumerable(Of IDocumentReference) = configuration.CreateReferenceReader.Read
     For Each reference In references
-      If IsCancelled Then Return
+      If IsCanceled Then Return
 
       If _includeSuppressedComponents = False AndAlso reference.IsSuppressed Then
         Continue For
@@ -182,7 +182,7 @@ Public Class DocumentReader
         Try
           childDocument = _documentContextService.CreateDocumentReader(reference.ReferencedDocumentPath).Read
           If childDocument Is Nothing Then
-            childDocument = _documentContextService.ResolveMissingReference(parentDocument, reference.ReferencedDocumentPath).Read
+            childDocument = _documentContextService.ResolveMissingReference(parentDocument, reference.ReferencedDocumentPath).Read(System.Threading.CancellationToken.None)
           End If
         Catch ex As OpeningDocumentFailedException
           NotifyOnNext(New FeedBase($"Failed to open document {reference.ReferencedDocumentPath}", Me.GetType.Name, System.Diagnostics.TraceLevel.Error))
@@ -230,7 +230,7 @@ Public Class DocumentReader
     Using measure = New TimeMeasure("Getting referenced documents")
       Dim referenced As IEnumerable(Of String) = document.GetReferencedDocuments
       For Each referencedPath In referenced
-        If IsCancelled Then Return
+        If IsCanceled Then Return
 
         Dim referencedDocument As IDocument = Nothing
 
@@ -244,7 +244,7 @@ Public Class DocumentReader
           Try
             referencedDocument = documentContextService.CreateDocumentReader(referencedPath).Read
             If referencedDocument Is Nothing Then
-              referencedDocument = documentContextService.ResolveMissingReference(document, referencedPath).Read
+              referencedDocument = documentContextService.ResolveMissingReference(document, referencedPath).Read(System.Threading.CancellationToken.None)
             End If
           Catch ex As OpeningDocumentFailedException
             NotifyOnNext(New FeedBase($"Failed to open document {referencedPath}", Me.GetType.Name, System.Diagnostics.TraceLevel.Error))
@@ -289,7 +289,7 @@ Public Class DocumentReader
     ' Only the document's own folder is searched.
     Dim drawings As List(Of System.IO.FileInfo) = GetPotentialReferencingDocumentsIn(drawingDirectory, document.FileName, System.IO.SearchOption.TopDirectoryOnly)
     For Each drawingFile In drawings
-      If IsCancelled Then Return
+      If IsCanceled Then Return
       If _documents.ContainsKey(drawingFile.Name.ToLower) Then
         Return
       End If
@@ -298,7 +298,7 @@ Public Class DocumentReader
       Try
         drawingDocument = _documentContextService.CreateDocumentReader(drawingFile.FullName).Read
         If drawingDocument Is Nothing Then
-          drawingDocument = _documentContextService.ResolveMissingReference(document, drawingFile.FullName).Read
+          drawingDocument = _documentContextService.ResolveMissingReference(document, drawingFile.FullName).Read(System.Threading.CancellationToken.None)
         End If
       Catch ex As OpeningDocumentFailedException
         NotifyOnNext(New FeedBase($"Failed to open document {drawingFile.FullName}", Me.GetType.Name, System.Diagnostics.TraceLevel.Error))
@@ -326,7 +326,7 @@ Public Class DocumentReader
   Private Function GetPotentialReferencingDocumentsIn(di As System.IO.DirectoryInfo, documentFileName As String, searchOption As System.IO.SearchOption) As List(Of System.IO.FileInfo)
     Dim files As New List(Of System.IO.FileInfo)
     Dim searchPattern As String
-    For Each filter In GetFilters()
+    For Each filter As String In GetFilters()
       ' The pattern is the document's name without its extension, followed by the filter, with no
       ' separator. For "Bracket.prt" and a filter ".drw" it is "Bracket.drw". Any dot must
       ' therefore come from the filter.

@@ -125,7 +125,7 @@ Public Class DocumentReader
         ' Paths are lower-cased so the same file reached with different casing maps to one entry.
         _documents.Add(document.FullPath.ToLower(), document)
         UpdateDocument(document)
-        NotifyOnNext(New DocumentReferenceFeed(String.Format("Reading document ({0}) {1}", document.Context.ContextType, document.FileName), Me.GetType().Name, CopyMode.DocumentReferenceType.Rcfs, Nothing, document, False))
+        NotifyOnNext(New DocumentReferenceFeed(String.Format("Reading document ({0}) {1}", document.Context.ContextType, document.FileName), Me.GetType().Name, Interfaces.ObveVik.CopyMode.DocumentReferenceType.Rcfs, Nothing, document, False))
         ' Drawings have no components to walk. Their referenced documents can still be read below.
         If document.Type <> DocumentType.Drawing Then
             TraverseComponents(document, Nothing)
@@ -166,7 +166,7 @@ Public Class DocumentReader
                          Select feature
 
         For Each component In components
-            If IsCancelled Then
+            If IsCanceled Then
                 Return
             End If
             Dim isSuppressed As Boolean
@@ -213,12 +213,12 @@ Public Class DocumentReader
                 ' cycles from recursing forever.
                 If _documents.ContainsKey(path.ToLower) Then
                     childDocument = _documents(path.ToLower)
-                    NotifyOnNext(New DocumentReferenceFeed(String.Format("Reading document ({0}) {1} -> {2}", childDocument.Context.ContextType, parentDocument.FileName, childDocument.FileName), Me.GetType().Name, CopyMode.DocumentReferenceType.Rcfs, parentDocument, childDocument, isSuppressed))
+                    NotifyOnNext(New DocumentReferenceFeed(String.Format("Reading document ({0}) {1} -> {2}", childDocument.Context.ContextType, parentDocument.FileName, childDocument.FileName), Me.GetType().Name, Interfaces.ObveVik.CopyMode.DocumentReferenceType.Rcfs, parentDocument, childDocument, isSuppressed))
                 Else
                     newDocument = Nothing
                     newDocument = _documentContextService.CreateDocumentReader(path).Read()
                     _documents.Add(newDocument.FullPath.ToLower, newDocument)
-                    NotifyOnNext(New DocumentReferenceFeed(String.Format("Reading document ({0}) {1} -> {2}", newDocument.Context.ContextType, parentDocument.FileName, newDocument.FileName), Me.GetType().Name, CopyMode.DocumentReferenceType.Rcfs, parentDocument, newDocument, isSuppressed))
+                    NotifyOnNext(New DocumentReferenceFeed(String.Format("Reading document ({0}) {1} -> {2}", newDocument.Context.ContextType, parentDocument.FileName, newDocument.FileName), Me.GetType().Name, Interfaces.ObveVik.CopyMode.DocumentReferenceType.Rcfs, parentDocument, newDocument, isSuppressed))
                     ' The child is walked in the configuration that the component references, not
                     ' in its own active one. Recursion depth equals the assembly nesting depth.
                     TraverseComponents(newDocument, configuration)
@@ -245,7 +245,7 @@ Public Class DocumentReader
             referencedDocuments = parent.GetReferencedDocuments
 
             For Each path In referencedDocuments
-                If IsCancelled Then
+                If IsCanceled Then
                     Return
                 End If
                 If _documents.ContainsKey(path.ToLower) Then
@@ -259,7 +259,7 @@ Public Class DocumentReader
                     _documents.Add(path.ToLower, document)
                     recurse = _recurseReferencedDocuments
                 End If
-                NotifyOnNext(New DocumentReferenceFeed(String.Format("Reading document ({0}) {1} -> {2}", parent.Context.ContextType, parent.FileName, document.FileName), Me.GetType().Name, CopyMode.DocumentReferenceType.Rcfs, parent, document, False))
+                NotifyOnNext(New DocumentReferenceFeed(String.Format("Reading document ({0}) {1} -> {2}", parent.Context.ContextType, parent.FileName, document.FileName), Me.GetType().Name, Interfaces.ObveVik.CopyMode.DocumentReferenceType.Rcfs, parent, document, False))
                 If recurse Then
                     TraverseReferencedDocuments(document)
                 End If
@@ -280,7 +280,7 @@ Public Class DocumentReader
         Dim di = New DirectoryInfo(IO.Path.GetDirectoryName(document.FullPath))
         Dim fileList As List(Of FileInfo) = GetPotentialReferencingDocumentsIn(di, document.FileName, SearchOption.TopDirectoryOnly)
         For Each file In fileList
-            If IsCancelled Then
+            If IsCanceled Then
                 Return
             End If
             Dim refDocument As IDocument
@@ -292,7 +292,7 @@ Public Class DocumentReader
             End If
             _documentContextService.CreateDocumentReader(file.FullName)
             UpdateDocument(refDocument)
-            NotifyOnNext(New DocumentReferenceFeed(String.Format("Reading document ({0}) {1} -> {2}", document.Context.ContextType, document.FileName, refDocument.FileName), Me.GetType().Name, CopyMode.DocumentReferenceType.SameLocation, document, refDocument, False))
+            NotifyOnNext(New DocumentReferenceFeed(String.Format("Reading document ({0}) {1} -> {2}", document.Context.ContextType, document.FileName, refDocument.FileName), Me.GetType().Name, Interfaces.ObveVik.CopyMode.DocumentReferenceType.SameLocation, document, refDocument, False))
             ' This runs whether or not ReadReferencedDocuments is set.
             TraverseReferencedDocuments(refDocument)
         Next
@@ -344,12 +344,12 @@ Public Class DocumentReferenceFeed
     Private _parentDocument As IDocument
     Private _childDocument As IDocument
     Private _isSuppressed As Boolean
-    Private _referenceType As CopyMode.DocumentReferenceType
+    Private _referenceType As Interfaces.ObveVik.CopyMode.DocumentReferenceType
 #End Region
 
 
 #Region "Constructors"
-    Public Sub New(message As String, source As Object, referenceType As CopyMode.DocumentReferenceType, parentDocument As IDocument, childDocument As IDocument, isSuppressed As Boolean)
+    Public Sub New(message As String, source As Object, referenceType As Interfaces.ObveVik.CopyMode.DocumentReferenceType, parentDocument As IDocument, childDocument As IDocument, isSuppressed As Boolean)
         MyBase.New(message, source)
         _parentDocument = parentDocument
         _childDocument = childDocument
@@ -377,7 +377,7 @@ Public Class DocumentReferenceFeed
         End Get
     End Property
 
-    Public ReadOnly Property ReferenceType As CopyMode.DocumentReferenceType
+    Public ReadOnly Property ReferenceType As Interfaces.ObveVik.CopyMode.DocumentReferenceType
         Get
             Return _referenceType
         End Get
