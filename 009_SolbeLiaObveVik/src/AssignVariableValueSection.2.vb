@@ -58,7 +58,7 @@ Namespace SolbeLia.ObveVik
 
     Public ReadOnly Property VariableRef As String
       Get
-        Return Me("Variable").Value
+        Return Me.Property("Variable").Value
       End Get
     End Property
     

@@ -31,5 +31,23 @@ Public MustInherit Class ClassificationVariableSectionBase
         End Get
     End Property
 
+    ''' <summary>
+    ''' The variables this classification adds.
+    ''' </summary>
+    Public MustOverride Function GetVariables() As IEnumerable(Of VariableSection)
+
+    Public MustOverride Function HasVariable(ByVal variable As VariableSection) As Boolean
+
+    ''' <summary>
+    ''' The Id of the variable this classification adds (the first, for a group).
+    ''' </summary>
+    Public ReadOnly Property VariableRef As String
+        Get
+            Dim variable = GetVariables().FirstOrDefault()
+            If variable Is Nothing Then Return String.Empty
+            Return variable.Id
+        End Get
+    End Property
+
 End Class
 End Namespace

@@ -31,10 +31,10 @@ Namespace SolbeLia.ObveVik
     <PropertyCategory("GeneralProperties")>
     Public Property Header As String
       Get
-        Return Me("Header").Value
+        Return Me.Property("Header").Value
       End Get
       Set (value As String)
-        Me("Header").Value = value
+        Me.Property("Header").Value = value
       End Set
     End Property
 

@@ -196,7 +196,7 @@ Namespace SolbeLia.ObveVik
                 ' With no reference there are no parameter paths; otherwise they are those
                 ' resolved by the referenced classification.
                 Return If(Classification Is Nothing,
-                    {},
+                    New String() {},
                     Classification.ResolveReferencedParameterPaths)
             End Get
         End Property

@@ -48,6 +48,7 @@ Namespace SolbeLia.ObveVik
   Public Enum ExistingFileAction
     Skip = 0
     Overwrite = 1
+    Replace = Overwrite
   End Enum
 
   Public Enum ExportOrder
@@ -58,6 +59,7 @@ Namespace SolbeLia.ObveVik
   Public Enum FileNameSource
     FirstItem = 0
     ActiveDocument = 1
+    CurrentDocument = ActiveDocument
   End Enum
 
   Public Enum FormatVariableSource
@@ -100,29 +102,50 @@ Namespace SolbeLia.ObveVik
     TotalQuantity = 16
     PreviewImage = 17
     ItemId = 18
+    FullName = FullPath
+    FileLocation = DirectoryName
+    ItemPosition = Position
+    FriendlyPosition = FormattedPosition
+    FriendlyPositionRootLevelEmpty = EmptyRootLevelFormattedPosition
+    QuantityPerParent = QuantityPerItem
+    Preview = PreviewImage
+    DisplayName = 19
   End Enum
 
   Public Enum ListEditMode
     Editable = 0
     [ReadOnly] = 1
     ReadOnlySearchable = 2
+    Strict = 3
   End Enum
 
   Public Enum ListSynchronizationMode
     None = 0
     Automatic = 1
     Manual = 2
+    Server = 4
+    Incremental = 8
+    UserBehavior = 16
+    IncludeDocumentRelated = 32
   End Enum
 
   Public Enum MakeIndependentMultiSelectionMode
     MatchDocumentName = 0
     ForEechSelection = 1
+    TreatAsNew = 2
+    UniqueOnSelection = 3
   End Enum
 
   Public Enum MakeIndependentTargetDirectorySource
     SourceDirectory = 0
     TopLevelAssembly = 1
     ParentAssembly = 2
+    ActiveDocument = 3
+    Component = 4
+    ItemDirectory = 5
+    ParentDrawingDirectory = 6
+    ParentItemDirectory = 7
+    Selection = 8
   End Enum
 
   Public Enum ModeIcon
@@ -152,6 +175,7 @@ Namespace SolbeLia.ObveVik
   Public Enum PdfCombineOrder
     Alphabetical = 0
     Export = 1
+    Name = Alphabetical
   End Enum
 
   ''' <summary>
@@ -172,12 +196,15 @@ Namespace SolbeLia.ObveVik
   Public Enum PlatformAuthenticationMethod
     PassportAuthentication = 0
     AgentAuthentication = 1
+    Passport = PassportAuthentication
   End Enum
 
   Public Enum ReadValueFrom
     CurrentItem = 0
     ParentItem = 1
     ParentItemIfEmpty = 2
+    SourceItem = 3
+    SourceItemHierarchyWithValue = 4
   End Enum
 
   Public Enum SearchFilterMode
@@ -185,10 +212,14 @@ Namespace SolbeLia.ObveVik
     StartsWith = 1
     EndsWith = 2
     Exact = 3
+    ContainsWord = 4
+    StartsWithWord = 5
+    EndsWithWord = 6
   End Enum
 
   Public Enum SelectorVariableTargetType
     Dimension = 0
+    Selected = 1
   End Enum
 
   Public Enum TimeSpanUnit
@@ -212,11 +243,17 @@ Namespace SolbeLia.ObveVik
     Information = 1
     Warning = 2
     [Error] = 4
+    None = Ok
   End Enum
 
   Public Enum VariableDataType
     [String] = 0
     [Integer] = 1
     Float = 2
+    Text = [String]
+    Whole_Number = [Integer]
+    Real_Number = Float
+    Real = Float
+    Number = Float
   End Enum
 End Namespace

@@ -9,7 +9,7 @@ Namespace SolbeLia.ObveVik
     ''' write its attributes directly.
     ''' </summary>
     Public Class EpdmCardButtonSection
-        Inherits XmlElementSection
+        Inherits UserDefinedProfileSection
 
 #Region " Public Properties "
 
@@ -82,12 +82,11 @@ Namespace SolbeLia.ObveVik
             MyBase.New(parent, serializedSection)
         End Sub
 
-        Friend Sub New(parent As ProfileSection, e As System.Xml.Linq.XElement)
-            MyBase.New(parent, e)
+        Friend Sub New(e As System.Xml.Linq.XElement)
+            MyBase.New(e)
         End Sub
 
-        Public Sub New(parent As ProfileSection)
-            MyBase.New(parent)
+        Public Sub New()
         End Sub
 
 

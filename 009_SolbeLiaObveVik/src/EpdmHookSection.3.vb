@@ -1,7 +1,7 @@
 Imports System.ComponentModel
 Imports SolbeLia.ObveVik
 Imports System.Linq
-Imports <xmlns:cw="http://www.solbelia.example/Schemas/ObveVik/Profile.6.0.0.xsd">
+Imports <xmlns:cw="http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd">
 
 Namespace SolbeLia.ObveVik
 '------------------------------------------------------------------------------

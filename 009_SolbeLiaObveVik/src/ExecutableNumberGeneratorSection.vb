@@ -83,7 +83,7 @@ Namespace SolbeLia.ObveVik
       End If
       If Not executableFile.Exists Then
         ' The message and file name report the path as stored, not as resolved.
-        Throw New FileNotFoundException("Number generator executable not found: " & Me.PathToExecutable.FullName, Me.PathToExecutable.FullName)
+        Throw New IO.FileNotFoundException("Number generator executable not found: " & Me.PathToExecutable.FullName, Me.PathToExecutable.FullName)
       End If
       Dim workingDirectory As String = Me.StartInDirectory
       ' An empty start-in value combines to the profile directory itself.

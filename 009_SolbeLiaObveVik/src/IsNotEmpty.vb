@@ -6,11 +6,11 @@ Namespace SolbeLia.ObveVik
   Public Class IsNotEmpty
     Inherits VariableValidationType
 
-    Public Sub New(section As VariableSection)
+    Public Sub New(section As VariableValidationSection)
       MyBase.New(section)
     End Sub
 
-    Public Sub New(e As XElement, section As VariableSection)
+    Public Sub New(e As XElement, section As VariableValidationSection)
       MyBase.New(e, section)
     End Sub
 

@@ -323,9 +323,9 @@ Namespace SolbeLia.ObveVik
                 ' The comparison is exact and case-sensitive. Only "True" maps to Hidden, and any
                 ' other value, including "true", maps to All.
                 If (a.Value = "True") Then
-                    Me.PartConfigurationGrouping = Interfaces.Cad.PartConfigurationGrouping.Hidden
+                    Me.PartConfigurationGrouping = Interfaces.Cad.PartConfigurationGrouping.GroupByDocumentName
                 Else
-                    Me.PartConfigurationGrouping = Interfaces.Cad.PartConfigurationGrouping.All
+                    Me.PartConfigurationGrouping = Interfaces.Cad.PartConfigurationGrouping.GroupByConfigurationName
                 End If
                 ' Removing the attribute makes a second parse a no-op, so it cannot overwrite a
                 ' grouping the user has since changed.

@@ -105,7 +105,7 @@ Namespace SolbeLia.ObveVik
                    Function(ls As ListSection, mode As ListSynchronizationMode) As Boolean
                        Return (ls.SynchronizationMode And mode) = ls.SynchronizationMode AndAlso
                                ((mode And ListSynchronizationMode.Manual) = ListSynchronizationMode.Manual OrElse
-                               ls(serviceContainer))
+                               ls.NeedsSynchronization(serviceContainer))
                    End Function
             Dim errors As New List(Of Exception)
             Try

@@ -1,6 +1,7 @@
 Imports System.Xml.Linq
 Imports SolbeLia.Interfaces.Application
 Imports SolbeLia.Interfaces.Cad
+Imports SolbeLia.Cad
 Imports SolbeLia.Library
 Imports <xmlns:cw="http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd">
 
@@ -710,7 +711,7 @@ Namespace SolbeLia.ObveVik
                                 Exit Sub
                             End If
 
-                            Dim row As DataRow = schemaTable.Rows(i)
+                            Dim row As System.Data.DataRow = schemaTable.Rows(i)
 
                             If i < columnSectionCount Then
                                 ' Every child is expected to be a DataColumnSection, and any other

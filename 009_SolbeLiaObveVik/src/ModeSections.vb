@@ -241,11 +241,11 @@ Partial Public Class SaveAsModeSection
         Else
 
             Select Case documentType
-                Case DocumentType.PartDocument
+                Case Global.SolbeLia.Interfaces.Cad.DocumentType.Part
                     Return Me.VisibleInParts
-                Case DocumentType.AssemblyDocument
+                Case Global.SolbeLia.Interfaces.Cad.DocumentType.Assembly
                     Return Me.VisibleInAssemblies
-                Case DocumentType.DrawingDocument
+                Case Global.SolbeLia.Interfaces.Cad.DocumentType.Drawing
                     Return Me.VisibleInDrawings
                 ' Any other document type is never valid for this mode.
                 Case Else

@@ -366,7 +366,7 @@ Public MustInherit Class TableItemDefinitionSectionBase
     <IsProfileSectionReference()>
     <PropertyCategory("Behavior")>
     <Weight(-10)>
-    Public Property Classification As ClassificationSectionBase
+    Public Property Classification As ClassificationSectionBase Implements IClassificationReferringSection.Classification
         Get
             Return Me.TypedProperty(Of ClassificationSectionBase)("Classification").TypedValue
         End Get

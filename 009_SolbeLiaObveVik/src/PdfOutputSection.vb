@@ -1,5 +1,5 @@
 Imports System.Xml.Linq
-Imports <xmlns:cw="http://www.vendor.example/Schemas/ObveVik/Profile.6.0.0.xsd">
+Imports <xmlns:cw="http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd">
 
 Namespace SolbeLia.ObveVik
 Partial Public Class PdfOutputSection

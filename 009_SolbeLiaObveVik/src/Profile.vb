@@ -31,8 +31,11 @@ Namespace SolbeLia.ObveVik
             Return New SchemaSource(Path.Combine(Path.GetDirectoryName(GetType(Profile).Assembly.Location), "Schemas"))
         End Function
 
+        ''' <summary>
+        ''' 6.0.0, converted from 5.10.0 with the style sheet Profile.5.10.0.To.6.0.0.xslt.
+        ''' </summary>
         Protected Overrides Function CreateDefinition() As DocumentVersionDefinition
-            Return New DocumentVersionDefinition("Profile", New DocumentVersion(6, 0, 0))
+            Return New DocumentVersionDefinition(New DocumentVersionDefinition("Profile", New DocumentVersion(5, 10, 0)), New DocumentVersion(6, 0, 0))
         End Function
 
         Public ReadOnly Property ServiceContainer As Interfaces.Application.IServiceContainer
@@ -52,9 +55,127 @@ Namespace SolbeLia.ObveVik
 
         Protected Overrides Sub LoadPostNotify(conversionResult As ConversionResult)
             MyBase.LoadPostNotify(conversionResult)
+            If DataCacheSource IsNot Nothing Then DataCacheSource.LoadPreNotify(Me)
             _root = New RootSection(Me)
             _root.CreateChildren()
+            _root.ParseLegacyData()
+            If DataCacheSource IsNot Nothing Then DataCacheSource.LoadPostNotify(Me)
         End Sub
+
+        Private Function ProfileElement(name As String, Optional ns As String = ProfileNamespace) As XElement
+            Return DocumentElement.Element(XName.Get(name, ns))
+        End Function
+
+        ''' <summary>
+        ''' The Lists element of the profile (list sources and the cached data).
+        ''' </summary>
+        Public ReadOnly Property Lists As XElement
+            Get
+                Return ProfileElement("Lists")
+            End Get
+        End Property
+
+        Public ReadOnly Property NumberGenerators As XElement
+            Get
+                Return ProfileElement("NumberGenerators")
+            End Get
+        End Property
+
+        Public ReadOnly Property VariableDefinitions As XElement
+            Get
+                Return ProfileElement("VariableDefinitions", "http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd")
+            End Get
+        End Property
+
+        Public ReadOnly Property Features As XElement
+            Get
+                Return ProfileElement("Features")
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The profile editor shows the sections of suppressed features when this is set.
+        ''' </summary>
+        Public Property ShowSuppressedSections As Boolean
+
+        ''' <summary>
+        ''' The undo manager of the host (the profile editor); Nothing where changes are not undoable.
+        ''' </summary>
+        Public ReadOnly Property UndoManager As SolbeLia.Library.Application.UndoManager
+            Get
+                If _serviceContainer Is Nothing Then Return Nothing
+                Return _serviceContainer.GetService(Of SolbeLia.Library.Application.UndoManager)()
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Where the lists of this profile are cached; given by the host as a service.
+        ''' </summary>
+        Public ReadOnly Property DataCacheSource As DataCacheSource
+            Get
+                If _serviceContainer Is Nothing Then Return Nothing
+                Return _serviceContainer.GetService(Of DataCacheSource)()
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The SQLite file that caches the lists: the host's cache file for this profile, or a file
+        ''' beside the profile.
+        ''' </summary>
+        Public ReadOnly Property DatabaseFileName As String
+            Get
+                If DataCacheSource IsNot Nothing Then Return DataCacheSource.GetCacheFileName(FullPath)
+                Return Path.ChangeExtension(FullPath, ".db")
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The Id of the active environment, kept on the Environments element.
+        ''' </summary>
+        Public Property ActiveEnvironmentRef As String
+            Get
+                Dim environments = ProfileElement("Environments")
+                If environments Is Nothing Then Return String.Empty
+                Return If(environments.@ActiveEnvironmentRef, String.Empty)
+            End Get
+            Set(value As String)
+                Dim environments = ProfileElement("Environments")
+                If environments Is Nothing Then
+                    environments = New XElement(XName.Get("Environments", ProfileNamespace))
+                    DocumentElement.Add(environments)
+                End If
+                environments.@ActiveEnvironmentRef = value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' The value of an environment variable of the active environment; a secret is given only
+        ''' where the caller may hold one. Unknown names give an empty string.
+        ''' </summary>
+        Public Function GetEnv(variableName As String, canBeSecret As Boolean) As String
+            If _root Is Nothing OrElse _root.Environments Is Nothing Then Return String.Empty
+            Dim activeRef = ActiveEnvironmentRef
+            Dim environment = _root.Environments.FindImmediateChildren(Of EnvironmentSection)(Function(e) e.Id = activeRef).FirstOrDefault()
+            If environment Is Nothing Then Return String.Empty
+            Dim variable = environment.FindImmediateChildren(Of EnvironmentVariableSectionBase)(Function(v) v.Name = variableName).FirstOrDefault()
+            If variable Is Nothing Then Return String.Empty
+            If TypeOf variable Is EnvironmentSecretSection AndAlso Not canBeSecret Then Return String.Empty
+            Return variable.GetValue()
+        End Function
+
+        ''' <summary>
+        ''' Every attribute under <paramref name="element"/> whose name ends in
+        ''' <paramref name="suffix"/>, grouped by value.
+        ''' </summary>
+        Public Function GetAttributesBySuffix(element As XElement, suffix As String) As Dictionary(Of String, List(Of XAttribute))
+            Dim result As New Dictionary(Of String, List(Of XAttribute))
+            For Each attribute In element.DescendantsAndSelf().Attributes()
+                If Not attribute.Name.LocalName.EndsWith(suffix, StringComparison.Ordinal) Then Continue For
+                If Not result.ContainsKey(attribute.Value) Then result.Add(attribute.Value, New List(Of XAttribute))
+                result(attribute.Value).Add(attribute)
+            Next
+            Return result
+        End Function
 
         ''' <summary>
         ''' The version of the profile in the file, read from its root element's schema namespace

@@ -39,6 +39,8 @@ Namespace SolbeLia.ObveVik
         Private Shared ReadOnly _validChildSectionTypes As New Dictionary(Of Type, List(Of Type))
         Private _dragDropBehavior As Nullable(Of SolbeLia.ObveVik.DragDropBehavior)
         Private _validDropTypes As List(Of Type)
+        Private _createdByFeature As CreateSectionFeatureSection
+        Private _legacyDataFeatures As Dictionary(Of ProfileSection, UserDefinedFeatureSection)
 
         ''' <summary>
         ''' Class With known Command line arguments For launching 
@@ -103,13 +105,13 @@ Namespace SolbeLia.ObveVik
             ''' <summary>
             ''' Position of a child, or -1 when the section is not a child. Item takes a position.
             ''' </summary>
-            Default Public ReadOnly Property IndexOf(section As ProfileSection) As Integer
+            Default Public ReadOnly Property Item(section As ProfileSection) As Integer
                 Get
                     Return _parent._actualChildren.IndexOf(section)
                 End Get
             End Property
 
-            Public ReadOnly Property Item(index As Integer) As ProfileSection
+            Default Public ReadOnly Property Item(index As Integer) As ProfileSection
                 Get
                     Return _parent._actualChildren(index)
                 End Get
@@ -210,7 +212,7 @@ Namespace SolbeLia.ObveVik
         ''' Defaults to the type name, so two instances of the same type without an override share
         ''' one index key. Rebuild keeps only the first.
         ''' </summary>
-        Public Overridable ReadOnly Property Id As String
+        Public Overridable ReadOnly Property Id As String Implements IProfileSection.Id
             Get
                 Return Me.GetType().Name
             End Get
@@ -444,7 +446,7 @@ Namespace SolbeLia.ObveVik
                     End If
                 Next
 
-                For Each parent In parents
+                For Each parent As ProfileSection In parents
                     Dim children = parent._actualChildren
                     ' OrderBy is stable, so children with equal Index keep the order in which they
                     ' were found in the index.
@@ -1288,7 +1290,7 @@ Namespace SolbeLia.ObveVik
         ''' Sections whose type declares a valid parent type can be copied, and all others cannot be
         ''' dragged. The result is cached per instance.
         ''' </summary>
-        Public ReadOnly Property DragDropBehavior As DragDropBehavior
+        Public Overridable ReadOnly Property DragDropBehavior As DragDropBehavior
             Get
                 If _dragDropBehavior Is Nothing Then
                     Dim validParents = Me.GetType().GetCustomAttributes(GetType(ParentSectionTypeAttribute), True)
@@ -1308,7 +1310,7 @@ Namespace SolbeLia.ObveVik
         ''' gets the types of sections that can be dropped onto this section.
         ''' </summary>
         ''' <returns></returns>
-        Public ReadOnly Property ValidDropTypes As IEnumerable(Of Type)
+        Public Overridable ReadOnly Property ValidDropTypes As IEnumerable(Of Type)
             Get
                 If _validDropTypes Is Nothing Then
                     _validDropTypes = New List(Of Type)

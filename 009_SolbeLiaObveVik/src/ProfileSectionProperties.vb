@@ -132,7 +132,7 @@ Namespace SolbeLia.ObveVik
             End Get
             Set(value As T)
                 _cachedValue = value
-                Value = Me.Serialize(value)
+                Me.Value = Me.Serialize(value)
             End Set
         End Property
 

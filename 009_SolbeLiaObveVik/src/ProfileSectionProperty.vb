@@ -106,18 +106,18 @@ Namespace SolbeLia.ObveVik
 
         Public Property Expression As String
             Get
-                Return Me._section.Item(AttributeName, Me._element)
+                Return Me._section.AttributeValue(AttributeName, Me._element)
             End Get
             Set(value As String)
 
-                Dim previous = Me._section.Item(AttributeName, Me._element)
+                Dim previous = Me._section.AttributeValue(AttributeName, Me._element)
                 If previous = value Then
                     Exit Property
                 End If
 
                 Dim manager = Me.UndoManager
                 If manager Is Nothing Then
-                    Me._section.Item(AttributeName, Me._element) = value
+                    Me._section.AttributeValue(AttributeName, Me._element) = value
                     OnValueChanged(EventArgs.Empty)
                 Else
                     Dim sectionName = Me._section.Id
@@ -126,17 +126,17 @@ Namespace SolbeLia.ObveVik
                     Dim propertyDisplayName = Me.DisplayName
 
                     Dim text = $"Change {propertyDisplayName} in {Me.Section.DisplayName}"
-                    manager.Add(New CallbackUndoUnit(Me, text,
+                    manager.Add(New SolbeLia.Library.Application.CallbackUndoUnit(Me, text,
                                                      Sub()
                                                          Dim targetSection = profile.Root.FindChild(sectionName, False)
                                                          If targetSection Is Nothing Then targetSection = Me._section
-                                                         targetSection.Item(AttributeName, Me._element) = value
+                                                         targetSection.AttributeValue(AttributeName, Me._element) = value
                                                          OnValueChanged(EventArgs.Empty)
                                                      End Sub,
                                                      Sub()
                                                          Dim targetSection = profile.Root.FindChild(sectionName, False)
                                                          If targetSection Is Nothing Then targetSection = Me._section
-                                                         targetSection.Item(AttributeName, Me._element) = oldValue
+                                                         targetSection.AttributeValue(AttributeName, Me._element) = oldValue
                                                          OnValueChanged(EventArgs.Empty)
                                                      End Sub))
                 End If
@@ -227,6 +227,7 @@ Namespace SolbeLia.ObveVik
 
 
         Public Delegate Sub StringValueCallback(stringValue As String)
+        Public Delegate Sub SettingCallback(setting As FeatureSettingSection, format As String)
         Public Delegate Sub EnvironmentVariableCallback(variableString As String, variableName As String, canContainPassword As Boolean)
         Public Sub EnumerateValueParts(onStringValue As StringValueCallback,
                                        onSetting As SettingCallback,

@@ -216,7 +216,7 @@ Public Class RegularListSection
                     Dim table As DataTable = Me.ReadTable(connection)
                     If table IsNot Nothing Then
 
-                        For Each data As DataRow In table.Rows
+                        For Each data As System.Data.DataRow In table.Rows
                             Dim row = <cw:TableRow Id=<%= Guid.NewGuid.ToString %>/>
 
                             For Each column As DataColumnSectionBase In Me.Columns

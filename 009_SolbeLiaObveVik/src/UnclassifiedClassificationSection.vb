@@ -1,4 +1,4 @@
-Imports <xmlns:cw="http://www.profiles.example/Schemas/ObveVik/Profile.6.0.0.xsd">
+Imports <xmlns:cw="http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd">
 
 Namespace SolbeLia.ObveVik
 Public Class UnclassifiedClassificationSection
@@ -54,7 +54,7 @@ Public Class DocumentsClassificationSection
     End Sub
     Public Overrides ReadOnly Property ClassificationBitmask As SolbeLia.Interfaces.Cad.ClassificationBitmask
         Get
-            Return Interfaces.Cad.ClassificationBitmask.Documents
+            Return Interfaces.Cad.ClassificationBitmask.Document
         End Get
     End Property
     ''' <inheritdoc/>
@@ -121,7 +121,7 @@ Public Class ModelsClassificationSection
     End Sub
     Public Overrides ReadOnly Property ClassificationBitmask As SolbeLia.Interfaces.Cad.ClassificationBitmask
         Get
-            Return Interfaces.Cad.ClassificationBitmask.Models
+            Return Interfaces.Cad.ClassificationBitmask.Model
         End Get
     End Property
     ''' <inheritdoc/>

@@ -12,5 +12,12 @@ Namespace SolbeLia.ObveVik
             MyBase.New(section)
         End Sub
 
+        ''' <summary>
+        ''' "var:" and the variable's Id, as VariableReferenceConverter reads it back.
+        ''' </summary>
+        Public Overrides Function GetExpression() As String
+            Return "var:" & DirectCast(Target, VariableSection).Id
+        End Function
+
     End Class
 End Namespace

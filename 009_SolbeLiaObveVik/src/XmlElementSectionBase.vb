@@ -124,7 +124,7 @@ Partial Public MustInherit Class XmlElementSectionBase
     ''' SectionRef and AttributeName. If there is no override, the target section's own attribute is
     ''' used. A missing attribute reads as String.Empty.
     ''' </summary>
-    Default Friend Property AttributeValueOf(section As XmlElementSectionBase, attributeName As String, Optional element As XElement = Nothing) As String
+    Default Friend Overloads Property AttributeValue(section As XmlElementSectionBase, attributeName As String, Optional element As XElement = Nothing) As String
 
         Get
 
@@ -225,7 +225,7 @@ Partial Public MustInherit Class XmlElementSectionBase
     ''' nearest UserDefinedProfileSection, then to the section's CreatedByFeature if it has one.
     ''' Inside a FileBasedFeatureSection, that feature holds the value as an override.
     ''' </summary>
-    Friend Overrides Property AttributeValue(attributeName As String, Optional element As XElement = Nothing) As String
+    Default Friend Overrides Property AttributeValue(attributeName As String, Optional element As XElement = Nothing) As String
         Get
 
             Dim section As XmlElementSectionBase = Me
@@ -250,7 +250,7 @@ Partial Public MustInherit Class XmlElementSectionBase
 
                 If Me.IsBuiltinSection Then
 
-                    Return section.AttributeValueOf(Me, attributeName)
+                    Return section.AttributeValue(Me, attributeName)
 
                 Else
 
@@ -278,7 +278,7 @@ Partial Public MustInherit Class XmlElementSectionBase
 
                 ' The caller's element is passed on so the fallback reads that element rather than
                 ' this section's.
-                Return fileBasedFeature.AttributeValueOf(Me, attributeName, element)
+                Return fileBasedFeature.AttributeValue(Me, attributeName, element)
 
             End If
 
@@ -308,7 +308,7 @@ Partial Public MustInherit Class XmlElementSectionBase
 
                 If Me.IsBuiltinSection Then
 
-                    section.AttributeValueOf(Me, attributeName) = value
+                    section.AttributeValue(Me, attributeName) = value
 
                 Else
 
@@ -348,7 +348,7 @@ Partial Public MustInherit Class XmlElementSectionBase
 
             Else
 
-                fileBasedFeature.AttributeValueOf(Me, attributeName, element) = value
+                fileBasedFeature.AttributeValue(Me, attributeName, element) = value
 
             End If
 
