@@ -10,4 +10,45 @@ Public Enum VariableValueSource
     Item
     ItemReference
     Hybrid
+    ActionGlobalPreference
+    ActionLastExecution
+    AllConfigurations
+    AllModelsInConfiguration
+    Any
+    Both
+    Break
+    CadDocument
+    Cancel
+    CatalogDefault
+    ComputedValue
+    ConfigurationAll
+    ConfigurationCustomProperty
+    ConfigurationProperty
+    ConflictResolution
+    Context
+    CustomVariable
+    Decide
+    [Default]
+    DerivedConfiguration
+    DerivedConfigurations
+    Document
+    DocumentCustomProperty
+    DocumentProperty
+    DocumentVariable
+    Fixed
+    FromVariables
+    Future
+    GlobalVariable
+    ItemProperty
+    ItemReferenceProperty
+    ModelConfiguration
+    None
+    NotSet
+    [Property]
+    ReferencedVariable
+    Repository
+    TemporaryTarget
+    TemporaryTargetLink
+    Unknown
+    UserEntered
 End Enum
