@@ -227,6 +227,7 @@ Partial Public Class SwAddin
         _services = New Services(Me.SolidWorks, Me.Application)
         ' ObveVik 6 views are placed in namespace {Assembly}.AddIn. To load general views pass "AddIn" to the view factory constructor
         _viewFactory = New ViewFactory(GetType(SwAddin).Assembly, "AddIn")
+        _viewFactory.Initialize(Application.CreateSettings().Theme)
         _modeFactory = New CallingAssemblyModeFactory(Me.Application)
         _modeFactory.Initialize("AddIn")
 
@@ -238,6 +239,7 @@ Partial Public Class SwAddin
             ' exists when the service is missing.
             _documentContextServiceSubscription = documentContextService.Throttle(TimeSpan.FromMilliseconds(100)).ObserveOnDispatcher().Subscribe(AddressOf HandleDocumentContextServiceFeed)
         End If
+        AddHandler SolidWorks.CommandOpenPreNotify, AddressOf OnCommandOpened
     End Sub
 
     ''' <summary>
@@ -251,6 +253,7 @@ Partial Public Class SwAddin
             _documentContextServiceSubscription.Dispose()
             _documentContextServiceSubscription = Nothing
         End If
+        RemoveHandler SolidWorks.CommandOpenPreNotify, AddressOf OnCommandOpened
         MyBase.TerminateServices()
 
         ' _services is not null-checked, so InitializeServices must have run before this.
@@ -265,7 +268,7 @@ Partial Public Class SwAddin
     ''' <typeparam name="T"></typeparam>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Overrides Function GetService(Of T)() As T
+    Public Overrides Function GetService(Of T As Class)() As T
         ' Lookup order: base services, then the mode factory, view factory and diagnostics service
         ' by assignability (first match wins), then _services. Before InitializeServices has
         ' created _services, an unmatched type returns Nothing.
@@ -384,7 +387,7 @@ Partial Public Class SwAddin
         ObveVik.Application.TerminateUsageProxy()
     End Sub
     Private Sub HandleDocumentContextServiceFeed(ByVal feed As IFeed)
-
+        Application.SubmitFeed(feed)
     End Sub
 
     Public Overrides Function CanActivateMode(ByVal descriptor As IApplicationModeDescriptor) As Boolean

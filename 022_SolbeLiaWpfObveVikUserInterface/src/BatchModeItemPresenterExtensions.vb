@@ -398,7 +398,7 @@ Public Class VariableColumn2
                 Case GetType(ToggleVariableTypeSection)
                     controlElement = New FrameworkElementFactory(GetType(ToggleView2))
                     controlElement.SetValue(FrameworkElement.MarginProperty, New Thickness(3, 0, 0, 0))
-                    controlElement.SetValue(FrameworkElement.HorizontalAlignmentProperty, HorizontalAlignment.Center)
+                    controlElement.SetValue(FrameworkElement.HorizontalAlignmentProperty, System.Windows.HorizontalAlignment.Center)
                     controlElement.SetValue(FrameworkElement.VerticalAlignmentProperty, VerticalAlignment.Center)
                     ' This second margin replaces the one set above, so the toggle ends up
                     ' with 20 units on the left.
@@ -575,7 +575,7 @@ Public Class VariableColumn2
                 Case GetType(ToggleVariableTypeSection)
                     controlElement = New FrameworkElementFactory(GetType(ToggleView2))
                     controlElement.SetValue(FrameworkElement.MarginProperty, New Thickness(3, 0, 0, 0))
-                    controlElement.SetValue(FrameworkElement.HorizontalAlignmentProperty, HorizontalAlignment.Center)
+                    controlElement.SetValue(FrameworkElement.HorizontalAlignmentProperty, System.Windows.HorizontalAlignment.Center)
                     controlElement.SetValue(FrameworkElement.VerticalAlignmentProperty, VerticalAlignment.Center)
                     controlElement.SetValue(FrameworkElement.MarginProperty, New Thickness(20, 0, 0, 0))
 

@@ -54,7 +54,7 @@ Partial Public Class ItemGridCellEditorView2
                 _editor = content.CreateEditorPresenter
 
                 ' The value is requested before the editor is published through EditorPresenter.
-                _editor.RequestUpdateValue(Threading.CancellationToken.None)
+                _editor.RequestUpdateValue(System.Threading.CancellationToken.None)
                 SetValue(EditorPresenterProperty, _editor)
 
             End If

@@ -1,0 +1,10 @@
+''' <summary>
+''' A toggle variable in a cell of the table view, in the Light and Dark themes.
+''' </summary>
+Partial Public Class ToggleView2
+
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
+End Class
