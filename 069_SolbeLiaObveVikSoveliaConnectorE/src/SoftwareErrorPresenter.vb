@@ -15,10 +15,10 @@ Public Class SoftwareErrorPresenter
         _exception = ex
 
         ' The command is always executable, because copying needs no precondition.
-        _copyToClipboardCommand = New SimpleCommand(Me.ServiceContainer, Sub() CopyToClipboard()) With {.CanExecute = True}
+        _copyToClipboardCommand = New Library.SimpleCommand(Me.ServiceContainer, Sub() CopyToClipboard()) With {.CanExecute = True}
     End Sub
 
-    Private _copyToClipboardCommand As SimpleCommand
+    Private _copyToClipboardCommand As Library.SimpleCommand
 
     Public ReadOnly Property Exception As Exception
         Get
@@ -52,7 +52,7 @@ Public Class SoftwareErrorPresenter
         Mode.Application.Presenter.Notifications.Notify("The exception message has been copied to the clipboard.", Nothing)
     End Sub
 
-    Public ReadOnly Property CopyToClipboardCommand As SimpleCommand
+    Public ReadOnly Property CopyToClipboardCommand As Library.SimpleCommand
         Get
             Return _copyToClipboardCommand
         End Get

@@ -37,11 +37,13 @@ Public Class SoveliaConnectorExtension
 #Region "Modes"
 
     ''' <summary>
-    ''' Always reports licensed, so license status never blocks this extension.
+    ''' Asks the licence the application holds for this extension, else the application's own
+    ''' licence.
     ''' </summary>
     Public Overrides ReadOnly Property IsLicensed() As Boolean
         Get
-            Return True
+            Dim license = If(Me.Application.GetLicenseFor(LicenseName), Me.Application.License)
+            Return license IsNot Nothing AndAlso license.IsValid
         End Get
     End Property
 
@@ -67,7 +69,7 @@ Public Class SoveliaConnectorExtension
         Dim result = MyBase.GetImplementedModes()
         ' The section is bound to the SoveliaConnectorMode descriptor, which must already be
         ' among the available modes.
-        result.Add(GetType(SoveliaConnectorModeSection), Me.Application.AvailableModes.Item(GetType(SoveliaConnectorMode)))
+        result.Add(GetType(SoveliaConnectorModeSection), Me.Application.AvailableModes.First(Function(d) d.ModeType Is GetType(SoveliaConnectorMode)))
         Return result
     End Function
 

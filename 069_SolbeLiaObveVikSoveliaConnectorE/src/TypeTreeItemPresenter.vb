@@ -7,7 +7,7 @@ Imports SolbeLia.Interfaces.Application
 ''' </summary>
 Public Class TypeTreePresenter
     Inherits SolbeLia.Library.PresenterBase
-    Public Sub New(ByVal serviceContainer As IServiceContainer, ByVal typeTreeSchema As SolbeLia.SoveliaConnector.TypeTreeSchema, ByVal localizationData As IDictionary(Of String, String))
+    Public Sub New(ByVal serviceContainer As Interfaces.Application.IServiceContainer, ByVal typeTreeSchema As SolbeLia.SoveliaConnector.TypeTreeSchema, ByVal localizationData As IDictionary(Of String, String))
         MyBase.New(serviceContainer)
 
         _typeTreeSchema = typeTreeSchema
@@ -64,7 +64,7 @@ End Class
 
 Public Class TypeTreeItemPresenter
     Inherits SolbeLia.Library.PresenterBase
-    Public Sub New(ByVal serviceContainer As IServiceContainer, ByVal type As SolbeLia.SoveliaConnector.SoveliaTypeSchema, ByVal localizationData As IDictionary(Of String, String))
+    Public Sub New(ByVal serviceContainer As Interfaces.Application.IServiceContainer, ByVal type As SolbeLia.SoveliaConnector.SoveliaTypeSchema, ByVal localizationData As IDictionary(Of String, String))
         MyBase.New(serviceContainer)
         _type = type
         _localizationData = localizationData

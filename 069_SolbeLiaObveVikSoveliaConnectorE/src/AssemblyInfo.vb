@@ -1,0 +1,1 @@
+<Assembly: SolbeLia.Wpf.ViewAssembly>
