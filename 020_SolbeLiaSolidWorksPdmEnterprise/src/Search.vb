@@ -239,6 +239,24 @@ Public Class Search
             _Variables = Value
         End Set
     End Property
+
+    ''' <summary>
+    ''' Runs the search in the vault. A start folder or state of 0 does not limit it; each variable
+    ''' must equal its value.
+    ''' </summary>
+    Public Function Execute() As IEnumerable(Of SearchResult)
+        Dim search As New Search2(_vault) With {.FindFiles = IncludeFiles, .FindFolders = IncludeFolders, .Recursive = Recursive,
+            .Name = SearchPattern, .StateHistoric = HistoricStates, .Locked = LockedFiles, .Unlocked = UnlockedFiles, .VersionComment = VersionComment}
+        If StartFolderId <> 0 Then search.FolderId = StartFolderId
+        If StateId <> 0 Then search.StateId = StateId
+        If Variables IsNot Nothing AndAlso Variables.Count > 0 Then
+            search.Variables = New PdmSearchBooleanOperator()
+            For Each pair In Variables
+                search.Variables.Variables.Add(New PdmSearchBooleanOperatorVariable With {.Name = CStr(pair.Key), .Value = pair.Value, .ComparisonType = EPDM.Interop.epdm.EdmVarOp.EdmVarOp_Equal})
+            Next
+        End If
+        Return search.Execute()
+    End Function
 End Class
 ''' <summary>
 ''' This attaches one EdmSearchToken to a member. Token can still be replaced after

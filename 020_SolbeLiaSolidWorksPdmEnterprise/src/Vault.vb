@@ -182,6 +182,13 @@ Public Class Vault
     End Function
 
     ''' <summary>
+    ''' The latest version of the file at a local path of the vault view.
+    ''' </summary>
+    Public Function GetLocalVaultFile(localPath As String) As File
+        Return GetFile(localPath)
+    End Function
+
+    ''' <summary>
     ''' Throws FileNotFoundException when the vault holds no file at the path.
     ''' </summary>
     Public Function GetFile(path As String, version As Integer) As File

@@ -8,4 +8,8 @@ Public Enum CheckChildComponentsProcessorMode
     Parents = 8
     ChildComponents = Children
     ParentComponents = Parents
+    CheckChildComponents = Check Or Children
+    CheckParentComponents = Check Or Parents
+    UnCheckChildComponents = Uncheck Or Children
+    UnCheckParentComponents = Uncheck Or Parents
 End Enum

@@ -4,4 +4,5 @@
 Public Enum ComponentProcessorResult
     Succesful
     Failed
+    NoErrors = Succesful
 End Enum

@@ -8,4 +8,5 @@ Public Enum ComponentProcessorStatus
     PostProcessing
     Finished
     Failed
+    None = Idle
 End Enum

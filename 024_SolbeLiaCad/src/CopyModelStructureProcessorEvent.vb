@@ -3,4 +3,5 @@ Public Enum CopyModelStructureProcessorEvent
     ''' This is the only member, so it is 0 and the default.
     ''' </summary>
     OverwriteExistingFiles
+    TargetFilesExist = OverwriteExistingFiles
 End Enum

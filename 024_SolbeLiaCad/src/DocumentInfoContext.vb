@@ -5,4 +5,5 @@ Public Enum DocumentInfoContext
     None
     Online
     Offline
+    Copy
 End Enum

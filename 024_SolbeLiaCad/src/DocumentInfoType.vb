@@ -5,4 +5,5 @@ Public Enum DocumentInfoType
     Model
     Drawing
     CutListItem
+    VirtualDocument
 End Enum

@@ -379,6 +379,11 @@ Partial Public MustInherit Class Document
 
     End Sub
 
+    Public Sub Close(ByVal saveChanges As Boolean)
+        If saveChanges Then Save()
+        Close()
+    End Sub
+
     Public Event Closed As EventHandler(Of EventArgs) Implements Interfaces.Cad.IDocument.Closed
 
     Protected Overridable Sub OnClosed(ByVal e As EventArgs)
@@ -590,6 +595,10 @@ Partial Public MustInherit Class Document
 
     Public Overridable Function Save() As Boolean Implements IDocument.Save
         Throw New NotImplementedException
+    End Function
+
+    Public Overridable Function SaveWithOptions(ByVal silent As Boolean, ByVal saveReferenced As Boolean, ByVal avoidRebuild As Boolean) As Boolean
+        Return Save()
     End Function
 
     Public Overridable Function SaveAs(fileName As String) As Boolean Implements IDocument.SaveAs

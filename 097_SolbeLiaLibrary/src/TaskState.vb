@@ -4,4 +4,5 @@
 Public Enum TaskState
     Starting
     Completed
+    Executed = Completed
 End Enum

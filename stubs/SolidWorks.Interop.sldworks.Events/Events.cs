@@ -14,6 +14,7 @@ namespace SolidWorks.Interop.sldworks
     public delegate int DSldWorksEvents_FileOpenNotify2EventHandler(string FileName);
     public delegate int DSldWorksEvents_DocumentLoadNotify2EventHandler(string docTitle, string docPath);
     public delegate int DSldWorksEvents_FileCloseNotifyEventHandler(string FileName, int reason);
+    public delegate int DSldWorksEvents_CommandOpenPreNotifyEventHandler(int Command, int UserCommand);
     public interface DSldWorksEvents_Event
     {
         event DSldWorksEvents_ActiveDocChangeNotifyEventHandler ActiveDocChangeNotify;
@@ -26,6 +27,7 @@ namespace SolidWorks.Interop.sldworks
         event DSldWorksEvents_FileOpenNotify2EventHandler FileOpenNotify2;
         event DSldWorksEvents_DocumentLoadNotify2EventHandler DocumentLoadNotify2;
         event DSldWorksEvents_FileCloseNotifyEventHandler FileCloseNotify;
+        event DSldWorksEvents_CommandOpenPreNotifyEventHandler CommandOpenPreNotify;
     }
 
     public delegate int DPartDocEvents_DestroyNotifyEventHandler();
@@ -151,6 +153,8 @@ namespace SolidWorks.Interop.sldworks.StandIn
         protected internal void RaiseDocumentLoadNotify2(string docTitle, string docPath) { DocumentLoadNotify2?.Invoke(docTitle, docPath); }
         public event DSldWorksEvents_FileCloseNotifyEventHandler FileCloseNotify;
         protected internal void RaiseFileCloseNotify(string FileName, int reason) { FileCloseNotify?.Invoke(FileName, reason); }
+        public event DSldWorksEvents_CommandOpenPreNotifyEventHandler CommandOpenPreNotify;
+        protected internal void RaiseCommandOpenPreNotify(int Command, int UserCommand) { CommandOpenPreNotify?.Invoke(Command, UserCommand); }
     }
     /// <summary>Raises the DTaskpaneViewEvents events of a stand-in object.</summary>
     public abstract class TaskpaneViewEventSource : DTaskpaneViewEvents_Event

@@ -209,6 +209,11 @@ Namespace SolidWorks.Interop.sldworks
             RaiseDestroyNotify()
         End Sub
 
+        ''' <summary>Tells the listeners that a command of the host opens, as RunCommand does before it runs one.</summary>
+        Friend Sub OpenCommand(command As Integer)
+            RaiseCommandOpenPreNotify(command, 0)
+        End Sub
+
         ''' <summary>Lets a runner play the host's idle loop.</summary>
         Public Sub RaiseIdle()
             RaiseOnIdleNotify()

@@ -10,5 +10,14 @@ Public Enum DocumentReferenceType
     ''' MissingReference marks a link whose target document was not found.
     ''' </summary>
     MissingReference
+    Child = ReferencedDocument
+    Parent = ReferencingDocument
+    Missing = MissingReference
+    Component
+    Rcfs
+    SameLocation
+    CalculatedFromDrawingNumber
+    Original
+    ReferenceCollection
 End Enum
 End Namespace

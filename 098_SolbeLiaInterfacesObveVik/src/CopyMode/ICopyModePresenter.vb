@@ -8,6 +8,9 @@ Public Enum CopyOperation
     Move
     Rename
     UpdateParameters
+    CopyAndAdd
+    CopyAndReplace
+    Replace
 End Enum
 
 ''' <summary>

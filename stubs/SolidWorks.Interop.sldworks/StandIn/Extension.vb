@@ -158,6 +158,7 @@ Namespace SolidWorks.Interop.sldworks
         End Function
 
         Public Function RunCommand(CommandID As Integer, NewTitle As String) As Boolean Implements IModelDocExtension.RunCommand
+            _document.App.OpenCommand(CommandID)
             Return False
         End Function
 
