@@ -161,7 +161,7 @@ Namespace SolbeLia.ObveVik
             ' disposed and can be added back below.
             Me.Children.Clear()
 
-            Dim servive As Library.IProfileExpressionService = MyBase.Definition.RootSection.CreateProfileExpressionService()
+            Dim servive As Library.IExpressionService = MyBase.Definition.RootSection.CreateProfileExpressionService()
             Dim newExpression As Library.Expression = servive.ConvertToExpression(currentExpression)
             Dim groupIndex As Integer
             Dim groupId As String = Me.VariableProxy.Definition.Id

@@ -103,13 +103,13 @@ Namespace SolbeLia.ObveVik
                 Dim _profile_error As String = _translator.Translate("Exceptions.UnknownDocumentException.Header")
 
                 _trace_message = _messageBoxText.ToString()
-                Diagnostics.Trace.TraceError(_trace_message, Me.[GetType]().Name)
+                Trace.TraceError(_trace_message, Me.[GetType]().Name)
 
                 MessageBox.Show(_messageBoxText.ToString(), _profile_error, MessageBoxButton.OK, _messageBoxImage)
 
             Catch ex As System.IO.FileNotFoundException
                 _trace_message = "Failed to load profile: " & ex.Message & ": " & ex.FileName
-                Diagnostics.Trace.TraceError(_trace_message, Me.[GetType]().Name)
+                Trace.TraceError(_trace_message, Me.[GetType]().Name)
 
                 MessageBox.Show("Failed to load profile: " & ex.Message & ": " & ex.FileName)
 
@@ -125,7 +125,7 @@ Namespace SolbeLia.ObveVik
 
                 _trace_message = _text.ToString()
 
-                Diagnostics.Trace.TraceError(_trace_message, Me.[GetType]().Name)
+                Trace.TraceError(_trace_message, Me.[GetType]().Name)
 
                 ' The box shows only the message. The full text with the stack trace goes to the
                 ' trace.

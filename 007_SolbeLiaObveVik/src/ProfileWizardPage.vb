@@ -16,7 +16,7 @@ Public MustInherit Class ProfileWizardPage
     End Sub
 
     Public Overrides Sub Activate()
-        ProfileWizardMode.PageActivated(Me.GetType.Name)
+        UsageProxy.ObveVik6.ProfileWizardMode.PageActivated(Me.GetType.Name)
 
         MyBase.Activate()
         _dcs = ServiceContainer.GetService(Of IDocumentContextService)()
@@ -68,7 +68,7 @@ Public MustInherit Class ProfileWizardPage
     End Sub
 
     Public Overrides Sub [Resume]()
-        ProfileWizardMode.PageActivated(Me.GetType.Name)
+        UsageProxy.ObveVik6.ProfileWizardMode.PageActivated(Me.GetType.Name)
 
         MyBase.[Resume]()
 

@@ -62,7 +62,7 @@ Public Class UseExistingModelsPage
     Private _modelFolder As String
     Private WithEvents _browseModelFolderCommand As New SimpleCommand(Me.ServiceContainer, Nothing) With {.CanExecute = True}
     Private _cancellationTokenSource As CancellationTokenSource
-    Private _currentTask As Task
+    Private _currentTask As Global.System.Threading.Tasks.Task
 
     Public Sub New(ByVal parent As ProfileWizardPresenter, ByVal previousPage As WizardPagePresenter)
         MyBase.New(parent, previousPage)
@@ -317,10 +317,10 @@ Public Class UseExistingModelsPage
             If IO.Path.GetFileName(docPath).StartsWith("~$") Then Continue For
             Dim doc As IDocument = Nothing
             Try
-                doc = Me.DocumentContextService.GetDocument(docPath, DocumentContextType.Inspect)
+                doc = Me.DocumentContextService.GetDocument(docPath, DocumentContextType.FileSystem)
                 ' The read runs on a pool thread; the code after the Await resumes on the UI
                 ' thread, so the collections are updated there.
-                Await Task.Factory.StartNew(Sub()
+                Await Global.System.Threading.Tasks.Task.Factory.StartNew(Sub()
                                                 ' CancellationToken.None means a file read cannot be
                                                 ' interrupted; Stop takes effect only between files.
                                                 doc.Read(CancellationToken.None)

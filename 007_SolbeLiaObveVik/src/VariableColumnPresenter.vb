@@ -25,6 +25,8 @@ Namespace SolbeLia.ObveVik
         Private WithEvents _toggleValueSource As SimpleCommand
         Private WithEvents _cycleSortDirectionCommand As SimpleCommand
 
+        Private _getter As Func(Of ItemItemPresenter, Object)
+
         Private _variableSource As VariableValueSource = VariableValueSource.Default
 
         Public Sub New(grid As TableViewGridPresenter, columnDefinition As VariableColumnSection)

@@ -389,10 +389,15 @@ Namespace SolbeLia.ObveVik
         ''' This is also recomputed on each read. No PropertyChanged is raised from here when the
         ''' underlying caches change.
         ''' </summary>
-        Public ReadOnly Property IsChangedByUser As Boolean Implements IVariable.IsChangedByUser
+        Public Property IsChangedByUser As Boolean Implements IVariable.IsChangedByUser
             Get
                 Return GetFlag(Function(caches, vs) caches.IsChangedByUser(vs))
             End Get
+            Set(value As Boolean)
+                For Each cacheItem In GetCacheItems()
+                    cacheItem.IsChangedByUser = value
+                Next
+            End Set
         End Property
 
 #End Region

@@ -352,7 +352,7 @@ Namespace SolbeLia.ObveVik
                         Dim Features = doc.Features.Values
                         ' Only the first CutList feature is considered, and only its first child
                         ' below. The result therefore depends on the order of these collections.
-                        Dim CutListParent = Features.Where(Function(f) f.Type = SolbeLia.Interfaces.Cad.FeatureType.CutList).FirstOrDefault
+                        Dim CutListParent = Features.Where(Function(f) f.Type = SolbeLia.Interfaces.Cad.FeatureType.CutListItems).FirstOrDefault
 
                         If CutListParent Is Nothing Then
                             'Return an empty name to indicate that there are no cut list children

@@ -746,8 +746,8 @@ Namespace SolbeLia.ObveVik
                     If values.Count > 0 AndAlso values.Last.IsSeparator Then
                         values.Remove(values.Last)
                     End If
-                    Dim sb = New StringBuilder
-                    For Each val In values
+                    Dim sb = New Text.StringBuilder
+                    For Each val As ExpressionValue In values
                         sb.Append(val.EvaluatedValue)
                     Next
                     ' An all-empty result leaves the previous value in place and raises no
@@ -856,8 +856,8 @@ Namespace SolbeLia.ObveVik
                     If values.Count > 0 AndAlso values.Last.IsSeparator Then
                         values.Remove(values.Last)
                     End If
-                    Dim sb = New StringBuilder
-                    For Each val In values
+                    Dim sb = New Text.StringBuilder
+                    For Each val As ExpressionValue In values
                         sb.Append(val.EvaluatedValue)
                     Next
                     Return sb.ToString

@@ -5,7 +5,6 @@ Namespace SolbeLia.ObveVik
 
     Partial Public MustInherit Class VariableProxy
 
-        Private _pendingDefaultValue As String
         Private _expressionDefaultValue As Func(Of String)
         Private ReadOnly _extraValidationErrors As New List(Of Object)
 
@@ -95,10 +94,20 @@ Namespace SolbeLia.ObveVik
         End Property
 
         ''' <summary>
-        ''' Keeps the default value to write when the variable is applied; Nothing drops it.
+        ''' Proposes a default that the caches put into the value when the variable is applied; the
+        ''' function is read only then. Nothing drops a proposed default.
         ''' </summary>
-        Friend Sub SetDefaultValue(value As String)
-            _pendingDefaultValue = value
+        Friend Sub SetDefaultValue(getDefaultValue As Func(Of String))
+            GetFlag(Function(caches, target)
+                        If getDefaultValue IsNot Nothing Then
+                            caches.SetDefaultValue(target, getDefaultValue)
+                        Else
+                            For Each cacheItem As CacheItem In caches.GetItems(target)
+                                cacheItem.ApplyDefaultValue = Nothing
+                            Next
+                        End If
+                        Return False
+                    End Function)
         End Sub
 
         ''' <summary>
