@@ -67,7 +67,7 @@ Namespace SolbeLia.ObveVik
                ' the box readable.
                If ex.Errors.Count > 0 Then
                   ' Grab just the first group.
-                  Dim group As KeyValuePair(Of DocumentVersion, StringCollection) = ex.Errors.First()
+                  Dim group As KeyValuePair(Of DocumentVersion, System.Collections.Specialized.StringCollection) = ex.Errors.First()
                   For Each line As String In group.Value
                      errorMessage.AppendLine(line)
                      errorMessage.AppendLine()
@@ -85,7 +85,7 @@ Namespace SolbeLia.ObveVik
               imageType)
             Return
 
-         Catch ex As FileNotFoundException
+         Catch ex As System.IO.FileNotFoundException
             ' Can happen when user uses file menu to "Open" a profile not in profile path.
             Trace.TraceError("Failed to load profile: " & ex.Message & ": " & ex.FileName, Me.GetType().Name)
             ' This case is not passed to the usage recorder.
@@ -165,7 +165,7 @@ Namespace SolbeLia.ObveVik
 
                   If ex.Errors.Count > 0 Then
                      ' Grab just the first group.
-                     Dim group As KeyValuePair(Of DocumentVersion, StringCollection) = ex.Errors.First()
+                     Dim group As KeyValuePair(Of DocumentVersion, System.Collections.Specialized.StringCollection) = ex.Errors.First()
                      For Each line As String In group.Value
                         errorMessage.AppendLine(line)
                         errorMessage.AppendLine()

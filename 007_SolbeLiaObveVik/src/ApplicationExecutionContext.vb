@@ -42,7 +42,7 @@ Public Class ApplicationExecutionContext
     End Sub
 
     Friend Sub New(ByVal documentMode As DocumentManagerMode)
-        MyBase.New(Nothing)
+        MyBase.New(CType(Nothing, CustomActionReferenceSectionBase))
         Me._mode = documentMode
         Me._application = Me._mode.Application
     End Sub

@@ -87,7 +87,7 @@ Namespace SolbeLia.ObveVik
         app.EnqueueTask(Sub(token As Threading.CancellationToken)
                           ' The CAD context is fetched when the task runs, not when the button is
                           ' clicked.
-                          Dim context = ServiceContainer.GetService(Of SolbeLia.Cad.DocumentContextService).GetContext(DocumentContextType.SolidWorksApplication)
+                          Dim context = ServiceContainer.GetService(Of SolbeLia.Cad.DocumentContextService).GetContext(DocumentContextType.CadSession)
                           If context Is Nothing Then
                             app.SubmitError(Me, "Failed to run macro: document context is null.")
                           Else
@@ -132,7 +132,7 @@ Namespace SolbeLia.ObveVik
         Dim definition = New CustomActionReferenceSection(customAction.RootSection)
         definition.CustomAction = customAction
         Dim action As New CustomAction(definition)
-        Dim context As New CustomActions.ApplicationExecutionContext(app, definition)
+        Dim context As New ApplicationExecutionContext(app, definition)
         app.EnqueueTask(Sub(token As Threading.CancellationToken)
                           action.Execute(context, token)
                           context.Dispose()

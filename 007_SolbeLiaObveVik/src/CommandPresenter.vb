@@ -4,5 +4,9 @@ Namespace SolbeLia.ObveVik
 ''' </summary>
 Public Class CommandPresenter
     Inherits UserInterfaceElementPresenter
+
+    Public Sub New(parent As UserInterfaceElementPresenter)
+        MyBase.New(parent)
+    End Sub
 End Class
 End Namespace

@@ -5,6 +5,13 @@ Namespace SolbeLia.ObveVik
         Private _dummyItemGrid As ItemGridPresenter
 
         ''' <summary>
+        ''' The selection manager that follows the user's selection in the CAD document for this
+        ''' mode; Nothing while none is attached. Editors switch it off while they take the
+        ''' selection themselves.
+        ''' </summary>
+        Public Property SelectionManager As Interfaces.Cad.ISelectionManager
+
+        ''' <summary>
         ''' Adds the item to the selection; notify tells the presenter the selection changed.
         ''' </summary>
         Friend Sub AddSelection(item As Item, notify As Boolean)

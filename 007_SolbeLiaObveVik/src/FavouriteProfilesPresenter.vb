@@ -9,11 +9,11 @@ Namespace SolbeLia.ObveVik
         Public Async Function LoadProfileAsync(ByVal outdatedServicePacksAllowed As Boolean) As System.Threading.Tasks.Task
             Dim translations = ServiceContainer.GetService(Of Interfaces.Application.ITranslationProvider)()
             ' Need to use the version directly as it is more accurate than the version stored in the file
-            Dim profileVersion As Version = Profile.GetProfileVersion(_selectedProfile.FullPath)
+            Dim profileVersion As Version = Profile.GetProfileVersion(_selectedProfile.FullName)
             ' Every exception is caught here, so the returned task completes normally even when
             ' loading fails.
             Try
-                Await Mode.Application.ActivateProfileAsync(_selectedProfile.FullPath, False)
+                Await Mode.Application.ActivateProfileAsync(_selectedProfile.FullName, False)
             Catch ex As Library.Xml.UnknownDocumentException
                 ' Get the running application version to compare with the profile version
                 Dim appVersion As New Version(FileVersionInfo.GetVersionInfo(Me.GetType.Assembly.Location).FileVersion)

@@ -77,7 +77,7 @@ Namespace SolbeLia.ObveVik
                 _activateHomeModeCommand = New HomeCommand(Me, True)
                 ' The lookup is by type, so ProfileWizardMode must be registered in
                 ' AvailableModes.
-                _profileWizardMode = New AvailableModePresenter(_homeMode.Application, .AvailableModes.Item(GetType(ProfileWizardMode)))
+                _profileWizardMode = New AvailableModePresenter(_homeMode.Application, .AvailableModes.FirstOrDefault(Function(d) d.ModeType Is GetType(ProfileWizardMode)))
                 ' This is the wizard presenter's own command instance, so the Executed handler
                 ' below runs when the wizard is started from this screen.
                 _activateProfileWizardCommand = _profileWizardMode.ActivateModeCommand

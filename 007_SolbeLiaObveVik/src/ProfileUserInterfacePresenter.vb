@@ -14,6 +14,10 @@ Namespace SolbeLia.ObveVik
     Public Class ProfileUserInterfacePresenter
         Inherits UserInterfaceElementPresenter
 
+        Public Sub New(documentManagerPresenter As DocumentManagerModePresenter)
+            MyBase.New(documentManagerPresenter)
+        End Sub
+
         ''' <summary>
         ''' Gets an enumerable set of all elements in this element's entire hierarcy.
         ''' </summary>

@@ -51,7 +51,7 @@ Public Class TaskWindowPresenter : Inherits PresenterBase
       If _app.IsPaused <> value Then
         _app.IsPaused = value
         UpdateState()
-        OnPropertyChanged(New ComponentModel.PropertyChangedEventArgs("IsPaused"))
+        OnPropertyChanged(New System.ComponentModel.PropertyChangedEventArgs("IsPaused"))
       End If
     End Set
   End Property

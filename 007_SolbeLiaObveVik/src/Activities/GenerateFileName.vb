@@ -127,13 +127,13 @@ Namespace SolbeLia.ObveVik.Activities
           dirRes = sb.ToString()
 
           Dim fnRes As FileNameResult = cw.GenerateFileName(row)
-          sb.Append(fnRes)
+          sb.Append(fnRes.FileName)
           Dim resValue As String = sb.ToString()
 
           Me.Result.Set(context, resValue)
           If Me.UseResult IsNot Nothing AndAlso Me.UseResult.Handler IsNot Nothing Then
             Dim args As IDictionary(Of String, Object) = New Dictionary(Of String, Object)
-            args("FileName") = fnRes
+            args("FileName") = fnRes.FileName
             args("DirectoryName") = dirRes
             args("FullPath") = resValue
 
