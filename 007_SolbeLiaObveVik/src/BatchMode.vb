@@ -20,7 +20,9 @@ Namespace SolbeLia.ObveVik
 
         Public Overrides Sub Activate()
             MyBase.Activate()
-            Presenter = CreatePresenter()
+            Dim modePresenter = CreatePresenter()
+            Presenter = modePresenter
+            modePresenter.ChangeState(modePresenter.CreateInitialStatePresenter())
         End Sub
 
         ''' <summary>

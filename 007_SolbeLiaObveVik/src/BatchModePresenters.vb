@@ -1,3 +1,4 @@
+Imports SolbeLia.Interfaces.Cad
 
 Namespace SolbeLia.ObveVik
 
@@ -161,49 +162,226 @@ Namespace SolbeLia.ObveVik
     End Class
 
     ''' <summary>
-    ''' Base of .
+    ''' A state of a batch mode (browse, initial, reading, waiting for input, processing, final,
+    ''' error). The mode presenter shows one state at a time and calls Enter when it becomes
+    ''' current.
     ''' </summary>
     Public MustInherit Class BatchModeStatePresenter
         Inherits SolbeLia.Library.PresenterBase
 
+        Private ReadOnly _modePresenter As BatchModePresenter
+
+        Protected Sub New(modePresenter As BatchModePresenter)
+            MyBase.New(modePresenter.ServiceContainer)
+            _modePresenter = modePresenter
+        End Sub
+
+        Public ReadOnly Property ModePresenter As BatchModePresenter
+            Get
+                Return _modePresenter
+            End Get
+        End Property
+
+        Friend Overridable Sub Enter()
+        End Sub
+
     End Class
 
     ''' <summary>
-    ''' Base of PrintModeInitialStatePresenter.
+    ''' Base of PrintModeInitialStatePresenter: a document is open, so its rows are read next.
     ''' </summary>
     Public MustInherit Class BatchModeInitialStatePresenter
         Inherits BatchModeStatePresenter
 
+        Protected Sub New(modePresenter As BatchModePresenter)
+            MyBase.New(modePresenter)
+        End Sub
+
+        Friend Overrides Sub Enter()
+            ModePresenter.ChangeState(ModePresenter.CreateReadingStatePresenter())
+        End Sub
+
     End Class
 
     ''' <summary>
-    ''' Base of PrintModeReadingStatePresenter.
+    ''' Base of PrintModeReadingStatePresenter: fills the table with the rows of the active
+    ''' document, then waits for the user's input.
     ''' </summary>
     Public MustInherit Class BatchModeReadingStatePresenter
         Inherits BatchModeStatePresenter
 
+        Protected Sub New(modePresenter As BatchModePresenter)
+            MyBase.New(modePresenter)
+        End Sub
+
         Public Overridable Function GetLatestBatchProcess() As BatchProcess
             Return Nothing
         End Function
+
+        Friend Overrides Sub Enter()
+            Dim modePresenter = Me.ModePresenter
+            Dim grid = modePresenter.ActiveGrid
+            If grid Is Nothing Then
+                modePresenter.ChangeState(modePresenter.CreateWaitForInputStatePresenter())
+                Return
+            End If
+            grid.Update(Threading.CancellationToken.None,
+                        Sub() Dispatcher.BeginInvoke(New Action(
+                            Sub()
+                                ' A state entered meanwhile (a resumed batch) stays.
+                                If modePresenter.CurrentStatePresenter Is Me Then modePresenter.ChangeState(modePresenter.CreateWaitForInputStatePresenter())
+                            End Sub)))
+        End Sub
     End Class
 
     ''' <summary>
-    ''' Base of PrintModeBrowseForDocumentStatePresenter.
+    ''' Base of PrintModeBrowseForDocumentStatePresenter: no document is open.
     ''' </summary>
     Public MustInherit Class BatchModeBrowseForDocumentStatePresenter
         Inherits BatchModeStatePresenter
 
+        Protected Sub New(modePresenter As BatchModePresenter)
+            MyBase.New(modePresenter)
+        End Sub
+
     End Class
 
     ''' <summary>
-    ''' Base of PrintModePresenter.
+    ''' Base of PrintModePresenter: the current state, the selected batch profile, the target
+    ''' directory and the vault the outputs go to.
     ''' </summary>
     Public MustInherit Class BatchModePresenter
         Inherits DocumentManagerModePresenter
 
+        Private _currentStatePresenter As BatchModeStatePresenter
+        Private _selectedProfile As BatchModeProfileSection
+        Private _targetDirectory As String
+
         Protected Sub New(mode As BatchMode)
             MyBase.New(mode)
+            If mode.ModeSection IsNot Nothing Then
+                _selectedProfile = mode.ModeSection.FindChildren(Of BatchModeProfileSection)().FirstOrDefault()
+            End If
+            If _selectedProfile IsNot Nothing AndAlso _selectedProfile.DefaultTargetDirectory IsNot Nothing Then
+                _targetDirectory = _selectedProfile.DefaultTargetDirectory.FullName
+            End If
         End Sub
+
+        Public ReadOnly Property CurrentStatePresenter As BatchModeStatePresenter
+            Get
+                Return _currentStatePresenter
+            End Get
+        End Property
+
+        Public ReadOnly Property CurrentState As BatchModeStatePresenter
+            Get
+                Return _currentStatePresenter
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Shows the new state in place of the current one and lets it start its work.
+        ''' </summary>
+        Friend Sub ChangeState(newState As BatchModeStatePresenter)
+            Dim oldState = _currentStatePresenter
+            _currentStatePresenter = newState
+            OnPropertyChanged(New ComponentModel.PropertyChangedEventArgs(NameOf(CurrentStatePresenter)))
+            OnPropertyChanged(New ComponentModel.PropertyChangedEventArgs(NameOf(CurrentState)))
+            If oldState IsNot Nothing AndAlso oldState IsNot newState Then oldState.Dispose()
+            If newState IsNot Nothing Then newState.Enter()
+        End Sub
+
+        ''' <summary>
+        ''' The batch profile (outputs, columns, custom actions) the rows are processed with.
+        ''' </summary>
+        Public Property SelectedProfile As BatchModeProfileSection
+            Get
+                Return _selectedProfile
+            End Get
+            Set(value As BatchModeProfileSection)
+                If _selectedProfile Is value Then Return
+                _selectedProfile = value
+                OnPropertyChanged(New ComponentModel.PropertyChangedEventArgs(NameOf(SelectedProfile)))
+                OnSelectedProfileChanged()
+            End Set
+        End Property
+
+        Public Property TargetDirectory As String
+            Get
+                Return _targetDirectory
+            End Get
+            Set(value As String)
+                If _targetDirectory = value Then Return
+                _targetDirectory = value
+                OnPropertyChanged(New ComponentModel.PropertyChangedEventArgs(NameOf(TargetDirectory)))
+                OnTargetDirectoryChanged()
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' True when the next process state makes a new batch of the checked rows rather than taking
+        ''' up the latest unfinished one.
+        ''' </summary>
+        Friend Property StartNewBatch As Boolean
+
+        ''' <summary>
+        ''' The batch the process state ran last; the final and error states show its outcome.
+        ''' </summary>
+        Friend Property LastBatchProcess As BatchProcess
+
+        ''' <summary>
+        ''' The grid of the active tab of the table view; Nothing before the table view has one.
+        ''' </summary>
+        Friend ReadOnly Property ActiveGrid As TableViewGridPresenter
+            Get
+                Dim tableView = TableViewPresenter
+                If tableView Is Nothing OrElse tableView.ActiveTab Is Nothing Then Return Nothing
+                Return tableView.ActiveTab.ContentPresenter
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Apply starts processing the checked rows.
+        ''' </summary>
+        Protected Overrides Sub Apply()
+            StartBatch()
+        End Sub
+
+        ''' <summary>
+        ''' Runs a new batch of the checked rows.
+        ''' </summary>
+        Friend Sub StartBatch()
+            StartNewBatch = True
+            ChangeState(CreateProcessStatePresenter())
+        End Sub
+
+        ''' <summary>
+        ''' The vault view whose local folder holds the path; Nothing when the path is outside every
+        ''' vault or no vault service is there.
+        ''' </summary>
+        Friend Function GetVaultView(path As String) As IVaultView
+            If String.IsNullOrEmpty(path) Then Return Nothing
+            Dim vaultService = Mode.Application.GetService(Of IVaultService)()
+            If vaultService Is Nothing OrElse Not vaultService.IsAvailable Then Return Nothing
+            Return vaultService.Views.FirstOrDefault(
+                Function(v) Not String.IsNullOrEmpty(v.VaultPath) AndAlso
+                            path.StartsWith(v.VaultPath.TrimEnd(IO.Path.DirectorySeparatorChar) & IO.Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase))
+        End Function
+
+        ''' <summary>
+        ''' An open connection to the view's vault, logged in as the profile's vault section says
+        ''' (automatic login when the profile names no such vault).
+        ''' </summary>
+        Friend Function GetVaultConnection(view As IVaultView) As IVaultConnection
+            Dim vaultService = Mode.Application.GetService(Of IVaultService)()
+            Dim section = Mode.Application.Profile.Root.FindChildren(Of EpdmVaultSection)().
+                FirstOrDefault(Function(v) String.Equals(v.VaultName, view.VaultName, StringComparison.OrdinalIgnoreCase))
+            Dim connection = If(section Is Nothing,
+                                vaultService.GetConnection(view.VaultName, True, Nothing, Nothing),
+                                vaultService.GetConnection(view.VaultName, section.AutoLogin, section.User, section.Password))
+            If Not connection.IsOpen Then connection.OpenConnection()
+            Return connection
+        End Function
 
         Friend Overridable Function CreateBrowseForModelStatePresenter() As BatchModeStatePresenter
             Return Nothing
@@ -234,6 +412,13 @@ Namespace SolbeLia.ObveVik
         End Sub
         Protected Overridable Function ProcessStepItemsFor(item As TableViewItemPresenter) As IEnumerable(Of Object)
             Return Nothing
+        End Function
+
+        ''' <summary>
+        ''' The items of the row whose batch process steps are run (outputs in print mode).
+        ''' </summary>
+        Friend Function GetProcessStepItems(item As TableViewItemPresenter) As IEnumerable(Of Object)
+            Return If(ProcessStepItemsFor(item), Enumerable.Empty(Of Object)())
         End Function
     End Class
 

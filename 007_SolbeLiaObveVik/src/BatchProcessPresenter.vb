@@ -21,6 +21,39 @@ Namespace SolbeLia.ObveVik
             End Get
         End Property
 
+        Public ReadOnly Property ItemPresenters As ObservableCollection(Of BatchProcessStepPresenter)
+            Get
+                Return _items
+            End Get
+        End Property
+
+        Public Event StepStarted As EventHandler(Of BatchProcessStepPresenterEventArgs)
+        Public Event StepCompleted As EventHandler(Of BatchProcessStepPresenterEventArgs)
+        Public Event StepFailed As EventHandler(Of BatchProcessStepPresenterEventArgs)
+
+        Friend Sub OnStepStarted(stepPresenter As BatchProcessStepPresenter)
+            RaiseEvent StepStarted(Me, New BatchProcessStepPresenterEventArgs(stepPresenter))
+        End Sub
+
+        Friend Sub OnStepCompleted(stepPresenter As BatchProcessStepPresenter)
+            RaiseEvent StepCompleted(Me, New BatchProcessStepPresenterEventArgs(stepPresenter))
+        End Sub
+
+        Friend Sub OnStepFailed(stepPresenter As BatchProcessStepPresenter)
+            RaiseEvent StepFailed(Me, New BatchProcessStepPresenterEventArgs(stepPresenter))
+        End Sub
+
+    End Class
+
+    Public Class BatchProcessStepPresenterEventArgs
+        Inherits EventArgs
+
+        Public Sub New(stepPresenter As BatchProcessStepPresenter)
+            Me.StepPresenter = stepPresenter
+        End Sub
+
+        Public ReadOnly Property StepPresenter As BatchProcessStepPresenter
+
     End Class
 
     ''' <summary>

@@ -69,7 +69,7 @@ Public MustInherit Class TypedCustomAction(Of T As CustomActionSectionBase)
     Public Shadows ReadOnly Property Section As T
         Get
             If MyBase.Section.CustomAction Is Nothing Then Return Nothing
-            Return CType(MyBase.Section.CustomAction, T)
+            Return CType(CObj(MyBase.Section.CustomAction), T)
         End Get
     End Property
 

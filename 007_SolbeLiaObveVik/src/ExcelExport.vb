@@ -214,7 +214,7 @@ Namespace SolbeLia.ObveVik
             End If
 
             'Create image if needed
-            Dim topLevelBom = CType(Table, ItemGridPresenter).CurrentRoot
+            Dim topLevelBom As VariableSource = CType(Table, ItemGridPresenter).CurrentRoot
             ' When the root row is among the exported items, its presenter supplies the preview
             ' and the top-level variables. Otherwise the root BomRow is used directly.
             Dim topLevelItem As ItemItemPresenter = items.Cast(Of ItemItemPresenter).Where(Function(ip) ip.Item.BomRow Is topLevelBom).FirstOrDefault

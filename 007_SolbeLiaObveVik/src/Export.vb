@@ -190,7 +190,7 @@ Namespace SolbeLia.ObveVik
                     Directory.CreateDirectory(path)
                 End If
             Catch ex As Exception
-                Dim sb As New StringBuilder()
+                Dim sb As New System.Text.StringBuilder()
                 sb.AppendFormat("Could Not create export directory path '{0}'", path)
                 sb.AppendLine()
                 sb.Append(ex.Message)

@@ -67,7 +67,7 @@ Namespace SolbeLia.ObveVik
                 If String.IsNullOrEmpty(Me.DefinitionRef) Then
                     Throw New InvalidOperationException("No definition reference in export process step.")
                 End If
-                Return Document(context).Application.Profile.Root.FindChild(Of PrintModeOutputSection)(Me.DefinitionRef)
+                Return Me.Mode(context).Application.Profile.Root.FindChild(Of PrintModeOutputSection)(Me.DefinitionRef)
             End Get
         End Property
 
@@ -99,13 +99,13 @@ Namespace SolbeLia.ObveVik
                                 Throw New ConfigurationMismatchException($"Referenced configuration mismatch: expected {expectedConfigurationName}, found {referencedConfigurationName}")
                             End If
                             Dim parentDocumentPath As String = context.GetObject(Of String)("ParentDocumentPath")
-                            Dim parentContext As BatchMode = Me.Document(context)
+                            Dim parentContext As BatchMode = Me.Mode(context)
                             Dim expectedValue As String = Nothing
                             Dim actualValue As String = Nothing
                             ' The parent is read from ParentDocumentPath so that one BOM row can
                             ' be built for each configuration. A value stays Nothing when its row
                             ' lacks the variable.
-                            Using parentDocument = context.DocumentContext.ContextService.GetDocument(parentDocumentPath)
+                            Using parentDocument = Me.DocumentContext(context).GetDocument(parentDocumentPath)
                                 parentDocument.Read(CancellationToken.None)
                                 Using reference As New DocumentReference(Function() parentContext, parentDocument, expectedConfigurationName)
                                     Using row As New BomRow(parentContext, reference, Nothing)
@@ -146,10 +146,10 @@ Namespace SolbeLia.ObveVik
                                     Throw New ConfigurationMismatchException($"Referenced configuration mismatch: expected {expectedConfigurationName}, found {referencedConfigurationName}")
                                 End If
                                 Dim parentDocumentPath As String = context.GetObject(Of String)("ParentDocumentPath")
-                                Dim parentContext As BatchMode = Me.Document(context)
+                                Dim parentContext As BatchMode = Me.Mode(context)
                                 Dim expectedValue As String = Nothing
                                 Dim actualValue As String = Nothing
-                                Using parentDocument = context.DocumentContext.ContextService.GetDocument(parentDocumentPath)
+                                Using parentDocument = Me.DocumentContext(context).GetDocument(parentDocumentPath)
                                     parentDocument.Read(CancellationToken.None)
                                     Using reference As New DocumentReference(Function() parentContext, parentDocument, expectedConfigurationName)
                                         Using row As New BomRow(parentContext, reference, Nothing)

@@ -83,9 +83,9 @@ Namespace SolbeLia.ObveVik
                     End If
 
                     ' An item with no related drawing is not an error and leaves no local copy.
-                    Dim drawing = file.GetRelatedDrawing(DrawingSearchOption.Default)
+                    Dim drawing = CType(file, SolbeLia.SolidWorks.PdmEnterprise.File).GetRelatedDrawing(DrawingSearchOption.ExactFileName)
                     If drawing IsNot Nothing Then
-                        drawing.EnsureLocalCopy()
+                        CType(drawing, SolbeLia.SolidWorks.PdmEnterprise.File).EnsureLocalCopy()
                     End If
                 End If
             Next

@@ -98,8 +98,8 @@ Namespace SolbeLia.ObveVik
 
                     tasks.Add(fetchDrawingTask.ContinueWith(Sub(t)
                                                                 Dim drawings = t.Result
-                                                                For Each drawing In drawings
-                                                                    fetchedDrawings.Add(drawing)
+                                                                For Each drawingFile In drawings
+                                                                    fetchedDrawings.Add(drawingFile)
                                                                 Next
                                                                 uiDispatcher.BeginInvoke(Sub()
                                                                                              notifyHandler($"Completed fetching {drawings.Count()} drawings for {selection.Id}")

@@ -669,7 +669,7 @@ Public Class PrintModePresenter
     ''' In print mode, the items processed for a row are its outputs: printer jobs and files.
     ''' </summary>
     Protected Overrides Function ProcessStepItemsFor(item As TableViewItemPresenter) As IEnumerable(Of Object)
-        Return item.AllOutputs
+        Return TryCast(item, ItemItemPresenter)?.AllOutputs
     End Function
 
 End Class
