@@ -1,7 +1,8 @@
 Namespace SolbeLia.ObveVik
 
     ''' <summary>
-    ''' The state of print mode that shows what went wrong when the batch could not run.
+    ''' A step stopped the batch: its message and where it failed. The batch stays unfinished, so it
+    ''' can be taken up again.
     ''' </summary>
     Public Class PrintModeErrorStatePresenter
         Inherits BatchModeStatePresenter
@@ -9,6 +10,18 @@ Namespace SolbeLia.ObveVik
         Friend Sub New(modePresenter As PrintModePresenter)
             MyBase.New(modePresenter)
         End Sub
+
+        Public ReadOnly Property ErrorMessage As String
+            Get
+                Return ModePresenter.LastBatchProcess?.ErrorMessage
+            End Get
+        End Property
+
+        Public ReadOnly Property StackTrace As String
+            Get
+                Return ModePresenter.LastBatchProcess?.StackTrace
+            End Get
+        End Property
 
     End Class
 

@@ -1,7 +1,7 @@
 Namespace SolbeLia.ObveVik
 
     ''' <summary>
-    ''' The state of print mode that shows the outcome after the outputs were processed.
+    ''' The batch ran to its end (or was cancelled, and can be taken up again).
     ''' </summary>
     Public Class PrintModeFinalStatePresenter
         Inherits BatchModeStatePresenter
@@ -9,6 +9,12 @@ Namespace SolbeLia.ObveVik
         Friend Sub New(modePresenter As PrintModePresenter)
             MyBase.New(modePresenter)
         End Sub
+
+        Public ReadOnly Property BatchProcess As BatchProcess
+            Get
+                Return ModePresenter.LastBatchProcess
+            End Get
+        End Property
 
     End Class
 

@@ -1,7 +1,8 @@
 Namespace SolbeLia.ObveVik
 
     ''' <summary>
-    ''' The state of print mode that waits for the user to check rows and apply.
+    ''' The rows are read: the user checks rows, picks the batch profile and the target directory,
+    ''' and starts the batch with Apply.
     ''' </summary>
     Public Class PrintModeWaitForInputStatePresenter
         Inherits BatchModeStatePresenter
