@@ -46,7 +46,7 @@ Namespace SolbeLia.ObveVik
             _rowNumber = reference.RowNumber
             _name = reference.Name
             _featureName = _name
-            If (reference.ClassificationBitmask And Interfaces.Cad.ClassificationBitmask.CutListFeatureItem) = Interfaces.Cad.ClassificationBitmask.CutListFeatureItem Then
+            If (reference.ClassificationBitmask And Interfaces.Cad.ClassificationBitmask.CutListItem) = Interfaces.Cad.ClassificationBitmask.CutListItem Then
 
                 _featureName = _featureName.Substring(0, _featureName.LastIndexOf("-"c))
 
@@ -93,7 +93,7 @@ Namespace SolbeLia.ObveVik
 
             Else
 
-                _componentDisplayState = Interfaces.Cad.ComponentDisplayState.None
+                _componentDisplayState = Interfaces.Cad.ComponentDisplayState.Show
 
             End If
             _parent = parent
@@ -175,7 +175,7 @@ Namespace SolbeLia.ObveVik
 
                 If parent Is Nothing Or reference.IsDrawing Then
 
-                    _componentDisplayState = Interfaces.Cad.ComponentDisplayState.None
+                    _componentDisplayState = Interfaces.Cad.ComponentDisplayState.Show
 
                 ElseIf ReferencedConfiguration IsNot Nothing _
                         AndAlso ReferencedConfiguration.ReferencedConfiguration IsNot Nothing Then
@@ -184,7 +184,7 @@ Namespace SolbeLia.ObveVik
 
                 Else
 
-                    _componentDisplayState = Interfaces.Cad.ComponentDisplayState.None
+                    _componentDisplayState = Interfaces.Cad.ComponentDisplayState.Show
 
                 End If
 
@@ -340,7 +340,7 @@ Namespace SolbeLia.ObveVik
 
             Dim root As IDocument = RootDocument()
             Dim itemName As String = String.Empty
-            If ((_classificationBitmask And Interfaces.Cad.ClassificationBitmask.CutListFeatureItem) = Interfaces.Cad.ClassificationBitmask.CutListFeatureItem) Then
+            If ((_classificationBitmask And Interfaces.Cad.ClassificationBitmask.CutListItem) = Interfaces.Cad.ClassificationBitmask.CutListItem) Then
 
                 itemName = Me._name
                 _referencedConfiguration = Me.Mode.DocumentReferences.GetReference(Me._fullPath, Me._configurationName, itemName, False)
@@ -454,7 +454,7 @@ Namespace SolbeLia.ObveVik
 
                 If Me.ReferencedDocument Is Nothing Then
 
-                    Return Interfaces.Cad.DocumentType.Nothing
+                    Return Interfaces.Cad.DocumentType.Unknown
 
                 Else
 
@@ -699,7 +699,7 @@ Namespace SolbeLia.ObveVik
             End Get
         End Property
 
-        Private ReadOnly Property Level As Integer Implements ActivitiesApi.IBomRow.Level
+        Public ReadOnly Property Level As Integer Implements ActivitiesApi.IBomRow.Level
             Get
                 If Not _level.HasValue Then
                     _level = 0
@@ -939,54 +939,54 @@ Namespace SolbeLia.ObveVik
             Dim bitmask As Interfaces.Cad.ClassificationBitmask
             If ReferencedConfiguration.Feature Is Nothing Then
 
-                bitmask = (bitmask Or Interfaces.Cad.ClassificationBitmask.Model)
+                bitmask = (bitmask Or Interfaces.Cad.ClassificationBitmask.Item)
 
                 Select Case ReferencedDocument.DocumentType
                     Case Interfaces.Cad.DocumentType.Part
 
                         bitmask = (bitmask _
                             Or Interfaces.Cad.ClassificationBitmask.Part _
-                            Or Interfaces.Cad.ClassificationBitmask.PhysicalAsset _
-                            Or Interfaces.Cad.ClassificationBitmask.OverrideActual)
+                            Or Interfaces.Cad.ClassificationBitmask.Model _
+                            Or Interfaces.Cad.ClassificationBitmask.RegularPart)
 
                         If ReferencedDocument.Document.IsWeldment Then
 
 
-                            bitmask = bitmask Or Interfaces.Cad.ClassificationBitmask.WeldmentFeatureItem
+                            bitmask = bitmask Or Interfaces.Cad.ClassificationBitmask.WeldmentPart
 
                             ' Patch to fix bad clasification bit water.
-                            bitmask = bitmask Xor Interfaces.Cad.ClassificationBitmask.OverrideActual
+                            bitmask = bitmask Xor Interfaces.Cad.ClassificationBitmask.RegularPart
 
                         End If
 
                         If ReferencedDocument.Document.IsSheetMetal Then
 
-                            bitmask = bitmask Or Interfaces.Cad.ClassificationBitmask.SheetMetalFeatureItem
+                            bitmask = bitmask Or Interfaces.Cad.ClassificationBitmask.SheetMetalPart
 
                             ' Patch to fix bad clasification bit water.
-                            bitmask = bitmask Xor Interfaces.Cad.ClassificationBitmask.OverrideActual
+                            bitmask = bitmask Xor Interfaces.Cad.ClassificationBitmask.RegularPart
 
                         End If
 
                         Dim referencedDocuments = _referencedDocument.Document.GetReferencedDocuments()
                         If referencedDocuments IsNot Nothing AndAlso referencedDocuments.Count > 0 Then
 
-                            bitmask = bitmask Or Interfaces.Cad.ClassificationBitmask.Multibody
+                            bitmask = bitmask Or Interfaces.Cad.ClassificationBitmask.ReferencingPart
 
                             ' Patch to fix bad clasification bit water.
-                            bitmask = bitmask Xor Interfaces.Cad.ClassificationBitmask.OverrideActual
+                            bitmask = bitmask Xor Interfaces.Cad.ClassificationBitmask.RegularPart
 
                             ' Surfaces
-                            If _referencedDocument.Document.GetFeaturesByType(FeatureType.Surface).Count > 0 Then
+                            If _referencedDocument.Document.GetFeaturesByType(FeatureType.MirroredPart).Count > 0 Then
 
-                                bitmask = bitmask Or Interfaces.Cad.ClassificationBitmask.SurfacedBody
+                                bitmask = bitmask Or Interfaces.Cad.ClassificationBitmask.MirroredPart
 
                             End If
 
                             ' Solids
-                            If _referencedDocument.Document.GetFeaturesByType(FeatureType.Solid).Count > 0 Then
+                            If _referencedDocument.Document.GetFeaturesByType(FeatureType.ExternallySavedBody).Count > 0 Then
 
-                                bitmask = bitmask Or Interfaces.Cad.ClassificationBitmask.StoredBody
+                                bitmask = bitmask Or Interfaces.Cad.ClassificationBitmask.ExternallySavedBody
 
                             End If
 
@@ -995,7 +995,7 @@ Namespace SolbeLia.ObveVik
 
                         bitmask = bitmask _
                            Or Interfaces.Cad.ClassificationBitmask.Assembly _
-                           Or Interfaces.Cad.ClassificationBitmask.PhysicalAsset
+                           Or Interfaces.Cad.ClassificationBitmask.Model
                     Case Interfaces.Cad.DocumentType.Drawing
 
                         bitmask = bitmask Or Interfaces.Cad.ClassificationBitmask.Drawing
@@ -1004,29 +1004,29 @@ Namespace SolbeLia.ObveVik
 
             Else
 
-                bitmask = (bitmask Or Interfaces.Cad.ClassificationBitmask.FeatureItem)
+                bitmask = (bitmask Or Interfaces.Cad.ClassificationBitmask.Item)
 
                 Select Case ReferencedConfiguration.Feature.CutListItemType
 
-                    Case CutListItemType.Assembly
+                    Case CutListItemType.Weldment
 
                         ' Assembly Feature
-                        bitmask = (bitmask Or Interfaces.Cad.ClassificationBitmask.CutListFeatureItem)
+                        bitmask = (bitmask Or Interfaces.Cad.ClassificationBitmask.CutListItem)
 
                         ' Just for consistency to include with all assembly folders
-                        bitmask = (bitmask Or Interfaces.Cad.ClassificationBitmask.AssemblyFeatureItem)
+                        bitmask = (bitmask Or Interfaces.Cad.ClassificationBitmask.WeldmentCutListItem)
 
-                    Case CutListItemType.Body
+                    Case CutListItemType.SheetMetal
 
-                        bitmask = (bitmask Or Interfaces.Cad.ClassificationBitmask.CutListFeatureItem)
+                        bitmask = (bitmask Or Interfaces.Cad.ClassificationBitmask.CutListItem)
 
                         ' Surfaces
-                        bitmask = (bitmask Or Interfaces.Cad.ClassificationBitmask.SurfacedBodyFeatureItem)
+                        bitmask = (bitmask Or Interfaces.Cad.ClassificationBitmask.SheetMetalCutListItem)
 
-                    Case CutListItemType.Folder
+                    Case CutListItemType.CutList
 
-                        bitmask = (bitmask Or Interfaces.Cad.ClassificationBitmask.CutListFeatureItem)
-                        bitmask = (bitmask Or Interfaces.Cad.ClassificationBitmask.SolidBodyFeatureItem)
+                        bitmask = (bitmask Or Interfaces.Cad.ClassificationBitmask.CutListItem)
+                        bitmask = (bitmask Or Interfaces.Cad.ClassificationBitmask.BodyCutListItem)
 
 
                 End Select

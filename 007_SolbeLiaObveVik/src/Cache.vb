@@ -129,13 +129,13 @@ Namespace SolbeLia.ObveVik
         End Sub
 
         Public Sub CommitChanges()
-            For Each item In ItemsWithChanges
+            For Each item As CacheItem In ItemsWithChanges
                 item.Commit()
             Next
         End Sub
 
         Public Sub CancelChanges()
-            For Each item In ItemsWithChanges
+            For Each item As CacheItem In ItemsWithChanges
                 item.RevertChanges()
             Next
         End Sub

@@ -111,7 +111,7 @@ Namespace SolbeLia.ObveVik
             ' With event handling disabled no subscription is made, so the field stays Nothing and
             ' Terminate skips disposing it.
             If CType(Application, Application).Settings.DisableHomeModeEventHandling Then
-                Dim context = DocumentContextService.GetContext(DocumentContextType.ActiveModel)
+                Dim context = DocumentContextService.GetContext(DocumentContextType.CadSession)
                 If context IsNot Nothing Then
                     context.DisableEvents()
                 End If

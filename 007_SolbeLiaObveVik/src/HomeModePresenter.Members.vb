@@ -10,7 +10,7 @@ Namespace SolbeLia.ObveVik
         Private ReadOnly _availableModes As New List(Of AvailableModePresenter)
 
         Friend Sub New(homeMode As HomeMode)
-            MyBase.New(homeMode.Application)
+            MyBase.New(homeMode)
             _homeMode = homeMode
             UpdateAvailableModes()
         End Sub

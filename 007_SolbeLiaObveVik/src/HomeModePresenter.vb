@@ -5,7 +5,7 @@ Imports Microsoft.Practices.Unity
 
 Namespace SolbeLia.ObveVik
 Partial Public Class HomeModePresenter
-    Inherits PresenterBase
+    Inherits ModePresenterBase
     Implements IHomeModePresenter
 
     ''' <summary>

@@ -48,6 +48,22 @@ Namespace SolbeLia.ObveVik
             _subscriptions.Add(row.Subscribe(AddressOf NotifyOnNext))
         End Sub
 
+        ''' <summary>
+        ''' A copy of parent under another definition (a reference): it takes the parent's id and
+        ''' row, and its cache falls back on the parent's.
+        ''' </summary>
+        Protected Sub New(definition As TableItemDefinitionSectionBase, parent As Item)
+            MyBase.New(parent.Mode, GetInitialVars(parent))
+            Initialize(definition, parent.Id)
+            _row = parent.BomRow
+            _internalRow = parent._internalRow
+            If _row IsNot Nothing Then _subscriptions.Add(_row.GlobalCache.Subscribe(AddressOf NotifyOnNext))
+            parent.Mode.AddItem(Me)
+            _documentReferences = parent._documentReferences
+            _itemCache = New Cache(parent.ItemCache, Me, _id)
+            _subscriptions.Add(_itemCache.Subscribe(AddressOf NotifyOnNext))
+        End Sub
+
         Private Sub Initialize(definition As TableItemDefinitionSectionBase, id As String)
             _definition = definition
             _id = id

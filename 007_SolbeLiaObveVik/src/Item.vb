@@ -656,13 +656,13 @@ Namespace SolbeLia.ObveVik
         End Property
 
         ''' <summary>
-        ''' An item without a bom row is classified as Configured.
+        ''' An item without a bom row is classified as an item only.
         ''' </summary>
         Protected Overrides Function ResolveStaticClassificationBitmask() As ClassificationBitmask
             If Me.BomRow Is Nothing Then
-                Return ClassificationBitmask.Configured
+                Return Interfaces.Cad.ClassificationBitmask.Item
             Else
-                Return Me.BomRow.Classification
+                Return Me.BomRow.ClassificationBitmask
             End If
         End Function
 

@@ -510,7 +510,7 @@ Namespace SolbeLia.ObveVik
 
     Public Overrides Function Update(token As Threading.CancellationToken, Optional onCompleted As Action = Nothing) As Threading.Tasks.Task
       ' Part numbers are ignored unless configurations are grouped as separate rows.
-      Me.Mode.IgnorePartNumbers = Not Me.ItemTableSection.PartConfigurationGrouping = SolbeLia.Interfaces.Cad.PartConfigurationGrouping.SeparateRows
+      Me.Mode.IgnorePartNumbers = Not Me.ItemTableSection.PartConfigurationGrouping = SolbeLia.Interfaces.Cad.PartConfigurationGrouping.GroupByPartNumber
       Dim newRoot = CreateRootRow()
       ' Records the new root and clears all rows, items and subscriptions. It returns an already
       ' completed task.

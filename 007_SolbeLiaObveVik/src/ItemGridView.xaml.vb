@@ -292,13 +292,13 @@ Namespace SolbeLia.ObveVik
         ''' and Cancel paths.
         ''' </summary>
         Private Sub _okCommand_Executed(sender As Object, e As EventArgs) Handles _okCommand.Executed
-            _mode.ApplyChanges(False)
+            _mode.ApplyChanges()
             Dialog.Close()
             _callback.Invoke()
         End Sub
 
         Private Sub _cancelCommand_Executed(sender As Object, e As EventArgs) Handles _cancelCommand.Executed
-            _mode.CancelChanges(False)
+            _mode.CancelChanges()
             Dialog.Close()
             _callback.Invoke()
         End Sub

@@ -192,7 +192,7 @@ Namespace SolbeLia.ObveVik
         Public Function GetPreviewBitmapBytes() As Byte()
             Dim reference = ReferencedConfiguration
             If reference Is Nothing OrElse reference.Document Is Nothing Then Return Nothing
-            Return reference.Document.GetPreviewBitmapBytes(reference.ConfigurationName)
+            Return reference.Document.GetPreviewBitmapBytes()
         End Function
 
 #Region "Xml export"

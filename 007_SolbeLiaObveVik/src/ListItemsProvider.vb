@@ -137,7 +137,7 @@ Namespace SolbeLia.ObveVik
                     Using reader = command.ExecuteReader()
                         Dim index = 0
                         While reader.Read()
-                            Dim row As New DataRow With {.Id = index}
+                            Dim row As New DataRow(_displayColumnRef) With {.Id = index}
                             For i = 0 To reader.FieldCount - 1
                                 Dim name = reader.GetName(i)
                                 Dim id As String = Nothing

@@ -11,7 +11,7 @@ Namespace SolbeLia.ObveVik
     Public Class MakeIndependentAction
         Inherits TypedCustomAction(Of MakeIndependentActionSection)
 
-        Sub New(ByVal section As MakeIndependentActionSection)
+        Sub New(ByVal section As CustomActionReferenceSectionBase)
             MyBase.New(section)
         End Sub
 
@@ -159,7 +159,7 @@ Namespace SolbeLia.ObveVik
             Dim selectionData As New List(Of ModelData)
 
             Dim configurationContext As IDocumentContextService = context.Application.GetService(Of IDocumentContextService)()
-            Dim drawingContext = configurationContext.GetContext(DocumentContextType.Drawing)
+            Dim drawingContext = configurationContext.GetContext(DocumentContextType.FileSystem)
             Dim drawingExtension As String = DirectCast(configurationContext, IDocumentContext).GetFileExtension(DocumentType.Drawing)
 
             Dim groupedItems As IEnumerable(Of IGrouping(Of String, Item))
@@ -241,7 +241,7 @@ Namespace SolbeLia.ObveVik
 
                 'Quick save as only with model -> big optimization
                 Using currentItemDocumentReader = firstItem.BomRow.ReferencedDocument.Document.SaveAsCopy(copyDestinationPath)
-                    currentItemDocumentReader.Document.Dispose()
+                    currentItemDocumentReader.Dispose()
                 End Using
                 ' When the copy was not written, the group adds nothing and none of its components
                 ' are replaced.
@@ -312,7 +312,7 @@ Namespace SolbeLia.ObveVik
 
                                                         Using drawingCopyDocumentReader = drawingRef.Document.SaveAsCopy(copyDrawingDestinationPath)
                                                             If IO.File.Exists(copyDrawingDestinationPath) Then
-                                                                Using copyDrawingDocument = drawingCopyDocumentReader.Read(True)
+                                                                Using copyDrawingDocument = drawingCopyDocumentReader.Read(CancellationToken.None)
 
                                                                     copyDrawingDocument.OpenConnection(False)
                                                                     Try

@@ -246,7 +246,7 @@ Public Class MakeIndependentMode
 
 
     Private Sub ReplaceComponents(context As CustomActionExecutionContext, selections As IEnumerable(Of ModelData))
-        Dim SelectionManager As ISelectionManager = context.Mode.ActiveDocument.Document.CreateSelectionManager(SelectionType.Assemblies)
+        Dim SelectionManager As ISelectionManager = context.Mode.ActiveDocument.Document.CreateSelectionManager(SelectionType.Component)
         SelectionManager.IsEnabled = True
         Dim asm As IDocument = context.Mode.ActiveDocument.Document
 
@@ -322,7 +322,7 @@ Public Class MakeIndependentMode
         Dim changedModels As List(Of ModelData) = New List(Of ModelData)
 
         Dim svc As IDocumentContextService = context.Application.GetService(Of IDocumentContextService)()
-        Dim assemblyContext As IDocumentContext = svc.GetContext(DocumentContextType.Assembly)
+        Dim assemblyContext As IDocumentContext = svc.GetContext(DocumentContextType.FileSystem)
 
         ' Despite the variable name, this holds the drawing file extension. It is used below to
         ' find the drawing that sits beside the source file.

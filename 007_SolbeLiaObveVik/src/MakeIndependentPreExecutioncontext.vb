@@ -49,7 +49,7 @@ Public Class MakeIndependentPreExecutioncontext
         ' Files that do not exist on disk are skipped, so they produce no row.
         Dim cfd = (From t In Me._files Where t.FileInfo.Exists)
         Dim getMode = Function() Me._mode
-        Dim context = Me._mode.DocumentContextService.GetContext(DocumentContextType.PartsInContextReadonly)
+        Dim context = Me._mode.DocumentContextService.GetContext(DocumentContextType.FileSystem)
         Dim docRefFunction As Func(Of String, String, DocumentReference) =
             Function(fullPath, configurationName)
 
@@ -63,7 +63,7 @@ Public Class MakeIndependentPreExecutioncontext
 
                 Else
                     doc = context.GetDocument(fullPath)
-                    doc.Read(Threading.CancellationToken.None)
+                    doc.Read(System.Threading.CancellationToken.None)
                     doc.OpenConnection(False)
                     _documents.Add(dName, doc)
                 End If
