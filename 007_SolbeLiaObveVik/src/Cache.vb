@@ -251,10 +251,13 @@ Namespace SolbeLia.ObveVik
             End Get
         End Property
 
-        Public ReadOnly Property IsChangedByUser As Boolean
+        Public Property IsChangedByUser As Boolean
             Get
                 Return _isChangedByUser AndAlso HasChanges
             End Get
+            Set(value As Boolean)
+                _isChangedByUser = value
+            End Set
         End Property
 
         Private Sub EnsureRead()
