@@ -80,6 +80,10 @@ Namespace SolbeLia.ObveVik
         ''' Keeps a value under the identifier for a later step (store/restore variable steps).
         ''' </summary>
         Public Sub StoreValue(identifier As String, value As String)
+            If _parent IsNot Nothing Then
+                _parent.StoreValue(identifier, value)
+                Return
+            End If
             _storedValues(identifier) = value
         End Sub
 
