@@ -7,5 +7,9 @@ Namespace SolbeLia.ObveVik
         Contains
         StartsWith
         EndsWith
+        MatchFull = Equals
+        MatchPrefix = StartsWith
+        MatchInfix = Contains
+        MatchSuffix = EndsWith
     End Enum
 End Namespace

@@ -6,4 +6,7 @@ Public Enum ConditionListMode
     All
     Any
     None
+    [And] = All
+    [Or] = Any
+    [Not] = None
 End Enum

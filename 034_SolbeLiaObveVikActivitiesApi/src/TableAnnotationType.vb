@@ -5,4 +5,5 @@ Public Enum TableAnnotationType
     Generic
     Bom
     CutList
+    All
 End Enum

@@ -5,4 +5,6 @@ Public Enum ComponentDisplayState As Integer
     Show = 0
     Hide = 1
     Promote = 2
+    Maintain = Promote
+    None = -1
 End Enum

@@ -11,4 +11,5 @@ Public Enum DefaultView As Integer
     Isometric = 6
     Trimetric = 7
     Dimetric = 8
+    TopLeftIsometric = Isometric
 End Enum

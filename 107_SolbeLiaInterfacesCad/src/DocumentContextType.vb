@@ -7,4 +7,19 @@ Public Enum DocumentContextType As Integer
     FileSystem = 2
     CadSession = 3
     Pdm = 4
+    ThreeDEXPERIENCE = 5
+    ReferencedDocument = 6
+    Base = FileSystem
+    Inspect = FileSystem
+    PartsInContextReadonly = FileSystem
+    Assembly = FileSystem
+    Drawing = FileSystem
+    Cad = CadSession
+    Solidworks = CadSession
+    SolidWorksApplication = CadSession
+    CURRENT = CadSession
+    ActiveModel = CadSession
+    ActiveDocument = CadSession
+    Any = CadSession
+    Part = CadSession
 End Enum

@@ -6,4 +6,5 @@ Public Enum DocumentType As Integer
     Part = 1
     Assembly = 2
     Drawing = 3
+    DrawingSheet = Drawing
 End Enum

@@ -31,4 +31,9 @@ Public Enum FeatureType As Integer
     J3D_FEATURES_FOLDER = 25
     ASSEMBLY_FOLDER = 26
     CUT_LIST_FOLDER = 27
+    DrawingSheet = Sheet
+    DrawingView = View
+    CutList = CutListItems
+    Solid = 28
+    Surface = 29
 End Enum

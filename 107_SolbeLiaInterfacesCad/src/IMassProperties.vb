@@ -9,6 +9,7 @@ Public Enum MassUnit
     Gram = 2
     Kilogram = 3
     Pounds = 4
+    Pound = Pounds
 End Enum
 
 Public Enum VolumeUnit
@@ -34,6 +35,9 @@ Public Enum VolumeUnit
     USGallons = 19
     IMPGallons = 20
     IMPCubicYards = 21
+    MillimeterCubed = Millimeters3
+    CentimeterCubed = Centimeters3
+    MeterCubed = Meters3
 End Enum
 
 
@@ -93,4 +97,6 @@ Public Enum SIMultiplier
     Kilo = 27
     Mega = 24
     Giga = 21
+    None = Unknown
+    Unit = Base
 End Enum

@@ -5,4 +5,5 @@ Public Enum PartConfigurationGrouping
     GroupByDocumentName = 0
     GroupByConfigurationName = 1
     GroupByPartNumber = 2
+    SeparateRows = GroupByPartNumber
 End Enum

@@ -6,4 +6,8 @@ Public Enum UnitScale
     Linear
     Area
     Volume
+    MassPropertyMass = Mass
+    LinearProperty = Linear
+    AreaProperty = Area
+    MassPropertyVolume = Volume
 End Enum

@@ -302,6 +302,12 @@ End Class
 Public Class SubroutineInArgumentsFactory
     Implements IActivityTemplateFactory
 
+    ''' <summary>
+    ''' The designers' helper that the profile editor publishes, found by name in the designers'
+    ''' assembly (SolbeLia.ObveVik.Activities).
+    ''' </summary>
+    Friend Shared ReadOnly DesignerHelperType As Type = Type.GetType("SolbeLia.ObveVik.Activities.ActivityDesignerHelper, SolbeLia.ObveVik.Activities")
+
     Public Function Create(target As DependencyObject) As Activity Implements IActivityTemplateFactory.Create
         Dim seq = New Statements.Sequence()
         Dim designer As ActivityDesigner = target
@@ -327,8 +333,8 @@ Public Class SubroutineInArgumentsFactory
             ' Subscribe runs the callback at once if ActivityDesignerHelper is already published.
             ' Otherwise it runs later, profile stays Nothing here, and the sequence comes back
             ' empty.
-            designer.Context.Services.Subscribe(Of ActivityDesignerHelper)(
-                Sub(helper As ActivityDesignerHelper)
+            designer.Context.Services.Subscribe(DesignerHelperType,
+                Sub(serviceType As Type, helper As Object)
                     Dim modeSection = helper.ModeSection
                     ' Without a mode section, the shared subroutines of the root profile are
                     ' searched.
@@ -393,8 +399,8 @@ Public Class SubroutineOutArgumentsFactory
             End If
 
             Dim profile As ActivitySection = Nothing
-            designer.Context.Services.Subscribe(Of ActivityDesignerHelper)(
-                Sub(helper As ActivityDesignerHelper)
+            designer.Context.Services.Subscribe(SubroutineInArgumentsFactory.DesignerHelperType,
+                Sub(serviceType As Type, helper As Object)
                     profile = CType(helper.ModeSection.Activities, ProfileSection).FindChild(Of ActivitySection)(useProfile.Value)
                 End Sub)
 

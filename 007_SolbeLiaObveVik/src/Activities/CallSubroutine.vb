@@ -70,7 +70,7 @@ Namespace SolbeLia.ObveVik.Activities
                         Case TypeOf mode Is UserDefinedModeSection
                             desiredModeDescriptorType = GetType(PropertiesMode)
                         Case TypeOf mode Is CopyModeSection
-                            desiredModeDescriptorType = GetType(CopyMode)
+                            desiredModeDescriptorType = Type.GetType("SolbeLia.ObveVik.CopyMode, SolbeLia.ObveVik")
                         Case TypeOf mode Is PrintModeSection
                             desiredModeDescriptorType = GetType(PrintMode)
                     End Select
@@ -448,7 +448,7 @@ Namespace SolbeLia.ObveVik.Activities
 
             ' Depth-first pre-order: each child is added before its own descendants, so a parent
             ' is always visited before its children.
-            For Each id In cw.GetChildActivityRefs(activityRef)
+            For Each id As String In cw.GetChildActivityRefs(activityRef)
 
                 Dim info = New ActivityInfo With {.Id = id, .ParentId = activityRef, .Level = level}
                 result.Add(info)

@@ -209,7 +209,7 @@ Public Class DocumentEnumerator
                                                 .Type = DocumentEnumeratorResultType.StartMainAssembly,
                                                 .ParentRow = _root
                                             }
-                _currentState = New DocumentEnumeratorState(_cw.CancellationToken.Token, _visitedRowKeys, Nothing, _root, _cutListMode, _skipExcludeFromBom, _includeSuppressedComponents)
+                _currentState = New DocumentEnumeratorState(_cw.CancellationToken, _visitedRowKeys, Nothing, _root, _cutListMode, _skipExcludeFromBom, _includeSuppressedComponents)
                 Return True
             End If
         Else

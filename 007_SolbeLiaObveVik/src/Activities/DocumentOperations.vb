@@ -186,7 +186,7 @@ Namespace SolbeLia.ObveVik.Activities
         ''' </summary>
         Protected Sub New()
             MyBase.New()
-            Document = New VisualBasicValue(Of IDocument)("Document")
+            Document = New VisualBasicValue(Of Global.SolbeLia.ObveVik.Activities.Api.IDocument)("Document")
         End Sub
 
         <RequiredArgument>

@@ -28,7 +28,7 @@ Namespace SolbeLia.ObveVik.Activities
                 ' The first parameter of the configuration type wins; a view without one yields an
                 ' empty string rather than Nothing.
                 Dim p = From par In _viewFeature.Parameters.Values
-                        Where par.ParameterType = ParameterType.View_SolidBody_Configuration
+                        Where par.ParameterType = ParameterType.ReferencedConfigurationName
                         Select par
                 Dim retval As String = String.Empty
                 If p.Count > 0 Then
@@ -43,7 +43,7 @@ Namespace SolbeLia.ObveVik.Activities
                 ' Same lookup as the configuration name, keyed on the file name parameter type;
                 ' empty string when absent.
                 Dim p = From par In _viewFeature.Parameters.Values
-                        Where par.ParameterType = ParameterType.View_SolidBody_FileName
+                        Where par.ParameterType = ParameterType.ReferencedDocumentName
                         Select par
                 Dim retval As String = String.Empty
                 If p.Count > 0 Then

@@ -168,37 +168,37 @@ Namespace SolbeLia.ObveVik.Activities
 
         ''' <summary>
         ''' Yields StartItem, then each child subtree, then EndItem. An item without a
-        ''' DocumentManager yields nothing.
+        ''' mode yields nothing.
         ''' </summary>
         Private Iterator Function GetItems(item As Item, parent As Item) As IEnumerable(Of ItemEnumeratorResult)
-            If item IsNot Nothing AndAlso item.DocumentManager IsNot Nothing Then
-                Yield New ItemEnumeratorResult(item, parent, ItemEnumeratorResult.ResultType.StartItem)
+            If item IsNot Nothing AndAlso item.Mode IsNot Nothing Then
+                Yield New ItemEnumeratorResult(ItemEnumeratorResult.ResultType.StartItem, item, parent)
                 ' Children are fetched only when the iterator resumes after StartItem, so the
                 ' StartItem handler runs before GetChildItems. They are ordered by Index, then
                 ' RowNumber, then referenced item Index, with 0 when there is none.
-                For Each child In (From i In item.DocumentManager.GetChildItems(item) Order By i.Index, i.RowNumber, If(i.ReferencedItem?.Index, 0))
+                For Each child In (From i In If(TryCast(item, ItemReference)?.ReferencedItem, item).References.Values Order By i.Index, i.RowNumber, If(i.ReferencedItem?.Index, 0))
                     ' Add runs first, so the id is recorded either way. With skipping on, a
                     ' repeated child's whole subtree is dropped. For example, if rows A and B are
                     ' both selected and B is a child of A, B is walked under A and its own
                     ' top-level row is skipped.
-                    If Not _exportedItems.Add(child.ItemId) AndAlso _skipVisited Then Continue For
+                    If Not _exportedItems.Add(child.Id) AndAlso _skipVisited Then Continue For
                     For Each p In GetItems(child, item)
                         Yield p
                     Next
                 Next
-                Yield New ItemEnumeratorResult(item, parent, ItemEnumeratorResult.ResultType.EndItem)
+                Yield New ItemEnumeratorResult(ItemEnumeratorResult.ResultType.EndItem, item, parent)
             End If
         End Function
 
         Public Iterator Function Items() As IEnumerable(Of ItemEnumeratorResult)
             ' Only selected rows are walked. The list is built up front, so selection changes made
             ' by handlers don't alter which rows are visited.
-            Dim l As New List(Of ItemReference)(From i In _grid.Items Where (i.Item?.ItemStatus = ItemStatus.Selected) Order By i.Index, i.RowNumber, i.ReferencedItem?.Index)
+            Dim l As New List(Of ItemItemPresenter)(From i In _grid.SelectedItems.OfType(Of ItemItemPresenter)() Order By i.Item?.Index, i.RowNumber)
 
             For Each i In l
                 If i.Item IsNot Nothing Then
-                    If Not _exportedItems.Add(i.Item.ItemId) AndAlso _skipVisited Then Continue For
-                    For Each child In GetItems(i.Item, i.Parent)
+                    If Not _exportedItems.Add(i.Item.Id) AndAlso _skipVisited Then Continue For
+                    For Each child In GetItems(i.Item, i.ParentItem?.Item)
                         Yield child
                     Next
                 End If

@@ -9,7 +9,7 @@ Public Class IsAssembly
     Inherits ConditionActivity
     Protected Overrides Function CreateCondition(context As System.Activities.NativeActivityContext) As Api.Condition
         ' Matches only whole-document references of assembly type.
-        Return New DocumentTypeCondition(GetObveVik(context).DocumentManagerMode.ModeSection.GetClassifications, DocumentType.SolidWorksAssembly)
+        Return New DocumentTypeCondition(GetObveVik(context).DocumentManagerMode.ModeSection.GetClassifications, DocumentType.Assembly)
     End Function
 End Class
 

@@ -9,7 +9,7 @@ Public Class IsDrawing
     Inherits ConditionActivity
     Protected Overrides Function CreateCondition(context As System.Activities.NativeActivityContext) As Api.Condition
         ' Matches only whole-document references of drawing type.
-        Return New DocumentTypeCondition(GetObveVik(context).DocumentManagerMode.ModeSection.GetClassifications, DocumentType.SolidWorksDrawing)
+        Return New DocumentTypeCondition(GetObveVik(context).DocumentManagerMode.ModeSection.GetClassifications, DocumentType.Drawing)
     End Function
 End Class
 End Namespace

@@ -11,7 +11,7 @@ Public Class IsPart
 
     Protected Overrides Function CreateCondition(context As System.Activities.NativeActivityContext) As Api.Condition
         ' Matches only whole-document references of part type, not feature references.
-        Return New DocumentTypeCondition(GetObveVik(context).DocumentManagerMode.ModeSection.GetClassifications, DocumentType.SolidWorksPart)
+        Return New DocumentTypeCondition(GetObveVik(context).DocumentManagerMode.ModeSection.GetClassifications, DocumentType.Part)
     End Function
 End Class
 End Namespace

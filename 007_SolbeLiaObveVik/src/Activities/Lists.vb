@@ -118,7 +118,7 @@ Namespace SolbeLia.ObveVik.Activities
             MyBase.Execute(context)
             ' Refreshes the cached lists in UserBehavior mode, stopping on the ObveVik
             ' cancellation token.
-            cw.DocumentManagerMode.Application.SynchronizeCache(cw.CancellationToken.Token, ListSynchronizationMode.UserBehavior)
+            cw.DocumentManagerMode.Application.SynchronizeCache(cw.CancellationToken, ListSynchronizationMode.UserBehavior)
             MyBase.OnCompleted(context)
         End Sub
     End Class

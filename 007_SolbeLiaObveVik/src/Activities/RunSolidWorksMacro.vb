@@ -85,7 +85,7 @@ Namespace SolbeLia.ObveVik.Activities
 				Try
 					cadApp.RunMacro(fileName, ModuleName.Get(context), ProcedureName.Get(context))
 					Result.Set(context, True)
-				Catch ex1 As RunningMacroFailedException
+				Catch ex1 As Global.SolbeLia.SolidWorks.CadSession.RunningMacroFailedException
 					ErrorCode.Set(context, ex1.ErrorCode)
 					Result.Set(context, False)
 					ErrorMessage.Set(context, ex1.Message)

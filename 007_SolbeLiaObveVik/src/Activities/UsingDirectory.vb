@@ -84,7 +84,7 @@ Namespace SolbeLia.ObveVik.Activities
 
         <Category("Input"),
         Description("SearchOption describing whether or not to traverse subdirectories.")>
-        Public Property SearchOption As New InArgument(Of SearchOption)(New Expressions.Literal(Of SearchOption)(System.IO.SearchOption.TopDirectoryOnly))
+        Public Property SearchOption As New InArgument(Of SearchOption)(New System.Activities.Expressions.Literal(Of SearchOption)(System.IO.SearchOption.TopDirectoryOnly))
 
         ''' <summary>
         ''' Holds the enumerator across delegate callbacks for each activity instance. It is usable
@@ -261,7 +261,7 @@ Namespace SolbeLia.ObveVik.Activities
 
         <Category("Behavior"),
         Description("If set to False, does not create visible row in the item table.")>
-        Public Property CreateTableRow As New InArgument(Of Boolean)(New Expressions.Literal(Of Boolean)(True))
+        Public Property CreateTableRow As New InArgument(Of Boolean)(New System.Activities.Expressions.Literal(Of Boolean)(True))
 
         Protected Overrides Sub Execute(context As NativeActivityContext)
 

@@ -110,7 +110,7 @@ Namespace SolbeLia.ObveVik.Activities
                 ' exactly when T is numeric. The "." is swapped for the current culture's decimal
                 ' separator because Convert.ChangeType parses with the current culture. For
                 ' example, "2.5" becomes "2,5" under a comma culture and parses as 2.5.
-                If IsNumeric(Activator.CreateInstance(Of T)()) Then
+                If Information.IsNumeric(Activator.CreateInstance(Of T)()) Then
                     tempVarValue = Replace(tempVarValue, ".", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
                 End If
                 typedVarValue = CType(Convert.ChangeType(tempVarValue, GetType(T)), T)
