@@ -22,17 +22,5 @@ Public Enum ClassificationBitmask As Integer
     WeldmentCutListItem = 2
     SheetMetalCutListItem = 1
     Undefined = 0
-    CutListFeatureItem = CutListItem
-    FeatureItem = Feature
-    WeldmentFeatureItem = WeldmentPart
-    SheetMetalFeatureItem = SheetMetalPart
     Multibody = ReferencingPart
-    SurfacedBodyFeatureItem = BodyCutListItem
-    Configured = Item
-    PhysicalAsset = 131072
-    OverrideActual = 262144
-    SurfacedBody = 524288
-    StoredBody = 1048576
-    AssemblyFeatureItem = 2097152
-    SolidBodyFeatureItem = 4194304
 End Enum

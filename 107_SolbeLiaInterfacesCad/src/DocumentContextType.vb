@@ -10,15 +10,9 @@ Public Enum DocumentContextType As Integer
     ThreeDEXPERIENCE = 5
     ReferencedDocument = 6
     Base = FileSystem
-    Inspect = FileSystem
-    PartsInContextReadonly = FileSystem
-    Assembly = FileSystem
-    Drawing = FileSystem
     Cad = CadSession
     Solidworks = CadSession
-    SolidWorksApplication = CadSession
     CURRENT = CadSession
-    ActiveModel = CadSession
     ActiveDocument = CadSession
     Any = CadSession
     Part = CadSession
