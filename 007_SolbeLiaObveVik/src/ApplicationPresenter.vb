@@ -8,7 +8,7 @@ Namespace SolbeLia.ObveVik
     ''' Presenter of the ObveVik application: the active mode's presenter, the notifications list and
     ''' the progress shown while long tasks run.
     ''' </summary>
-    Public Class ApplicationPresenter
+    Partial Public Class ApplicationPresenter
         Inherits PresenterBase
         Implements IApplicationPresenter
 
