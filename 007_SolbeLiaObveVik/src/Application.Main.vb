@@ -237,11 +237,13 @@ Namespace SolbeLia.ObveVik
         End Sub
 
         Public Sub DisableDocumentEvents()
+            IgnoreDocumentEvents = True
             Dim service = GetService(Of IDocumentContextService)()
             If service IsNot Nothing Then service.DisableEvents()
         End Sub
 
         Public Sub EnableDocumentEvents()
+            IgnoreDocumentEvents = False
             Dim service = GetService(Of IDocumentContextService)()
             If service IsNot Nothing Then service.EnableEvents()
         End Sub
