@@ -74,6 +74,14 @@ Namespace SolbeLia.ObveVik
             IsPaused = True
         End Sub
 
+        ''' <summary>
+        ''' Starts the usage session of the program or add-in, recorded under the application's key\UsageRecorder.
+        ''' </summary>
+        Public Shared Sub InitializeUsageProxy(entryPoint As String, version As Version, hostName As String, hostVersion As String)
+            UsageProxy.ObveVik6.UsageRecorder.Initialize(RegistryKeyName & "\UsageRecorder", New Microsoft.VisualBasic.ApplicationServices.AssemblyInfo(GetType(Application).Assembly))
+            UsageProxy.ObveVik6.BeginSession(entryPoint, version, hostName, hostVersion)
+        End Sub
+
         Public Shared Sub TerminateUsageProxy()
             UsageProxy.ObveVik6.EndSession()
         End Sub

@@ -65,8 +65,18 @@ Namespace SolbeLia.Library.Application
 
         Public Overrides Sub Initialize(filter As String)
             MyBase.Initialize(filter)
-            For Each modeType In Application.GetType().Assembly.GetTypes()
-                AddMode(modeType)
+            Dim types As Type()
+            Try
+                types = Application.GetType().Assembly.GetTypes()
+            Catch ex As Reflection.ReflectionTypeLoadException
+                ' Types over a framework the runtime lacks (workflow designers) can't be offered.
+                types = ex.Types.Where(Function(t) t IsNot Nothing).ToArray()
+            End Try
+            For Each modeType In types
+                Try
+                    AddMode(modeType)
+                Catch ex As TypeLoadException
+                End Try
             Next
         End Sub
 

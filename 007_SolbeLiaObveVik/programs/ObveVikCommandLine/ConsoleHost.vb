@@ -1,0 +1,109 @@
+Imports System.ComponentModel
+Imports SolbeLia.Interfaces.Application
+Imports SolbeLia.Interfaces.Security
+Imports SolbeLia.Library.Application
+
+''' <summary>
+''' The host of ObveVik run from the command line: it offers the modes of the application's
+''' assembly and the licence manager, no views and no windows. Feeds are traced; the failures
+''' among them are counted.
+''' </summary>
+Public Class ConsoleHost
+    Implements IApplicationHost
+
+    Private _modeFactory As CallingAssemblyModeFactory
+    Private _licenseManager As SolbeLia.Security.RepriseImplementation.LicenseManager
+    Private _failures As Integer
+
+    Public Property Application As SolbeLia.ObveVik.Application
+
+    ''' <summary>
+    ''' The number of feeds at error level and errors so far.
+    ''' </summary>
+    Public ReadOnly Property Failures As Integer
+        Get
+            Return _failures
+        End Get
+    End Property
+
+    Public ReadOnly Property HostType As ApplicationHostType Implements IApplicationHost.HostType
+        Get
+            Return ApplicationHostType.Console
+        End Get
+    End Property
+
+    Public ReadOnly Property HWnd As Integer Implements IApplicationHost.HWnd
+        Get
+            Return 0
+        End Get
+    End Property
+
+    Public Event Closing As EventHandler Implements IApplicationHost.Closing
+
+    Public Sub InitializeServices() Implements IApplicationHost.InitializeServices
+    End Sub
+
+    Public Sub TerminateServices() Implements IApplicationHost.TerminateServices
+        If _licenseManager IsNot Nothing Then
+            _licenseManager.Dispose()
+            _licenseManager = Nothing
+        End If
+    End Sub
+
+    Public Sub Close() Implements IApplicationHost.Close
+        RaiseEvent Closing(Me, New CancelEventArgs())
+    End Sub
+
+    Public Function GetService(Of T As Class)() As T Implements IApplicationHost.GetService
+        If GetType(T) Is GetType(IApplicationHost) Then
+            Return CType(CObj(Me), T)
+        ElseIf GetType(T) Is GetType(IApplicationModeFactory) Then
+            If _modeFactory Is Nothing Then
+                _modeFactory = New CallingAssemblyModeFactory(Application)
+                _modeFactory.Initialize(HostType.ToString())
+            End If
+            Return CType(CObj(_modeFactory), T)
+        ElseIf GetType(T) Is GetType(ILicenseManager) Then
+            If _licenseManager Is Nothing Then
+                _licenseManager = New SolbeLia.Security.RepriseImplementation.LicenseManager()
+                Dim settings = Application?.Settings
+                If settings IsNot Nothing Then _licenseManager.Initialize(settings.LicenseFileDirectoryName, settings.ActivationServerUri)
+            End If
+            Return CType(CObj(_licenseManager), T)
+        End If
+        Return Nothing
+    End Function
+
+    Public Function CanActivateMode(descriptor As IApplicationModeDescriptor) As Boolean Implements IApplicationHost.CanActivateMode
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' A console has no idle loop: the callback runs once, at once.
+    ''' </summary>
+    Public Function SetIdleCallback(callback As Action) As IDisposable Implements IApplicationHost.SetIdleCallback
+        callback()
+        Return New CancellationDisposable()
+    End Function
+
+    Public Sub OnNext(value As IFeed) Implements IObserver(Of IFeed).OnNext
+        If value.Level = TraceLevel.Error Then Threading.Interlocked.Increment(_failures)
+        Console.WriteLine(value.Message)
+    End Sub
+
+    Public Sub OnError([error] As Exception) Implements IObserver(Of IFeed).OnError
+        Threading.Interlocked.Increment(_failures)
+        Console.Error.WriteLine([error].Message)
+    End Sub
+
+    Public Sub OnCompleted() Implements IObserver(Of IFeed).OnCompleted
+    End Sub
+
+    Private NotInheritable Class CancellationDisposable
+        Implements IDisposable
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
+    End Class
+
+End Class
