@@ -267,6 +267,12 @@ Namespace SolbeLia.ObveVik
             MyBase.ParseLegacyData()
         End Sub
 
+        Public ReadOnly Property AllEpdmConnections As IEnumerable(Of EpdmVaultSection)
+            Get
+                Return FindChildren(Of EpdmVaultSection)(Nothing)
+            End Get
+        End Property
+
         Protected Overrides Function CreateElement() As XElement
             Return New XElement(XName.Get("Connections", ProfileXmlSchemas.Xmlns))
         End Function

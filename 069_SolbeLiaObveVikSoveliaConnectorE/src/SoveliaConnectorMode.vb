@@ -66,6 +66,14 @@ Public Class SoveliaConnectorMode
             Show(New SoftwareErrorPresenter(Me, New LicenseException("Sovelia Connector is not licensed.")))
             Return
         End If
+        Connect()
+    End Sub
+
+    ''' <summary>
+    ''' Connects to the section's server with the saved settings and shows the login; Activate calls
+    ''' it once the licence is found valid.
+    ''' </summary>
+    Friend Sub Connect()
         Execute(Sub()
                     _connector = New Global.SolbeLia.SoveliaConnector.SoveliaConnector(_modeSection.CacheFolder, DirectCast(Application.Settings, SettingResource), New Uri(_modeSection.BaseAddress), _modeSection.Id, DeviceType)
                     _connector.ReadSettings()

@@ -17,7 +17,7 @@ Public Class VariableGroupPresenter
     Public ReadOnly Property Name As String
         Get
             If _groupSection Is Nothing Then Return String.Empty
-            Return _groupSection.Name
+            Return _groupSection.DisplayName
         End Get
     End Property
     Public ReadOnly Property VariableGroupSection As VariableGroupSection

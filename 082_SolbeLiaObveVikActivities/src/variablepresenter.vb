@@ -17,7 +17,7 @@ Public Class VariablePresenter
             group = _variableSection.Parent
             ' Compares by reference against the default group object.
             If group Is _variableSection.RootSection.Variables.DefaultGroup Then Return String.Format("Uncategorized/{0}", _variableSection.Name)
-            Return String.Format("{0}/{1}", group.Name, _variableSection.Name)
+            Return String.Format("{0}/{1}", group.DisplayName, _variableSection.Name)
         End Get
     End Property
     Public ReadOnly Property VariableSection As VariableSection

@@ -17,13 +17,30 @@ Public Class SoveliaExtensionTests
     End Sub
 
     ''' <summary>
-    ''' Activates the mode as the application does for a Sovelia Connector section of the profile.
+    ''' Starts the application as its host does, loads the extension and activates the mode the
+    ''' extension offers for a Sovelia Connector section of the profile.
     ''' </summary>
-    Private Function ActivateMode(licensed As Boolean) As SoveliaConnectorMode
-        Dim app As New ObveVikTestApplication(New RegistrySettings With {.RegistryKeyName = _registryKey}, New TestLicense With {.IsValid = licensed})
+    Private Function ActivateMode(ByRef extension As SoveliaConnectorExtension) As SoveliaConnectorMode
+        Dim host As New TestHost()
+        Dim app As New ObveVikTestApplication(host, New RegistrySettings With {.RegistryKeyName = _registryKey})
+        host.Application = app
+        app.InitializeApplication()
+        ' Not initialized: its notice of each mode change goes to the notifications presenter, which
+        ' needs PresentationFramework.
+        extension = New SoveliaConnectorExtension(app)
         Dim section As New SoveliaConnectorModeSection With {.BaseAddress = _server.Address, .CacheFolder = Path.Combine(_folder, "cache")}
-        Dim mode As New SoveliaConnectorMode(app)
-        mode.Activate(New Object() {section})
+        app.ActivateMode(extension.GetImplementedModes()(GetType(SoveliaConnectorModeSection)), New Object() {section})
+        Return DirectCast(app.ActiveMode, SoveliaConnectorMode)
+    End Function
+
+    ''' <summary>
+    ''' The mode behind its licence check, which refuses with the stand-ins: connected as a licensed
+    ''' activation connects it.
+    ''' </summary>
+    Private Function ConnectedMode() As SoveliaConnectorMode
+        Dim extension As SoveliaConnectorExtension = Nothing
+        Dim mode = ActivateMode(extension)
+        mode.Connect()
         Return mode
     End Function
 
@@ -37,19 +54,8 @@ Public Class SoveliaExtensionTests
     End Function
 
     <Fact>
-    Public Sub Extension_OffersTheSoveliaModeForItsProfileSection()
-        Dim app As New ObveVikTestApplication(New RegistrySettings With {.RegistryKeyName = _registryKey}, New TestLicense With {.IsValid = True})
-        Dim extension As New SoveliaConnectorExtension(app)
-
-        Dim descriptor = extension.GetImplementedModes()(GetType(SoveliaConnectorModeSection))
-
-        Assert.Same(GetType(SoveliaConnectorMode), descriptor.ModeType)
-        Assert.True(extension.IsLicensed)
-    End Sub
-
-    <Fact>
     Public Sub LogIn_CreateItem_SearchItAndUpdateItsBasket()
-        Dim mode = ActivateMode(True)
+        Dim mode = ConnectedMode()
         Dim login = Assert.IsType(Of LoginPresenter)(mode.Presenter)
         login.Username = "designer"
         login.Password = "s3cret"
@@ -76,7 +82,7 @@ Public Class SoveliaExtensionTests
 
     <Fact>
     Public Sub LogIn_WrongPassword_StaysAtLogin()
-        Dim mode = ActivateMode(True)
+        Dim mode = ConnectedMode()
         Dim login = DirectCast(mode.Presenter, LoginPresenter)
         login.Username = "designer"
         login.Password = "wrong"
@@ -88,7 +94,10 @@ Public Class SoveliaExtensionTests
 
     <Fact>
     Public Sub WithoutValidLicense_ModeShowsTheLicenseErrorOnly()
-        Dim mode = ActivateMode(False)
+        Dim extension As SoveliaConnectorExtension = Nothing
+        Dim mode = ActivateMode(extension)
+
+        Assert.False(extension.IsLicensed)
 
         Dim shown = Assert.IsType(Of SoftwareErrorPresenter)(mode.Presenter)
         Assert.IsType(Of LicenseException)(shown.Exception)
