@@ -11,7 +11,7 @@ Namespace SolbeLia.ObveVik
 
         Private Const RegistryKeyName As String = "Software\GarneRia Software\ObveVik 6"
 
-        Private _profile As Profile
+        Private _profile As New Profile()
         Private _activeDocument As IDocument
         Private _previousMode As IApplicationModeDescriptor
         Private _isCheckingSecurity As Boolean
@@ -57,7 +57,7 @@ Namespace SolbeLia.ObveVik
         End Property
 
         ''' <summary>
-        ''' The active profile; Nothing until one is activated.
+        ''' The active profile; a new, unsaved one until one is activated.
         ''' </summary>
         Public ReadOnly Property Profile As Profile
             Get

@@ -5,20 +5,22 @@ Imports SolbeLia.Library.Application
 
 ''' <summary>
 ''' The host of ObveVik run from the command line: it offers the modes of the application's
-''' assembly and the licence manager, no views and no windows. Feeds are traced; the failures
-''' among them are counted.
+''' assembly, the document contexts and the licence manager, no views and no windows. Feeds are
+''' written to the console; errors are counted.
 ''' </summary>
 Public Class ConsoleHost
     Implements IApplicationHost
 
     Private _modeFactory As CallingAssemblyModeFactory
     Private _licenseManager As SolbeLia.Security.RepriseImplementation.LicenseManager
+    Private _services As SolbeLia.ObveVik.Services
     Private _failures As Integer
 
     Public Property Application As SolbeLia.ObveVik.Application
 
     ''' <summary>
-    ''' The number of feeds at error level and errors so far.
+    ''' The number of errors reported so far (feeds are only written out: the sequencer's notices
+    ''' come at error level too).
     ''' </summary>
     Public ReadOnly Property Failures As Integer
         Get
@@ -40,10 +42,19 @@ Public Class ConsoleHost
 
     Public Event Closing As EventHandler Implements IApplicationHost.Closing
 
+    ''' <summary>
+    ''' The document contexts (files through the Document Manager; the CAD session once one runs),
+    ''' vaults and material databases, as the add-in has them.
+    ''' </summary>
     Public Sub InitializeServices() Implements IApplicationHost.InitializeServices
+        _services = New SolbeLia.ObveVik.Services(Application, New SolbeLia.ObveVik.ServiceOptions With {.UseFileSystem = True})
     End Sub
 
     Public Sub TerminateServices() Implements IApplicationHost.TerminateServices
+        If _services IsNot Nothing Then
+            _services.Dispose()
+            _services = Nothing
+        End If
         If _licenseManager IsNot Nothing Then
             _licenseManager.Dispose()
             _licenseManager = Nothing
@@ -71,7 +82,7 @@ Public Class ConsoleHost
             End If
             Return CType(CObj(_licenseManager), T)
         End If
-        Return Nothing
+        Return _services?.GetService(Of T)()
     End Function
 
     Public Function CanActivateMode(descriptor As IApplicationModeDescriptor) As Boolean Implements IApplicationHost.CanActivateMode
@@ -87,7 +98,6 @@ Public Class ConsoleHost
     End Function
 
     Public Sub OnNext(value As IFeed) Implements IObserver(Of IFeed).OnNext
-        If value.Level = TraceLevel.Error Then Threading.Interlocked.Increment(_failures)
         Console.WriteLine(value.Message)
     End Sub
 

@@ -25,6 +25,7 @@ Public Module Program
         Dim application As New Application(host)
         host.Application = application
         Try
+            host.InitializeServices()
             application.InitializeApplication()
             Dim sequencer As New StandaloneApplicationSequencer(application)
             Using sequencer.Subscribe(host)
@@ -38,6 +39,7 @@ Public Module Program
             Return 1
         Finally
             application.TerminateApplication()
+            host.TerminateServices()
         End Try
     End Function
 
