@@ -15,7 +15,13 @@ Namespace SolbeLia.ObveVik
             Me.SectionType = sectionType
         End Sub
 
+        Public Sub New(name As String)
+            Me.Name = name
+        End Sub
+
         Public ReadOnly Property SectionType As Type
+
+        Public ReadOnly Property Name As String
 
     End Class
 

@@ -93,6 +93,12 @@ Namespace SolbeLia.ObveVik
             End Get
         End Property
 
+        Public ReadOnly Property DataSets As XElement
+            Get
+                Return ProfileElement("DataSets")
+            End Get
+        End Property
+
         ''' <summary>
         ''' The profile editor shows the sections of suppressed features when this is set.
         ''' </summary>

@@ -14,7 +14,7 @@ Public Class ComponentToTreeViewItemsSourceConverter
         Dim result As New ArrayList
         Dim col As ComponentCollection = TryCast(value, ComponentCollection)
         If col IsNot Nothing Then
-            Dim cmp As Component = col.Owner
+            Dim cmp As Cad.Component = col.Owner
             If cmp IsNot Nothing Then
                 ' Only a root-level assembly lists its subcomponents; a nested assembly lists
                 ' none.
@@ -30,7 +30,7 @@ Public Class ComponentToTreeViewItemsSourceConverter
                         For Each doc In cmp.ReferencedDocument.ReferencingDocuments
                             ' Each referencing document becomes a new child Component whose parent
                             ' is cmp.
-                            result.Add(New Component(doc, Nothing, Nothing, cmp))
+                            result.Add(New Cad.Component(doc, Nothing, Nothing, cmp))
                         Next
                     End If
                     result.AddRange(col)

@@ -506,7 +506,7 @@ Partial Public Class CopyController
     ''' <summary>
     ''' Computes each component's proposed name as soon as it is flattened.
     ''' </summary>
-    Protected Overrides Sub FlatteningComponentCallback(c As Component)
+    Protected Overrides Sub FlatteningComponentCallback(c As Cad.Component)
         MyBase.FlatteningComponentCallback(c)
         UpdateProposedFileNameAndPath(c)
     End Sub
@@ -530,7 +530,7 @@ Partial Public Class CopyController
     ''' Keep in step with RemoveComponentEventHandlers; a handler added here and not removed there
     ''' keeps firing for removed components.
     ''' </summary>
-    Protected Overrides Sub AddComponentEventHandlers(c As Component)
+    Protected Overrides Sub AddComponentEventHandlers(c As Cad.Component)
 
         MyBase.AddComponentEventHandlers(c)
 
@@ -539,7 +539,7 @@ Partial Public Class CopyController
 
     End Sub
 
-    Protected Overrides Sub RemoveComponentEventHandlers(c As Component)
+    Protected Overrides Sub RemoveComponentEventHandlers(c As Cad.Component)
         MyBase.RemoveComponentEventHandlers(c)
         RemoveHandler c.ReferencedDocument.ParameterValues.ParameterValueChanged, AddressOf DocumentParameterValueChangedHandler
         RemoveHandler c.PropertyChanged, AddressOf ComponentPropertyChangedHandler
@@ -552,7 +552,7 @@ Partial Public Class CopyController
     Private Sub ComponentPropertyChangedHandler(sender As Object, e As ComponentModel.PropertyChangedEventArgs)
 
         ' get the component.
-        Dim c = DirectCast(sender, Component)
+        Dim c = DirectCast(sender, Cad.Component)
 
         ' did the checked state change?
         If e.PropertyName = "IsChecked" Then
@@ -592,7 +592,7 @@ Partial Public Class CopyController
     ''' the component and of each ancestor. Exceptions are swallowed, and the flag is always cleared
     ''' in Finally.
     ''' </summary>
-    Private Sub DoCheckingRoutine(ByVal component As Component)
+    Private Sub DoCheckingRoutine(ByVal component As Cad.Component)
         If _doingCheckRoutine Then
             Return
         End If
@@ -625,7 +625,7 @@ Partial Public Class CopyController
         End Try
     End Sub
 
-    Private Sub CheckAllParentComponents(component As Component)
+    Private Sub CheckAllParentComponents(component As Cad.Component)
         If _checkLock Then
             Return
         End If
@@ -638,7 +638,7 @@ Partial Public Class CopyController
         End Try
     End Sub
 
-    Private Sub UncheckAllParentComponents(component As Component)
+    Private Sub UncheckAllParentComponents(component As Cad.Component)
         If _checkLock Then
             Return
         End If
@@ -655,7 +655,7 @@ Partial Public Class CopyController
     ''' Recursive over ChildComponents; sets the component, its drawings, and every descendant with
     ''' its drawings to the same value.
     ''' </summary>
-    Private Sub SetIsCheckedAllChildren(component As Component, value As Boolean)
+    Private Sub SetIsCheckedAllChildren(component As Cad.Component, value As Boolean)
         ComponentProcessor.SetIsChecked(component.Data, value)
         SetIsCheckedRelatedDrawings(component, value)
         For Each child In component.ChildComponents
@@ -665,7 +665,7 @@ Partial Public Class CopyController
         Next
     End Sub
 
-    Private Sub SetIsCheckedRelatedDrawings(component As Component, value As Boolean)
+    Private Sub SetIsCheckedRelatedDrawings(component As Cad.Component, value As Boolean)
         ' get all related components at root level
         Dim relatedDrawings = From c In RootComponents
                                    Where c.ParentComponent Is component And
@@ -678,7 +678,7 @@ Partial Public Class CopyController
     ''' <summary>
     ''' Starts at the parent, so the component itself and its own drawings keep their state.
     ''' </summary>
-    Private Sub SetIsCheckedAllParents(component As Component, value As Boolean)
+    Private Sub SetIsCheckedAllParents(component As Cad.Component, value As Boolean)
         Dim parent = component.ParentComponent
         Do Until parent Is Nothing
             ComponentProcessor.SetIsChecked(parent.Data, value)
@@ -687,7 +687,7 @@ Partial Public Class CopyController
         Loop
     End Sub
 
-    Private Sub CheckAllChildComponents(component As Component)
+    Private Sub CheckAllChildComponents(component As Cad.Component)
         If _checkLock Then
             Return
         End If
@@ -700,7 +700,7 @@ Partial Public Class CopyController
         End Try
     End Sub
 
-    Private Sub UncheckAllChildComponents(component As Component)
+    Private Sub UncheckAllChildComponents(component As Cad.Component)
         If _checkLock Then
             Return
         End If
@@ -717,7 +717,7 @@ Partial Public Class CopyController
     ''' Unchecking touches only the component's related drawings; its children and ancestors keep
     ''' their checked state.
     ''' </summary>
-    Private Sub DoUncheckingRoutine(ByVal component As Component)
+    Private Sub DoUncheckingRoutine(ByVal component As Cad.Component)
         If _doingUncheckRoutine Then
             Return
         End If
@@ -738,11 +738,11 @@ Partial Public Class CopyController
         End Try
     End Sub
 
-    Private Function GetRelatedDrawings(c As Component) As Component()
+    Private Function GetRelatedDrawings(c As Cad.Component) As Cad.Component()
         Dim relatedDrawings = From m In RootComponents
                               Where m.ParentComponent Is c And
                               (m.Type And ComponentType.RelatedDocument) = ComponentType.RelatedDocument
-        Dim result = New List(Of Component)
+        Dim result = New List(Of Cad.Component)
         For Each e In relatedDrawings
             result.Add(e)
         Next
@@ -770,7 +770,7 @@ Partial Public Class CopyController
     ''' drawings and all descendants. Cut list items get an empty name, and their directory is left
     ''' unchanged.
     ''' </summary>
-    Private Sub UpdateProposedFileNameAndPath(c As Component)
+    Private Sub UpdateProposedFileNameAndPath(c As Cad.Component)
         ' Update all the proposed file names and paths.
         If (c.Type And ComponentType.CutListItem) = ComponentType.CutListItem Then
             CopyModelStructureProcessor.SetProposedNewFileName(c.Data, String.Empty)
@@ -882,7 +882,7 @@ Partial Public Class CopyController
             ' target folder.
 
             ' Create a list of all children.
-            Dim allChildComponents As New List(Of Component)
+            Dim allChildComponents As New List(Of Cad.Component)
 
             ' Every call made below gathers and updates its own subtree again, so deeper
             ' components are recomputed several times per call here: once at one level down, twice
@@ -890,7 +890,7 @@ Partial Public Class CopyController
             GetAllChildComponents(c, allChildComponents)
 
             ' Update the components in the list.
-            For Each item As Component In allChildComponents
+            For Each item As Cad.Component In allChildComponents
                 UpdateProposedFileNameAndPath(item)
             Next
         End If
@@ -900,7 +900,7 @@ Partial Public Class CopyController
     ''' Collects every non-drawing descendant of parentComponent into result, depth first, scanning
     ''' the flat RootComponents list at each level.
     ''' </summary>
-    Private Sub GetAllChildComponents(parentComponent As Component, ByRef result As List(Of Component))
+    Private Sub GetAllChildComponents(parentComponent As Cad.Component, ByRef result As List(Of Cad.Component))
         For Each c In RootComponents
             If c.ParentComponent Is parentComponent Then
                 If (c.Type And ComponentType.RelatedDocument) = ComponentType.RelatedDocument Then
@@ -1185,13 +1185,13 @@ Partial Public Class CopyController
             If c.SelectedComponents.Count = 0 Then
                 Return
             End If
-            Dim comp = TryCast(c.SelectedComponents(0), Component)
+            Dim comp = TryCast(c.SelectedComponents(0), Cad.Component)
             If comp IsNot Nothing Then
                 DoAction(comp)
             End If
         End Sub
 
-        Public MustOverride Sub DoAction(ByVal component As Component)
+        Public MustOverride Sub DoAction(ByVal component As Cad.Component)
 
     End Class
 
@@ -1206,7 +1206,7 @@ Partial Public Class CopyController
             MyBase.New(controller, "Check Parents", "Checks all parent components of the selected component.")
         End Sub
 
-        Public Overrides Sub DoAction(component As Component)
+        Public Overrides Sub DoAction(component As Cad.Component)
             Dim c = DirectCast(Controller, CopyController)
             c.CheckAllParentComponents(component)
         End Sub
@@ -1220,7 +1220,7 @@ Partial Public Class CopyController
             MyBase.New(controller, "Uncheck Parents", "Unchecks all parent components of the selected component.")
         End Sub
 
-        Public Overrides Sub DoAction(component As Component)
+        Public Overrides Sub DoAction(component As Cad.Component)
             Dim c = DirectCast(Controller, CopyController)
             c.UncheckAllParentComponents(component)
         End Sub
@@ -1234,7 +1234,7 @@ Partial Public Class CopyController
             MyBase.New(controller, "Check Children", "Checks all child components of the selected component.")
         End Sub
 
-        Public Overrides Sub DoAction(component As Component)
+        Public Overrides Sub DoAction(component As Cad.Component)
             Dim c = DirectCast(Controller, CopyController)
             c.CheckAllChildComponents(component)
         End Sub
@@ -1247,7 +1247,7 @@ Partial Public Class CopyController
             MyBase.New(controller, "Uncheck Children", "Unchecks all child components of the selected component.")
         End Sub
 
-        Public Overrides Sub DoAction(component As Component)
+        Public Overrides Sub DoAction(component As Cad.Component)
             Dim c = DirectCast(Controller, CopyController)
             c.UncheckAllChildComponents(component)
         End Sub

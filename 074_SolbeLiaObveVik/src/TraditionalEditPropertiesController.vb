@@ -212,13 +212,13 @@ Public Class TraditionalEditPropertiesController
 			MyBase.New(controller)
 		End Sub
 
-		Private _selectedItemProxy As SelectedItemProxy
+		Private _selectedItemProxy As Cad.Proxies.SelectedItemProxy
 		Private _isCanceling As Boolean = False
 
 		Protected Overrides Sub AddHandlers()
 			MyBase.AddHandlers()
 
-			Dim proxy As SelectedItemProxy = TryCast(Me.Controller.ResourceContainer.Resources.Item("SelectedItemProxy"), SelectedItemProxy)
+			Dim proxy As Cad.Proxies.SelectedItemProxy = TryCast(Me.Controller.ResourceContainer.Resources.Item("SelectedItemProxy"), Cad.Proxies.SelectedItemProxy)
 			If proxy IsNot Nothing Then
 				Me._selectedItemProxy = proxy
 				AddHandler Me._selectedItemProxy.Selections.CollectionChanged, AddressOf Me.SelectionsChangedHandler

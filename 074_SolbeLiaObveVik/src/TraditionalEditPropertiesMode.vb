@@ -56,7 +56,7 @@ Imports System.Windows.Controls
 
 		' The proxy shares the document collection's parameter definitions. It is stored under
 		' the key SelectedItemProxy, which CancelCommand looks up by that exact name.
-		Dim p As New SelectedItemProxy
+		Dim p As New Cad.Proxies.SelectedItemProxy
 		p.ParameterDefinitions = doc.ParameterDefinitions
 		resources.Add("SelectedItemProxy", p)
 		Return resources

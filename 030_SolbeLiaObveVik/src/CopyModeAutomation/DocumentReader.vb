@@ -119,7 +119,7 @@ Public Class DocumentReader
       FindDrawings(rootDocument)
     End If
 
-    If _includeSuppressedComponents = False And rootDocument.Type <> DocumentType.Drawing Then
+    If rootDocument.Type <> DocumentType.Drawing Then
       ReadComponents(rootDocument, rootDocument.ActiveConfiguration.Name)
     End If
 
@@ -131,7 +131,7 @@ Public Class DocumentReader
 
   Private Sub UpdateDocument(ByVal document As IDocument)
 
-    Using measure As New TimeMeasure("Updating document " & document.FileName)
+    Using measure As New Library.Diagnostics.TimeMeasure("Updating document " & document.FileName)
       NotifyOnNext(New FeedBase($"Updating document {document.FileName}...", Me.GetType.Name, System.Diagnostics.TraceLevel.Info))
     End Using
 
@@ -227,7 +227,7 @@ Public Class DocumentReader
   Private Sub ReadReferencedDocuments(ByVal document As IDocument, recurse As Boolean)
     Dim documentContextService As IDocumentContextService = EnterpriseLibraryContainer.Current.GetInstance(Of IDocumentContextService)
 
-    Using measure = New TimeMeasure("Getting referenced documents")
+    Using measure = New Library.Diagnostics.TimeMeasure("Getting referenced documents")
       Dim referenced As IEnumerable(Of String) = document.GetReferencedDocuments
       For Each referencedPath In referenced
         If IsCanceled Then Return

@@ -113,14 +113,12 @@ Public Class DocumentReader
             If String.IsNullOrEmpty(cadSessionContext.ActiveDocumentPath) Then
                 Throw New UserFriendlyException("Failed to start reading document: no active document.")
             End If
-            ' DirectCast throws InvalidCastException if the service does not also implement
-            ' IDocumentContext.
-            document = DirectCast(documentContextService, IDocumentContext).CreateDocumentReader(cadSessionContext.ActiveDocumentPath).Read()
+            document = documentContextService.CreateDocumentReader(cadSessionContext.ActiveDocumentPath).Read()
         Else
             If Not File.Exists(_rootDocumentPath) Then
                 Throw New UserFriendlyException(String.Format("Failed to get document {0}: file not found.", _rootDocumentPath))
             End If
-            document = DirectCast(documentContextService, IDocumentContext).CreateDocumentReader(_rootDocumentPath).Read()
+            document = documentContextService.CreateDocumentReader(_rootDocumentPath).Read()
         End If
         ' Paths are lower-cased so the same file reached with different casing maps to one entry.
         _documents.Add(document.FullPath.ToLower(), document)
@@ -129,8 +127,7 @@ Public Class DocumentReader
         ' Drawings have no components to walk. Their referenced documents can still be read below.
         If document.Type <> DocumentType.Drawing Then
             TraverseComponents(document, Nothing)
-        End If
-        If _readReferencedDocuments Then
+        ElseIf _readReferencedDocuments Then
             TraverseReferencedDocuments(document)
         End If
     End Sub
@@ -144,7 +141,7 @@ Public Class DocumentReader
         If document.Features.Count > 0 Then
             Return
         End If
-        Using New TimeMeasure("Updating document " & document.FileName)
+        Using New Library.Diagnostics.TimeMeasure("Updating document " & document.FileName)
         End Using
 
     End Sub
@@ -177,8 +174,8 @@ Public Class DocumentReader
             Dim suppressionStateParameter As IParameter
             Dim childDocument As IDocument
             Dim newDocument As IDocument
-            Using New TimeMeasure("Reading component parameter values")
-                Using New TimeMeasure("Reading ReferencedDocumentName")
+            Using New Library.Diagnostics.TimeMeasure("Reading component parameter values")
+                Using New Library.Diagnostics.TimeMeasure("Reading ReferencedDocumentName")
                     ' The value for this configuration is used first. An empty value falls back to
                     ' the configuration-independent parameter. The same rule applies to the next
                     ' two reads.
@@ -188,14 +185,14 @@ Public Class DocumentReader
                     End If
                     path = pathParameter.Value
                 End Using
-                Using New TimeMeasure("Reading ReferencedConfigurationName")
+                Using New Library.Diagnostics.TimeMeasure("Reading ReferencedConfigurationName")
                     configurationParameter = component.Parameter("ReferencedConfigurationName", configurationName)
                     If String.IsNullOrEmpty(configurationParameter.Value) Then
                         configurationParameter = component.Parameter("ReferencedConfigurationName")
                     End If
                     configuration = configurationParameter.Value
                 End Using
-                Using New TimeMeasure("Reading SuppressionState")
+                Using New Library.Diagnostics.TimeMeasure("Reading SuppressionState")
                     suppressionStateParameter = component.Parameter("SuppressionState", configurationName)
                     ' This checks for Nothing rather than empty, because the value is used as a
                     ' Boolean, not as text.
@@ -241,7 +238,7 @@ Public Class DocumentReader
         Dim path As String
         Dim document As IDocument
         Dim recurse As Boolean
-        Using New TimeMeasure("Getting referenced documents")
+        Using New Library.Diagnostics.TimeMeasure("Getting referenced documents")
             referencedDocuments = parent.GetReferencedDocuments
 
             For Each path In referencedDocuments
