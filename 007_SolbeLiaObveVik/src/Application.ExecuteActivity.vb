@@ -26,7 +26,7 @@ Partial Public Class Application
         SubmitInfo(Me, "Activating DocumentManagerMode to run workflow activity {0}.", activityName)
         ' Activity helpers live on DocumentManagerMode, so it must be active before the cast and
         ' lookup below.
-        ActivateMode(AvailableModes.FirstOrDefault(Function(a) a.ModeType Is GetType(DocumentManagerMode)))
+        ActivateMode(AvailableModes.FirstOrDefault(Function(a) GetType(DocumentManagerMode).IsAssignableFrom(a.ModeType)))
 
         Dim mode = DirectCast(ActiveMode, DocumentManagerMode)
 
@@ -38,8 +38,6 @@ Partial Public Class Application
         Dim started = Sub()
                       End Sub
         Dim completed = Sub(workflowResult As Boolean, message As String, returnValue As Object)
-                            ' The token is only consulted for this message; the run itself is
-                            ' given CancellationToken.None.
                             If token.IsCancellationRequested Then
                                 Me.SubmitInfo(Me, "Application workflow was cancelled.", Me)
                             Else
@@ -55,7 +53,7 @@ Partial Public Class Application
 
         mode.RunWorkflowActivity(helper, CType(createdByFeature, FeatureSection), parameters,
                                  started, completed, finished, failed,
-                                 CancellationToken.None, False, CancellationToken.None)
+                                 token, False, CancellationToken.None)
         Return Not exceptionOccured
     End Function
 

@@ -23,7 +23,7 @@ Namespace SolbeLia.ObveVik
             ' With no result file name, a targetDirectory that has an extension is read as the
             ' full output path. For example, "C:\out\report.xlsx" gives resultFileName
             ' "report.xlsx" and targetDirectory "C:\out".
-            If System.String.IsNullOrEmpty(resultFileName) AndAlso Not System.String.IsNullOrEmpty(Path.GetExtension(targetDirectory.FullName)) Then
+            If System.String.IsNullOrEmpty(resultFileName) AndAlso targetDirectory IsNot Nothing AndAlso Not System.String.IsNullOrEmpty(Path.GetExtension(targetDirectory.FullName)) Then
                 resultFileName = Path.GetFileName(targetDirectory.FullName)
                 targetDirectory = targetDirectory.Parent
             End If

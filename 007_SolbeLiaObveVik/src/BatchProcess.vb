@@ -129,15 +129,37 @@ Namespace SolbeLia.ObveVik
             ' Built once and cached; the first call scans every type in this assembly. Step types
             ' must be concrete, while BatchProcess subclasses are included even when abstract.
             If _serializer Is Nothing Then
-                Dim actualTypes As Type() = GetType(BatchProcess).Assembly.GetTypes()
+                Dim actualTypes As Type() = LoadableTypes(GetType(BatchProcess).Assembly)
                 Dim relevantTypes As Type() = actualTypes.Where(Function(t) (Not t.IsAbstract AndAlso t.IsSubclassOf(GetType(BatchProcessStep))) Or t.IsSubclassOf(GetType(BatchProcess))).ToArray()
                 Dim ns As String = "http://www.solbelia.com/Schemas/BatchProcess.1.0.0.xsd"
                 _serializer = New XmlSerializer(GetType(BatchProcess), Nothing, relevantTypes, New XmlRootAttribute("BatchProcess"), ns)
             End If
             Return _serializer
         End Function
+        ''' <summary>
+        ''' The types of the assembly that load: where a framework part is missing (WPF, WF4 under
+        ''' Mono) the types that derive from it are left out.
+        ''' </summary>
+        Private Shared Function LoadableTypes(assembly As Assembly) As Type()
+            Try
+                Return assembly.GetTypes()
+            Catch ex As ReflectionTypeLoadException
+                Return ex.Types.Where(Function(t) t IsNot Nothing AndAlso CanLoad(t)).ToArray()
+            End Try
+        End Function
+
+        Private Shared Function CanLoad(t As Type) As Boolean
+            Try
+                Return t.IsInterface OrElse t Is GetType(Object) OrElse t.IsSubclassOf(GetType(Object))
+            Catch ex As TypeLoadException
+                Return False
+            Catch ex As FileNotFoundException
+                Return False
+            End Try
+        End Function
+
         Public Sub Serialize(ByVal fileName As String)
-            Dim actualTypes As Type() = Me.GetType().Assembly.GetTypes()
+            Dim actualTypes As Type() = LoadableTypes(Me.GetType().Assembly)
             Dim relevantTypes As Type() = actualTypes.Where(Function(t) t.IsSubclassOf(GetType(BatchProcess)) AndAlso Not t.IsAbstract).ToArray()
 
 
