@@ -229,12 +229,12 @@ Namespace SolbeLia.ObveVik
                 Return False
             End If
 
-            Dim parentClassifications As ClassificationsSection = Classification.FindParent(Of ClassificationsSection)
+            Dim referencedClassification As ClassificationSectionBase = Classification
+            If (referencedClassification Is Nothing) Then Return False
+            Dim parentClassifications As ClassificationsSection = referencedClassification.FindParent(Of ClassificationsSection)
             ' A referenced classification that does not sit under a ClassificationsSection never
             ' applies.
             If (parentClassifications Is Nothing) Then Return False
-            Dim referencedClassification As ClassificationSectionBase = Classification
-            If (referencedClassification Is Nothing) Then Return False
             ' The result is whatever the referenced classification decides for the same selection
             ' and logger.
             Return referencedClassification.AppliesTo(selection, logger)

@@ -67,6 +67,18 @@ Namespace SolbeLia.ObveVik
         End Function
 
         ''' <summary>
+        ''' The folder of the profile file, ending in a separator: the file and folder names the
+        ''' profile holds are relative to it and are joined to it as they stand.
+        ''' </summary>
+        Public Shadows ReadOnly Property DirectoryName As String
+            Get
+                Dim name = MyBase.DirectoryName
+                If String.IsNullOrEmpty(name) OrElse name.EndsWith(Path.DirectorySeparatorChar) Then Return name
+                Return name & Path.DirectorySeparatorChar
+            End Get
+        End Property
+
+        ''' <summary>
         ''' The Lists element of the profile (list sources and the cached data).
         ''' </summary>
         Public ReadOnly Property Lists As XElement

@@ -641,23 +641,26 @@ Namespace SolbeLia.ObveVik
         End Function
 
         ''' <summary>
-        ''' The reflected property list is cached per runtime type and shared by all instances. The
-        ''' property objects are created anew for each call and bound to section and element.
+        ''' The reflected property list is cached per runtime type and shared by all instances (and
+        ''' threads: profiles are also loaded in the background). The property objects are created
+        ''' anew for each call and bound to section and element.
         ''' </summary>
         Friend Shared Function CreateProperties(target As Object, section As ProfileSection, Optional element As XElement = Nothing) As Dictionary(Of String, ProfileSectionProperty)
 
             Dim properties As List(Of PropertyInfo)
-            If _propertyTypes.ContainsKey(target.GetType) Then
-                properties = _propertyTypes(target.GetType)
-            Else
-                properties = New List(Of PropertyInfo)
-                For Each prop In target.GetType().GetProperties()
-                    If prop.GetCustomAttributes(GetType(ProfileSectionPropertyAttribute), True).Count > 0 Then
-                        properties.Add(prop)
-                    End If
-                Next
-                _propertyTypes.Add(target.GetType(), properties)
-            End If
+            SyncLock _propertyTypes
+                If _propertyTypes.ContainsKey(target.GetType) Then
+                    properties = _propertyTypes(target.GetType)
+                Else
+                    properties = New List(Of PropertyInfo)
+                    For Each prop In target.GetType().GetProperties()
+                        If prop.GetCustomAttributes(GetType(ProfileSectionPropertyAttribute), True).Count > 0 Then
+                            properties.Add(prop)
+                        End If
+                    Next
+                    _propertyTypes.Add(target.GetType(), properties)
+                End If
+            End SyncLock
 
             Dim result = New Dictionary(Of String, ProfileSectionProperty)
             For Each prop In properties

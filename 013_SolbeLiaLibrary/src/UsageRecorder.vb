@@ -140,8 +140,8 @@ Public Class UsageRecorder
         End If
 
         ' This is decided once per Initialize. When disabled, every queued write is dropped,
-        ' _writer is never created and no session file is produced. Initialize must run before any
-        ' Begin, Record or Enter call, because _enqueueTask is Nothing until then.
+        ' _writer is never created and no session file is produced. Until Initialize runs, nothing
+        ' is recorded.
         If IsEnabled Then
             _enqueueTask = AddressOf _ops.Enqueue
         Else
@@ -166,7 +166,8 @@ Public Class UsageRecorder
     End Sub
 
     Private Const _ns As String = "http://www.solbelia.com/Schemas/UsageRecorder.1.0.0.xsd"
-    Private _enqueueTask As Action(Of Action)
+    Private _enqueueTask As Action(Of Action) = Sub(a)
+                                                End Sub
     Private _mainThread As Thread
     Private _sessionId As Guid
     Private ReadOnly _ops As New ConcurrentQueue(Of Action)

@@ -39,15 +39,18 @@ Namespace Z.Expressions
 
         ''' <summary>
         ''' Compiles the expression with the given variables (name and type). The delegate takes the
-        ''' variable values by name; a missing value or one that does not convert to the variable's
-        ''' type gives the type's default.
+        ''' values of the variables the expression uses, by name; a missing value or one that does not
+        ''' convert to the variable's type gives the type's default. Without case sensitivity, names
+        ''' that differ only in case are one variable.
         ''' </summary>
         Public Function Compile(code As String, parameterTypes As IDictionary(Of String, Type)) As Func(Of IDictionary, Object)
             Dim interpreter = CreateInterpreter()
+            Dim nameComparer = If(IsCaseSensitive, StringComparer.Ordinal, StringComparer.OrdinalIgnoreCase)
             Dim declared = If(parameterTypes, New Dictionary(Of String, Type)).
+                GroupBy(Function(p) p.Key, nameComparer).Select(Function(g) g.First()).
                 Select(Function(p) New Parameter(p.Key, If(p.Value, GetType(Object)))).ToArray()
             Dim lambda = interpreter.Parse(code, declared)
-            Return Function(values As IDictionary) lambda.Invoke(declared.Select(Function(p) New Parameter(p.Name, p.Type, GetValue(values, p))))
+            Return Function(values As IDictionary) lambda.Invoke(lambda.UsedParameters.Select(Function(p) New Parameter(p.Name, p.Type, GetValue(values, p))))
         End Function
 
         Private Function CreateInterpreter() As Interpreter

@@ -1,0 +1,49 @@
+Imports System.IO
+Imports SolbeLia.Library.Xml
+Imports SolbeLia.ObveVik
+Imports Xunit
+
+Public Class ProfileTests
+
+    Friend Shared Function DataFile(name As String) As String
+        Return Path.Combine(Path.GetDirectoryName(GetType(ProfileTests).Assembly.Location), "Data", name)
+    End Function
+
+    Friend Shared Function CreateApplication() As SolbeLia.ObveVik.Application
+        Dim host As New ProfileJobsHost()
+        host.Application = New SolbeLia.ObveVik.Application(host)
+        Return host.Application
+    End Function
+
+    <Fact>
+    Public Sub ActivateProfile_LoadsTheSampleIntoTheModel()
+        Dim app = CreateApplication()
+        app.ActivateProfile(DataFile("Sample.cwpx"), False, False)
+
+        Assert.Equal("Sample.cwpx", app.Profile.FileName)
+        Dim mode = app.Profile.Root.Modes.FindChildren(Of ModeSection)().Single()
+        Assert.Equal("Properties", mode.Name)
+    End Sub
+
+    <Fact>
+    Public Sub ActivateProfile_ConvertsAnOlderVersion()
+        Assert.Equal(New Version(5, 10, 0), Profile.GetProfileVersion(DataFile("Sample.5.10.0.cwpx")))
+        Dim app = CreateApplication()
+        app.ActivateProfile(DataFile("Sample.5.10.0.cwpx"), False, False)
+
+        Assert.Equal("http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd", app.Profile.DocumentElement.Name.NamespaceName)
+        Assert.Equal("Properties", app.Profile.Root.Modes.FindChildren(Of ModeSection)().Single().Name)
+    End Sub
+
+    <Fact>
+    Public Sub ActivateProfile_RefusesAMalformedProfileAndKeepsTheActiveOne()
+        Dim app = CreateApplication()
+        app.ActivateProfile(DataFile("Sample.cwpx"), False, False)
+        Dim active = app.Profile
+
+        Dim ex = Assert.Throws(Of UnknownDocumentException)(Sub() app.ActivateProfile(DataFile("Malformed.cwpx"), False, False))
+        Assert.Equal(2, ex.Errors.Count)
+        Assert.Same(active, app.Profile)
+    End Sub
+
+End Class
