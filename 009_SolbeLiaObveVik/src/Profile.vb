@@ -100,6 +100,54 @@ Namespace SolbeLia.ObveVik
         End Property
 
         ''' <summary>
+        ''' The DataSources element of the profile (the sources that fill the data sets).
+        ''' </summary>
+        Public ReadOnly Property DataSources As XElement
+            Get
+                Return ProfileElement("DataSources")
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The ParameterDefinitions element of the profile (definitions, at any depth in groups).
+        ''' </summary>
+        Public ReadOnly Property ParameterDefinitions As XElement
+            Get
+                Return ProfileElement("ParameterDefinitions", "http://www.solbelia.com/Schemas/Cad/ParameterDefinition.1.1.0.xsd")
+            End Get
+        End Property
+
+        Public ReadOnly Property ParameterLinkDefinitions As XElement
+            Get
+                Return ProfileElement("ParameterLinkDefinitions", "http://www.solbelia.com/Schemas/Cad/ParameterLink.1.1.0.xsd")
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The profile's own settings (its set:SettingResource element, added on first use); edits
+        ''' go into the profile document.
+        ''' </summary>
+        Public ReadOnly Property Settings As SolbeLia.Library.Settings.SettingResource
+            Get
+                Dim element = ProfileElement("SettingResource", "http://www.solbelia.com/Schemas/Settings.1.1.0.xsd")
+                If element Is Nothing Then
+                    element = New XElement(XName.Get("SettingResource", "http://www.solbelia.com/Schemas/Settings.1.1.0.xsd"))
+                    DocumentElement.Add(element)
+                End If
+                Return New SolbeLia.Library.Settings.SettingResource(element)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The profile's script: the script host element (language, assembly references, code).
+        ''' </summary>
+        Public ReadOnly Property Script As XElement
+            Get
+                Return ProfileElement("Script", "http://www.solbelia.com/Schemas/Scripting/ScriptHost.1.1.0.xsd")
+            End Get
+        End Property
+
+        ''' <summary>
         ''' The profile editor shows the sections of suppressed features when this is set.
         ''' </summary>
         Public Property ShowSuppressedSections As Boolean

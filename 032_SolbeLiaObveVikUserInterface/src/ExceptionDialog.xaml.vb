@@ -17,6 +17,10 @@ Partial Public Class ExceptionDialog
         DetailsTextBox.Text = exception.ToString()
     End Sub
 
+    Public Sub New(ByVal exception As Exception)
+        Me.New(exception, exception.Message)
+    End Sub
+
 #End Region
 
 #Region " Methods "

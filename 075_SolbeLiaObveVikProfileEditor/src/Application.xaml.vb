@@ -68,7 +68,7 @@ Partial Public Class Application
 
 
     Private Sub Application_Startup(ByVal sender As Object, ByVal e As StartupEventArgs) Handles Me.Startup
-        Configuration.Load(Me.GetType.Assembly)
+        SolbeLia.EnterpriseLibrary.Configuration.Load(Me.GetType.Assembly)
         'Get from commandline
         Library.Resources.ResourceStringExtension.Strings = Editor.Strings
         ' Set in Startup, which runs before the StartupUri window is created, so resource
