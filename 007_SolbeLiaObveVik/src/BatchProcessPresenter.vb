@@ -6,7 +6,7 @@ Namespace SolbeLia.ObveVik
     ''' <summary>
     ''' The steps of a batch process as shown while it runs, each with its status.
     ''' </summary>
-    Public Class BatchProcessPresenter
+    Partial Public Class BatchProcessPresenter
         Inherits Library.PresenterBase
 
         Private ReadOnly _items As New ObservableCollection(Of BatchProcessStepPresenter)
@@ -26,7 +26,7 @@ Namespace SolbeLia.ObveVik
     ''' <summary>
     ''' One step of a batch process and its status.
     ''' </summary>
-    Public Class BatchProcessStepPresenter
+    Partial Public Class BatchProcessStepPresenter
         Inherits Library.PresenterBase
 
         Private ReadOnly _parent As BatchProcessPresenter
@@ -76,7 +76,7 @@ Namespace SolbeLia.ObveVik
     ''' <summary>
     ''' A message about the item grid as a whole (not about one variable).
     ''' </summary>
-    Public Class ItemGridErrorPresenter
+    Partial Public Class ItemGridErrorPresenter
 
         Public Property Level As ValidationLevel
         Public Property Message As String

@@ -391,7 +391,7 @@ Namespace SolbeLia.ObveVik
     ''' <summary>
     ''' Picks the value of a list variable from the rows of its list.
     ''' </summary>
-    Public Class ListPresenter2
+    Partial Public Class ListPresenter2
         Inherits HeaderInputPresenter(Of ListVariableTypeSection)
         Implements IListProxyListener
 

@@ -11,7 +11,7 @@ Namespace SolbeLia.ObveVik
     ''' A row of an item grid: one item of the table, its level in the item tree and the rows of its
     ''' child items.
     ''' </summary>
-    Public Class ItemItemPresenter
+    Partial Public Class ItemItemPresenter
         Inherits TableViewItemPresenter
 
         Private ReadOnly _parentItem As ItemItemPresenter

@@ -1,6 +1,6 @@
 Imports System.Windows.Controls
 
-<SolbeLia.Interfaces.Application.Represents(GetType(Library.Application.ActivationManagerPresenter))>
+<SolbeLia.Interfaces.Application.Represents(GetType(SolbeLia.Library.Application.ActivationManagerPresenter))>
 Partial Public Class ActivationManagerView
     Inherits UserControl
     Implements SolbeLia.Interfaces.Application.IView

@@ -7,12 +7,12 @@ Public Class BatchModeErrosViewErrorMessageDataTemplateSelector
 
     ''' <summary>
     ''' Returns Nothing, meaning no template, unless the container is a FrameworkElement and the
-    ''' item is a BatchModeMessagePresenter.
+    ''' item is a BatchModeItemMessagePresenter.
     ''' </summary>
     Public Overrides Function SelectTemplate(item As Object, container As DependencyObject) As DataTemplate
 
         Dim element = TryCast(container, FrameworkElement)
-        If element IsNot Nothing AndAlso item IsNot Nothing AndAlso TypeOf item Is BatchModeMessagePresenter Then
+        If element IsNot Nothing AndAlso item IsNot Nothing AndAlso TypeOf item Is BatchModeItemMessagePresenter Then
 
             Dim errorMessage As ItemErrorsSummaryMessage = TryCast(item, ItemErrorsSummaryMessage)
 

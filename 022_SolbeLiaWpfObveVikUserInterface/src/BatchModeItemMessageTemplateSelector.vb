@@ -24,7 +24,7 @@ Public Class BatchModeItemMessageTemplateSelector
                 iconFactory = New FrameworkElementFactory(GetType(ErrorIcon16x16))
             Case LogLevel.Warning
                 iconFactory = New FrameworkElementFactory(GetType(WarningIcon16x16))
-            Case LogLevel.SeriousWarning
+            Case LogLevel.Critical
                 iconFactory = New FrameworkElementFactory(GetType(SeriousWarningIcon16x16))
             Case LogLevel.Info
                 iconFactory = New FrameworkElementFactory(GetType(InfoIcon16x16))
@@ -68,7 +68,7 @@ Public Class BatchModeItemMessageTemplateSelector
                 textFactory = New FrameworkElementFactory(GetType(TextBlock))
                 ' The count text is bound, but which pairs appear is decided once, when the
                 ' template is built. A count that later rises from zero stays hidden.
-                textFactory.SetBinding(TextBlock.TextProperty, New Data.Binding("InfoCount"))
+                textFactory.SetBinding(TextBlock.TextProperty, New System.Windows.Data.Binding("InfoCount"))
                 textFactory.SetValue(FrameworkElement.MarginProperty, New Thickness(0, 2.5, 0, 0))
 
                 stackPanelFactory.AppendChild(textFactory)
@@ -80,7 +80,7 @@ Public Class BatchModeItemMessageTemplateSelector
                 stackPanelFactory.AppendChild(GetIcon(LogLevel.Warning))
 
                 textFactory = New FrameworkElementFactory(GetType(TextBlock))
-                textFactory.SetBinding(TextBlock.TextProperty, New Data.Binding("WarningCount"))
+                textFactory.SetBinding(TextBlock.TextProperty, New System.Windows.Data.Binding("WarningCount"))
                 textFactory.SetValue(FrameworkElement.MarginProperty, New Thickness(0, 2.5, 0, 0))
 
                 stackPanelFactory.AppendChild(textFactory)
@@ -92,7 +92,7 @@ Public Class BatchModeItemMessageTemplateSelector
                 stackPanelFactory.AppendChild(GetIcon(LogLevel.Error))
 
                 textFactory = New FrameworkElementFactory(GetType(TextBlock))
-                textFactory.SetBinding(TextBlock.TextProperty, New Data.Binding("ErrorCount"))
+                textFactory.SetBinding(TextBlock.TextProperty, New System.Windows.Data.Binding("ErrorCount"))
                 textFactory.SetValue(FrameworkElement.MarginProperty, New Thickness(0, 2.5, 0, 0))
 
                 stackPanelFactory.AppendChild(textFactory)
@@ -102,10 +102,10 @@ Public Class BatchModeItemMessageTemplateSelector
             If combinedMessage.CriticalCount > 0 Then
 
                 ' CriticalCount is shown with the serious-warning icon.
-                stackPanelFactory.AppendChild(GetIcon(LogLevel.SeriousWarning))
+                stackPanelFactory.AppendChild(GetIcon(LogLevel.Critical))
 
                 textFactory = New FrameworkElementFactory(GetType(TextBlock))
-                textFactory.SetBinding(TextBlock.TextProperty, New Data.Binding("CriticalCount"))
+                textFactory.SetBinding(TextBlock.TextProperty, New System.Windows.Data.Binding("CriticalCount"))
 
                 textFactory.SetValue(FrameworkElement.MarginProperty, New Thickness(0, 2.5, 0, 0))
 
@@ -115,9 +115,8 @@ Public Class BatchModeItemMessageTemplateSelector
 
         Else
 
-            ' A message that is not grouped must be a BatchModeMessagePresenter, otherwise
-            ' CType throws InvalidCastException.
-            Dim icon As FrameworkElementFactory = GetIcon(CType(CType(message, BatchModeMessagePresenter).LogLevel, LogLevel))
+            ' A message that is not grouped shows its own level, text and details.
+            Dim icon As FrameworkElementFactory = GetIcon(message.Level)
 
             If icon IsNot Nothing Then
                 stackPanelFactory.AppendChild(icon)
@@ -128,8 +127,8 @@ Public Class BatchModeItemMessageTemplateSelector
             ' Message and Details are copied in at build time rather than bound, so later
             ' changes to the presenter do not refresh this row. Details appears as the
             ' tooltip.
-            textFactory.SetValue(TextBlock.TextProperty, CType(message, BatchModeMessagePresenter).Message)
-            textFactory.SetValue(FrameworkElement.ToolTipProperty, CType(message, BatchModeMessagePresenter).Details)
+            textFactory.SetValue(TextBlock.TextProperty, message.Message)
+            textFactory.SetValue(FrameworkElement.ToolTipProperty, message.DetailedMessage)
             textFactory.SetValue(FrameworkElement.VerticalAlignmentProperty, VerticalAlignment.Center)
 
             stackPanelFactory.AppendChild(textFactory)

@@ -24,9 +24,9 @@ Public Class BatchModeItemMessageTemplateSelector2
             Case LogLevel.Critical
                 ' Critical reuses the error icon, so the two levels look the same.
                 icon = New FrameworkElementFactory(GetType(TableErrorDark))
-            Case LogLevel.Information
+            Case LogLevel.Info
                 icon = New FrameworkElementFactory(GetType(TableInfoDark))
-            Case LogLevel.Trace
+            Case LogLevel.Success
                 icon = New FrameworkElementFactory(GetType(ApplyDark))
         End Select
 
@@ -68,7 +68,7 @@ Public Class BatchModeItemMessageTemplateSelector2
             Dim label As FrameworkElementFactory = Nothing
 
             If rollup.InfoCount > 0 Then
-                factory.AppendChild(GetIcon(LogLevel.Information))
+                factory.AppendChild(GetIcon(LogLevel.Info))
 
                 label = New FrameworkElementFactory(GetType(TextBlock))
                 ' The count text is bound, so it follows changes to the count on the message
@@ -106,9 +106,8 @@ Public Class BatchModeItemMessageTemplateSelector2
                 factory.AppendChild(label)
             End If
         Else
-            ' Any message that is not a rollup must be a BatchModeMessagePresenter, or this
-            ' cast throws InvalidCastException.
-            Dim icon = GetIcon(DirectCast(message, BatchModeMessagePresenter).LogLevel)
+            ' Any message that is not a rollup shows its own level, text and details.
+            Dim icon = GetIcon(message.Level)
 
             If icon IsNot Nothing Then
                 ' Overrides the 16 height from GetIcon; single messages use a larger 20x20
@@ -121,8 +120,8 @@ Public Class BatchModeItemMessageTemplateSelector2
             Dim label = New FrameworkElementFactory(GetType(TextBlock))
             ' Text and tooltip are copied in when the template is built, not bound, so later
             ' changes to the message do not show.
-            label.SetValue(TextBlock.TextProperty, DirectCast(message, BatchModeMessagePresenter).Message)
-            label.SetValue(FrameworkElement.ToolTipProperty, DirectCast(message, BatchModeMessagePresenter).Details)
+            label.SetValue(TextBlock.TextProperty, message.Message)
+            label.SetValue(FrameworkElement.ToolTipProperty, message.DetailedMessage)
             label.SetValue(FrameworkElement.VerticalAlignmentProperty, VerticalAlignment.Center)
             factory.AppendChild(label)
         End If

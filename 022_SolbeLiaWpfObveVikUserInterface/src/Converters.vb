@@ -145,7 +145,7 @@ Public Class ExportIconConverter
 
     Public Function Convert(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object Implements IValueConverter.Convert
         ' extract icon form the specified file
-        Dim _extension As String = TryCast(value, ExecuteExportCommand).ExportSection.DefaultFileExtension
+        Dim _extension As String = TryCast(value, ExportCommand).ExportSection.DefaultFileExtension
         Dim _tempFilePath = IO.Path.GetTempFileName
         Dim _newFileName = "DefaultIcon" & _extension
         Dim _newFilePath = IO.Path.Combine(IO.Path.GetDirectoryName(_tempFilePath), _newFileName)

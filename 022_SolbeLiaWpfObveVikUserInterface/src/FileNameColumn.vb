@@ -93,7 +93,7 @@ Public Class FileNameColumn
             Dim textFactory As New FrameworkElementFactory(GetType(TextBlock))
             textFactory.SetValue(FrameworkElement.VerticalAlignmentProperty, VerticalAlignment.Center)
             ' OneWay binding: the cell shows FileName but never writes edits back to it.
-            textFactory.SetBinding(TextBlock.TextProperty, New Data.Binding("FileName") With {.Mode = Data.BindingMode.OneWay})
+            textFactory.SetBinding(TextBlock.TextProperty, New System.Windows.Data.Binding("FileName") With {.Mode = System.Windows.Data.BindingMode.OneWay})
             textFactory.SetValue(Grid.ColumnProperty, 1)
 
             stackPanelFactory.AppendChild(textFactory)

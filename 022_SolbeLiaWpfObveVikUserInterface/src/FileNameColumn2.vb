@@ -78,7 +78,7 @@ Public Class FileNameColumn2 : Inherits TreeGridTemplateColumn
             Dim textFactory = New FrameworkElementFactory(GetType(TextBlock))
             textFactory.SetValue(FrameworkElement.VerticalAlignmentProperty, VerticalAlignment.Center)
             ' OneWay: the cell only shows FileName and never writes it back.
-            textFactory.SetBinding(TextBlock.TextProperty, New Data.Binding("FileName") With {.Mode = Data.BindingMode.OneWay})
+            textFactory.SetBinding(TextBlock.TextProperty, New System.Windows.Data.Binding("FileName") With {.Mode = System.Windows.Data.BindingMode.OneWay})
 
             textFactory.SetValue(Grid.ColumnProperty, 1) ' Second column for the filename
             gridFactory.AppendChild(textFactory)

@@ -37,7 +37,7 @@ Public Class ListInputView2
         Me.ItemCombo.Focus()
     End Sub
 
-    Private Sub TextBox1_TextChanged_1(sender As Object, e As Controls.TextChangedEventArgs)
+    Private Sub TextBox1_TextChanged_1(sender As Object, e As System.Windows.Controls.TextChangedEventArgs)
         ' Events raised before the control is loaded, or without a list presenter, are ignored.
         If IsLoaded AndAlso ListPresenter IsNot Nothing Then
             ListPresenter.OnSearchTextChanged(TextBox1.Text)
@@ -45,10 +45,10 @@ Public Class ListInputView2
 
     End Sub
 
-    Private Sub SearchList1_SelectionChanged_1(sender As Object, e As Controls.SelectionChangedEventArgs)
+    Private Sub SearchList1_SelectionChanged_1(sender As Object, e As System.Windows.Controls.SelectionChangedEventArgs)
     End Sub
 
-    Private Sub ItemCombo_SelectionChanged_1(sender As Object, e As Controls.SelectionChangedEventArgs)
+    Private Sub ItemCombo_SelectionChanged_1(sender As Object, e As System.Windows.Controls.SelectionChangedEventArgs)
         If _selectingItem Then Return
         If IsLoaded AndAlso ListPresenter IsNot Nothing Then
             _selectingItem = True

@@ -114,7 +114,7 @@ Public Class PrintModeOutputTypePresenterTemplateSelector2 : Inherits DataTempla
         ' Every file output gets the same part icon, whatever its file type.
         rootFactory.AppendChild(GetIcon)
         factory = New FrameworkElementFactory(GetType(TextBlock))
-        factory.SetBinding(TextBlock.TextProperty, New Data.Binding("FileName") With {.Mode = Data.BindingMode.OneWay})
+        factory.SetBinding(TextBlock.TextProperty, New System.Windows.Data.Binding("FileName") With {.Mode = System.Windows.Data.BindingMode.OneWay})
         rootFactory.AppendChild(factory)
         template.VisualTree = rootFactory
 

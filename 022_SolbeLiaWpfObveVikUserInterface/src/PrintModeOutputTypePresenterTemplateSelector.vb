@@ -43,7 +43,7 @@ Public Class PrintModeOutputTypePresenterTemplateSelector
         stackPanelFactory.AppendChild(GetIcon())
 
         textFactory = New FrameworkElementFactory(GetType(TextBlock))
-        textFactory.SetBinding(TextBlock.TextProperty, New Data.Binding("FileName") With {.Mode = Data.BindingMode.OneWay})
+        textFactory.SetBinding(TextBlock.TextProperty, New System.Windows.Data.Binding("FileName") With {.Mode = System.Windows.Data.BindingMode.OneWay})
 
         stackPanelFactory.AppendChild(textFactory)
 

@@ -35,9 +35,9 @@ Public Partial Class PropertiesTableViewView
 			_errorView.Focus()
 		Else
 			_errorView = New ErrorView
-			' Throws unless Presenter is a PropertiesPresenter whose active tab holds an
+			' Throws unless Presenter is a PropertiesTableViewPresenter whose active tab holds an
 			' ItemGridPresenter.
-			Dim itemGridPresenter = DirectCast(CType(Presenter, PropertiesPresenter).ActiveTab.ContentPresenter, ItemGridPresenter)
+			Dim itemGridPresenter = DirectCast(CType(Presenter, PropertiesTableViewPresenter).ActiveTab.ContentPresenter, ItemGridPresenter)
 			_errorView.DataContext = itemGridPresenter.ErrorSummaries
 			_errorView.Show()
 		End If

@@ -110,7 +110,7 @@ Public Class ProposedFileNameColumn2 : Inherits TreeGridTextColumn
             ' border.
             If TypeOf fileNameItem Is ParentPlaceholderItem OrElse TypeOf fileNameItem Is PlaceholderItem Then
                 'Placeholder items
-                Dim placeHolderBorderFactory = New FrameworkElementFactory(GetType(Controls.Border))
+                Dim placeHolderBorderFactory = New FrameworkElementFactory(GetType(System.Windows.Controls.Border))
                 placeHolderBorderFactory.SetValue(FrameworkElement.VerticalAlignmentProperty, VerticalAlignment.Center)
                 placeHolderBorderFactory.SetValue(Border.CornerRadiusProperty, New CornerRadius(3))
                 placeHolderBorderFactory.SetValue(Border.BackgroundProperty, New SolidColorBrush(ColorConverter.ConvertFromString("#F1F1F1")))
