@@ -70,12 +70,15 @@ Namespace SolbeLia.ObveVik
         ''' The folder of the profile file, ending in a separator: the file and folder names the
         ''' profile holds are relative to it and are joined to it as they stand.
         ''' </summary>
-        Public Shadows ReadOnly Property DirectoryName As String
+        Public Shadows Property DirectoryName As String
             Get
                 Dim name = MyBase.DirectoryName
                 If String.IsNullOrEmpty(name) OrElse name.EndsWith(Path.DirectorySeparatorChar) Then Return name
                 Return name & Path.DirectorySeparatorChar
             End Get
+            Set(value As String)
+                MyBase.DirectoryName = value
+            End Set
         End Property
 
         ''' <summary>
