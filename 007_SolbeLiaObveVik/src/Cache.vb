@@ -363,8 +363,9 @@ Namespace SolbeLia.ObveVik
             If Not String.IsNullOrEmpty(reference.ConfigurationName) AndAlso document.Configurations.ContainsKey(reference.ConfigurationName) Then
                 configuration = document.Configurations(reference.ConfigurationName)
             End If
-            Dim info As New Cad.ParameterInfo(Nothing, ParameterType.CustomProperty, _propertyName)
-            Return document.Parameters(info, configuration)
+            Dim feature = reference.CustomPropertiesFeature()
+            If feature Is Nothing Then Return Nothing
+            Return document.Parameters(feature.CreateParameterInfo(_propertyName), configuration)
         End Function
 
         Protected Overrides Function ReadValue() As String

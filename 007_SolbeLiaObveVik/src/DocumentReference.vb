@@ -318,8 +318,20 @@ Namespace SolbeLia.ObveVik
         ''' </summary>
         Friend Function FindCustomProperty(propertyName As String) As IParameter
             If Not Read() OrElse _document.Parameters Is Nothing Then Return Nothing
-            Dim info As New Cad.ParameterInfo(Nothing, ParameterType.CustomProperty, propertyName)
-            Return _document.Parameters(info, _configuration)
+            Dim feature = CustomPropertiesFeature()
+            If feature Is Nothing Then Return Nothing
+            Return _document.Parameters(feature.CreateParameterInfo(propertyName), _configuration)
+        End Function
+
+        ''' <summary>
+        ''' The feature that holds the custom properties: the cut-list item's own for a reference to
+        ''' one, else the document's.
+        ''' </summary>
+        Friend Function CustomPropertiesFeature() As IFeature
+            Dim features = If(_feature IsNot Nothing, _feature.ChildFeatures, _document.Features)
+            Dim feature As IFeature = Nothing
+            If features Is Nothing OrElse Not features.TryGetValue(Cad.Document.CustomPropertiesFeatureName, feature) Then Return Nothing
+            Return feature
         End Function
 
         Private Function GetCustomPropertyText(propertyName As String) As String

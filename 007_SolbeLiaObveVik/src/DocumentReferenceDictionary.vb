@@ -71,7 +71,7 @@ Namespace SolbeLia.ObveVik
             If service Is Nothing Then Return Nothing
             Dim context = If(service.GetContext(DocumentContextType.CadSession), service.GetContext(DocumentContextType.FileSystem))
             If context Is Nothing Then Return Nothing
-            document = context.GetDocument(fullPath)
+            document = context.GetDocument(fullPath)?.Read(Threading.CancellationToken.None)
             If document Is Nothing Then
                 Dim reader = context.CreateDocumentReader(fullPath)
                 If reader IsNot Nothing Then document = reader.Read(Threading.CancellationToken.None)

@@ -69,6 +69,7 @@ Namespace SolbeLia.ObveVik
             _id = id
             _subscriptions = New List(Of IDisposable)
             _references = New ConcurrentDictionary(Of String, ItemReference)
+            _cahcedValidations = New Dictionary(Of String, IEnumerable(Of VariableValidationType))
             _countLock = New Object
             AddHandler VariableValueChanged, AddressOf Item_VariableValueChanged
         End Sub

@@ -112,7 +112,7 @@ Namespace SolbeLia.ObveVik
                                 GlobalCaches.SetValue(variableTarget, value)
                         End Select
 
-                    Case VariableValueSource.Break
+                    Case VariableValueSource.Break, VariableValueSource.NotSet
 
                         Select Case variableTarget.ValueSource
 
@@ -335,7 +335,7 @@ Namespace SolbeLia.ObveVik
                         Return False
                     Case VariableValueSource.ItemReference
                         Return False
-                    Case VariableValueSource.Break
+                    Case VariableValueSource.Break, VariableValueSource.NotSet
                         Select Case variableTarget.ValueSource
                             Case VariableValueSource.Model,
                                 VariableValueSource.Configuration,
@@ -453,7 +453,7 @@ Namespace SolbeLia.ObveVik
                                 Return Me.ItemReferenceCaches.GetValues(variableTarget)
                         End Select
 
-                    Case VariableValueSource.Break
+                    Case VariableValueSource.Break, VariableValueSource.NotSet
                         Select Case variableTarget.ValueSource
 
                             Case VariableValueSource.Model,

@@ -647,6 +647,7 @@ Namespace SolbeLia.ObveVik
         Friend Shared Function CreateProperties(target As Object, section As ProfileSection, Optional element As XElement = Nothing) As Dictionary(Of String, ProfileSectionProperty)
 
             Dim properties As List(Of PropertyInfo)
+            SyncLock _propertyTypes
             If _propertyTypes.ContainsKey(target.GetType) Then
                 properties = _propertyTypes(target.GetType)
             Else
@@ -658,6 +659,7 @@ Namespace SolbeLia.ObveVik
                 Next
                 _propertyTypes.Add(target.GetType(), properties)
             End If
+            End SyncLock
 
             Dim result = New Dictionary(Of String, ProfileSectionProperty)
             For Each prop In properties

@@ -402,8 +402,8 @@ Namespace SolbeLia.Library.Application
         End Sub
 
         ''' <summary>
-        ''' Terminates the active mode and activates a new instance of the described one. Nothing
-        ''' changes when the mode cannot be activated.
+        ''' Terminates the active mode and activates a new instance of the described one, which
+        ''' then queues its tasks (RunTasks). Nothing changes when the mode cannot be activated.
         ''' </summary>
         Public Sub ActivateMode(descriptor As IApplicationModeDescriptor, parameters As Object()) Implements IApplication.ActivateMode
             If Not CanActivateMode(descriptor) Then Return
@@ -420,6 +420,7 @@ Namespace SolbeLia.Library.Application
             Else
                 newMode.Activate(parameters)
             End If
+            newMode.RunTasks()
             OnPropertyChanged(NameOf(ActiveMode))
             RaiseEvent ModeActivated(Me, EventArgs.Empty)
         End Sub

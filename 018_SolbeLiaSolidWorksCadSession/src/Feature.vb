@@ -56,7 +56,7 @@ Namespace SolbeLia.SolidWorks.CadSession
         Protected Overrides Function GetName() As String
             ' When no native feature was supplied, the base class name is used.
             If _name Is Nothing Then
-                Return MyBase.Name
+                Return MyBase.GetName()
             End If
 
             Return _name

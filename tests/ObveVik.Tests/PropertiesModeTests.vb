@@ -1,0 +1,36 @@
+Imports System.IO
+Imports SolbeLia.ObveVik
+Imports Xunit
+
+Public Class PropertiesModeTests
+
+    ' The properties mode as the add-in shows it: the profile's properties mode is activated on the document open in
+    ' SOLIDWORKS, its variables read the document's custom properties; an edit is pending until the mode applies it.
+    <Fact>
+    Public Sub ReadEditAndApplyTheActiveDocumentsProperties()
+        Dim part = Path.Combine(DocumentJobsHost.NewFolder(), "Bracket.SLDPRT")
+        File.WriteAllText(part, <StandInDocument type="1">
+                                    <Property name="Description" type="30" value="Bracket"/>
+                                    <Property name="PartNo" type="30" value="100-001"/>
+                                </StandInDocument>.ToString())
+        Dim host = DocumentJobsHost.WithProfile()
+        Dim errors, warnings As Integer
+        host.SolidWorks.OpenDoc6(part, 1, 0, "", errors, warnings)
+
+        Dim section = host.Application.Profile.Root.FindChildren(Of PropertiesModeSection)().Single()
+        host.Application.ActivatePropertiesMode(section, Nothing)
+        host.Application.RunPendingTasks()
+
+        Dim mode = DirectCast(host.Application.ActiveMode, PropertiesMode)
+        Dim item = mode.SelectedItem
+        Assert.Equal("Bracket", item.Variable("Description").Value)
+        Assert.Equal("100-001", item.Variable("PartNo").Value)
+
+        item.Variable("Description").Value = "Bracket, welded"
+        Assert.Equal("Bracket, welded", item.Variable("Description").Value)
+        Assert.Contains(item.BomRow.AllCacheItems, Function(c) c.HasChanges)
+        mode.ApplyChanges()
+        Assert.DoesNotContain(item.BomRow.AllCacheItems, Function(c) c.HasChanges)
+    End Sub
+
+End Class
