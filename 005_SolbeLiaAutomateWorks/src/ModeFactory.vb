@@ -1,67 +1,11 @@
-Imports System.Reflection
 Imports SolbeLia.Interfaces.Application
 Imports SolbeLia.Library.Application
-
-''' <summary>
-''' Offers the modes of an application: each registered mode type whose constructor takes the
-''' application. The filter given to Initialize names the host the modes are offered in.
-''' </summary>
-Public Class ModeFactory
-    Implements IApplicationModeFactory
-
-    Private ReadOnly _application As IApplication
-    Private ReadOnly _modeTypes As New List(Of Type)
-    Private _filter As String
-
-    Public Sub New(application As IApplication)
-        _application = application
-    End Sub
-
-    Public ReadOnly Property Application As IApplication
-        Get
-            Return _application
-        End Get
-    End Property
-
-    Public ReadOnly Property Filter As String Implements IApplicationModeFactory.Filter
-        Get
-            Return _filter
-        End Get
-    End Property
-
-    Public Overridable Sub Initialize(filter As String) Implements IApplicationModeFactory.Initialize
-        _filter = filter
-    End Sub
-
-    ''' <summary>
-    ''' Registers a mode type; one whose constructor does not take the application is not offered.
-    ''' </summary>
-    Protected Sub AddMode(modeType As Type)
-        If _modeTypes.Contains(modeType) Then Return
-        If modeType.IsAbstract OrElse Not GetType(IApplicationMode).IsAssignableFrom(modeType) Then Return
-        If Not modeType.GetCustomAttributes(GetType(ModeAttribute), False).Any() Then Return
-        Dim applicationType = _application.GetType()
-        If modeType.GetConstructors().Any(Function(c) c.GetParameters().Length = 1 AndAlso c.GetParameters()(0).ParameterType.IsAssignableFrom(applicationType)) Then
-            _modeTypes.Add(modeType)
-        End If
-    End Sub
-
-    Public Function GetAvailableModes() As IApplicationModeDescriptor() Implements IApplicationModeFactory.GetAvailableModes
-        Return _modeTypes.Select(Function(t) CType(New ApplicationModeDescriptor(_application, t), IApplicationModeDescriptor)).ToArray()
-    End Function
-
-    Public Function CreateMode(descriptor As IApplicationModeDescriptor) As IApplicationMode Implements IApplicationModeFactory.CreateMode
-        If Not _modeTypes.Contains(descriptor.ModeType) Then Return Nothing
-        Return CType(Activator.CreateInstance(descriptor.ModeType, _application), IApplicationMode)
-    End Function
-
-End Class
 
 ''' <summary>
 ''' Offers the modes declared in the application's own assembly and the licence activation mode.
 ''' </summary>
 Public Class CallingAssemblyModeFactory
-    Inherits ModeFactory
+    Inherits SolbeLia.Library.Application.CallingAssemblyModeFactory
 
     Public Sub New(application As IApplication)
         MyBase.New(application)
@@ -69,9 +13,6 @@ Public Class CallingAssemblyModeFactory
 
     Public Overrides Sub Initialize(filter As String)
         MyBase.Initialize(filter)
-        For Each modeType In Application.GetType().Assembly.GetTypes()
-            AddMode(modeType)
-        Next
         AddMode(GetType(ActivationMode))
     End Sub
 

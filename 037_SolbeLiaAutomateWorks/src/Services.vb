@@ -23,7 +23,7 @@ Namespace Global.SolbeLia.AutomateWorks
         Private _revisionResolver As SolidWorksRevisionResolver
         Private _solidWorks As SldWorks
 
-        Private _documentContextService As ContextService
+        Private _documentContextService As SolbeLia.SolidWorks.CadSession.DocumentContextService
         Private _materialDatabaseService As SolidWorksMaterialDatabaseService
         Private _materialDatabasePathProvider As SolidWorksMaterialDatabasePathService
         Private _cadSessionContext As SolbeLia.SolidWorks.CadSession.DocumentContext
@@ -60,7 +60,7 @@ Namespace Global.SolbeLia.AutomateWorks
         End Sub
 
         Private Sub InitializeServices()
-            _documentContextService = New ContextService(AddressOf RequestCreateContext, AddressOf RequestDestroyContext)
+            _documentContextService = New SolbeLia.SolidWorks.CadSession.DocumentContextService(AddressOf RequestCreateContext, AddressOf RequestDestroyContext)
 
             _materialDatabaseService = New SolidWorksMaterialDatabaseService(_materialDatabasePathProvider)
 
@@ -181,32 +181,6 @@ Namespace Global.SolbeLia.AutomateWorks
             Next
             Return Nothing
         End Function
-
-        ''' <summary>
-        ''' The document context service whose requests to create or destroy a context go to the
-        ''' services.
-        ''' </summary>
-        Private Class ContextService
-            Inherits SolbeLia.Cad.DocumentContextService
-            Implements IDocumentContextService
-
-            Private ReadOnly _requestCreateContext As Func(Of DocumentContextType, Boolean)
-            Private ReadOnly _requestDestroyContext As Func(Of DocumentContextType, Boolean)
-
-            Public Sub New(requestCreateContext As Func(Of DocumentContextType, Boolean), requestDestroyContext As Func(Of DocumentContextType, Boolean))
-                _requestCreateContext = requestCreateContext
-                _requestDestroyContext = requestDestroyContext
-            End Sub
-
-            Public Shadows Function RequestCreateContext(contextType As DocumentContextType) As IDocumentContext Implements IDocumentContextService.RequestCreateContext
-                If GetContext(contextType) Is Nothing Then _requestCreateContext(contextType)
-                Return GetContext(contextType)
-            End Function
-
-            Public Shadows Function RequestDestroyContext(contextType As DocumentContextType) As Boolean Implements IDocumentContextService.RequestDestroyContext
-                Return _requestDestroyContext(contextType)
-            End Function
-        End Class
 
 #Region "IDisposable"
         Private disposedValue As Boolean
