@@ -1,7 +1,7 @@
 Imports Composition = SolbeLia.ObveVik.Activities
 
 
-Namespace SolbeLia.ObveVik
+Namespace Global.SolbeLia.ObveVik
 
     Public Class ActivityDesignerHelper
         Inherits Composition.ActivityDesignerHelper

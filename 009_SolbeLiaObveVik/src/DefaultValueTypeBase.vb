@@ -31,6 +31,9 @@ Namespace SolbeLia.ObveVik
                 Case "TextDefaultValue" : Return New TextDefaultValue(e, section)
                 Case "GuidDefaultValue" : Return New GuidDefaultValue(e, section)
                 Case "DocumentExpressionDefaultValue" : Return New DocumentExpressionDefaultValue(e, section)
+                Case "NumberSequenceDefaultValue" : Return New NumberSequenceDefaultValue(e, section)
+                Case "DateDefaultValue" : Return New DateDefaultValue(e, section)
+                Case "UserNameDefaultValue" : Return New UserNameDefaultValue(e, section)
             End Select
             Return New NoneDefaultValue(e, section)
         End Function
@@ -126,6 +129,29 @@ Namespace SolbeLia.ObveVik
         Public Sub New(e As XElement, s As DefaultValueBaseSection)
             MyBase.New(e, s)
         End Sub
+
+        ''' <summary>
+        ''' The expression the default value is read by, and the document part it is read from.
+        ''' </summary>
+        Public Property Value As String
+            Get
+                Return If(Element.@Value, String.Empty)
+            End Get
+            Set(value As String)
+                Element.@Value = value
+            End Set
+        End Property
+
+        Public Property Target As DocumentExpressionTarget
+            Get
+                Dim result As DocumentExpressionTarget
+                [Enum].TryParse(Element.@Target, result)
+                Return result
+            End Get
+            Set(value As DocumentExpressionTarget)
+                Element.@Target = value.ToString()
+            End Set
+        End Property
 
         Public Overrides Function CreateElement() As XElement
             Dim e = New XElement(XName.Get("DocumentExpressionDefaultValue", "http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"))

@@ -30,6 +30,7 @@ Namespace SolbeLia.ObveVik
     Model = 0
     Configuration = 1
     CutListItem = 2
+    BendExpressionEditor = 3
   End Enum
 
   Public Enum DragDropBehavior
@@ -197,6 +198,7 @@ Namespace SolbeLia.ObveVik
     PassportAuthentication = 0
     AgentAuthentication = 1
     Passport = PassportAuthentication
+    PdmVault = AgentAuthentication
   End Enum
 
   Public Enum ReadValueFrom

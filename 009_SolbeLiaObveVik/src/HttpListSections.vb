@@ -38,6 +38,51 @@ Namespace SolbeLia.ObveVik
             End Set
         End Property
 
+        <IsEditableProperty>
+        <PropertyCategory("GeneralProperties")>
+        Public Property AuthenticationType As AuthenticationType
+            Get
+                Return TypedProperty(Of AuthenticationType)("AuthenticationType").CachedValue
+            End Get
+            Set(value As AuthenticationType)
+                TypedProperty(Of AuthenticationType)("AuthenticationType").TypedValue = value
+            End Set
+        End Property
+
+        <IsEditableProperty>
+        <PropertyCategory("GeneralProperties")>
+        Public Property UserName As String
+            Get
+                Return [Property]("UserName").Value
+            End Get
+            Set(value As String)
+                [Property]("UserName").Value = value
+            End Set
+        End Property
+
+        <IsEditableProperty>
+        <PropertyCategory("GeneralProperties")>
+        Public Property Password As String
+            Get
+                Return [Property]("Password").Value
+            End Get
+            Set(value As String)
+                [Property]("Password").Value = value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' The headers that sign the requests in: for Monitor, the token the service gives for
+        ''' the user name and password.
+        ''' </summary>
+        Public Function GetAuthHeaders() As Dictionary(Of String, String)
+            If AuthenticationType = AuthenticationType.None Then Return New Dictionary(Of String, String)
+            Dim server As New Global.SolbeLia.Interfaces.Security.ServerInfo() With {.BaseAddress = New Uri(BaseAddress)}
+            server.Username = New Net.NetworkCredential(String.Empty, If(UserName, String.Empty)).SecurePassword
+            server.Password = New Net.NetworkCredential(String.Empty, If(Password, String.Empty)).SecurePassword
+            Return New Global.SolbeLia.Library.Application.GarneRiaServicesWrapper(server).GetAuthHeaders()
+        End Function
+
         Protected Overrides Sub ParseLegacyData()
             ParseLegacyData(Of JsonHttpListSection)(Element.Elements(XName.Get("JsonHttpList", ProfileXmlSchemas.Xmlns)), "Web lists", Nothing)
             MyBase.ParseLegacyData()

@@ -70,6 +70,23 @@ Namespace SolbeLia.ObveVik
             End Set
         End Property
 
+        ''' <summary>
+        ''' Takes the designer's debug symbols out of the workflow; caller names who asks, for the trace.
+        ''' </summary>
+        Public Sub RemoveDebugSymbols(caller As String)
+            Dim xaml = Element.Elements().FirstOrDefault()
+            If xaml Is Nothing Then Return
+            Trace.WriteLine($"Removing debug symbols ({caller})")
+            RemoveDebugSymbols(xaml)
+        End Sub
+
+        ''' <summary>
+        ''' Removes the DebugSymbol.Symbol attributes of the workflow debugger from the element.
+        ''' </summary>
+        Public Shared Sub RemoveDebugSymbols(element As XElement)
+            element.DescendantsAndSelf().Attributes().Where(Function(a) a.Name.LocalName = "DebugSymbol.Symbol").Remove()
+        End Sub
+
         Public Overrides ReadOnly Property DisplayName As String
             Get
                 If String.IsNullOrEmpty(Name) Then Return MyBase.DisplayName
@@ -469,7 +486,7 @@ Namespace SolbeLia.ObveVik
     ''' A feature that comes with the profile: its content is the Feature element it holds.
     ''' </summary>
     Public Class BuiltinFeatureSection
-        Inherits ExternalFeatureSection
+        Inherits FileBasedFeatureSection
 
         Private _parsedFeature As UserDefinedFeatureSection
 

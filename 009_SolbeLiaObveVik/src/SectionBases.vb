@@ -31,6 +31,56 @@ Namespace SolbeLia.ObveVik
         Protected Sub New()
         End Sub
 
+        Public Property FileNameDefinitionRef As String
+            Get
+                Return Me.[Property]("FileNameDefinition").Value
+            End Get
+            Set(value As String)
+                Me.[Property]("FileNameDefinition").Value = value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' The directory name definition the documents of this classification are placed by.
+        ''' </summary>
+        <IsProfileSectionReference()> Public Property DirectoryNameDefinition As DirectoryNameDefinitionSection
+            Get
+                Return Me.TypedProperty(Of DirectoryNameDefinitionSection)("DirectoryNameDefinition").TypedValue
+            End Get
+            Set(value As DirectoryNameDefinitionSection)
+                Me.TypedProperty(Of DirectoryNameDefinitionSection)("DirectoryNameDefinition").TypedValue = value
+            End Set
+        End Property
+
+        Public Property DirectoryNameDefinitionRef As String
+            Get
+                Return Me.[Property]("DirectoryNameDefinition").Value
+            End Get
+            Set(value As String)
+                Me.[Property]("DirectoryNameDefinition").Value = value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' The names of the classifications from the top one down to this one, for example
+        ''' "Parts/Sheet metal".
+        ''' </summary>
+        Public ReadOnly Property FullDisplayName As String
+            Get
+                Dim parentClassification = TryCast(Parent, ClassificationSectionBase)
+                If parentClassification Is Nothing Then Return DisplayName
+                Return parentClassification.FullDisplayName & "/" & DisplayName
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' True when one of the classification's variables is the variable.
+        ''' </summary>
+        Public Function IsVariableInUse(variable As VariableSection) As Boolean
+            Return ClassificationVariables IsNot Nothing AndAlso
+                ClassificationVariables.Children.OfType(Of ClassificationVariableSection)().Any(Function(c) c.Variable Is variable)
+        End Function
+
         Public MustOverride Function AppliesTo(selection As Interfaces.Cad.ISelection, logger As Interfaces.Application.ILogger) As Boolean
 
         ''' <summary>

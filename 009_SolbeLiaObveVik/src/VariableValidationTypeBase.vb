@@ -40,6 +40,8 @@ Namespace SolbeLia.ObveVik
                 Case "MinInteger" : Return New MinIntegerValidationType(e, parent)
                 Case "MaxInteger" : Return New MaxIntegerValidationType(e, parent)
                 Case "IsNumeric" : Return New IsNumericValidationType(e, parent)
+                Case "IsValidFileName" : Return New IsValidFileNameValidationType(e, parent)
+                Case "IsValidPath" : Return New IsValidPathValidationType(e, parent)
             End Select
             Return Nothing
         End Function

@@ -16,7 +16,7 @@ Public Class CommandButtonEditorPresenter
   ''' raised before the base handling runs.
   ''' </summary>
   Friend Overrides Sub OnProfileEditorPropertyChanged(p As ProfileSectionProperty)
-    If p.PropertyInfo.Name = NameOf(ObveVik.UserInterfaceElementSection.Classification) Then
+    If p.PropertyInfo.Name = "Classification" Then
       OnPropertyChanged(New PropertyChangedEventArgs(NameOf(UsedInClassifications)))
     End If
     MyBase.OnProfileEditorPropertyChanged(p)

@@ -635,7 +635,7 @@ Public Class ParameterPresenter
             AddressOf FilenameEditor.ProfileEditorModePresenter.RequestEditorForNewSection,
             Function() FilenameEditor.ProfileEditorModePresenter.Mode.Profile.Root.Variables.AllVariables,
             Function(where) FilenameEditor.ProfileEditorModePresenter.Mode.CreateNewVariableSection(FilenameEditor.SectionPresenter.Section, where),
-            Function() CType(Me.Element, ProfileSection).GetProperty(Of CwTextChoice)("Parameter").Value,
+            Function() CType(Me.Element, ProfileSection).Property("Parameter").Value,
             Function(p) False,
             Nothing,
             Function(var) New SelectedVariable(Me.ServiceContainer, var),

@@ -31,7 +31,7 @@ Public Class ItemTableEditorPresenter
     Dispatcher.BeginInvoke(Sub() _tableItems.Clear())
 
     ' Add back the table items
-    For Each item In SectionPresenter.Section.FindChildren(Of TableItemDefinitionSection)(Nothing)
+    For Each item As TableItemDefinitionSection In SectionPresenter.Section.FindChildren(Of TableItemDefinitionSection)(Nothing)
       ' Definitions without a classification are skipped because
       ' ItemDefinitionPresenter.Classification reads its display name.
       If item.Classification IsNot Nothing Then

@@ -18,7 +18,7 @@ Private _updateTableSubscription As IDisposable
 Friend Sub New(section As JsonHttpListSectionPresenter, editorClosed As EditorClosedDelegate)
  MyBase.New(section, editorClosed)
  _updateTableCommand = New UpdateJsonTableCommand(Me)
- _relativePathHelpCommand = New ShowHelpTopicCommand(ServiceContainer, Function() section.Section.GetHelpTopic(NameOf(JsonHttpListSection.Query)))
+ _relativePathHelpCommand = New ShowHelpTopicCommand(ServiceContainer, Function() section.Section.GetHelpTopic("Query"))
 End Sub
 
 Public ReadOnly Property RelativePathHelpCommand As ShowHelpTopicCommand

@@ -208,7 +208,7 @@ Public Class MaterialListEditorPresenter
                 ' Synchronizing runs on the thread pool to keep the UI responsive. When
                 ' started on the UI thread, the base read resumes there. The token is never
                 ' cancelled here.
-                Await Task.Run(Sub() SectionPresenter.Section.SynchronizeTable(cts.Token, Nothing))
+                Await System.Threading.Tasks.Task.Run(Sub() SectionPresenter.Section.SynchronizeTable(cts.Token, Nothing))
             End Using
             MyBase.ReadTable()
             IsValid = True

@@ -36,7 +36,7 @@ Public Class ModeEditorPresenter(Of T As ModeSection)
                            Dim iconName As String
                            ' Auto resolves to the section's ModeName, which is read when the
                            ' icon is converted, not when the template is built.
-                           If value = ModeIcon.Auto Then
+                           If value = ModeIcon.UseDefaultIcon Then
                              iconName = SectionPresenter.Section.ModeName
                            Else
                              iconName = value.ToString()
@@ -52,7 +52,7 @@ Public Class ModeEditorPresenter(Of T As ModeSection)
         ' Resources/ModeIcons2/Copy.32x32.Dark.png.
         getResourceUri = Function(value)
                            Dim iconName As String
-                           If value = ModeIcon.Auto Then
+                           If value = ModeIcon.UseDefaultIcon Then
                              iconName = SectionPresenter.Section.ModeName
                            Else
                              iconName = value.ToString()

@@ -14,7 +14,7 @@ Public Class PlatformConnectionSectionPresenter
     End Function
 
     Friend Overrides Sub UpdateHeader()
-        Header = Section.Name
+        Header = Section.DisplayName
     End Sub
 
     Protected Overrides Function DoValidate() As ValidationResultPresenter

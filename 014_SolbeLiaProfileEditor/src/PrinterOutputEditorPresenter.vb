@@ -20,7 +20,7 @@ Public Class PrinterOutputEditorPresenter
     Select Case editor.Property.PropertyInfo.Name
       ' No generic editors are made for these two properties. PrinterName is handled by the
       ' property below.
-      Case NameOf(ProfileSection.PrinterName), NameOf(ProfileSection.Landscape)
+      Case NameOf(PrinterOutputSection.PrinterName), NameOf(PrinterOutputSection.Landscape)
         Return False
       Case Else
         Return MyBase.IncludeEditor(editor)

@@ -192,6 +192,18 @@ Public Class ProfileEditorMode
     ''' The feature that a new section made for the given section goes into: the current target
     ''' feature, or Nothing when none is set.
     ''' </summary>
+    ''' <summary>
+    ''' Makes a new variable in the profile's default variable group, in the feature new sections go
+    ''' to, for the section that asks for it.
+    ''' </summary>
+    Public Function CreateNewVariableSection(section As ProfileSection, where As CreateNewSection) As VariableSection
+        Using SuppressValidation()
+            Dim added = _profile.Root.Variables.DefaultGroup.AddChild(Of VariableSection)(Function() GetDefaultTargetFeature(section), Nothing, Nothing)
+            added.CreateChildren()
+            Return added
+        End Using
+    End Function
+
     Public Function GetDefaultTargetFeature(section As ProfileSection) As UserDefinedFeatureSection
         If String.IsNullOrEmpty(_targetFeatureRef) Then Return Nothing
         Return TryCast(_profile.Root.FindChild(_targetFeatureRef, False), UserDefinedFeatureSection)

@@ -15,7 +15,7 @@ Public Class SelectedFileNameDefinition
   Public ReadOnly Property Id As String
     Get
       ' Throws InvalidCastException if the section is not an XmlElementSection.
-      Return DirectCast(Me.Section, XmlElementSection).Id
+      Return DirectCast(Me.Section, ProfileSection).Id
     End Get
   End Property
 
@@ -100,7 +100,7 @@ Public Class SelectedSectionProperty(Of T As ProfileSection)
                        Dim sectionObject = CType(createSectionConstructor.Invoke({parentSection}), T)
                        ' The section is attached here, before any editor opens; see
                        ' CreateNewSection for how a cancel undoes this.
-                       parentSection.AddChild(sectionObject, -1)
+                       parentSection.AddChild(sectionObject)
                        Return sectionObject
                      End Function
     _removeSection = AddressOf RemoveSectionItem
@@ -441,6 +441,8 @@ Public Class EditSelectedItemCommand(Of T As ProfileSection)
   End Sub
 End Class
 
+' Another version: the editors of copy and export definitions, whose sections the core's model does not have.
+#If COPY_AND_EXPORT_DEFINITIONS Then
 Public Class CopyDocumentDefinitionEditorPresenter
   Inherits EditorPresenter(Of CopyDocumentDefinitionSectionPresenter)
 
@@ -776,3 +778,4 @@ Public Class ExportDefinitionEditorPresenter
 
   Private _activity As SelectedSectionProperty(Of ActivitySection)
 End Class
+#End If

@@ -122,6 +122,15 @@ Public MustInherit Class ProfileSectionPresenter
     End Sub
 
     ''' <summary>
+    ''' Moves the section under the section of the other node, and this node under that node.
+    ''' </summary>
+    Public Sub MoveTo(newParent As ProfileSectionPresenter)
+        _section.MoveTo(newParent.Section)
+        If _parent IsNot Nothing Then _parent.Children.Remove(Me)
+        newParent.AddChild(Me)
+    End Sub
+
+    ''' <summary>
     ''' Removes the section from the profile and this node from the tree.
     ''' </summary>
     Public Sub Remove()
@@ -164,6 +173,24 @@ Public MustInherit Class ProfileSectionPresenter
                 OnPropertyChanged(New PropertyChangedEventArgs(NameOf(IsExpanded)))
             End If
         End Set
+    End Property
+
+    ''' <summary>
+    ''' True for the section the editor works on at present (the feature that is the target).
+    ''' </summary>
+    Public Overridable ReadOnly Property IsCurrentTarget As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' True while the section is suppressed.
+    ''' </summary>
+    Public ReadOnly Property IsSuppressed As Boolean
+        Get
+            Return Visibility = ProfileSectionVisibility.Suppressed
+        End Get
     End Property
 
     Public Property Visibility As ProfileSectionVisibility

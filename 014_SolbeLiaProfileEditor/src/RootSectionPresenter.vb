@@ -63,6 +63,13 @@ Public Class RootSectionPresenter
     ''' Headers and visibility of every node made so far are brought up to date, after sections
     ''' were added, moved or removed.
     ''' </summary>
+    ''' <summary>
+    ''' Validates the sections of the tree again.
+    ''' </summary>
+    Friend Sub BeginValidation()
+        ProfileEditorModePresenter.RebuildAndEnqueueValidation()
+    End Sub
+
     Friend Sub UpdateContextMenus()
         Dim update As Action(Of ProfileSectionPresenter) = Nothing
         update = Sub(p)

@@ -18,7 +18,7 @@ Public MustInherit Class TableEditorPresenter(Of T As ObveVik.TableSectionBase)
   ''' </summary>
   Protected Overrides Sub RevertChanges()
     MyBase.RevertChanges()
-    OnPropertyChanged(New PropertyChangedEventArgs(NameOf(Commands)))
+    OnPropertyChanged(New PropertyChangedEventArgs("Commands"))
   End Sub
 
 End Class

@@ -16,7 +16,7 @@ Public Class TemporaryVariableVariableTargetTypePresenter
         MyBase.New(serviceContainer, targetType)
     End Sub
     Friend Overrides Function CreatePresenter(parent As PresenterBase) As IPresenter
-        Return New TemporaryVariableEditorPresenter(parent)
+        Return New VariableTargetTypeEditorPresenter(Of TemporaryVariableTargetSection)(parent)
     End Function
 
     ''' <summary>

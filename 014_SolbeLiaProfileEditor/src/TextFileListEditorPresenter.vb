@@ -77,9 +77,9 @@ Public Class TextFileListEditorPresenter
     ' are ignored.
     Dim propertyChangedEvents = Observable.FromEventPattern(Of PropertyChangedEventArgs)(Me, NameOf(Me.PropertyChanged)).
       Where(Function(e) {
-              NameOf(TextFileSectionPresenter.FileName),
-              NameOf(TextFileSectionPresenter.Separator),
-              NameOf(TextFileSectionPresenter.Encoding)}.
+              NameOf(TextFileSection.FileName),
+              NameOf(TextFileSection.Separator),
+              NameOf(TextFileSection.Encoding)}.
               Contains(e.EventArgs.PropertyName)).
       Select(Function(e) e)
 

@@ -62,7 +62,7 @@ Public Class VariableColumnPresenter
       If _isChecked = value Then Return
 
       _isChecked = value
-      OnPropertyChanged(New PropertyChangedEventArgs(NameOf(IsChecked)))
+      OnPropertyChanged(New System.ComponentModel.PropertyChangedEventArgs(NameOf(IsChecked)))
       _userMadeChanges.Invoke()
     End Set
   End Property

@@ -410,7 +410,7 @@ Public Class DimensionSelectorPresenter
 			End Sub,
 			AddressOf Me.Parent.Parent.Parent.ProfileEditorModePresenter.RequestEditorForNewSection,
 		Function() Me.Parent.Parent.Parent.SectionPresenter.Section.RootSection.Variables.AllVariables,
-		Function(where As SolbeLia.ObveVik.CreateNewSection) As SolbeLia.ObveVik.VariableSection
+		Function(where As CreateNewSection) As SolbeLia.ObveVik.VariableSection
 			Dim defaultVariableGroup As SolbeLia.ObveVik.DefaultVariableGroupSection = Me.Parent.Parent.Parent.SectionPresenter.Section.RootSection.Variables.DefaultGroup
 			Dim target As VariableSection
 			' The variable and its children are built while validation is suppressed, and the

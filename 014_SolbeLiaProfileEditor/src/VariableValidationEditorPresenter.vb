@@ -110,7 +110,7 @@ Public Class VariableValidationEditorPresenter
     If _validationTypeEditor IsNot Nothing Then
       _validationTypeEditor.CommitChanges()
     End If
-    SectionPresenter.Section.Type = _validationTypeEditor.ValidationType
+    SectionPresenter.Section.Type = _validationTypeEditor.ValidationTypePresenter.VariableValidationType
 
   End Sub
 

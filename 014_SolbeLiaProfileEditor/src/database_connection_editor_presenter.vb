@@ -121,7 +121,7 @@ Public Class DatabaseConnectionEditorPresenter
     ConnectionTestStatus = ConnectionTestStatus.TestingConnection
     ConnectionIsValid = False
     ConnectionError = String.Empty
-    Await Task.Run(Sub()
+    Await System.Threading.Tasks.Task.Run(Sub()
                      Try
                        ' Opening and closing the connection only proves it can connect. On any
                        ' exception ConnectionIsValid stays False and the exception message

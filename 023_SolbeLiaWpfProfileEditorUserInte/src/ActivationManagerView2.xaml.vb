@@ -40,7 +40,7 @@ Partial Public Class ActivationManagerView2
                     ActivationServerRadioButton.IsChecked = True
                 Case LicenseSource.LicenseManager
                     LicenseManagerRadioButton.IsChecked = True
-                Case LicenseSource.File
+                Case LicenseSource.LicenseFile
                     LicenseFileRadioButton.IsChecked = True
             End Select
         End If
@@ -58,7 +58,7 @@ Partial Public Class ActivationManagerView2
     End Sub
 
     Private Sub LicenseFileRadioButton_Checked(sender As Object, e As RoutedEventArgs)
-        DirectCast(Presenter, IActivationManagerPresenter).Source = LicenseSource.File
+        DirectCast(Presenter, IActivationManagerPresenter).Source = LicenseSource.LicenseFile
     End Sub
 
 

@@ -5,7 +5,7 @@ Imports SolbeLia.ProfileEditor
 ''' Interaction logic for FileNameDefinitionElementView.xaml
 ''' </summary>
 Partial Public Class FileNameDefinitionElementView
-    Inherits Controls.ContentControl
+    Inherits System.Windows.Controls.ContentControl
 
     ''' <summary>
     ''' Only editable elements take focus when loaded. Any other DataContext, or none, leaves

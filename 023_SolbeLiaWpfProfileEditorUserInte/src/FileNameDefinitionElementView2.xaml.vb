@@ -1,6 +1,7 @@
 Imports System.Windows
 Imports System.Windows.Controls
 Imports SolbeLia.ProfileEditor
+Imports SolbeLia.Interfaces.Application
 
 <Theme("Light")>
 <Theme("Dark")>

@@ -631,7 +631,7 @@ Public Class ProfileEditorModeView2
 
 		' Populate the column for the profile section tree with the current settings
 		If modePresenter IsNot Nothing Then
-			Dim settings As RegistrySettings = modePresenter.Mode.Application.Settings
+			Dim settings As SolbeLia.ProfileEditor.RegistrySettings = modePresenter.Mode.Application.Settings
 			Dim profileExplorerWidth As Double = settings.ProfileExplorerWidth
 			' A GridLength built from a number is in pixels, so the column gets a fixed width
 			' instead of the default star sizing.
@@ -648,7 +648,7 @@ Public Class ProfileEditorModeView2
 
 		' Do not link to settings after presenter Is disposed.
 		If modePresenter IsNot Nothing AndAlso Not modePresenter.IsDisposed Then
-			Dim settings As RegistrySettings = DirectCast(modePresenter.Mode.Application.Settings, RegistrySettings)
+			Dim settings As SolbeLia.ProfileEditor.RegistrySettings = DirectCast(modePresenter.Mode.Application.Settings, SolbeLia.ProfileEditor.RegistrySettings)
 			' Width.Value is saved without checking GridUnitType, and it is read back as
 			' pixels at load.
 			settings.ProfileExplorerWidth = Me.ProfileTreeColumn.Width.Value

@@ -333,7 +333,7 @@ Public Class StringToValuePartCollectionConverter
 
         ' The default is an empty expression rather than Nothing, so controls bound to it
         ' always receive an Expression.
-        Dim result As New Library.Expression
+        Dim result As New Global.SolbeLia.Library.Expression
         Dim parseTextResult As String = TryCast(value, String)
 
         ' Non-string input, including Nothing, yields an empty expression without trying to
@@ -345,7 +345,7 @@ Public Class StringToValuePartCollectionConverter
         Try
             ' If Parse throws, result keeps the empty expression, so bad text shows as empty
             ' instead of failing the binding.
-            result = Library.Expression.Parse(parseTextResult)
+            result = Global.SolbeLia.Library.Expression.Parse(parseTextResult)
         Catch ex As Exception
             Trace.WriteLine("Failed to parse value part collection")
         End Try
@@ -357,7 +357,7 @@ Public Class StringToValuePartCollectionConverter
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
 
         Dim result As Object
-        Dim valuePartCollection = TryCast(value, Library.Expression)
+        Dim valuePartCollection = TryCast(value, Global.SolbeLia.Library.Expression)
 
         ' Nothing converts back to an empty string, so the source text is cleared rather than
         ' set to Nothing.
@@ -381,7 +381,7 @@ Public Class StringToValuePartCollectionConverter2
 
     Public Function Convert(values() As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IMultiValueConverter.Convert
 
-        Dim result As New Library.Expression
+        Dim result As New Global.SolbeLia.Library.Expression
 
         ' A missing or empty values array gives an empty expression, the same as unparseable
         ' text.
@@ -402,7 +402,7 @@ Public Class StringToValuePartCollectionConverter2
         End If
 
         Try
-            result = Library.Expression.Parse(valueString)
+            result = Global.SolbeLia.Library.Expression.Parse(valueString)
         Catch ex As Exception
             Trace.WriteLine("Failed to parse value part collection")
         End Try
@@ -413,7 +413,7 @@ Public Class StringToValuePartCollectionConverter2
 
     Public Function ConvertBack(value As Object, targetTypes() As Type, parameter As Object, culture As Globalization.CultureInfo) As Object() Implements IMultiValueConverter.ConvertBack
 
-        Dim valuePartCollection As Library.Expression = TryCast(value, Library.Expression)
+        Dim valuePartCollection As Global.SolbeLia.Library.Expression = TryCast(value, Global.SolbeLia.Library.Expression)
 
         If (valuePartCollection Is Nothing) Then
             ' A one-element array is returned, so only the first binding receives the text

@@ -124,7 +124,7 @@ Public Class RegistrySettings
             Dim value As String = Me.Sections("Security").Settings("LicenseSource").Value
 
             If String.IsNullOrEmpty(value) Then
-                Return LicenseSource.None
+                Return CType(0, LicenseSource)
             Else
                 Return System.Enum.Parse(GetType(LicenseSource), value)
             End If
@@ -629,7 +629,7 @@ Public Class RegistrySettings
     ''' <summary>
     ''' This is the only member of the class that calls WriteToRegistry.
     ''' </summary>
-    Public Sub Save()
+    Public Sub Save() Implements IApplicationSettings.Save
 
         Me.WriteToRegistry()
 

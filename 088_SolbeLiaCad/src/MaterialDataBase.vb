@@ -56,6 +56,23 @@ Public Class MaterialDataBase
         End Get
     End Property
 
+    ''' <summary>
+    ''' Reads the file again.
+    ''' </summary>
+    Public Sub Read()
+        _classifications = Nothing
+        Dim classifications = Me.Classifications
+    End Sub
+
+    ''' <summary>
+    ''' The materials of all classifications of the file.
+    ''' </summary>
+    Public ReadOnly Property AllMaterials As IEnumerable(Of IMaterialInfo)
+        Get
+            Return Classifications.SelectMany(Function(c) c.Materials)
+        End Get
+    End Property
+
     Private Class MaterialClassification
         Implements IMaterialClassification
 

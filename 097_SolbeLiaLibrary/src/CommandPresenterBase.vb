@@ -71,6 +71,13 @@ Public Class CommandPresenterBase
         Me.DoExecute(parameter)
     End Sub
 
+    ''' <summary>
+    ''' Runs the command, as a click on it does.
+    ''' </summary>
+    Public Sub Execute(parameter As Object)
+        ExecuteImpl(parameter)
+    End Sub
+
     Public ReadOnly Property HelpTopic() As String
         Get
             Return GetHelpTopic()

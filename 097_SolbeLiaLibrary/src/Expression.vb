@@ -73,6 +73,23 @@ End Class
 Public Class Expression
     Inherits List(Of ExpressionPart)
 
+    ''' <summary>
+    ''' The expression that GetExpression wrote the text from: the text between two ";" is a part
+    ''' named by it, and the rest is text.
+    ''' </summary>
+    Public Shared Function Parse(text As String) As Expression
+        Dim result As New Expression
+        Dim pieces = If(text, String.Empty).Split(";"c)
+        For i = 0 To pieces.Length - 1
+            If i Mod 2 = 1 Then
+                result.Add(New ExpressionPart With {.Target = pieces(i)})
+            ElseIf pieces(i).Length > 0 Then
+                result.Add(New TextPart(pieces(i)))
+            End If
+        Next
+        Return result
+    End Function
+
     Public Function GetExpression() As String
         Dim builder As New System.Text.StringBuilder
         For Each part In Me

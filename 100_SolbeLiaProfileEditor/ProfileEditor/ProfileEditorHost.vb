@@ -53,6 +53,7 @@ Public Class ProfileEditorHost
     End Sub
 
     Public Function GetService(Of T As Class)() As T Implements IApplicationHost.GetService
+        If GetType(T) Is GetType(IApplicationHost) Then Return CType(CObj(Me), T)
         If GetType(T) Is GetType(IViewFactory) Then
             If _viewFactory Is Nothing Then
                 _viewFactory = New SolbeLia.Wpf.ViewFactory(GetType(ProfileEditorHost).Assembly, String.Empty)

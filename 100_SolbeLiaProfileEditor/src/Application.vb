@@ -137,11 +137,9 @@ Partial Public Class Application
     Overrides Function GetService(Of T)() As T
         ' Me, then the own services in this order, are matched first, and the first one assignable
         ' to T wins. A request for a type the application itself implements returns the
-        ' application. Before InitializeServices, and after TerminateServices clears
-        ' _sequencerFactory, an entry is Nothing and service.GetType() throws. Callers must only
-        ' use this while services are live.
+        ' application. Services not made yet are skipped.
         For Each service In New Object() {Me, _dataCacheSource, _helpService, _sequencerFactory, _undoManager}
-            If GetType(T).IsAssignableFrom(service.GetType()) Then Return CType(service, T)
+            If service IsNot Nothing AndAlso GetType(T).IsAssignableFrom(service.GetType()) Then Return CType(service, T)
         Next
         ' Base services come next, then the active mode. With no active mode the result is
         ' Nothing.

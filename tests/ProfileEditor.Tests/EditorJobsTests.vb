@@ -1,0 +1,42 @@
+Imports System.IO
+Imports SolbeLia.ObveVik
+Imports SolbeLia.ProfileEditor
+Imports Xunit
+
+Public Class EditorJobsTests
+
+    Private Shared Function DataFile(name As String) As String
+        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", name)
+    End Function
+
+    ''' <summary>
+    ''' A copy of a test profile in a folder of its own.
+    ''' </summary>
+    Private Shared Function CopyOfProfile(name As String) As String
+        Dim folder = Path.Combine(Path.GetTempPath(), "ProfileEditorTests", Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Dim target = Path.Combine(folder, name)
+        File.Copy(DataFile(name), target)
+        Return target
+    End Function
+
+    Private Shared Function OpenInEditor(profileFile As String) As ProfileEditorMode
+        Dim application As New SolbeLia.ProfileEditor.Application(New EditorHost())
+        application.InitializeServices()
+        Dim mode As New ProfileEditorMode(application)
+        mode.Activate(New Object() {profileFile})
+        Return mode
+    End Function
+
+    <Fact>
+    Public Sub OpenExistingProfileShowsItsTree()
+        Dim mode = OpenInEditor(CopyOfProfile("Sample.cwpx"))
+
+        Assert.NotNull(mode.Profile)
+        Dim root = mode.Presenter.Root
+        Assert.NotNull(root)
+        Dim variable = mode.Profile.Root.Variables.AllVariables.Single(Function(v) v.Name = "Description")
+        Assert.NotNull(root.FindPresenter(variable))
+    End Sub
+
+End Class
