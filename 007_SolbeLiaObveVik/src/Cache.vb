@@ -378,6 +378,7 @@ Namespace SolbeLia.ObveVik
             Dim parameter = FindParameter()
             If parameter Is Nothing Then Return
             parameter.Value = value
+            TryCast(parameter, IParameterCommit)?.Commit()
         End Sub
 
     End Class

@@ -35,6 +35,21 @@ Namespace SolbeLia.ObveVik
         End Function
 
         ''' <summary>
+        ''' Selects the components selected in the active document, as items under the item of the
+        ''' active document.
+        ''' </summary>
+        Friend Sub SelectActiveDocumentComponents()
+            Dim rootRow = GetActiveDocumentRow()
+            If rootRow Is Nothing Then Return
+            Dim root As New Item(Nothing, rootRow.Key, rootRow)
+            For Each info In ActiveDocument.Document.CreateSelectionManager(Interfaces.Cad.SelectionType.Component).Selections
+                Dim reference = DocumentReferences.GetReference(info.ComponentFileName, info.ReferencedConfiguration, Nothing, True)
+                Dim row As New BomRow(rootRow, reference, 0, False, False, False, False, info.ComponentReference)
+                AddSelection(New Item(Nothing, Nothing, row, Nothing, Nothing, info, root), False)
+            Next
+        End Sub
+
+        ''' <summary>
         ''' The grid of the table view tab that shows the item table with the id.
         ''' </summary>
         Public Function GetItemTable(itemTableRef As String) As ItemGridPresenter

@@ -29,11 +29,13 @@ Namespace SolbeLia.ObveVik
                        Optional row As BomRow = Nothing,
                        Optional initialValues As IDictionary(Of String, Object) = Nothing,
                        Optional classificationBitmask As ClassificationBitmask? = Nothing,
-                       Optional selectionInfo As ISelectionInfo = Nothing)
+                       Optional selectionInfo As ISelectionInfo = Nothing,
+                       Optional parent As Item = Nothing)
             MyBase.New(row.Mode, If(initialValues, row.InitialVariableValues), classificationBitmask)
             Initialize(definition, If(id, row.Key))
             _count = row.Count
             _selectionInfo = selectionInfo
+            _parent = parent
 
             _subscriptions.Add(row.GlobalCache.Subscribe(AddressOf NotifyOnNext))
             _itemCache = New Cache(If(row.ReferencedConfiguration Is Nothing, Nothing, row.ReferencedConfiguration.Cache), Me, _id)

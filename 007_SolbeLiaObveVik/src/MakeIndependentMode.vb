@@ -68,6 +68,7 @@ Public Class MakeIndependentMode
 
     Private Sub PerformMakeIndependent(ByVal token As CancellationToken)
         Dim p As MakeIndependentModePresenter = Presenter
+        UpdateActiveDocument(token)
 
         If ActiveDocument Is Nothing Then
             NotifyError("No active document.")
@@ -79,6 +80,7 @@ Public Class MakeIndependentMode
             Return
         End If
 
+        If Selections.Count = 0 Then SelectActiveDocumentComponents()
         Dim children As Item() = Selections.ToArray
 
         ' Selection grouping below reads the parent of every item, so the root item is rejected

@@ -171,6 +171,8 @@ Namespace SolidWorks.Interop.sldworks
             If doc.OpenedReadOnly AndAlso spec IsNot Nothing Then spec.Warning = spec.Warning Or 2
             doc.Visible = visible
             _documents.Add(doc)
+            ' The components of an assembly are loaded with it, hidden, as SOLIDWORKS loads them resolved.
+            If TypeOf doc Is AssemblyDocument Then DirectCast(doc, AssemblyDocument).Components.ForEach(Sub(c) Load(c.PathName, 0, False, Nothing, False))
             RaiseDocumentLoadNotify2(doc.GetTitle(), fileName)
             RaiseFileOpenNotify2(fileName)
             RaiseFileOpenPostNotify(fileName)

@@ -1,6 +1,8 @@
 ' Stand-in for the SOLIDWORKS Document Manager interop (SolidWorks.Interop.swdocumentmgr): the document store.
 ' A document is a file on disk. The stand-in cannot read SOLIDWORKS' own format; it reads and writes its own
-' XML form of what the Document Manager exposes. An empty file is a blank document. The form:
+' XML form of what the Document Manager exposes, and the properties and configurations of the SOLIDWORKS
+' stand-in's form (<StandInDocument>), as the Document Manager reads the files SOLIDWORKS saves. An empty file is a
+' blank document. The form:
 '   <SwDMDocument activeConfiguration="" activeSheet="" title="" author="" subject="" keywords="" comments="">
 '     <Property name="" type="swDmCustomInfoText" value="" linkedTo=""/>
 '     <Setting id="11" value="3"/>  <Toggle id="5" value="true"/>
@@ -220,9 +222,11 @@ Namespace SolidWorks.Interop.swdocumentmgr
             Catch ex As System.Xml.XmlException
                 Return Nothing
             End Try
-            If root Is Nothing OrElse root.Name.LocalName <> "SwDMDocument" Then Return Nothing
+            If root Is Nothing OrElse (root.Name.LocalName <> "SwDMDocument" AndAlso root.Name.LocalName <> "StandInDocument") Then Return Nothing
 
             result.ActiveConfiguration = AttrText(root, "activeConfiguration")
+            ' A file saved by the SOLIDWORKS stand-in (stubs/SolidWorks.Interop.sldworks) marks its active configuration.
+            If root.Name.LocalName = "StandInDocument" Then result.ActiveConfiguration = If(root.Elements("Configuration").Where(Function(c) AttrText(c, "active") = "true").Select(Function(c) AttrText(c, "name")).FirstOrDefault(), String.Empty)
             result.ActiveSheet = AttrText(root, "activeSheet")
             result.Title = AttrText(root, "title")
             result.Author = AttrText(root, "author")

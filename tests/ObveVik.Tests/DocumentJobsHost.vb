@@ -1,6 +1,7 @@
 Imports System.IO
 Imports SolbeLia.Interfaces
 Imports SolbeLia.Interfaces.Application
+Imports SolbeLia.Interfaces.Cad
 Imports SolidWorks.Interop.sldworks
 
 ''' <summary>
@@ -20,12 +21,18 @@ Public NotInheritable Class DocumentJobsHost
         Application = New SolbeLia.ObveVik.Application(Me)
         _services = New SolbeLia.ObveVik.Services(SolidWorks, Application)
         Application.InitializeServices()
+        ' COM activation of the Document Manager ("SwDocumentMgr.SwDMClassFactory") is not there under Mono: its class
+        ' factory is handed the file system context's licence key, and its application is put where the context keeps it.
+        Dim fileSystem = _services.GetService(Of IDocumentContextService)().GetContext(Cad.DocumentContextType.FileSystem)
+        Dim fields = GetType(SolbeLia.SolidWorks.FileSystem.DocumentContext)
+        Dim key = CStr(fields.GetField("_licenseKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(fileSystem))
+        fields.GetField("_manager", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(fileSystem, New Global.SolidWorks.Interop.swdocumentmgr.SwDMClassFactoryClass().GetApplication(key))
     End Sub
 
-    ''' <summary>The application with the profile of Data/DocumentJobs loaded, as the add-in starts with its active profile.</summary>
-    Public Shared Function WithProfile() As DocumentJobsHost
+    ''' <summary>The application with a profile of Data/DocumentJobs loaded, as the add-in starts with its active profile.</summary>
+    Public Shared Function WithProfile(Optional profile As String = "Jobs.cwpx") As DocumentJobsHost
         Dim host As New DocumentJobsHost()
-        host.Application.ActivateProfile(DataPath("Jobs.cwpx"), False, False)
+        host.Application.ActivateProfile(DataPath(profile), False, False)
         Return host
     End Function
 
@@ -71,8 +78,18 @@ Public NotInheritable Class DocumentJobsHost
         Return True
     End Function
 
+    Private ReadOnly _idleCallbacks As New List(Of Action)
+
+    ''' <summary>The host's idle time: the callbacks set until now run once, as the CAD system calls them when idle.</summary>
+    Public Sub RunIdle()
+        For Each callback In _idleCallbacks.ToArray()
+            callback()
+        Next
+    End Sub
+
     Public Function SetIdleCallback(callback As Action) As IDisposable Implements IApplicationHost.SetIdleCallback
-        Return Nothing
+        _idleCallbacks.Add(callback)
+        Return System.Reactive.Disposables.Disposable.Create(Sub() _idleCallbacks.Remove(callback))
     End Function
 
     Public Sub OnNext(value As IFeed) Implements IObserver(Of IFeed).OnNext

@@ -15,7 +15,7 @@ Public Class PropertiesModeTests
                                 </StandInDocument>.ToString())
         Dim host = DocumentJobsHost.WithProfile()
         Dim errors, warnings As Integer
-        host.SolidWorks.OpenDoc6(part, 1, 0, "", errors, warnings)
+        Dim document = host.SolidWorks.OpenDoc6(part, 1, 0, "", errors, warnings)
 
         Dim section = host.Application.Profile.Root.FindChildren(Of PropertiesModeSection)().Single()
         host.Application.ActivatePropertiesMode(section, Nothing)
@@ -31,6 +31,12 @@ Public Class PropertiesModeTests
         Assert.Contains(item.BomRow.AllCacheItems, Function(c) c.HasChanges)
         mode.ApplyChanges()
         Assert.DoesNotContain(item.BomRow.AllCacheItems, Function(c) c.HasChanges)
+        Assert.Equal("Bracket, welded", document.CustomInfo2("", "Description"))
+
+        document.Save3(1, errors, warnings)
+        host.SolidWorks.CloseDoc(part)
+        document = host.SolidWorks.OpenDoc6(part, 1, 0, "", errors, warnings)
+        Assert.Equal("Bracket, welded", document.CustomInfo2("", "Description"))
     End Sub
 
 End Class

@@ -228,7 +228,7 @@ Namespace SolidWorks.Interop.sldworks
     End Class
 
     Friend Class ComponentItem
-        Implements Component2, Entity
+        Implements Component2, Entity, Component
 
         Private ReadOnly _assembly As AssemblyDocument
         Private ReadOnly _parent As ComponentItem
@@ -382,7 +382,11 @@ Namespace SolidWorks.Interop.sldworks
             Return _assembly.Selection.Add(Me, 20, 0, Append)
         End Function
 
-        Public Function DeSelect() As Boolean Implements IEntity.DeSelect
+        Public Function [Select](AppendFlag As Boolean) As Boolean Implements IComponent.Select
+            Return Select4(AppendFlag, Nothing)
+        End Function
+
+        Public Function DeSelect() As Boolean Implements IEntity.DeSelect, IComponent.DeSelect
             Return _assembly.Selection.Remove(Me)
         End Function
     End Class
