@@ -258,6 +258,7 @@ Partial Public Class SwAddin
 
         ' _services is not null-checked, so InitializeServices must have run before this.
         _services.Dispose()
+        TerminateLicenseManager()
         _viewFactory = Nothing
         _modeFactory = Nothing
     End Sub
@@ -273,6 +274,7 @@ Partial Public Class SwAddin
         ' by assignability (first match wins), then _services. Before InitializeServices has
         ' created _services, an unmatched type returns Nothing.
         Dim service As T = MyBase.GetService(Of T)()
+        If service Is Nothing AndAlso GetType(T) Is GetType(Interfaces.Security.ILicenseManager) Then Return CType(GetLicenseManager(), T)
         If service Is Nothing Then
             ' Only the factories and diagnostics service are checked here; each must be
             ' non-Nothing and assignable to T.
@@ -388,6 +390,10 @@ Partial Public Class SwAddin
     End Sub
     Private Sub HandleDocumentContextServiceFeed(ByVal feed As IFeed)
         Application.SubmitFeed(feed)
+        Dim mode = TryCast(Application.ActiveMode, ModeBase)
+        If mode IsNot Nothing AndAlso (TypeOf feed Is IActiveDocumentChangedFeed OrElse TypeOf feed Is INoActiveDocumentFeed) Then
+            Application.EnqueueTask(AddressOf mode.UpdateActiveDocument, "Update active document")
+        End If
     End Sub
 
     Public Overrides Function CanActivateMode(ByVal descriptor As IApplicationModeDescriptor) As Boolean

@@ -1,0 +1,193 @@
+Imports System.IO
+Imports Microsoft.Win32
+Imports SolbeLia.Interfaces.Application
+Imports SolbeLia.Interfaces.Cad
+Imports SolbeLia.ObveVik
+Imports SolbeLia.ObveVik.SolidWorksAddin
+Imports SolbeLia.SolidWorks.AddIn
+Imports SolidWorks.Interop.sldworks
+Imports Xunit
+
+' The add-in's settings, SolidWorks' add-in keys and the stand-in's revision are shared: one test at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' The ObveVik 6 add-in as SolidWorks loads it (the SolidWorks stand-in, ConnectToSW with cookie 1, idle time between
+''' clicks), with the sample profile as the active profile in the settings.
+''' </summary>
+Public Class AddInJobsTests
+    Implements IDisposable
+
+    Private Const Cookie As Integer = 1
+    Private Const GeneralSettingsKey As String = "Software\GarneRia Software\ObveVik 6\General"
+
+    Private ReadOnly _sampleProfile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Sample.cwpx")
+    Private ReadOnly _previousProfile As Object
+    Private ReadOnly _sw As New SldWorks()
+    Private ReadOnly _addIn As New TestSwAddin()
+
+    Public Sub New()
+        SldWorks.StandInRevision = "32.1.0"
+        Using key = Registry.CurrentUser.CreateSubKey(GeneralSettingsKey)
+            _previousProfile = key.GetValue("ActiveProfile")
+            key.SetValue("ActiveProfile", _sampleProfile)
+        End Using
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If _addIn.SolidWorks IsNot Nothing Then _addIn.DisconnectFromSW()
+        Using key = Registry.CurrentUser.CreateSubKey(GeneralSettingsKey)
+            If _previousProfile Is Nothing Then key.DeleteValue("ActiveProfile", False) Else key.SetValue("ActiveProfile", _previousProfile)
+        End Using
+    End Sub
+
+    ''' <summary>Connects the add-in and lets SolidWorks go idle until the application's queued tasks have run.</summary>
+    Private Function Connect() As SolbeLia.ObveVik.Application
+        Assert.True(_addIn.ConnectToSW(_sw, Cookie), _addIn.Failure?.ToString())
+        Idle()
+        Return _addIn.Application
+    End Function
+
+    Private Sub Idle()
+        For i = 1 To 20
+            _sw.RaiseIdle()
+            Threading.Thread.Sleep(50)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Job 1: SolidWorks loads the add-in; it puts its help menu into SolidWorks, creates the application in its home
+    ''' mode, loads the active profile of the settings, and checks out its licence, which the licence server refuses.
+    ''' </summary>
+    <Fact>
+    Public Sub LoadsWithTheActiveProfileAndARefusedLicence()
+        Dim app = Connect()
+
+        Assert.Null(_addIn.Failure)
+        Assert.Contains(_sw.GetAddinCommands(Cookie), Function(c) c.Item3 = "MainUserInterface_SolidWorksHelpMenu_ShowHelpCommand_Invoke")
+        Assert.IsType(Of HomeMode)(app.ActiveMode)
+        Assert.Equal(_sampleProfile, app.Profile.FullPath)
+        Assert.Equal(_sampleProfile, _addIn.GetActiveProfileName())
+        Assert.False(app.License.IsValid)
+    End Sub
+
+    ''' <summary>
+    ''' Job 2: SolidWorks asks the enable callback of a command before it runs its callback; the add-in answers both by
+    ''' the names it registered, and a mode leaves home mode only where the add-in lets it (CanActivateMode).
+    ''' </summary>
+    <Fact>
+    Public Sub AnswersItsMenuCallbacksByNameAndGatesTheModes()
+        Dim app = Connect()
+        Dim callbacks = _sw.GetAddinCallbackObject(Cookie)
+
+        Assert.Equal(CInt(CommandItemState.Enabled), CInt(CallByName(callbacks, "MainUserInterface_SolidWorksHelpMenu_ShowAboutDialogCommand_Enable", CallType.Method)))
+        Assert.Throws(Of CallbackMethodNotRegisteredException)(Sub() _addIn.UserDefinedMode_20_Invoke())
+
+        Dim options = app.AvailableModes.Single(Function(d) d.ModeType Is GetType(OptionsMode))
+        Assert.True(app.CanActivateMode(options))
+        Assert.False(app.CanActivateMode(Nothing))
+    End Sub
+
+    ''' <summary>
+    ''' Job 3: when SolidWorks opens its own Save As command (RunCommand raises CommandOpenPreNotify), the add-in leaves
+    ''' the mode it is in for home mode; a command it ignores (1625) and any command while document events are ignored
+    ''' leave the mode as it is.
+    ''' </summary>
+    <Fact>
+    Public Sub ReturnsToHomeModeWhenSolidWorksOpensSaveAs()
+        Dim app = Connect()
+        Dim part = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".sldprt")
+        File.WriteAllText(part, String.Empty)
+        Try
+            Dim doc = _sw.OpenDoc6(part, 1, 0, String.Empty, 0, 0)
+            app.ActivateMode(app.AvailableModes.Single(Function(d) d.ModeType Is GetType(OptionsMode)))
+            Assert.IsType(Of OptionsMode)(app.ActiveMode)
+
+            doc.Extension.RunCommand(1625, String.Empty)
+            Assert.IsType(Of OptionsMode)(app.ActiveMode)
+            app.IgnoreDocumentEvents = True
+            doc.Extension.RunCommand(620, String.Empty)
+            Assert.IsType(Of OptionsMode)(app.ActiveMode)
+
+            app.IgnoreDocumentEvents = False
+            doc.Extension.RunCommand(620, String.Empty)
+            Assert.IsType(Of HomeMode)(app.ActiveMode)
+        Finally
+            File.Delete(part)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Job 4: the Profile Editor reaches the running add-in through IObveVikAddIn: it loads another profile, and
+    ''' reloads the active one from its file after saving it.
+    ''' </summary>
+    <Fact>
+    Public Sub LoadsAndReloadsAProfileForTheProfileEditor()
+        Dim app = Connect()
+        Dim copy = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".cwpx")
+        File.Copy(_sampleProfile, copy)
+        Try
+            Dim editorsView As IObveVikAddIn = _addIn
+            editorsView.LoadProfile(copy)
+            Idle()
+            Assert.Equal(copy, app.Profile.FullPath)
+            Assert.Equal(copy, editorsView.GetActiveProfileName())
+
+            Dim loaded = app.Profile
+            editorsView.ReloadProfile()
+            Idle()
+            Assert.NotSame(loaded, app.Profile)
+            Assert.Equal(copy, app.Profile.FullPath)
+        Finally
+            File.Delete(copy)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Job 7: SolidWorks unloads the add-in: its commands leave SolidWorks and the application ends.
+    ''' </summary>
+    <Fact>
+    Public Sub UnloadingTakesItsCommandsAwayAndEndsTheApplication()
+        Connect()
+
+        Assert.True(_addIn.DisconnectFromSW())
+
+        Assert.Empty(_sw.GetAddinCommands(Cookie))
+        Assert.Null(_addIn.Application)
+        Assert.Null(_addIn.Failure)
+    End Sub
+
+End Class
+
+''' <summary>
+''' The ObveVik 6 add-in as SolidWorks loads it, less what needs WPF under Mono: its screens (the user interface factory
+''' is not offered, so the task pane is not made) and the document feed it observes on the WPF dispatcher while it starts
+''' (Mono's DispatcherSynchronizationContext is not implemented); a failure is kept instead of shown in a message box.
+''' </summary>
+Public Class TestSwAddin
+    Inherits SwAddin
+
+    Private _initializing As Boolean
+
+    Public Property Failure As Exception
+
+    Protected Overrides Sub HandleException(ex As Exception)
+        Failure = ex
+    End Sub
+
+    Public Overrides Sub InitializeServices()
+        _initializing = True
+        Try
+            MyBase.InitializeServices()
+        Finally
+            _initializing = False
+        End Try
+    End Sub
+
+    Public Overrides Function GetService(Of T As Class)() As T
+        If GetType(T) Is GetType(IUserInterfaceFactory) Then Return Nothing
+        If _initializing AndAlso GetType(T) Is GetType(IDocumentContextService) Then Return Nothing
+        Return MyBase.GetService(Of T)()
+    End Function
+
+End Class
