@@ -726,7 +726,7 @@ Public Class CopyMode
 
       ' Insert task lists for the document in the approproate workers
       Me._libraryComponentWorker.Tasks.Add(New LibraryDocumentTask(documentPresenter))
-      Me._numberWorker.Tasks.Add(New GenerateNumberTask(documentPresenter, Profile.Root.NumberGenerators))
+      Me._numberWorker.Tasks.Add(New GenerateNumberTask(documentPresenter, Profile.Root?.NumberGenerators))
       Me._fileNameWorker.Tasks.Add(New FileNameTask(documentPresenter, Me._rootDocumentPresenter, Me._profile, Me))
       Me._copyDocumentWorker.Tasks.Add(New CopyDocumentTask(documentPresenter))
       Me._parameterWorker.Tasks.Add(New CommitParametersTask(documentPresenter, Me._rootDocumentPresenter))

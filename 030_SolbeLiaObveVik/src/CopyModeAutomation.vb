@@ -117,13 +117,13 @@ Namespace CopyModeAutomation
 
         Public Function GetProposedDirectoryNameFor(ByVal document As SolbeLia.ObveVik.DocumentPresenter) As String
 
-            Return "Fix this"
+            Return _copyMode.TargetDirectoryName
         End Function
 
 
         Public Function GetProposedFileNameFor(ByVal documentPresenter As DocumentPresenter) As String
 
-            Return "Fix this"
+            Return documentPresenter.OriginalFileName
 
         End Function
 
@@ -269,7 +269,7 @@ Namespace CopyModeAutomation
     End Class
 
     Public Class LibraryDocumentTask : Inherits DocumentPresenterTask
-        Dim _libraryComponentRules As IEnumerable(Of ILibraryComponentRulePresenter)
+        Dim _libraryComponentRules As IEnumerable(Of ILibraryComponentRulePresenter) = Enumerable.Empty(Of ILibraryComponentRulePresenter)()
         Friend Sub New(ByVal document As SolbeLia.ObveVik.DocumentPresenter)
             MyBase.New(document)
         End Sub
@@ -360,7 +360,7 @@ Namespace CopyModeAutomation
             ' this task.
             If cadDocument Is Nothing Then Throw New InvalidOperationException("Cannot update references: copiedDocument == NULL")
             If cadDocument.Context.ContextType <> DocumentContextType.Base Then Throw New InvalidOperationException(String.Format("Failed to update references: document is in {0} context", cadDocument.Context.ContextType))
-            If Not cadDocument.ConnectionIsOpen Then Me.DocumentPresenter.CopiedDocument.OpenConnection(False)
+            Me.DocumentPresenter.CopiedDocument.OpenConnection(False)
             ' References of type CalculatedFromDrawingNumber, Original and ReferenceCollection are
             ' never rewritten. The query is lazy, so Count and the loop below each enumerate
             ' ReferencedDocuments.

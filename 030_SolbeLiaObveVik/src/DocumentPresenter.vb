@@ -508,6 +508,7 @@ Public Class DocumentPresenter
 
         Dim originalFullPath = Me.NewDirectoryName & Me.NewFileName
         Dim context = Me._copiedDocument
+        _copiedDocument = _originalDocument.SaveAsCopy(originalFullPath)
     End Sub
 
     ''' <summary>

@@ -43,6 +43,7 @@ Partial Public Class Mode
 
     Protected Overrides Sub CreateResources()
         MyBase.CreateResources()
+        _documentContextService = Microsoft.Practices.EnterpriseLibrary.Common.Configuration.EnterpriseLibraryContainer.Current.GetInstance(Of IDocumentContextService)()
     End Sub
 
     Protected Overrides Sub DisposeResources()
@@ -61,10 +62,6 @@ Partial Public Class Mode
         MyBase.Terminate()
     End Sub
 
-    ''' <summary>
-    ''' _documentContextService must be set before this runs, because AddHandler on Nothing
-    ''' throws.
-    ''' </summary>
     Protected Overrides Sub AddHandlers()
         AddHandler _documentContextService.ActiveDocumentChanged, AddressOf ActiveDocumentChangedHandler
         AddHandler _documentContextService.ActiveDocumentChanging, AddressOf ActiveDocumentChangingHandler

@@ -123,8 +123,23 @@ Partial Public MustInherit Class DocumentContext
     ''' A reader that reads the document at the path from this context and reports its feeds.
     ''' </summary>
     Public Overridable Function CreateDocumentReader(ByVal documentPath As String) As IDocumentReader Implements IDocumentContext.CreateDocumentReader
-        Throw New NotImplementedException
+        Return New ContextDocumentReader(CType(GetDocument(documentPath), Document))
     End Function
+
+    ''' <summary>
+    ''' Reads the document through its own Read (configurations, references, properties).
+    ''' </summary>
+    Private Class ContextDocumentReader
+        Inherits DocumentReader
+
+        Public Sub New(ByVal document As Document)
+            MyBase.New(document)
+        End Sub
+
+        Public Overrides Function Read(ByVal cancellationToken As Threading.CancellationToken, ByVal featureCallback As Func(Of IFeature, Boolean), Optional ByVal doInvoke As Boolean = True) As IDocument
+            Return Document.Read(cancellationToken)
+        End Function
+    End Class
 
     Public Overridable Function CreateCommand(ByVal info As Command) As CommandImplementation Implements ICommandFactory.CreateCommand
         Throw New NotImplementedException

@@ -1,51 +1,84 @@
-Imports SolbeLia.Interfaces.Application
-Imports SolbeLia.Interfaces.Cad
+Imports System.IO
 Imports SolbeLia.ObveVik
-Imports SolbeLia.ObveVik.CopyModeAutomation
 Imports Xunit
 
-' CopyMode and ExportMode themselves derive from the task-pane Mode, whose members carry WPF types
-' (ResourceDictionary, UIElement): Mono cannot load them, so the copy run is joined, not run, from
-' the mode on. These tests drive the worker the mode starts first: the reader of the model tree.
+' The copy mode is driven as its screen drives it once activated (the "Copy" sequencer reaches it
+' through Application.ActivateMode, behind the licence, which the stand-ins refuse): activation
+' reads the model tree and proposes names, the user edits them, the copy command copies.
 <Collection("ServiceLocator")>
 Public Class CopyModeTests
 
-    Private Shared Function ReadTree(includeSuppressed As Boolean) As List(Of IFeed)
-        Dim context As New ModelContext
-        Dim main = context.Add("/models/main.sldasm")
-        main.AddComponent(context.Add("/models/frame.sldprt"))
-        main.AddComponent(context.Add("/models/cover.sldprt"), suppressed:=True)
-        context.Register()
-
-        Dim documents As New DocumentDictionary
-        Dim reader As New DocumentReader(documents) With {.RootDocumentPath = main.FullPath,
-                                                          .IncludeSuppressedComponents = includeSuppressed}
-        Dim feeds As New List(Of IFeed)
-        Dim [error] As Exception = Nothing
-        reader.Subscribe(Sub(f) feeds.Add(f), Sub(e) [error] = e)
-        reader.Start(False)
-        Assert.Null([error])
-        Return feeds
+    Friend Shared Function CreateApplication() As SolbeLia.ObveVik.Application
+        Dim host As New ObveVikCommandLine.ConsoleHost()
+        host.Application = New SolbeLia.ObveVik.Application(host)
+        Return host.Application
     End Function
 
-    ' Job 4: copy mode reads the model tree it copies: the root, its components and their links.
-    <Fact>
-    Public Sub Reader_FeedsTheRootItsComponentsAndTheirLinksAndSkipsSuppressedOnes()
-        Dim feeds = ReadTree(includeSuppressed:=False)
+    ''' <summary>Activates copy mode on the tree of files, reads it and answers the screen's presenter.</summary>
+    Private Shared Function Read(files As ModelFiles, target As String) As CopyModePresenter
+        Dim mode As New CopyMode(CreateApplication()) With {.RootDocumentPath = files.WriteAssembly(), .TargetDirectoryName = target}
+        Assert.Null(ModelFiles.RunToEnd(mode, Sub() mode.Activate(New Object() {})))
+        Return DirectCast(mode.Presenter, CopyModePresenter)
+    End Function
 
-        Assert.Equal({"main.sldasm", "frame.sldprt"}, feeds.OfType(Of DocumentFeed).Select(Function(f) f.Document.FileName.ToLower))
-        Dim link = feeds.OfType(Of DocumentReferenceFeed).Single()
-        Assert.Equal("main.sldasm", link.ParentDocument.FileName.ToLower)
-        Assert.Equal("frame.sldprt", link.ChildDocument.FileName.ToLower)
+    Private Shared Function Copy(presenter As CopyModePresenter) As Exception
+        Return ModelFiles.RunToEnd(presenter.Mode, Sub() CType(presenter.CopyCommand, Windows.Input.ICommand).Execute(Nothing))
+    End Function
+
+    Private Shared Function ComponentPath(file As String) As String
+        Return XElement.Load(file).Descendants("Component").First().@path
+    End Function
+
+    ' Job 4: copy a model tree (suppressed components left out) to new names in a new folder; the
+    ' copied assembly points at the copied part, the original is untouched.
+    <Fact>
+    Public Sub CopyMode_CopiesTheTreeToNewNamesInTheTargetFolderAndRedirectsTheReferences()
+        Using files As New ModelFiles()
+            Dim target = Path.Combine(files.Folder, "copies")
+            Dim presenter = Read(files, target)
+            Assert.Equal({"main.sldasm", "frame.sldprt"}, presenter.Documents.Select(Function(d) d.NewFileName))
+            Assert.All(presenter.Documents, Sub(d) Assert.Equal(target & Path.DirectorySeparatorChar, d.NewDirectoryName))
+
+            For Each document In presenter.Documents
+                document.NewFileName = "P100-" & document.OriginalFileName
+            Next
+            Assert.Null(Copy(presenter))
+
+            Assert.Equal({"P100-frame.sldprt", "P100-main.sldasm"}, Directory.GetFiles(target).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n))
+            Assert.Equal(Path.Combine(target, "P100-frame.sldprt"), ComponentPath(Path.Combine(target, "P100-main.sldasm")))
+            Assert.Equal(Path.Combine(files.Folder, "frame.sldprt"), ComponentPath(Path.Combine(files.Folder, "main.sldasm")))
+        End Using
     End Sub
 
-    ' The sequencer's -IncludeSuppressedComponents True: suppressed components are copied too.
+    ' A document the user unchecks is not copied, and the copies keep pointing at the original.
     <Fact>
-    Public Sub Reader_IncludesSuppressedComponentsWhenAsked()
-        Dim feeds = ReadTree(includeSuppressed:=True)
+    Public Sub CopyMode_LeavesAnUncheckedPartOutAndTheCopiedAssemblyKeepsItsOriginal()
+        Using files As New ModelFiles()
+            Dim target = Path.Combine(files.Folder, "copies")
+            Dim presenter = Read(files, target)
+            presenter.Documents.Single(Function(d) d.OriginalFileName = "frame.sldprt").IsChecked = False
 
-        Assert.Equal(3, feeds.OfType(Of DocumentFeed).Count)
-        Assert.True(feeds.OfType(Of DocumentReferenceFeed).Single(Function(f) f.ChildDocument.FileName.ToLower = "cover.sldprt").IsSuppressed)
+            Assert.Null(Copy(presenter))
+
+            Assert.Equal({Path.Combine(target, "main.sldasm")}, Directory.GetFiles(target))
+            Assert.Equal(Path.Combine(files.Folder, "frame.sldprt"), ComponentPath(Path.Combine(target, "main.sldasm")))
+        End Using
+    End Sub
+
+    ' Without a target folder the proposed names are invalid: the documents carry the error and the
+    ' copy command copies nothing.
+    <Fact>
+    Public Sub CopyMode_RefusesToCopyWhileTheNewNamesHaveErrors()
+        Using files As New ModelFiles()
+            Dim presenter = Read(files, Nothing)
+            Assert.True(presenter.HasErrors)
+            Assert.All(presenter.Documents, Sub(d) Assert.Contains("Directory name is null or empty.", d.Errors))
+
+            CType(presenter.CopyCommand, Windows.Input.ICommand).Execute(Nothing)
+
+            Assert.False(presenter.Mode.IsWorking)
+            Assert.Equal(3, Directory.GetFiles(files.Folder).Length)
+        End Using
     End Sub
 
 End Class
