@@ -8,7 +8,7 @@ Namespace SolbeLia.Library.Application
         Private _Serialize As Func(Of String)
         Private _NotifyDocumentOpened As Action(Of String)
 
-        Protected Sub New(serviceContainer As IServiceContainer)
+        Protected Sub New(serviceContainer As Interfaces.Application.IServiceContainer)
             MyBase.New(serviceContainer)
         End Sub
 

@@ -8,7 +8,7 @@ Namespace SolbeLia.Library.Application
 	Public Class SaveFileAsCommand
 		Inherits FileDialogCommand
 
-		Public Sub New(serviceContainer As IServiceContainer, localizationPath As String, filter As String, checkIfExists As Boolean)
+		Public Sub New(serviceContainer As Interfaces.Application.IServiceContainer, localizationPath As String, filter As String, checkIfExists As Boolean)
 			MyBase.New(serviceContainer, localizationPath, filter, checkIfExists)
 		End Sub
 

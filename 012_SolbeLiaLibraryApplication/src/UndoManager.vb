@@ -23,7 +23,7 @@ Public Class UndoManager
   ''' </summary>
   Private _isUndoing As Boolean = False
 
-  Public Sub New(serviceContainer As IServiceContainer)
+  Public Sub New(serviceContainer As Interfaces.Application.IServiceContainer)
     MyBase.New(serviceContainer)
 
   End Sub

@@ -73,7 +73,7 @@ Public Class ProfileEditorMode
     ''' profile.
     ''' </summary>
     Public Overrides Sub Activate(parameters As Object())
-        MyBase.Activate(parameters)
+        MyBase.Activate()
         Dim fileName As String = Nothing
         If parameters IsNot Nothing AndAlso parameters.Length > 0 Then fileName = TryCast(parameters(0), String)
         If String.IsNullOrEmpty(fileName) Then

@@ -161,7 +161,12 @@ Public Class ProfileEditorModeFactory
         _filter = filter
         Dim candidates = _application.GetType().Assembly.GetTypes().Concat({GetType(ActivationMode)})
         For Each modeType In candidates
-            If modeType.IsAbstract OrElse Not GetType(IApplicationMode).IsAssignableFrom(modeType) Then Continue For
+            Try
+                If modeType.IsAbstract OrElse Not GetType(IApplicationMode).IsAssignableFrom(modeType) Then Continue For
+            Catch ex As TypeLoadException
+                ' Types over a framework the runtime lacks (workflow designers) can't be offered.
+                Continue For
+            End Try
             If Not modeType.GetCustomAttributes(GetType(ModeAttribute), False).Any() Then Continue For
             If Not _modeTypes.Contains(modeType) Then _modeTypes.Add(modeType)
         Next

@@ -19,7 +19,7 @@ Partial Public Class Application
         Get
             Dim mode = TryCast(ActiveMode, ProfileEditorMode)
             If mode Is Nothing OrElse mode.Profile Is Nothing Then Return Nothing
-            Return mode.Profile.FileName
+            Return mode.Profile.FullPath
         End Get
     End Property
 

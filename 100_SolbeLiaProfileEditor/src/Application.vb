@@ -148,7 +148,7 @@ Partial Public Class Application
             If Me.ActiveMode Is Nothing Then
                 Return Nothing
             End If
-            Return CType(GetType(IApplicationMode).GetMethod("GetService").MakeGenericMethod(GetType(T)).Invoke(Me.ActiveMode, Nothing), T)
+            Return CType(GetType(Global.SolbeLia.Interfaces.Application.IServiceContainer).GetMethod("GetService").MakeGenericMethod(GetType(T)).Invoke(Me.ActiveMode, Nothing), T)
         End If
         Return appService
     End Function

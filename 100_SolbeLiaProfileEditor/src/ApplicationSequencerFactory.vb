@@ -16,11 +16,26 @@ Public Class ApplicationSequencerFactory
     End Sub
 
     Public Sub Initialize() Implements IApplicationSequencerFactory.Initialize
-        _descriptors = (From t In _application.GetType().Assembly.GetTypes()
-                        Where Not t.IsAbstract AndAlso GetType(IApplicationSequencer).IsAssignableFrom(t) AndAlso
-                              t.GetCustomAttributes(GetType(ApplicationSequencerAttribute), False).Any()
+        Dim types As Type()
+        Try
+            types = _application.GetType().Assembly.GetTypes()
+        Catch ex As Reflection.ReflectionTypeLoadException
+            types = ex.Types.Where(Function(t) t IsNot Nothing).ToArray()
+        End Try
+        _descriptors = (From t In types
+                        Where IsSequencer(t)
                         Select New ApplicationSequencerDescriptor(_application, t)).ToArray()
     End Sub
+
+    Private Shared Function IsSequencer(t As Type) As Boolean
+        Try
+            Return Not t.IsAbstract AndAlso GetType(IApplicationSequencer).IsAssignableFrom(t) AndAlso
+                   t.GetCustomAttributes(GetType(ApplicationSequencerAttribute), False).Any()
+        Catch ex As TypeLoadException
+            ' Types over a framework the runtime lacks (workflow designers) can't be offered.
+            Return False
+        End Try
+    End Function
 
     Public Function GetAvailableSequencers() As IApplicationSequencerDescriptor() Implements IApplicationSequencerFactory.GetAvailableSequencers
         Return _descriptors.Cast(Of IApplicationSequencerDescriptor)().ToArray()

@@ -13,6 +13,8 @@ Public Class EditorHost
 
     Public ReadOnly Property Errors As New List(Of Exception)
 
+    Public Property ModeFactory As IApplicationModeFactory
+
     Public ReadOnly Property HostType As ApplicationHostType Implements IApplicationHost.HostType
         Get
             Return ApplicationHostType.Standalone
@@ -43,6 +45,7 @@ Public Class EditorHost
 
     Public Function GetService(Of T As Class)() As T Implements IApplicationHost.GetService
         If GetType(T) Is GetType(IApplicationHost) Then Return CType(CObj(Me), T)
+        If GetType(T) Is GetType(IApplicationModeFactory) Then Return CType(CObj(ModeFactory), T)
         If GetType(T) Is GetType(ILicenseManager) Then
             If _licenseManager Is Nothing Then _licenseManager = New SolbeLia.Security.RepriseImplementation.LicenseManager()
             Return CType(CObj(_licenseManager), T)

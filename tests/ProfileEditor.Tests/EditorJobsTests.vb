@@ -3,7 +3,7 @@ Imports SolbeLia.ObveVik
 Imports SolbeLia.ProfileEditor
 Imports Xunit
 
-Public Class EditorJobsTests
+Partial Public Class EditorJobsTests
 
     Private Shared Function DataFile(name As String) As String
         Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", name)
@@ -20,12 +20,22 @@ Public Class EditorJobsTests
         Return target
     End Function
 
-    Private Shared Function OpenInEditor(profileFile As String) As ProfileEditorMode
-        Dim application As New SolbeLia.ProfileEditor.Application(New EditorHost())
+    Private Shared Function StartEditor() As SolbeLia.ProfileEditor.Application
+        Dim host As New EditorHost()
+        Dim application As New SolbeLia.ProfileEditor.Application(host)
+        host.ModeFactory = New SolbeLia.Library.Application.CallingAssemblyModeFactory(application)
+        host.ModeFactory.Initialize(String.Empty)
         application.InitializeServices()
-        Dim mode As New ProfileEditorMode(application)
-        mode.Activate(New Object() {profileFile})
-        Return mode
+        Return application
+    End Function
+
+    ''' <summary>
+    ''' The editor started as ProfileEditor.exe starts it, with the profile opened in the editor mode.
+    ''' </summary>
+    Private Shared Function OpenInEditor(profileFile As String) As ProfileEditorMode
+        Dim application = StartEditor()
+        application.ActivateProfileEditorMode(profileFile)
+        Return CType(application.ActiveMode, ProfileEditorMode)
     End Function
 
     <Fact>
