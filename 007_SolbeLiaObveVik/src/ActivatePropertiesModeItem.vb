@@ -17,6 +17,18 @@ Namespace SolbeLia.ObveVik
         End Sub
 
         ''' <summary>
+        ''' The place of the mode among the profile's user-defined modes; it names the item's
+        ''' callbacks in the CAD system ("UserDefinedMode_0").
+        ''' </summary>
+        Friend Property Index As Integer
+
+        Public Overrides ReadOnly Property LocalizationPath As String
+            Get
+                Return $"UserDefinedMode.{Index}"
+            End Get
+        End Property
+
+        ''' <summary>
         ''' The icon the profile gives the mode: the name of its ModeIcon, or the mode's own name
         ''' when it uses the default icon.
         ''' </summary>

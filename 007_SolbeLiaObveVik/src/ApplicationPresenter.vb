@@ -29,9 +29,20 @@ Namespace SolbeLia.ObveVik
             End Get
         End Property
 
+        Private _applicationMenu As SolidWorksAddinMenu
+        Private _applicationMenuProfile As Profile
+
+        ''' <summary>
+        ''' The add-in's menu, built for the active profile; a new one after the profile changes.
+        ''' </summary>
         Public ReadOnly Property ApplicationMenu As IMenuItemPresenter Implements IApplicationPresenter.ApplicationMenu
             Get
-                Return Nothing
+                If _applicationMenu Is Nothing OrElse _applicationMenuProfile IsNot _application.Profile Then
+                    _applicationMenu?.Dispose()
+                    _applicationMenuProfile = _application.Profile
+                    _applicationMenu = New SolidWorksAddinMenu(Me)
+                End If
+                Return _applicationMenu
             End Get
         End Property
 
@@ -82,6 +93,7 @@ Namespace SolbeLia.ObveVik
         Protected Overrides Sub Dispose(disposing As Boolean)
             _notifications.Dispose()
             _progressPresenter.Dispose()
+            _applicationMenu?.Dispose()
             MyBase.Dispose(disposing)
         End Sub
 

@@ -24,7 +24,7 @@ Namespace SolbeLia.ObveVik
     ''' Lets the user pick a profile file and loads it (Application.OpenProfile).
     ''' </summary>
     Public Class OpenProfileCommand
-        Inherits CommandPresenterBase
+        Inherits MenuItemPresenterBase
 
         Private ReadOnly _application As Application
 

@@ -360,9 +360,11 @@ Partial Public Class SwAddin
 
         ' The help menu is added after the base creates the command manager, which it requires.
         CommandManager.AddGlobalMenu(Application.Presenter.HelpMenu)
+        AddHandler Application.PropertyChanged, AddressOf OnApplicationPropertyChanged
     End Sub
 
     Protected Overrides Sub TerminateCommandManager()
+        If Application IsNot Nothing Then RemoveHandler Application.PropertyChanged, AddressOf OnApplicationPropertyChanged
         MyBase.TerminateCommandManager()
     End Sub
 

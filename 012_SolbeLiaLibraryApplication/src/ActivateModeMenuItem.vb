@@ -79,6 +79,7 @@ Public Class ActivateModeMenuItem
         Me.New(parent, applicationPresenter, modeDescriptor)
 
         _canAlwaysExecute = canAlwaysExecute
+        UpdateCanExecute()
 
     End Sub
 
@@ -89,6 +90,7 @@ Public Class ActivateModeMenuItem
         Me.New(applicationPresenter, modeDescriptor)
 
         _canAlwaysExecute = canAlwaysExecute
+        UpdateCanExecute()
 
     End Sub
 

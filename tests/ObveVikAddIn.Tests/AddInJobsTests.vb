@@ -73,7 +73,9 @@ Public Class AddInJobsTests
 
     ''' <summary>
     ''' Job 2: SolidWorks asks the enable callback of a command before it runs its callback; the add-in answers both by
-    ''' the names it registered, and a mode leaves home mode only where the add-in lets it (CanActivateMode).
+    ''' the names it registered (the profile's user-defined mode and custom action as UserDefinedMode_0 and CustomCommand_0);
+    ''' Options and Home switch the mode, the user-defined mode and the custom command stay off with the licence refused,
+    ''' and a mode leaves home mode only where the add-in lets it (CanActivateMode).
     ''' </summary>
     <Fact>
     Public Sub AnswersItsMenuCallbacksByNameAndGatesTheModes()
@@ -82,6 +84,15 @@ Public Class AddInJobsTests
 
         Assert.Equal(CInt(CommandItemState.Enabled), CInt(CallByName(callbacks, "MainUserInterface_SolidWorksHelpMenu_ShowAboutDialogCommand_Enable", CallType.Method)))
         Assert.Throws(Of CallbackMethodNotRegisteredException)(Sub() _addIn.UserDefinedMode_20_Invoke())
+
+        CallByName(callbacks, "Modes_OptionsMode_Invoke", CallType.Method)
+        Assert.IsType(Of OptionsMode)(app.ActiveMode)
+        Assert.Equal(CInt(CommandItemState.DeselectedAndDisabled), _addIn.UserDefinedMode_0_Enable())
+        Assert.Equal(CInt(CommandItemState.DeselectedAndDisabled), _addIn.CustomCommand_0_Enable())
+        _addIn.UserDefinedMode_0_Invoke()
+        Assert.IsType(Of OptionsMode)(app.ActiveMode)
+        _addIn.Modes_HomeMode_Invoke()
+        Assert.IsType(Of HomeMode)(app.ActiveMode)
 
         Dim options = app.AvailableModes.Single(Function(d) d.ModeType Is GetType(OptionsMode))
         Assert.True(app.CanActivateMode(options))
