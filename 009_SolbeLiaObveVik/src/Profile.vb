@@ -19,6 +19,7 @@ Namespace SolbeLia.ObveVik
 
         Public Sub New()
             MyBase.New(CreateSchemaSource(), New ResourceStyleSheetSource(GetType(Profile).Assembly))
+            Document = New XDocument(New XElement(XName.Get("Profile", ProfileNamespace)))
         End Sub
 
         Public Sub New(serviceContainer As Interfaces.Application.IServiceContainer)

@@ -50,7 +50,7 @@ Public Class ScriptCompiler
     ''' </summary>
     Public Sub CompileScript()
         _host = Nothing
-        SetValue(CompileErrorsProperty, Nothing)
+        ClearValue(CompileErrorsProperty)
         If Script Is Nothing Then Return
 
         Dim host = DirectCast(ScriptHostFactory.CreateScriptHost(Script, _editor.Profile.DirectoryName), ScriptHost)

@@ -60,8 +60,8 @@ Public MustInherit Class UnhandledExceptionHandler
     ''' raised on that thread reach these handlers.
     ''' </summary>
     Public Sub New()
-        AddHandler Me.Dispatcher.UnhandledExceptionFilter, AddressOf Me.UnhandledExceptionFilterHandler
-        AddHandler Me.Dispatcher.UnhandledException, AddressOf Me.HandleDispatcherUnhandledException
+        AddHandler Threading.Dispatcher.CurrentDispatcher.UnhandledExceptionFilter, AddressOf Me.UnhandledExceptionFilterHandler
+        AddHandler Threading.Dispatcher.CurrentDispatcher.UnhandledException, AddressOf Me.HandleDispatcherUnhandledException
     End Sub
 
 #End Region ' Construction

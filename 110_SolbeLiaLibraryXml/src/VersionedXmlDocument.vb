@@ -206,10 +206,9 @@ Public MustInherit Class VersionedXmlDocument
             Me.FileName = fullPath
             _documentIsNew = False
         End If
+        LoadPostNotify(result)
         ' A converted document differs from its file until it is saved.
         SetHasChanges(result.ConversionLevel <> ConversionLevel.None)
-
-        LoadPostNotify(result)
         RaiseEvent Loaded(Me, EventArgs.Empty)
         Return result
     End Function

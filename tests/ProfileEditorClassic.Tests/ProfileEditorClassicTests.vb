@@ -1,23 +1,24 @@
 Imports System.IO
-Imports SolbeLia.Data
-Imports SolbeLia.Data.DataSource
-Imports SolbeLia.Library.Xml
+Imports System.Reflection
+Imports System.Threading
+Imports System.Windows
+Imports System.Windows.Input
 Imports SolbeLia.NumberGenerator
-Imports SolbeLia.ObveVik
 Imports SolbeLia.ObveVik.ProfileEditor
-Imports SolbeLia.Scripting
 Imports SolbeLia.SolidWorks.Services
+Imports SolbeLia.Wpf
 Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
 Imports Xunit
 Imports <xmlns:cw="http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd">
+Imports <xmlns:old="http://www.solbelia.com/Schemas/ObveVik/Profile.5.10.0.xsd">
 Imports <xmlns:data="http://www.solbelia.com/Schemas/Data.1.1.0.xsd">
 Imports <xmlns:xn="http://www.solbelia.com/Schemas/ObveVik/XmlNumberGenerator.1.0.0.xsd">
 
 ''' <summary>
-''' The older Profile Editor (010/047, program 075). Its editor and controllers are DependencyObjects with
-''' FrameworkPropertyMetadata and RoutedCommands (PresentationFramework/PresentationCore), which Mono lacks:
-''' each test runs the job's path up to that point with the calls the editor makes, from a copy of Data/.
+''' The older Profile Editor (010/047, program 075): its editor and controllers run over a copy of Data/, their
+''' commands executed as the window's command bindings execute them. Under Mono (WPF stand-ins) no binding or
+''' property-change callback runs by itself: where the editor rests on one, the test raises it (Changed).
 ''' </summary>
 Public Class ProfileEditorClassicTests
     Implements IDisposable
@@ -37,52 +38,119 @@ Public Class ProfileEditorClassicTests
         Directory.Delete(_folder, True)
     End Sub
 
-    ''' <summary>As ProfileEditor.OpenProfile: a new Profile loads the file named on the command line.</summary>
-    Private Function OpenProfile(ByRef conversion As ConversionResult) As Profile
-        Dim profile As New Profile
-        conversion = profile.Load(Path.Combine(_folder, "Classic.cwpx"))
-        Return profile
+    ''' <summary>
+    ''' As a command binding does: the command runs only where the sink allows it. Gives the number of message boxes
+    ''' it showed (see CloseMessageBoxes).
+    ''' </summary>
+    Private Shared Function Execute(sink As CommandSink, command As ICommand, Optional parameter As Object = Nothing) As Integer
+        Assert.True(sink.CanExecuteCommand(command, parameter, False))
+        Return CloseMessageBoxes(Sub() sink.ExecuteCommand(command, parameter, False))
     End Function
 
-    ''' <summary>
-    ''' Job 1: a 5.10.0 profile opens converted (so the editor saves it under a new name); a command builds
-    ''' the element it drops inside its parent from the factory; a deletion is undone through the undo
-    ''' manager the editor keeps on the document root; saving writes a file that opens unconverted.
-    ''' </summary>
-    <Fact>
-    Public Sub OpenEditUndoAndSaveAProfile()
-        Dim conversion As ConversionResult = Nothing
-        Dim profile = OpenProfile(conversion)
-        Assert.True(conversion.ConversionLevel > ConversionLevel.None)
-        Assert.Equal("6.0.0", conversion.CurrentVersion.ToString())
-        Assert.True(profile.HasChanges)
-
-        Dim command As New CreateXmlElementCommand With {.Key = "DataTable", .ParentKey = "DataSet"}
-        Assert.Equal(XName.Get("DataSet", "http://www.solbelia.com/Schemas/Data.1.1.0.xsd"), command.ParentElement.Name)
-        Assert.Same(command.ParentElement, command.Element.Parent)
-        Assert.Null(ProfileElementFactory.CreateProfileElement("ContentRow").Attribute("Id"))
-
-        Dim undo As New UndoRedoManager(profile.Document.Root)
-        Dim textBox = profile.DocumentElement...<cw:TextBox>.Single()
-        textBox.Parent.Remove()
-        Assert.Empty(profile.DocumentElement...<cw:TextBox>)
-        undo.Undo()
-        Assert.Single(profile.DocumentElement...<cw:TextBox>)
-
-        profile.SaveAs(Path.Combine(_folder, "Classic.6.0.0.cwpx"))
-        Assert.False(profile.HasChanges)
-        Dim reopened As New Profile
-        Assert.Equal(ConversionLevel.None, reopened.Load(profile.FullPath).ConversionLevel)
+    ''' <summary>WPF's property system after a change: the object's OnPropertyChanged, which Mono's WindowsBase never calls.</summary>
+    Private Shared Sub Changed(target As DependencyObject, dp As DependencyProperty)
+        GetType(DependencyObject).GetMethod("OnPropertyChanged", BindingFlags.Instance Or BindingFlags.NonPublic).
+            Invoke(target, {New DependencyPropertyChangedEventArgs(dp, Nothing, target.GetValue(dp))})
     End Sub
 
     ''' <summary>
-    ''' The editor's catch path: a document that is no profile raises UnknownDocumentException.
+    ''' The user's part at the message boxes an action shows (Visual Basic's MsgBox, a Windows Forms box): each is
+    ''' closed as it appears. Gives how many there were.
+    ''' </summary>
+    Private Shared Function CloseMessageBoxes(action As Action) As Integer
+        Dim closed As New HashSet(Of Forms.Form)
+        Using finished As New ManualResetEvent(False)
+            Dim closer As New Thread(Sub()
+                                         While Not finished.WaitOne(50)
+                                             For Each box In Forms.Application.OpenForms.Cast(Of Forms.Form)().ToArray()
+                                                 If closed.Add(box) Then box.Invoke(New Action(AddressOf box.Close))
+                                             Next
+                                         End While
+                                     End Sub) With {.IsBackground = True}
+            closer.Start()
+            Try
+                action()
+            Finally
+                finished.Set()
+                closer.Join()
+            End Try
+        End Using
+        Return closed.Count
+    End Function
+
+    ''' <summary>As 075's main window on start: a new editor opens the profile named on the command line.</summary>
+    Private Function OpenEditor() As ProfileEditor
+        Dim editor As New ProfileEditor()
+        Assert.Equal(1, CloseMessageBoxes(Sub() editor.OpenProfile(Path.Combine(_folder, "Classic.cwpx"))))
+        Return editor
+    End Function
+
+    ''' <summary>
+    ''' Job 1: a 5.10.0 profile opens converted, under a new file name (after a message); deleting the text box
+    ''' takes its content row along, and undo brings it back; the factory's text box row dropped on the user
+    ''' interface lands in it; save writes the new file, reload reads it back, and a new profile starts beside it.
     ''' </summary>
     <Fact>
-    Public Sub AFileThatIsNoProfileIsRefused()
+    Public Sub ProfileIsOpenedEditedSavedReloadedAndRenewedThroughTheEditorsCommands()
+        Dim editor = OpenEditor()
+        Dim profile = editor.Profile
+        Assert.Equal("Classic.6.0.0.cwpx", profile.FileName)
+        Dim ui = profile.DocumentElement.<cw:UserInterface>.Single()
+
+        editor.SelectedItem = ui...<cw:TextBox>.Single()
+        Execute(editor, EditorCommands.DeleteSelectedItem)
+        Assert.Empty(ui.Elements)
+        Execute(editor, EditorCommands.Undo)
+        Assert.Single(ui.<cw:ContentRow>)
+
+        editor.DoDrop(ui, New CreateXmlElementCommand With {.Key = "TextBox"}, DragDropEffects.Copy Or DragDropEffects.Move, DragDropKeyStates.None)
+        Assert.Single(ui.Elements.Skip(1)...<old:TextBox>)
+
+        Assert.Equal(0, Execute(editor, EditorCommands.SaveProfile))
+        Assert.False(profile.HasChanges)
+        Assert.True(IO.File.Exists(Path.Combine(_folder, "Classic.6.0.0.cwpx")))
+
+        Assert.Equal(0, Execute(editor, EditorCommands.Reload))
+        Assert.NotSame(profile, editor.Profile)
+        Assert.False(editor.Profile.HasChanges)
+        Assert.Equal(2, editor.Profile.DocumentElement.<cw:UserInterface>.Elements.Count())
+
+        Assert.Equal(0, Execute(editor, EditorCommands.CreateNewProfile))
+        Assert.Matches("^Profile\d+\.xml$", editor.Profile.FileName)
+        Assert.Equal(_folder, editor.Profile.DirectoryName.TrimEnd(Path.DirectorySeparatorChar))
+    End Sub
+
+    ''' <summary>
+    ''' The drag-and-drop and delete rules: no element drops into itself or below itself; the root's children are
+    ''' neither dragged nor deleted.
+    ''' </summary>
+    <Fact>
+    Public Sub ElementsDropNotIntoThemselvesAndTheRootsChildrenStay()
+        Dim editor = OpenEditor()
+        Dim ui = editor.Profile.DocumentElement.<cw:UserInterface>.Single()
+        Dim textBox = ui...<cw:TextBox>.Single()
+
+        Assert.Equal(DragDropEffects.None, editor.CanDrop(textBox, ui, DragDropEffects.Move, DragDropKeyStates.None))
+        Assert.Equal(DragDropEffects.None, editor.CanDrag(ui))
+        Assert.NotEqual(DragDropEffects.None, editor.CanDrag(textBox))
+
+        editor.SelectedItem = ui
+        Execute(editor, EditorCommands.DeleteSelectedItem)
+        Assert.Same(editor.Profile.Document.Root, ui.Parent)
+    End Sub
+
+    ''' <summary>
+    ''' The editor's catch path: a document that is no profile is refused with a message, and an empty new profile
+    ''' takes its place.
+    ''' </summary>
+    <Fact>
+    Public Sub AFileThatIsNoProfileLeavesANewProfile()
+        Dim editor As New ProfileEditor()
         Dim file = Path.Combine(_folder, "Other.xml")
         IO.File.WriteAllText(file, "<Other/>")
-        Assert.Throws(Of UnknownDocumentException)(Function() New Profile().Load(file))
+        Assert.Equal(1, CloseMessageBoxes(Sub() editor.OpenProfile(file)))
+        Assert.Matches("^Profile\d+\.xml$", editor.Profile.FileName)
+        Assert.False(IO.File.Exists(editor.Profile.FullPath))
     End Sub
 
     ''' <summary>
@@ -104,80 +172,82 @@ Public Class ProfileEditorClassicTests
     End Sub
 
     ''' <summary>
-    ''' Job 4, as ProfileEditor.UpdateDataSet: the profile's data sets and sources parsed from its XML, the
-    ''' text file found beside the profile, the set updated and its rows written back into the profile.
+    ''' Job 4: the editor's update command refreshes a data set by its Id from the text file beside the profile and
+    ''' writes its rows back; a data set that no source fills can't be updated.
     ''' </summary>
     <Fact>
     Public Sub DataSetIsRefreshedFromItsSource()
-        Dim profile = OpenProfile(Nothing)
-        Dim dataSetElement = profile.DataSets.<data:DataSet>.Single()
+        Dim editor = OpenEditor()
 
-        Dim dataSets = DataSetDictionary.Parse(profile.DataSets)
-        Dim dataSources = DataSourceDictionary.Create(profile.DataSources, dataSets, profile.DirectoryName, New String() {})
-        Dim dataSet = dataSets(dataSetElement.@Id)
-        dataSet.Update(True)
-        dataSetElement.Elements.Remove()
-        dataSetElement.Add(dataSet.ToXml().Elements.ToArray())
-
-        Assert.Same(dataSet, dataSources.Values.Single().DataSet)
-        Assert.Equal(2, dataSetElement...<data:Row>.Count())
-        Assert.Equal("Catalog", dataSetElement.@Id)
+        Execute(editor, EditorCommands.UpdateDataSetData, "Catalog")
+        Dim dataSet = editor.Profile.DataSets.<data:DataSet>.Single()
+        Assert.Equal("Catalog", dataSet.@Id)
+        Assert.Equal(2, dataSet...<data:Row>.Count())
+        Assert.False(editor.CanExecuteCommand(EditorCommands.UpdateDataSetData, "Other", False))
     End Sub
 
     ''' <summary>
-    ''' Job 5, as ScriptCompiler.CompileScript: the profile's script, its code file relative to the profile's
-    ''' folder, compiles and lists its methods; a broken file gives its compile errors.
+    ''' Job 5: the editor's compile command compiles the profile's script (its code file relative to the profile's
+    ''' folder) and lists its methods and their parameters for the script panels; a broken file gives its errors.
     ''' </summary>
     <Fact>
     Public Sub ProfileScriptCompilesOrShowsItsErrors()
-        Dim profile = OpenProfile(Nothing)
+        Dim editor = OpenEditor()
+        Changed(editor, ProfileEditor.ProfileProperty)
+        Dim compiler = editor.ScriptCompiler
 
-        Dim host = DirectCast(ScriptHostFactory.CreateScriptHost(profile.Script, profile.DirectoryName), ScriptHost)
-        Assert.True(host.Compile())
-        Dim method = host.Methods.Cast(Of SolbeLia.Interfaces.Scripting.Method)().Single(Function(m) m.Name = "PartNumber")
-        Assert.Equal({"prefix", "index"}, method.Parameters.Cast(Of SolbeLia.Interfaces.Scripting.Parameter)().Select(Function(p) p.Name))
+        Execute(editor, EditorCommands.CompileScript)
+        Assert.Empty(compiler.CompileErrors)
+        Assert.Contains("PartNumber", compiler.GetAvailableMethodNames())
+        Assert.Equal({"prefix", "index"}, compiler.GetValidParametersFor("PartNumber"))
 
         IO.File.WriteAllText(Path.Combine(_folder, "Script.cs"), "public class Script { public string Broken( }")
-        Dim broken = DirectCast(ScriptHostFactory.CreateScriptHost(profile.Script, profile.DirectoryName), ScriptHost)
-        Assert.False(broken.Compile())
-        Assert.NotEmpty(broken.CompileErrors)
+        Execute(editor, EditorCommands.CompileScript)
+        Assert.NotEmpty(compiler.CompileErrors)
+        Assert.Empty(compiler.GetAvailableMethodNames())
     End Sub
 
     ''' <summary>
-    ''' Job 6, as XmlNumberGeneratorController: a new counter file (an empty NumberSeries), the counter the
-    ''' editor adds, saved; testing the generator gives its next number and counts on in the file. Once the
-    ''' counter is removed, testing fails (the controller shows the error).
+    ''' Job 6, below XmlNumberGeneratorController, whose every file action starts by clearing its state with
+    ''' SetValue(..., Nothing), which Mono's WindowsBase refuses: the generator it makes from its source element
+    ''' on a new counter file (an empty NumberSeries) with the counter it adds gives the next number and counts on in
+    ''' the file; once the counter is removed, testing fails.
     ''' </summary>
     <Fact>
     Public Sub XmlCounterFileIsKeptAndTested()
         Dim source = <cw:XmlNumberGenerator Id="Drawings" FileName="Numbers.xml" CounterRef="New Counter"/>
         Dim generator = DirectCast(NumberGeneratorFactory.CreateGenerator(source, _folder), XmlNumberGenerator)
-        Dim root = <xn:NumberSeries/>
+        Dim root = XDocument.Load(generator.ActualFileName).Root
         root.Add(<xn:Counter Id="New Counter" CurrentValue="10000" Increment="1" LowerBound="10000" UpperBound="" FormatString="{0:00000}"/>)
-        Call New XDocument(root).Save(generator.ActualFileName)
+        root.Document.Save(generator.ActualFileName)
 
         Assert.Equal("10001", generator.GetNextNumber())
         Assert.Equal("10001", XDocument.Load(generator.ActualFileName).Root.<xn:Counter>.Single().@CurrentValue)
 
         root.Elements.Remove()
-        Call New XDocument(root).Save(generator.ActualFileName)
+        root.Document.Save(generator.ActualFileName)
         Assert.ThrowsAny(Of Exception)(Function() generator.GetNextNumber())
     End Sub
 
     ''' <summary>
-    ''' Job 7, as NumberGeneratorController: with no SQL Server to answer, the database is not found, and
-    ''' creating it or connecting fails (the controller shows the error and clears its state).
+    ''' Job 7's error path: the controller makes its generator from the source element; with a connection string and
+    ''' no database known, only connecting and creating are offered; with no SQL Server to answer, creating fails
+    ''' with a message and changes nothing. (Connecting fails too, but its reset, SetValue(..., Nothing), stops
+    ''' under Mono.)
     ''' </summary>
     <Fact>
     Public Sub SqlNumberSeriesFailWithoutAServer()
         Dim source = ProfileElementFactory.CreateProfileElement("SqlNumberGenerator")
         source.@ConnectionString = "Data Source=127.0.0.1,1;Initial Catalog=ObveVik;User ID=sa;Password=none;Connect Timeout=2"
         source.@CounterName = "Sample"
-        Dim generator = DirectCast(NumberGeneratorFactory.CreateGenerator(source, Nothing), SqlNumberGenerator)
+        Dim controller As New NumberGeneratorController With {.SourceElement = source}
+        Changed(controller, NumberGeneratorController.SourceElementProperty)
 
-        Assert.False(generator.DatabaseExists)
-        Assert.ThrowsAny(Of Exception)(Sub() generator.CreateDatabase())
-        Assert.ThrowsAny(Of Exception)(Sub() generator.OpenConnection())
+        Assert.True(controller.CanExecuteCommand(NumberGeneratorControllerCommands.OpenConnection, Nothing, False))
+        Assert.False(controller.CanExecuteCommand(NumberGeneratorControllerCommands.DeleteDatabase, Nothing, False))
+        Assert.Equal(1, Execute(controller, NumberGeneratorControllerCommands.CreateDatabase))
+        Assert.False(controller.DatabaseExists)
+        Assert.Null(controller.Counters)
     End Sub
 
 End Class
