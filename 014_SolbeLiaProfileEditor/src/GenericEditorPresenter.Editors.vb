@@ -26,7 +26,7 @@ Partial Public Class GenericEditorPresenter(Of T As {ProfileSectionPresenter})
     Private ReadOnly Property Editors As IEnumerable(Of ProfileSectionPropertyEditorPresenter)
         Get
             If _editors Is Nothing Then
-                _editors = GetPropertyValueEditors(SectionPresenter.Section).Where(AddressOf IncludeEditor).ToList()
+                _editors = GetPropertyValueEditors(SectionPresenter.Section).ToList()
                 For Each editor In _editors
                     AddHandler editor.Property.ValueChanged, AddressOf Property_ValueChanged
                 Next

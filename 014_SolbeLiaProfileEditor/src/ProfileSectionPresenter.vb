@@ -282,6 +282,7 @@ Public MustInherit Class ProfileSectionPresenter
     Public Overridable Function InternalCreateContextMenu() As ProfileSectionContextMenuItem
         Dim menu = New ProfileSectionContextMenuItem(Me)
         If Not _section.IsBuiltinSection Then menu.Children.Add(New DeleteSectionContextMenuItem(menu))
+        If _section.SupportsCommandLineApplication Then menu.Children.Add(New CopyCommandLineArgumentsContextMenu(menu))
         Return menu
     End Function
 

@@ -22,6 +22,12 @@ Public Class VariableSectionPresenter
         Header = Section.Name
     End Sub
 
+    Public Overrides Function InternalCreateContextMenu() As ProfileSectionContextMenuItem
+        Dim menu = MyBase.InternalCreateContextMenu()
+        menu.Children.Add(New CopyVariableIdToClipboardContextMenu(menu))
+        Return menu
+    End Function
+
 End Class
 
 ''' <summary>

@@ -292,7 +292,7 @@ Public Class StringResource
         End If
 
         Dim sectionName As String = q.Dequeue()
-        Dim currentSection As Section = _currentLanguage.Sections(sectionName, True)
+        Dim currentSection As Section = CurrentLanguage.Sections(sectionName, True)
         ' Stops with one segment left, which names the string.
         While q.Count <> 1
             sectionName = q.Dequeue()

@@ -1,0 +1,20 @@
+Imports SolbeLia.ObveVik
+Imports SolbeLia.ProfileEditor
+Imports Xunit
+
+Partial Public Class EditorJobsTests
+
+    <Fact>
+    Public Sub MoveToNewFolderAddsUserDefinedFeatureHoldingTheFeatures()
+        Dim mode = OpenInEditor(CopyOfProfile("Sample.cwpx"))
+        Dim features = mode.Profile.Root.Features
+        Dim menu = mode.Presenter.Root.FindPresenter(features).InternalCreateContextMenu()
+
+        menu.Children.OfType(Of MoveToNewFolderMenuItem)().Single().Execute(Nothing)
+
+        Dim folder = Assert.IsType(Of UserDefinedFeatureSection)(Assert.Single(features.Children))
+        Assert.Equal(3, folder.Children.OfType(Of CreateSectionFeatureSection)().Count())
+        Assert.Contains("Description", mode.Profile.Root.Variables.AllVariables.Select(Function(v) v.Name))
+    End Sub
+
+End Class
