@@ -48,8 +48,8 @@ Namespace SolbeLia.ObveVik
     End Class
 
     ''' <summary>
-    ''' The workflows of the profile's hooks (the classes of ActivityHelper.vb, whose file also holds
-    ''' the older generation's ActivityBase). They only forward to the ActivityHelper constructor.
+    ''' This subclass and the ones below only forward to the ActivityHelper constructor and add no
+    ''' members.
     ''' </summary>
     Public Class CopyActivityHelper
         Inherits ActivityHelper
