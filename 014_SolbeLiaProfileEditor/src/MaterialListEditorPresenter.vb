@@ -112,7 +112,6 @@ Public Class MaterialListEditorPresenter
         _currentPaths = New ObservableCollection(Of String)
         UpdatePaths()
         OnPropertyChanged(New PropertyChangedEventArgs(NameOf(Databases)))
-        ReadTable()
     End Sub
     Public Sub MoveUp(db As SolidWorksMaterialDatabasePresenter)
         ' The item must be in the list and not first, because Move is called with index - 1.
