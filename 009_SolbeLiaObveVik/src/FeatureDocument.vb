@@ -19,7 +19,7 @@ Namespace SolbeLia.ObveVik
     Private Shared Function CreateSchemaSource() As ISchemaSource
       ' Schemas are looked up in a "Schemas" folder beside the assembly that defines Profile, not
       ' in the working directory.
-      Return New SchemaSource(Path.GetDirectoryName(GetType(Profile).Assembly.Location) & "\Schemas")
+      Return New SchemaSource(Path.Combine(Path.GetDirectoryName(GetType(Profile).Assembly.Location), "Schemas"))
     End Function
 
     Private Shared Function CreateStylesheetSource() As IStyleSheetSource

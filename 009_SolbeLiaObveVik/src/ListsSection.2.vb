@@ -16,6 +16,9 @@ Namespace SolbeLia.ObveVik
             End If
         End Sub
 
+        Friend Sub New()
+        End Sub
+
         Public Overrides ReadOnly Property IsBuiltinSection As Boolean
             Get
                 Return True

@@ -19,7 +19,8 @@ Namespace SolbeLia.ObveVik
 
         Public Sub New()
             MyBase.New(CreateSchemaSource(), New ResourceStyleSheetSource(GetType(Profile).Assembly))
-            Document = New XDocument(New XElement(XName.Get("Profile", ProfileNamespace)))
+            Document = New XDocument(New XElement(XName.Get("Profile", ProfileNamespace),
+                New XElement(XName.Get("Header", ProfileNamespace), New XElement(XName.Get("ProfileDescription", ProfileNamespace)), New XElement(XName.Get("Comments", ProfileNamespace)))))
         End Sub
 
         Public Sub New(serviceContainer As Interfaces.Application.IServiceContainer)

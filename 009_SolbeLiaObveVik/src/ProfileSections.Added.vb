@@ -447,10 +447,11 @@ Namespace SolbeLia.ObveVik
         Public ReadOnly Property FullPath As String
             Get
                 Dim name = FileName
-                If String.IsNullOrEmpty(name) OrElse IO.Path.IsPathRooted(name) Then Return name
+                If String.IsNullOrEmpty(name) OrElse (IO.Path.IsPathRooted(name) AndAlso IO.File.Exists(name)) Then Return name
                 Dim profile = If(RootSection Is Nothing, Nothing, RootSection.Profile)
                 If profile Is Nothing OrElse String.IsNullOrEmpty(profile.DirectoryName) Then Return name
-                Return IO.Path.Combine(profile.DirectoryName, name)
+                ' A file under the profile folder is stored with the separator in front ("\f\a.cwfx").
+                Return IO.Path.Combine(profile.DirectoryName, name.TrimStart("\"c, "/"c))
             End Get
         End Property
 

@@ -77,7 +77,9 @@ Public Class ProfileEditorMode
         Dim fileName As String = Nothing
         If parameters IsNot Nothing AndAlso parameters.Length > 0 Then fileName = TryCast(parameters(0), String)
         If String.IsNullOrEmpty(fileName) Then
-            SetProfile(New Profile(Application))
+            Dim created = New Profile(Application)
+            created.Load(created.Document.CreateReader())
+            SetProfile(created)
         Else
             OpenProfile(fileName)
         End If

@@ -3,14 +3,15 @@ Imports SolbeLia.ObveVik
 
 ''' <summary>
 ''' Makes the presenter of a profile section: the class named after the section type with
-''' "Presenter" added (OverrideFileNameSection gives OverrideFileNameSectionPresenter), made with the
+''' "Presenter" added (OverrideFileNameSection gives OverrideFileNameSectionPresenter; a user-defined
+''' feature folder gets FeatureSectionPresenter), made with the
 ''' constructor that takes the parent node, the mode presenter or the service container; a section
 ''' without such a class gets a plain ProfileSectionPresenter(Of T).
 ''' </summary>
 Public Class SectionPresenterFactory
 
     Private Shared ReadOnly _instance As New SectionPresenterFactory
-    Private ReadOnly _presenterTypes As New Dictionary(Of Type, Type)
+    Private ReadOnly _presenterTypes As New Dictionary(Of Type, Type) From {{GetType(UserDefinedFeatureSection), GetType(FeatureSectionPresenter)}}
 
     Public Shared ReadOnly Property Instance As SectionPresenterFactory
         Get
