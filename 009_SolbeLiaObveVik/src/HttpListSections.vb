@@ -29,12 +29,12 @@ Namespace SolbeLia.ObveVik
         ''' </summary>
         <IsEditableProperty>
         <PropertyCategory("GeneralProperties")>
-        Public Property BaseAddress As String
+        Public Property BaseUrl As String
             Get
-                Return [Property]("BaseAddress").Value
+                Return [Property]("BaseUrl").Value
             End Get
             Set(value As String)
-                [Property]("BaseAddress").Value = value
+                [Property]("BaseUrl").Value = value
             End Set
         End Property
 
@@ -77,7 +77,7 @@ Namespace SolbeLia.ObveVik
         ''' </summary>
         Public Function GetAuthHeaders() As Dictionary(Of String, String)
             If AuthenticationType = AuthenticationType.None Then Return New Dictionary(Of String, String)
-            Dim server As New Global.SolbeLia.Interfaces.Security.ServerInfo() With {.BaseAddress = New Uri(BaseAddress)}
+            Dim server As New Global.SolbeLia.Interfaces.Security.ServerInfo() With {.BaseAddress = New Uri(BaseUrl)}
             server.Username = New Net.NetworkCredential(String.Empty, If(UserName, String.Empty)).SecurePassword
             server.Password = New Net.NetworkCredential(String.Empty, If(Password, String.Empty)).SecurePassword
             Return New Global.SolbeLia.Library.Application.GarneRiaServicesWrapper(server).GetAuthHeaders()
@@ -123,10 +123,10 @@ Namespace SolbeLia.ObveVik
                 Dim absolute As Uri = Nothing
                 If Uri.TryCreate(relative, UriKind.Absolute, absolute) Then Return absolute
                 Dim connection = TryCast(Parent, HttpConnectionSection)
-                If connection Is Nothing OrElse String.IsNullOrEmpty(connection.BaseAddress) Then
+                If connection Is Nothing OrElse String.IsNullOrEmpty(connection.BaseUrl) Then
                     Throw New InvalidOperationException($"The web list {Name} has no address.")
                 End If
-                Return New Uri(New Uri(connection.BaseAddress), relative)
+                Return New Uri(New Uri(connection.BaseUrl), relative)
             End Get
         End Property
 
@@ -138,6 +138,9 @@ Namespace SolbeLia.ObveVik
 
             Dim text As String
             Using client As New HttpClient()
+                For Each header In If(TryCast(Parent, HttpConnectionSection)?.GetAuthHeaders(), New Dictionary(Of String, String))
+                    client.DefaultRequestHeaders.TryAddWithoutValidation(header.Key, header.Value)
+                Next
                 Using response = client.GetAsync(Address, cancellationToken).Result
                     response.EnsureSuccessStatusCode()
                     text = response.Content.ReadAsStringAsync().Result

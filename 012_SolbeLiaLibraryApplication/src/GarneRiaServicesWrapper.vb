@@ -68,7 +68,7 @@ Namespace SolbeLia.Library.Application
                 Dim responseData = PostJSON(Of AuthTokenRequest, AuthTokenResponse)(ServerInfo.TokenPath, req)
                 ' A missing or empty token raises LoginFailedException instead of returning an
                 ' empty string, so LogIn surfaces the exception rather than returning False.
-                If (String.IsNullOrEmpty(responseData.Data.Token)) Then
+                If (String.IsNullOrEmpty(responseData.Data?.Token)) Then
                     Throw New LoginFailedException("Login failed: Could not get authorization token.")
                 End If
                 Return responseData.Data.Token
