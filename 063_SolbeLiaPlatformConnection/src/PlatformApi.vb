@@ -24,6 +24,8 @@ Public Class PlatformApi
     ''' <param name="serverUrl">Optional address that takes the place of the platform's hosts in every URL.</param>
     Public Sub New(ByVal tenantId As String, ByVal region As String, ByVal serverDependant As String, Optional ByVal serverUrl As String = Nothing)
         _serverDependant = serverDependant
+        ' A server given as an address (a profile's Server setting "http://host:port") is that address.
+        If serverUrl Is Nothing AndAlso serverDependant IsNot Nothing AndAlso serverDependant.Contains("://") Then serverUrl = serverDependant
         _serverUrl = serverUrl
         _region = region
         ' Stored upper-cased; TenantId and CreateUriBuilderFor use this form. A Nothing
