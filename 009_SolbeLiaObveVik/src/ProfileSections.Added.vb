@@ -390,6 +390,27 @@ Namespace SolbeLia.ObveVik
         Public Sub New()
         End Sub
 
+        Protected Overrides Function CreateElement() As XElement
+            Return New XElement(XName.Get("TableRow", ProfileXmlSchemas.Xmlns), New XAttribute("Id", Guid.NewGuid().ToString()))
+        End Function
+
+        ''' <summary>
+        ''' The row's value in the column of the given id, kept in a TableRowValue element.
+        ''' </summary>
+        Default Public Shadows Property Item(columnRef As String) As String
+            Get
+                Return Element.Elements(XName.Get("TableRowValue", ProfileXmlSchemas.Xmlns)).FirstOrDefault(Function(e) e.@ColumnRef = columnRef)?.@Value
+            End Get
+            Set(value As String)
+                Dim rowValue = Element.Elements(XName.Get("TableRowValue", ProfileXmlSchemas.Xmlns)).FirstOrDefault(Function(e) e.@ColumnRef = columnRef)
+                If rowValue Is Nothing Then
+                    rowValue = New XElement(XName.Get("TableRowValue", ProfileXmlSchemas.Xmlns), New XAttribute("ColumnRef", columnRef))
+                    Element.Add(rowValue)
+                End If
+                rowValue.@Value = value
+            End Set
+        End Property
+
     End Class
 
     ''' <summary>

@@ -116,7 +116,9 @@ Namespace SolbeLia.ObveVik
                 Dim endIdx = line.IndexOf(separator, effStartIdx)
 
                 If endIdx < 0 Then
-                    Yield line.Substring(effStartIdx)
+                    Dim lastField = line.Substring(effStartIdx)
+                    If effStartIdx > startIdx AndAlso lastField.EndsWith("""") Then lastField = lastField.Substring(0, lastField.Length - 1)
+                    Yield lastField
                     Exit Do
                 Else
                     Yield line.Substring(effStartIdx, endIdx - effStartIdx)

@@ -212,11 +212,11 @@ Namespace SolbeLia.ObveVik
         Friend Function GetTargetFeatureForNewSection() As UserDefinedFeatureSection
             Dim targetFeature As UserDefinedFeatureSection = Nothing
             If targetFeature Is Nothing Then
-                ' Outside a file-based feature, the section joins the feature that created it.
-                ' CreatedByFeature's parent must then be a UserDefinedFeatureSection.
+                ' Outside a file-based feature, the section joins the feature that created it;
+                ' one created straight under the profile's features gives Nothing.
                 If Me.FindParent(Of FileBasedFeatureSection) Is Nothing Then
                     'Add the new section to the parent feature
-                    targetFeature = CType(CreatedByFeature.Parent, UserDefinedFeatureSection)
+                    targetFeature = TryCast(CreatedByFeature.Parent, UserDefinedFeatureSection)
                 Else
                     'Add the new section to a new generic feature.
                     targetFeature = RootSection.Features.AddChild(Of UserDefinedFeatureSection)

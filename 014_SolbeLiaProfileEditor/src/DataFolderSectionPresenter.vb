@@ -15,6 +15,13 @@ Public Class DataFolderSectionPresenter
         Return New DataFolderEditorPresenter(Me, editorClosed)
     End Function
 
+    Public Overrides Function InternalCreateContextMenu() As ProfileSectionContextMenuItem
+        Dim menu = MyBase.InternalCreateContextMenu()
+        menu.Children.Add(New AddChildSectionMenuItem(Of TextFileSection)(menu, $"{LocalizationPath}.AddTextFileMenuItem"))
+        menu.Children.Add(New AddChildSectionMenuItem(Of XmlFileSection)(menu, $"{LocalizationPath}.AddXmlFileMenuItem"))
+        Return menu
+    End Function
+
     ''' <summary>
     ''' The header follows the section name, so a rename shows only after UpdateHeader runs
     ''' again.

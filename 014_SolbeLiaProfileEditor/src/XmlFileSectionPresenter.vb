@@ -11,6 +11,10 @@ Public Class XmlFileSectionPresenter
         MyBase.New(services, profileSection)
     End Sub
 
+    Public Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As EditorPresenter
+        Return New XmlFileListEditorPresenter(Me, editorClosed)
+    End Function
+
     Friend Overrides Sub UpdateHeader()
         Header = Section.Name
     End Sub
