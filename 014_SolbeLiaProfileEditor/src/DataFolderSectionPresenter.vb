@@ -19,6 +19,7 @@ Public Class DataFolderSectionPresenter
         Dim menu = MyBase.InternalCreateContextMenu()
         menu.Children.Add(New AddChildSectionMenuItem(Of TextFileSection)(menu, $"{LocalizationPath}.AddTextFileMenuItem"))
         menu.Children.Add(New AddChildSectionMenuItem(Of XmlFileSection)(menu, $"{LocalizationPath}.AddXmlFileMenuItem"))
+        menu.Children.Add(New AddChildSectionMenuItem(Of ExcelColumnListSection)(menu, $"{LocalizationPath}.AddExcelColumnListMenuItem"))
         Return menu
     End Function
 
