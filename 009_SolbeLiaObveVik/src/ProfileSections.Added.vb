@@ -465,7 +465,7 @@ Namespace SolbeLia.ObveVik
             End Set
         End Property
 
-        Public ReadOnly Property FullPath As String
+        Public Overridable ReadOnly Property FullPath As String
             Get
                 Dim name = FileName
                 If String.IsNullOrEmpty(name) OrElse (IO.Path.IsPathRooted(name) AndAlso IO.File.Exists(name)) Then Return name
@@ -511,12 +511,11 @@ Namespace SolbeLia.ObveVik
     End Class
 
     ''' <summary>
-    ''' A feature that comes with the profile: its content is the Feature element it holds.
+    ''' A feature that comes with the program: its file is found under the "Features" folder
+    ''' beside the assembly that holds ProfileSection.
     ''' </summary>
     Public Class BuiltinFeatureSection
         Inherits FileBasedFeatureSection
-
-        Private _parsedFeature As UserDefinedFeatureSection
 
         Public Sub New(parent As ProfileSection, serializedSection As SerializedProfileSection)
             MyBase.New(parent, serializedSection)
@@ -529,20 +528,16 @@ Namespace SolbeLia.ObveVik
         Public Sub New()
         End Sub
 
-        Public Overrides ReadOnly Property ParsedFeature As FeatureSection
+        ''' <summary>
+        ''' The first file of this name in the folder tree of the built-in features.
+        ''' </summary>
+        Public Overrides ReadOnly Property FullPath As String
             Get
-                Return _parsedFeature
+                Dim folder = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(ProfileSection).Assembly.Location), "Features")
+                If String.IsNullOrEmpty(FileName) OrElse Not IO.Directory.Exists(folder) Then Return Nothing
+                Return IO.Directory.GetFiles(folder, FileName, IO.SearchOption.AllDirectories).FirstOrDefault()
             End Get
         End Property
-
-        Public Overrides Sub CreateChildren()
-            Dim featureElement = Element.Element(XName.Get("Feature", ProfileXmlSchemas.Xmlns))
-            If featureElement IsNot Nothing Then
-                _parsedFeature = New UserDefinedFeatureSection(featureElement)
-                AddChild(_parsedFeature)
-            End If
-            MyBase.CreateChildren()
-        End Sub
 
         Protected Overrides Function CreateElement() As XElement
             Return New XElement(XName.Get("BuiltinFeature", ProfileXmlSchemas.Xmlns), New XAttribute("Id", Guid.NewGuid().ToString()))

@@ -129,6 +129,7 @@ Public Class FeatureSectionPresenter
                                          End Sub)
         result.Children.Add(New SaveFeatureAsMenuItem(result, Me))
         result.Children.Add(New BrowseForFeatureMenuItem(result, Me))
+        result.Children.Add(New BuiltinFeaturesMenuItem(result))
         result.Children.Add(New CleanUpMenuItem(result, Me))
         result.Children.Add(New MoveToNewFolderMenuItem(result, Me))
         result.Children.Add(New SetAsCurrentTargetMenuItem(result, Me))

@@ -358,6 +358,7 @@ Public Class FeaturesSectionPresenter
                                          End If
                                      End Sub)
         menu.Children.Add(New BrowseForFeatureMenuItem(menu, Me))
+        menu.Children.Add(New BuiltinFeaturesMenuItem(menu))
         menu.Children.Add(New MoveToNewFolderMenuItem(menu, Me))
 
         Return menu
