@@ -1,6 +1,9 @@
 Imports <xmlns:cw="http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd">
 
 Namespace SolbeLia.ObveVik
+<ValidChildSectionType(GetType(UserDefinedFeatureSection))>
+<ValidChildSectionType(GetType(BuiltinFeatureSection))>
+<ValidChildSectionType(GetType(FileBasedFeatureSection))>
 Public Class FeaturesSection
     Inherits AttachedXmlElementSection
 

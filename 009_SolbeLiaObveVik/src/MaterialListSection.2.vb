@@ -538,6 +538,7 @@ Namespace SolbeLia.ObveVik
     ''' <summary>
     ''' A section for a material list
     ''' </summary>
+    <ValidChildSectionType(GetType(MaterialListSection))>
     Public Class MaterialListsSection
         Inherits ListTypeSection
 

@@ -10,6 +10,9 @@ Namespace SolbeLia.ObveVik
     ''' Feature defined in the profile that can be exported to its own .cwfx file, nested features
     ''' included.
     ''' </summary>
+    <ValidChildSectionType(GetType(UserDefinedFeatureSection))>
+    <ValidChildSectionType(GetType(BuiltinFeatureSection))>
+    <ValidChildSectionType(GetType(FileBasedFeatureSection))>
     Public Class UserDefinedFeatureSection
         Inherits FeatureSection
 

@@ -4,6 +4,7 @@ Namespace SolbeLia.ObveVik
     ''' <summary>
     ''' Represents a group of variables within a custom profile.
     ''' </summary>
+    <ValidChildSectionType(GetType(VariableSection))>
     Public MustInherit Class VariableGroupSection
         Inherits UserDefinedProfileSection
 

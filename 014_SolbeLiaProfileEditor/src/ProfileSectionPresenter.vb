@@ -114,6 +114,18 @@ Public MustInherit Class ProfileSectionPresenter
     End Property
 
     ''' <summary>
+    ''' Once the children were read, adds the presenters of child sections made since, in their place.
+    ''' </summary>
+    Friend Sub AddMissingChildren()
+        If _children Is Nothing Then Return
+        Dim sections = VisibleChildSections.ToList()
+        For Each child In sections.Where(Function(s) Not _children.Any(Function(p) p.Section Is s))
+            Dim presenter = SectionPresenterFactory.Instance.Create(Me, child)
+            If presenter IsNot Nothing Then _children.Insert(Math.Min(sections.IndexOf(child), _children.Count), presenter)
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Adds the presenter of a section that is already a child of this section.
     ''' </summary>
     Public Sub AddChild(child As ProfileSectionPresenter)
@@ -281,6 +293,12 @@ Public MustInherit Class ProfileSectionPresenter
 
     Public Overridable Function InternalCreateContextMenu() As ProfileSectionContextMenuItem
         Dim menu = New ProfileSectionContextMenuItem(Me)
+        ' One generic add item per child type the section's class declares.
+        For Each attrib As ValidChildSectionTypeAttribute In _section.GetType().GetCustomAttributes(GetType(ValidChildSectionTypeAttribute), True)
+            If attrib.ChildSectionType.IsAbstract Then Continue For
+            menu.Children.Add(DirectCast(Activator.CreateInstance(GetType(AddChildSectionMenuItem(Of )).MakeGenericType(attrib.ChildSectionType), Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic, Nothing,
+                                                                  {menu, $"{LocalizationPathForContextMenu}.Add{attrib.ChildSectionType.Name}MenuItem"}, Nothing), ProfileSectionContextMenuItem))
+        Next
         If Not _section.IsBuiltinSection Then menu.Children.Add(New DeleteSectionContextMenuItem(menu))
         If _section.SupportsCommandLineApplication Then menu.Children.Add(New CopyCommandLineArgumentsContextMenu(menu))
         Return menu

@@ -75,6 +75,7 @@ Public Class RootSectionPresenter
         update = Sub(p)
                      p.UpdateHeader()
                      p.UpdateVisibility()
+                     p.AddMissingChildren()
                      For Each child In p.Children
                          update(child)
                      Next

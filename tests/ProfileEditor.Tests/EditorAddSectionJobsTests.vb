@@ -1,0 +1,42 @@
+' The drag-and-drop enums live in PresentationCore, which the tests can't name here: the drop is asked late-bound.
+Option Strict Off
+
+Imports SolbeLia.ObveVik
+Imports SolbeLia.ProfileEditor
+Imports Xunit
+
+Partial Public Class EditorJobsTests
+
+    <Fact>
+    Public Sub AddMenusAddMaterialListAndVariable()
+        Dim mode = OpenInEditor(CopyOfProfile("Sample.cwpx"))
+        Dim materialLists = mode.Profile.Root.Lists.MaterialLists
+        Dim group = mode.Profile.Root.Variables.AllVariables.Single().Parent
+
+        mode.Presenter.Root.FindPresenter(materialLists).InternalCreateContextMenu().Children.OfType(Of AddMaterialListMenuItem)().Single().Execute(Nothing)
+        Dim groupMenu = mode.Presenter.Root.FindPresenter(group).InternalCreateContextMenu()
+        Assert.DoesNotContain(groupMenu.Children, Function(item) item.GetType() Is GetType(AddChildSectionMenuItem(Of VariableSection)))
+        groupMenu.Children.OfType(Of AddVariableMenuItem)().Single().Execute(Nothing)
+
+        Dim list = Assert.Single(materialLists.Children.OfType(Of MaterialListSection)())
+        Assert.Equal(4, list.Children.Count())
+        Assert.NotNull(mode.Presenter.Root.FindPresenter(list))
+        Dim added = mode.Profile.Root.Variables.AllVariables.Single(Function(v) v.Name <> "Description")
+        Assert.Same(group, added.Parent)
+        Assert.NotNull(mode.Presenter.Root.FindPresenter(added))
+    End Sub
+
+    <Fact>
+    Public Sub VariableDropsOntoVariableGroupOnly()
+        Dim mode = OpenInEditor(CopyOfProfile("Sample.cwpx"))
+        Dim variable = mode.Profile.Root.Variables.AllVariables.Single()
+        Dim dragged = mode.Presenter.Root.FindPresenter(variable)
+        Dim group As Object = mode.Presenter.Root.FindPresenter(variable.Parent)
+        Dim materialLists As Object = mode.Presenter.Root.FindPresenter(mode.Profile.Root.Lists.MaterialLists)
+        Const Move = 2
+
+        Assert.Equal(Move, CInt(group.CanDrop(dragged, Move, 0)))
+        Assert.Equal(0, CInt(materialLists.CanDrop(dragged, Move, 0)))
+    End Sub
+
+End Class
