@@ -80,8 +80,9 @@ Namespace SolbeLia.ObveVik
       If cancellationToken.IsCancellationRequested OrElse FileName Is Nothing OrElse String.IsNullOrEmpty(Column) Then Exit Sub
       If Not FileName.Exists Then Throw New IO.FileNotFoundException(String.Format("File not found: {0}", FileName.FullName))
 
-      Dim values As New List(Of String)
+      Dim table As New System.Data.DataTable()
       Dim columnLetters = Column.Trim().ToUpperInvariant()
+      table.Columns.Add(columnLetters)
       Using document = SpreadsheetDocument.Open(FileName.FullName, False)
         Dim workbookPart = document.WorkbookPart
         Dim sheet = workbookPart.Workbook.Sheets.Elements(Of Sheet)().FirstOrDefault(Function(s) String.IsNullOrEmpty(WorksheetName) OrElse String.Equals(s.Name.Value, WorksheetName, StringComparison.OrdinalIgnoreCase))
@@ -97,38 +98,11 @@ Namespace SolbeLia.ObveVik
           Else
             value = cell.CellValue?.Text
           End If
-          If Not String.IsNullOrEmpty(value) Then values.Add(value)
+          If Not String.IsNullOrEmpty(value) Then table.Rows.Add(value)
         Next
       End Using
 
-      Dim columnSections = Columns.ToList()
-      For i = columnSections.Count - 1 To 1 Step -1
-        columnSections(i).Remove()
-      Next
-      If columnSections.Count = 0 Then
-        AddChild(Of DataColumnSection)(AddressOf GetTargetFeatureForNewSection).Name = columnLetters
-      Else
-        columnSections(0).Name = columnLetters
-      End If
-
-      Using connection = RootSection.Lists.OpenConnection()
-        Using transaction = connection.BeginTransaction()
-          Using drop = connection.CreateCommand()
-            drop.CommandText = "drop table if exists """ & Id & """"
-            drop.ExecuteNonQuery()
-          End Using
-          VerifyTableExists(connection)
-          Using insert = CreateInsertCommand(connection)
-            For Each value In values
-              If cancellationToken.IsCancellationRequested Then Exit Sub
-              CType(insert.Parameters(0), System.Data.IDbDataParameter).Value = value
-              insert.ExecuteNonQuery()
-            Next
-          End Using
-          transaction.Commit()
-        End Using
-      End Using
-      UpdateSynchronizationData(serviceContainer)
+      If WriteTable(table, cancellationToken) Then UpdateSynchronizationData(serviceContainer)
     End Sub
 
   End Class

@@ -136,6 +136,45 @@ Namespace SolbeLia.ObveVik
 			End Get
 		End Property
 
+		''' <summary>
+		''' Writes the table's rows into the list's cached table; the list's columns take the table's column names.
+		''' False when cancelled before all rows were written.
+		''' </summary>
+		Protected Function WriteTable(table As System.Data.DataTable, cancellationToken As Threading.CancellationToken) As Boolean
+			Dim columnSections = Columns.ToList()
+			For i = columnSections.Count - 1 To table.Columns.Count Step -1
+				columnSections(i).Remove()
+			Next
+			For i = 0 To table.Columns.Count - 1
+				If i < columnSections.Count Then
+					columnSections(i).Name = table.Columns(i).ColumnName
+				Else
+					AddChild(Of DataColumnSection)(AddressOf GetTargetFeatureForNewSection).Name = table.Columns(i).ColumnName
+				End If
+			Next
+
+			Using connection = RootSection.Lists.OpenConnection()
+				Using transaction = connection.BeginTransaction()
+					Using drop = connection.CreateCommand()
+						drop.CommandText = "drop table if exists """ & Id & """"
+						drop.ExecuteNonQuery()
+					End Using
+					VerifyTableExists(connection)
+					Using insert = CreateInsertCommand(connection)
+						For Each row As System.Data.DataRow In table.Rows
+							If cancellationToken.IsCancellationRequested Then Return False
+							For i = 0 To table.Columns.Count - 1
+								CType(insert.Parameters(i), System.Data.IDbDataParameter).Value = If(row.IsNull(i), Nothing, row(i).ToString())
+							Next
+							insert.ExecuteNonQuery()
+						Next
+					End Using
+					transaction.Commit()
+				End Using
+			End Using
+			Return True
+		End Function
+
 		Public Overrides Function LaunchEditor(listEditorExecutable As String) As ListEditorListener
 			' A missing file returns Nothing and starts no process.
 			MyBase.LaunchEditor(listEditorExecutable)

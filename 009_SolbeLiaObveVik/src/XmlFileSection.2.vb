@@ -66,38 +66,7 @@ Namespace SolbeLia.ObveVik
       Dim table As New Global.SolbeLia.Data.DataTable()
       table.Read(XDocument.Load(FileName.FullName).Root)
 
-      Dim columnSections = Columns.ToList()
-      For i = columnSections.Count - 1 To table.Columns.Count Step -1
-        columnSections(i).Remove()
-      Next
-      For i = 0 To table.Columns.Count - 1
-        If i < columnSections.Count Then
-          columnSections(i).Name = table.Columns(i).ColumnName
-        Else
-          AddChild(Of DataColumnSection)(AddressOf GetTargetFeatureForNewSection).Name = table.Columns(i).ColumnName
-        End If
-      Next
-
-      Using connection = RootSection.Lists.OpenConnection()
-        Using transaction = connection.BeginTransaction()
-          Using drop = connection.CreateCommand()
-            drop.CommandText = "drop table if exists """ & Id & """"
-            drop.ExecuteNonQuery()
-          End Using
-          VerifyTableExists(connection)
-          Using insert = CreateInsertCommand(connection)
-            For Each row As System.Data.DataRow In table.Rows
-              If cancellationToken.IsCancellationRequested Then Exit Sub
-              For i = 0 To table.Columns.Count - 1
-                CType(insert.Parameters(i), System.Data.IDbDataParameter).Value = If(row.IsNull(i), Nothing, row(i).ToString())
-              Next
-              insert.ExecuteNonQuery()
-            Next
-          End Using
-          transaction.Commit()
-        End Using
-      End Using
-      UpdateSynchronizationData(serviceContainer)
+      If WriteTable(table, cancellationToken) Then UpdateSynchronizationData(serviceContainer)
     End Sub
 
   End Class
