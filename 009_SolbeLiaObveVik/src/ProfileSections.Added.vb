@@ -397,7 +397,7 @@ Namespace SolbeLia.ObveVik
         ''' <summary>
         ''' The row's value in the column of the given id, kept in a TableRowValue element.
         ''' </summary>
-        Default Public Shadows Property Item(columnRef As String) As String
+        Default Public Shadows Property Value(columnRef As String) As String
             Get
                 Return Element.Elements(XName.Get("TableRowValue", ProfileXmlSchemas.Xmlns)).FirstOrDefault(Function(e) e.@ColumnRef = columnRef)?.@Value
             End Get
@@ -409,6 +409,34 @@ Namespace SolbeLia.ObveVik
                 End If
                 rowValue.@Value = value
             End Set
+        End Property
+
+        ''' <summary>
+        ''' The columns of the list the row belongs to.
+        ''' </summary>
+        Public ReadOnly Property Columns As IEnumerable(Of DataColumnSectionBase)
+            Get
+                Return FindParent(Of ListSection)().Columns
+            End Get
+        End Property
+
+        Public ReadOnly Property Name As String
+            Get
+                Return TypeName
+            End Get
+        End Property
+
+    End Class
+
+    Partial Public Class RegularListSection
+
+        ''' <summary>
+        ''' The list's data: its rows.
+        ''' </summary>
+        Public ReadOnly Property Data As IEnumerable(Of TableRowSection)
+            Get
+                Return Rows
+            End Get
         End Property
 
     End Class

@@ -99,7 +99,9 @@ Public MustInherit Class ProfileSectionPresenter
                 If _section IsNot Nothing Then
                     For Each child In VisibleChildSections
                         Dim presenter = SectionPresenterFactory.Instance.Create(Me, child)
-                        If presenter IsNot Nothing Then _children.Add(presenter)
+                        If presenter Is Nothing Then Continue For
+                        presenter._parent = Me
+                        _children.Add(presenter)
                     Next
                 End If
             End If
@@ -121,7 +123,9 @@ Public MustInherit Class ProfileSectionPresenter
         Dim sections = VisibleChildSections.ToList()
         For Each child In sections.Where(Function(s) Not _children.Any(Function(p) p.Section Is s))
             Dim presenter = SectionPresenterFactory.Instance.Create(Me, child)
-            If presenter IsNot Nothing Then _children.Insert(Math.Min(sections.IndexOf(child), _children.Count), presenter)
+            If presenter Is Nothing Then Continue For
+            presenter._parent = Me
+            _children.Insert(Math.Min(sections.IndexOf(child), _children.Count), presenter)
         Next
     End Sub
 
@@ -140,6 +144,16 @@ Public MustInherit Class ProfileSectionPresenter
         _section.MoveTo(newParent.Section)
         If _parent IsNot Nothing Then _parent.Children.Remove(Me)
         newParent.AddChild(Me)
+    End Sub
+
+    ''' <summary>
+    ''' Moves the section after the section of the other node, and this node after that node.
+    ''' </summary>
+    Public Sub MoveAfter(other As ProfileSectionPresenter)
+        _section.MoveAfter(other.Section)
+        If _parent IsNot Nothing Then _parent.Children.Remove(Me)
+        _parent = other._parent
+        _parent.Children.Insert(_parent.Children.IndexOf(other) + 1, Me)
     End Sub
 
     ''' <summary>

@@ -145,7 +145,7 @@ Public Class RegularListEditorPresenter
     SectionPresenter.AddChild(rowPresenters)
 
     Dim rowPresenter As New RegularListRowPresenter(Me, rowPresenters)
-    RowPresenters.Add(rowPresenter)
+    Me.RowPresenters.Add(rowPresenter)
   End Sub
 
   ''' <summary>

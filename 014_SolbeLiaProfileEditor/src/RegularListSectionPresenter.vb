@@ -12,7 +12,7 @@ Public Class RegularListSectionPresenter
     End Sub
 
     Public Overrides Function CreateEditor(editorClosed As EditorClosedDelegate, hideAdvancedSettings As Boolean) As EditorPresenter
-        Return MyBase.CreateEditor(editorClosed, hideAdvancedSettings)
+        Return New RegularListEditorPresenter(Me, editorClosed)
     End Function
 
     Public Overrides Function InternalCreateContextMenu() As ProfileSectionContextMenuItem
