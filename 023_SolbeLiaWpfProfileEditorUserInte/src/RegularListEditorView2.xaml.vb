@@ -33,7 +33,7 @@ Public Class RegularListEditorView2
 
 #Region "Public Properties"
 
-    Public Property Presenter As IPresenter Implements ICoreView.Presenter
+    Public Property Presenter As IPresenter Implements IView.Presenter
         Get
             Return DataContext
         End Get
@@ -288,19 +288,19 @@ Public Class RegularListEditorView2
     Public Shared ReadOnly IsStartingDraggingProperty As DependencyProperty = _
         DependencyProperty.Register("IsStartingDragging", _
                                     GetType(Boolean), _
-                                    GetType(RegularListEditorView), _
+                                    GetType(RegularListEditorView2), _
                                     New PropertyMetadata(False))
 
     Public Shared ReadOnly IsDraggingProperty As DependencyProperty = _
         DependencyProperty.Register("IsDragging", _
                                     GetType(Boolean), _
-                                    GetType(RegularListEditorView), _
+                                    GetType(RegularListEditorView2), _
                                     New PropertyMetadata(False))
 
     Public Shared ReadOnly DraggedRowProperty As DependencyProperty = _
         DependencyProperty.Register("DraggedRow", _
                                     GetType(RegularListRowPresenter), _
-                                    GetType(RegularListEditorView), _
+                                    GetType(RegularListEditorView2), _
                                     New PropertyMetadata(Nothing))
 
     ''' <summary>
