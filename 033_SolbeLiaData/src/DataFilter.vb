@@ -95,7 +95,7 @@ Public Class DataFilter
     Public Function ToXml() As XElement
 
         'Build the xml for this filter.
-        Return <data:RowFilter ColumnRef=<%= _columnName %> Value=<%= _value %>/>
+        Return <data:DataFilter ColumnRef=<%= _columnName %> Value=<%= _value %>/>
     End Function
 
 End Class

@@ -40,6 +40,14 @@ Public Class DataViewTests
     End Sub
 
     <Fact>
+    Public Sub SavedFilterReadsBackAndFilters()
+        Dim view = DirectCast(Parts().CreateDataView("CatalogSet", "PartsTable"), DataView)
+        Dim saved = New DataFilter With {.ColumnName = "Material", .Value = "Alu'minium"}.ToXml()
+        view.Filters.Add(DataFilter.Parse(saved))
+        Assert.Equal({"Cover"}, view.Cast(Of DataRowView).Select(Function(r) CStr(r("Name"))).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub ViewFindsTableByNameAndFollowsRefs()
         Dim sets = Parts()
         Dim view As New DataView With {.DataSets = sets, .DataSetRef = "CatalogSet", .DataTableRef = "Parts"}
