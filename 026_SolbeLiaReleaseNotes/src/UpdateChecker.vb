@@ -183,6 +183,7 @@ Public Class UpdateChecker
     Dim descriptionName As XName = defaultNS.GetName("Description")
     Dim issuesName As XName = storageNS.GetName("Issues")
     Dim issueName As XName = storageNS.GetName("Issue")
+    Dim fixVersionName As XName = storageNS.GetName("FixVersion")
 
     StructuredTraceSource.Instance.Enter()
 
@@ -247,11 +248,13 @@ Public Class UpdateChecker
     '
     If hasUpdate Then
       ' Issues are read only when there is an update; otherwise ClosedIssues is reset to empty.
-      ' Only the first Issues element is used.
-      If latestVersionXElement.Elements(issuesName).Count > 0 Then
+      ' Only the first Issues element is used. Issues sit at the root, as the query writes them,
+      ' and name the versions they are fixed in by Id.
+      If _document.Root.Elements(issuesName).Count > 0 Then
         ' The query is deferred over the ToList snapshot, so new Issue objects are built each
         ' time ClosedIssues is enumerated.
-        issues = (From i In latestVersionXElement.Elements(issuesName).First.Elements(issueName).ToList _
+        issues = (From i In _document.Root.Elements(issuesName).First.Elements(issueName).ToList _
+                     Where i.Elements(fixVersionName).Any(Function(f) f.@VersionRef = latestVersionXElement.@Id) _
                      Select New Issue(i))
       End If
     End If

@@ -68,6 +68,40 @@ Public Class ReleaseNotesTests
     End Sub
 
     <Fact>
+    Public Sub TheUpdateCheckerShowsTheClosedIssuesOfTheNewestVersionFromTheQuerysNotes()
+        Dim notes As XDocument
+        Using tracker As JiraSoapStandIn = CreateTracker()
+            Dim query As New JiraReleaseNotesQuery With {.ProjectKey = "OV"}
+            query.IssueStatuses.Add("Closed")
+            Assert.True(query.Login(tracker.Url, "builder", "secret"))
+            notes = query.Execute()
+        End Using
+
+        ' The notes are published on a web server of the test's own.
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        Dim url As String = String.Format("http://127.0.0.1:{0}/", CType(probe.LocalEndpoint, Net.IPEndPoint).Port)
+        probe.Stop()
+        Using server As New Net.HttpListener
+            server.Prefixes.Add(url)
+            server.Start()
+            Dim publish = Threading.Tasks.Task.Run(Sub()
+                                                       Dim context = server.GetContext()
+                                                       notes.Save(context.Response.OutputStream)
+                                                       context.Response.Close()
+                                                   End Sub)
+            ' Created on a thread with a dispatcher, as a program's UI thread has (Mono's DependencyObject makes none).
+            Dim dispatcher = Windows.Threading.Dispatcher.CurrentDispatcher
+            Dim checker As New UpdateChecker(New Uri(url & "ReleaseNotes.xml"), New Version(6, 0, 0))
+            Assert.True(checker.Refresh())
+            publish.Wait()
+            Assert.Equal(New Version(6, 1, 0), checker.LatestVersion)
+            Assert.Equal({"OV-1"}, checker.ClosedIssues.Select(Function(i) i.Id))
+            Assert.Equal("Crash on save", checker.ClosedIssues.Single().Summary)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AFailedLoginLeavesTheQueryWithoutNotes()
         Using tracker As JiraSoapStandIn = CreateTracker()
             Dim query As New JiraReleaseNotesQuery With {.ProjectKey = "OV"}
