@@ -134,14 +134,15 @@ Public Class LocalizableStringResource
         If _FileName.Equals(String.Empty) Then Throw New ApplicationException()
 
         ' Only the rows changed since the last load or save are merged onto a fresh read of the
-        ' file, so rows already in the file but not held in memory are kept.
+        ' file, so rows already in the file but not held in memory are kept. A new file gets all
+        ' rows held.
         Try
             ''                                                                  Get a copy of the current changes
             Dim dsChangeSet As DataSet = _Dataset.GetChanges()
 
             ''                                                                  Get a new dataset reference
             Dim ds As DataSet = New ResourceDataset()
-            ds.ReadXml(_FileName)
+            If File.Exists(_FileName) Then ds.ReadXml(_FileName) Else dsChangeSet = _Dataset
 
             ''                                                                  Merge the change set into the dataset
             Try
