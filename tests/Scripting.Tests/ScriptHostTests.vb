@@ -14,6 +14,17 @@ Public Class ScriptHostTests
         "  int _count; public int Next() { return ++_count; }" & vbLf &
         "}"
 
+    Private Const VBScript As String =
+        "Public Class Script" & vbLf &
+        "  Inherits SolbeLia.Scripting.ScriptBase" & vbLf &
+        "  Public Sub New(r As SolbeLia.Interfaces.Scripting.ObjectReferenceCollection)" & vbLf &
+        "    MyBase.New(r)" & vbLf &
+        "  End Sub" & vbLf &
+        "  Public Function Join(a As String, b As String) As String" & vbLf &
+        "    Return a & ""-"" & b" & vbLf &
+        "  End Function" & vbLf &
+        "End Class"
+
     ''' <summary>A script host definition as the profile holds it.</summary>
     Private Shared Function Definition(language As String, code As String) As XElement
         Dim ns As XNamespace = "http://www.solbelia.com/Schemas/Scripting/ScriptHost.1.1.0.xsd"
@@ -38,6 +49,16 @@ Public Class ScriptHostTests
 
         Dim invoker As New ScriptInvoker With {.Implementation = host.Implementation, .MethodName = "Shout", .Parameter = "x", .Mode = ScriptInvocationMode.Background}
         Assert.Equal("X!", invoker.InvokeScript().EvaluatedValue)
+    End Sub
+
+    <Fact>
+    Public Sub VBScriptCompilesThroughTheVbncOnThePathAndItsMethodIsCalled()
+        ' Mono's VB CodeDom provider runs vbnc from PATH; the stand-in (stubs/EpdmHost/vbnc) is copied beside the tests.
+        Environment.SetEnvironmentVariable("PATH", AppDomain.CurrentDomain.BaseDirectory & IO.Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
+        Dim host = CreateHost("VB", VBScript)
+
+        Assert.True(host.Compile())
+        Assert.Equal("x-y", host.Implementation.Invoke("Join", New Object() {"x", "y"}))
     End Sub
 
     <Fact>
