@@ -220,13 +220,14 @@ Namespace SolbeLia.ObveVik
         End Sub
 
         ''' <summary>
-        ''' Opens the document through the document context service and makes it the active
-        ''' document of the application and the active mode.
+        ''' Opens the document through the document context service (a console host, which has no
+        ''' CAD session, reads it through the Document Manager) and makes it the active document of
+        ''' the application and the active mode.
         ''' </summary>
         Public Sub OpenDocument(fileName As String)
             Dim service = GetService(Of IDocumentContextService)()
             If service Is Nothing Then Return
-            Dim document = service.OpenDocument(fileName)
+            Dim document = If(Host?.HostType = ApplicationHostType.Console, service.GetDocument(fileName)?.Read(CancellationToken.None), service.OpenDocument(fileName))
 
             OnPropertyChanging(NameOf(ActiveDocument))
             _activeDocument = document

@@ -374,11 +374,22 @@ Namespace SolbeLia.ObveVik
             Return Convert.ToString(parameter.Value, Globalization.CultureInfo.InvariantCulture)
         End Function
 
+        ''' <summary>
+        ''' A document read through the Document Manager (no CAD session) is written on a writable
+        ''' connection and saved, so that the value reaches the file.
+        ''' </summary>
         Protected Overrides Sub WriteValue(value As String)
             Dim parameter = FindParameter()
             If parameter Is Nothing Then Return
+            Dim document = Cache.DocumentReference.Document
+            Dim onFile = document.Context?.ContextType = DocumentContextType.FileSystem
+            If onFile Then document.OpenConnection(False)
             parameter.Value = value
             TryCast(parameter, IParameterCommit)?.Commit()
+            If onFile Then
+                document.Save()
+                document.CloseConnection()
+            End If
         End Sub
 
     End Class

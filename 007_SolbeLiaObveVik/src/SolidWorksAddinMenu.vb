@@ -11,10 +11,15 @@ Namespace SolbeLia.ObveVik
     Public Class SolidWorksAddinMenu
         Inherits ApplicationMenuItem
 
+        ''' <summary>
+        ''' The modes the menu offers whatever the licence; the others need a valid one.
+        ''' </summary>
+        Public Shared ReadOnly AlwaysExecutableModes As Type() = {GetType(HomeMode), GetType(ActivationMode), GetType(OptionsMode)}
+
         Public Sub New(applicationPresenter As ApplicationPresenter)
             MyBase.New(applicationPresenter, "MainUserInterface.SolidWorksAddinMenu")
             Dim app = DirectCast(applicationPresenter.Application, Application)
-            For Each modeType In {GetType(HomeMode), GetType(ActivationMode), GetType(OptionsMode)}
+            For Each modeType In AlwaysExecutableModes
                 Children.Add(New ActivateModeMenuItem(applicationPresenter, New ApplicationModeDescriptor(app, modeType), True))
             Next
             Children.Add(New OpenProfileCommand(app, LocalizationPath & ".OpenProfileCommand"))

@@ -71,9 +71,6 @@ Namespace SolbeLia.ObveVik
                         Throw New UserFriendlyException("Failed to start application workflow, profile not found: " + _profilePath)
                     Else
                         OnNext(New ApplicationSequencerFeed("Loading profile: " + _profilePath, Me))
-                        ' Read before activation so the stored setting can be put back after the
-                        ' profile at _profilePath is loaded.
-                        Dim oldProfile = Application.ApplicationSettings.ActiveProfile
                         Application.ActivateProfile(_profilePath, False, False)
                         If (_synchronizeLists) Then
                             Me.NotifyOnNext(new Global.SolbeLia.Library.FeedBase("Synchronizing lists with synchronization modes:",Me,TraceLevel.Error))
@@ -87,10 +84,6 @@ Namespace SolbeLia.ObveVik
                             ' if data synchronization is enabled, then it is done now, after the profile activation
                             Application.SynchronizeCache(Nothing, _syncModes)
                         End If
-
-                        ' After this, ActiveProfile holds its earlier value even though the
-                        ' profile at _profilePath was activated.
-                        Application.ApplicationSettings.ActiveProfile = oldProfile
                     End If
                 End If
                 ' execute pending workflow tasks
@@ -120,6 +113,9 @@ Namespace SolbeLia.ObveVik
                             ' Completion is signalled at once here, unlike the Properties mode
                             ' branch.
                             OnCompleted()
+                        ElseIf Application.Host.HostType = ApplicationHostType.Console Then
+                            ' A console has no notifications to show: the message is its error.
+                            OnError(New UserFriendlyException(message.ToString()))
                         Else
                             ' in all other cases log the error and continue
                             Application.Presenter.Notifications.Notify(message.ToString(), Nothing)
@@ -135,16 +131,9 @@ Namespace SolbeLia.ObveVik
                 End If
                 ' open the specified document (if any) after the application is initialized
                 If (Not String.IsNullOrEmpty(_documentPath)) AndAlso System.IO.File.Exists(_documentPath) Then
-                    ' Waiting on a background task keeps Start from blocking until initialization.
-                    ' A missing or empty document path is skipped without a message.
-                    Task.Run(Sub()
-                                 ' Exceptions thrown inside this task do not reach the Catch
-                                 ' below.
-                                 Me.Application.ApplicationInitialized.WaitOne()
-                                 ' Opening is queued as an application task rather than run on
-                                 ' this background thread.
-                                 Me.Application.EnqueueTask(Sub() Me.Application.OpenDocument(_documentPath), "Open document", Nothing, Nothing, False, False)
-                             End Sub)
+                    ' A missing or empty document path is skipped without a message. The open is
+                    ' queued as an application task, which the caller runs with the others.
+                    Me.Application.EnqueueTask(Sub() Me.Application.OpenDocument(_documentPath), "Open document", Nothing, Nothing, False, False)
                 End If
             Catch ex As Exception
                 ' Failures in Start are reported through OnError instead of being thrown to the

@@ -65,10 +65,9 @@ Public Class DocumentContext
     '''	Creates a new SolidWorks Document Manager application instance, and returns the application object
     ''' </summary>
     Friend Function CreateNewManager() As ISwDMApplication4
-        ' If the ProgID is not registered, GetTypeFromProgID returns Nothing and
-        ' Activator.CreateInstance throws ArgumentNullException.
+        ' CreateObject throws when no class is registered under the ProgID.
         Return CType(
-            CType(Activator.CreateInstance(Type.GetTypeFromProgID("SwDocumentMgr.SwDMClassFactory")), ISwDMClassFactory).GetApplication(_licenseKey),
+            CType(CreateObject("SwDocumentMgr.SwDMClassFactory"), ISwDMClassFactory).GetApplication(_licenseKey),
             ISwDMApplication4)
     End Function
 

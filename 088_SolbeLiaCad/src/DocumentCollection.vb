@@ -1098,11 +1098,12 @@ Partial Public Class DocumentCollection
 
                 Try
 
-                    ' Open the document connection, commit changes,
-                    ' and close the connection.
+                    ' Open the document connection, commit and save the
+                    ' changes, and close the connection.
 
                     doc.OpenConnection()
                     doc.CommitChanges()
+                    doc.Save()
 
                 Catch ex As Exception
                     Throw

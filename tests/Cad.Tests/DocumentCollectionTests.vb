@@ -53,7 +53,7 @@ Public Class DocumentCollectionTests
         Assert.Null(generator.GetProposedFileNameFor(component, "Assembly"))
     End Sub
 
-    ' Job 3 across a document collection: edits in two documents are gathered, reported and committed.
+    ' Job 3 across a document collection: edits in two documents are gathered, reported, committed and saved.
     <Fact>
     Public Sub CommitsTheEditsGatheredFromItsDocuments()
         Dim files As New FakeContext(DocumentContextType.FileSystem)
@@ -77,6 +77,7 @@ Public Class DocumentCollectionTests
 
         Assert.Equal("Bracket, welded", first.Values("Description@CustomProperties"))
         Assert.Equal("Plate, bent", second.Values("Description@CustomProperties"))
+        Assert.Equal({1, 1}, {first.Saves, second.Saves})
         Assert.Equal(0, documents.UncommittedChangesCount)
         Assert.Empty(documents.UncommittedChanges)
     End Sub

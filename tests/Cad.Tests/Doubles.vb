@@ -83,6 +83,14 @@ Friend Class FakeDocument
     Public Overrides Function Read(cancellationToken As CancellationToken) As IDocument
         Return Me
     End Function
+
+    ''' <summary>The values stand in the dictionary at once; a save is only counted.</summary>
+    Public Property Saves As Integer
+
+    Public Overrides Function Save() As Boolean
+        Saves += 1
+        Return True
+    End Function
 End Class
 
 Friend Class FakeFeature

@@ -1,4 +1,6 @@
 Imports System.IO
+Imports Microsoft.Win32
+Imports SolbeLia.ObveVik
 Imports Xunit
 
 ''' <summary>
@@ -7,6 +9,8 @@ Imports Xunit
 Public Class CommandLineTests
 
     Private Shared ReadOnly DataPath As String = Path.Combine(Path.GetDirectoryName(GetType(CommandLineTests).Assembly.Location), "Data")
+    Private Shared ReadOnly Sample As String = Path.Combine(DataPath, "Sample.cwpx")
+    Private Shared ReadOnly Jobs As String = DocumentJobsHost.DataPath("Jobs.cwpx")
 
     <Fact>
     Public Sub RunsAProfileAndFailsOnAMissingOne()
@@ -20,6 +24,98 @@ Public Class CommandLineTests
         Assert.Equal("a.cwpx", parameters("profile"))
         Assert.Equal(True, parameters("SynchronizeLists"))
         Assert.Equal("Manual;Server", parameters("SynchronizationModes"))
+    End Sub
+
+    ''' <summary>Runs the program; errors holds what it wrote to the error output.</summary>
+    Private Shared Function Run(args As String(), ByRef errors As String, Optional host As ObveVikCommandLine.ConsoleHost = Nothing) As Integer
+        Dim original = Console.Error
+        Dim writer As New StringWriter()
+        Console.SetError(writer)
+        Try
+            Return ObveVikCommandLine.Program.Run(args, host)
+        Finally
+            Console.SetError(original)
+            errors = writer.ToString()
+        End Try
+    End Function
+
+    ''' <summary>A part in the Document Manager stand-in's form, with a description, in a folder of its own.</summary>
+    Private Shared Function WritePart() As String
+        Dim part = Path.Combine(DocumentJobsHost.NewFolder(), "Bracket.sldprt")
+        File.WriteAllText(part, <SwDMDocument activeConfiguration="Default">
+                                    <Property name="Description" type="swDmCustomInfoText" value="Bracket"/>
+                                    <Configuration name="Default"/>
+                                </SwDMDocument>.ToString())
+        Return part
+    End Function
+
+    ' Issue 26, 1 and 6: with the refusing licence stand-in a mode the add-in's menu gates (a properties mode) is
+    ' refused with a message; the home mode, which the menu always offers, runs; an unknown mode is shown. Refusals end
+    ' with exit code 1.
+    <Fact>
+    Public Sub RefusesAGatedModeAndShowsAnUnknownOne()
+        Dim errors As String = Nothing
+        Assert.Equal(1, Run({"-Profile", Sample, "-Mode", "Properties"}, errors))
+        Assert.Contains("The licence is not valid: PropertiesMode can't be activated.", errors)
+
+        Assert.Equal(0, Run({"-Profile", Sample}, errors))
+        Assert.Equal(String.Empty, errors)
+
+        Assert.Equal(1, Run({"-Profile", Sample, "-Mode", "Drawing"}, errors))
+        Assert.Contains("Mode not found: Drawing", errors)
+    End Sub
+
+    ' Issue 26, 2: the profile given replaces the active profile of the registry for the run.
+    <Fact>
+    Public Sub RunsTheProfileItIsGiven()
+        Using general = Registry.CurrentUser.CreateSubKey("Software\GarneRia Software\ObveVik 6\General")
+            general.SetValue("ActiveProfile", Sample)
+            Try
+                Dim host As New ObveVikCommandLine.ConsoleHost()
+                Assert.Equal(0, Run({"-Profile", Jobs}, Nothing, host))
+                Assert.Equal(Jobs, host.Application.Settings.ActiveProfile)
+                Assert.Equal("Jobs.cwpx", host.Application.Profile.FileName)
+            Finally
+                general.DeleteValue("ActiveProfile")
+            End Try
+        End Using
+    End Sub
+
+    ' Issue 26, 3 and 4: the document given is read through the Document Manager, which the file system context
+    ' makes by its ProgId (the stand-in's class factory here).
+    <Fact>
+    Public Sub ReadsTheDocumentItIsGiven()
+        Dim part = WritePart()
+        Dim host As New ObveVikCommandLine.ConsoleHost()
+        Assert.Equal(0, Run({"-Profile", Jobs, "-Document", part}, Nothing, host))
+        Dim document = host.Application.ActiveDocument
+        Assert.Equal(part, document.FullPath)
+        Assert.Equal("Default", document.ActiveConfigurationName)
+    End Sub
+
+    ' Issue 26, 5: in the application as the command line makes it (a console host, no CAD session) the properties
+    ' mode reads a part through the Document Manager, and its applied edit reaches the file. The test begins behind
+    ' the licence check: it makes the mode as the mode factory does.
+    <Fact>
+    Public Sub AppliedPropertiesReachTheFile()
+        Dim part = WritePart()
+        Dim host As New ObveVikCommandLine.ConsoleHost()
+        Dim app As New SolbeLia.ObveVik.Application(host)
+        host.Application = app
+        host.InitializeServices()
+        app.InitializeApplication()
+        app.ActivateProfile(Jobs, False, False)
+        Dim mode As New PropertiesMode(app)
+        mode.Activate({app.Profile.Root.FindChildren(Of PropertiesModeSection)().Single()})
+        mode.SetActiveDocument(part, Nothing, True)
+        Assert.Equal("Bracket", mode.SelectedItem.Variable("Description").Value)
+
+        mode.SelectedItem.Variable("Description").Value = "Bracket, welded"
+        mode.ApplyChanges()
+        app.TerminateApplication()
+        host.TerminateServices()
+
+        Assert.Equal("Bracket, welded", XElement.Load(part).<Property>.Single(Function(p) p.@name = "Description").@value)
     End Sub
 
 End Class

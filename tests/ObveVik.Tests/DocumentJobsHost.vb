@@ -21,12 +21,6 @@ Public NotInheritable Class DocumentJobsHost
         Application = New SolbeLia.ObveVik.Application(Me)
         _services = New SolbeLia.ObveVik.Services(SolidWorks, Application)
         Application.InitializeServices()
-        ' COM activation of the Document Manager ("SwDocumentMgr.SwDMClassFactory") is not there under Mono: its class
-        ' factory is handed the file system context's licence key, and its application is put where the context keeps it.
-        Dim fileSystem = _services.GetService(Of IDocumentContextService)().GetContext(Cad.DocumentContextType.FileSystem)
-        Dim fields = GetType(SolbeLia.SolidWorks.FileSystem.DocumentContext)
-        Dim key = CStr(fields.GetField("_licenseKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(fileSystem))
-        fields.GetField("_manager", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(fileSystem, New Global.SolidWorks.Interop.swdocumentmgr.SwDMClassFactoryClass().GetApplication(key))
     End Sub
 
     ''' <summary>The application with a profile of Data/DocumentJobs loaded, as the add-in starts with its active profile.</summary>

@@ -1,19 +1,15 @@
 Imports System.IO
-Imports System.Reflection
 Imports System.Windows.Threading
 Imports Microsoft.Practices.ServiceLocation
 Imports Microsoft.Practices.Unity
 Imports SolbeLia.Interfaces.Application
 Imports SolbeLia.Interfaces.Cad
-Imports SolidWorks.Interop.swdocumentmgr
 Imports FileSystem = SolbeLia.SolidWorks.FileSystem
 
 ''' <summary>
 ''' A model tree as files in a temporary folder, in the Document Manager stand-in's XML form, read
 ''' through the program's file system context (019) in its document context service (096). It plays
-''' the host's part: COM activation of "SwDocumentMgr.SwDMClassFactory" is not there under Mono, so
-''' the stand-in's class factory is handed the context's licence key and its application is put
-''' where the context keeps it; and the service locator, which the modes reach through
+''' the host's part: the service locator, which the modes reach through
 ''' EnterpriseLibraryContainer.Current, hands out the context service and the program's string
 ''' resource as translator, as the program's container configuration does. The modes' dispatcher
 ''' runs on Mono through DispatcherContext.
@@ -27,11 +23,7 @@ Friend NotInheritable Class ModelFiles
     Public Sub New()
         DispatcherContext.Patch()
         Directory.CreateDirectory(Folder)
-        Dim context As New FileSystem.DocumentContext(Service, "placeholder-licence-key")
-        Dim type = GetType(FileSystem.DocumentContext)
-        Dim key = CStr(type.GetField("_licenseKey", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(context))
-        type.GetField("_manager", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(context, New SwDMClassFactoryClass().GetApplication(key))
-        Service.AddContext(context)
+        Service.AddContext(New FileSystem.DocumentContext(Service, "placeholder-licence-key"))
         Dim container As New UnityContainer()
         container.RegisterInstance(Of IDocumentContextService)(Service)
         Dim strings As New SolbeLia.Library.Resources.StringResource()

@@ -1,15 +1,11 @@
 Imports System.IO
-Imports System.Reflection
 Imports SolbeLia.Interfaces.Cad
-Imports SolidWorks.Interop.swdocumentmgr
 Imports FileSystem = SolbeLia.SolidWorks.FileSystem
 
 ''' <summary>
-''' Plays the host's part for the Document Manager context: COM activation of
-''' "SwDocumentMgr.SwDMClassFactory" is not there under Mono (Type.GetTypeFromProgID throws
-''' "Unmanaged activation is not supported"), so the stand-in's class factory is handed the
-''' context's licence key and its application is put where DocumentContext.Manager keeps it.
-''' Documents are files in a temporary folder, in the stand-in's XML form.
+''' The program's Document Manager context (019), which makes the Document Manager through its ProgId
+''' "SwDocumentMgr.SwDMClassFactory" (the stand-in's class factory under Mono). Documents are files in a
+''' temporary folder, in the stand-in's XML form.
 ''' </summary>
 Friend NotInheritable Class FileSystemHost
     Implements IDisposable
@@ -21,12 +17,7 @@ Friend NotInheritable Class FileSystemHost
     End Sub
 
     Public Function CreateContext() As FileSystem.DocumentContext
-        Dim context As New FileSystem.DocumentContext(Nothing, "placeholder-licence-key")
-        Dim fields = GetType(FileSystem.DocumentContext)
-        Dim key = CStr(fields.GetField("_licenseKey", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(context))
-        Dim application = New SwDMClassFactoryClass().GetApplication(key)
-        fields.GetField("_manager", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(context, application)
-        Return context
+        Return New FileSystem.DocumentContext(Nothing, "placeholder-licence-key")
     End Function
 
     Public Function Write(name As String, xml As XElement) As String

@@ -85,8 +85,15 @@ Public Class ConsoleHost
         Return _services?.GetService(Of T)()
     End Function
 
+    ''' <summary>
+    ''' The rule of the add-in's mode menu: a mode it offers whatever the licence, or any mode with a
+    ''' valid licence (or none). A refused mode is reported as an error.
+    ''' </summary>
     Public Function CanActivateMode(descriptor As IApplicationModeDescriptor) As Boolean Implements IApplicationHost.CanActivateMode
-        Return True
+        Dim license = Application?.License
+        If SolbeLia.ObveVik.SolidWorksAddinMenu.AlwaysExecutableModes.Contains(descriptor.ModeType) OrElse license Is Nothing OrElse license.IsValid Then Return True
+        OnError(New InvalidOperationException($"The licence is not valid: {descriptor.ModeType.Name} can't be activated."))
+        Return False
     End Function
 
     ''' <summary>

@@ -18,10 +18,11 @@ Public Module Program
     End Function
 
     ''' <summary>
-    ''' Runs the arguments in a console host; 0 when the run ended without an error.
+    ''' Runs the arguments in a console host (a new one unless given); 0 when the run ended without
+    ''' an error.
     ''' </summary>
-    Public Function Run(args As String()) As Integer
-        Dim host As New ConsoleHost()
+    Public Function Run(args As String(), Optional host As ConsoleHost = Nothing) As Integer
+        If host Is Nothing Then host = New ConsoleHost()
         Dim application As New Application(host)
         host.Application = application
         Try
