@@ -38,6 +38,26 @@ Namespace SolbeLia.ObveVik
             Return settings
         End Function
 
+        ''' <summary>
+        ''' The extensions enabled under HKCU\Software\GarneRia Software\ObveVik 6\Extensions, as the
+        ''' Profile Editor reads them.
+        ''' </summary>
+        Public Overrides ReadOnly Property ExtensionRegistryKey As String
+            Get
+                Return RegistryKeyName & "\Extensions"
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Also registers the host's document contexts in the program's container, where the modes of
+        ''' the modes assembly (copy, export) read them through EnterpriseLibraryContainer.Current.
+        ''' </summary>
+        Public Overrides Sub InitializeServices()
+            MyBase.InitializeServices()
+            Dim contexts = GetService(Of IDocumentContextService)()
+            If contexts IsNot Nothing Then Global.Microsoft.Practices.Unity.UnityContainerExtensions.RegisterInstance(EnterpriseLibrary.Unity.CurrentContainer, contexts)
+        End Sub
+
         Public Shadows ReadOnly Property Presenter As ApplicationPresenter
             Get
                 Return TryCast(MyBase.Presenter, ApplicationPresenter)

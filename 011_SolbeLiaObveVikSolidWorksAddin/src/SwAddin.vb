@@ -228,7 +228,7 @@ Partial Public Class SwAddin
         ' ObveVik 6 views are placed in namespace {Assembly}.AddIn. To load general views pass "AddIn" to the view factory constructor
         _viewFactory = New ViewFactory(GetType(SwAddin).Assembly, "AddIn")
         _viewFactory.Initialize(Application.CreateSettings().Theme)
-        _modeFactory = New CallingAssemblyModeFactory(Me.Application)
+        _modeFactory = New CallingAssemblyModeFactory(Me.Application, GetType(ModeAssemblyAttribute))
         _modeFactory.Initialize("AddIn")
 
         Dim documentContextService = GetService(Of IDocumentContextService)()

@@ -463,6 +463,8 @@ Namespace SolbeLia.Library.Application
                 For Each extension In New ApplicationExtensionFactory(ExtensionRegistryKey).CreateExtensions(Me)
                     extension.Initialize()
                     _extensions.Add(extension)
+                    ' The modes its assembly declares join those the host's mode factory offers.
+                    TryCast(GetService(Of IApplicationModeFactory)(), ModeFactory)?.AddModes(extension.GetType().Assembly)
                     If extension.License IsNot Nothing Then
                         _extensionLicenses(extension.LicenseName) = extension.License
                     End If

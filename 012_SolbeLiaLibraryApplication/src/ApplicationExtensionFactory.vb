@@ -50,10 +50,11 @@ Namespace SolbeLia.Library.Application
                             Continue For
                         End If
 
-                        'Extract path to extension.
-                        Dim _extensionFile As String = Path.Combine(_appDirectory, _extension & ".dll")
+                        'Extract path to extension (named as the key in any case, as Windows finds it: Mono's
+                        'registry keeps key names in lower case).
+                        Dim _extensionFile As String = Directory.GetFiles(_appDirectory, "*.dll").FirstOrDefault(Function(f) String.Equals(Path.GetFileNameWithoutExtension(f), _extension, StringComparison.OrdinalIgnoreCase))
                         ' A missing DLL skips the extension without any message.
-                        If Not File.Exists(_extensionFile) Then
+                        If _extensionFile Is Nothing Then
                             Continue For
                         End If
 
@@ -64,7 +65,8 @@ Namespace SolbeLia.Library.Application
                         For Each _configType In _extensionAssembly.GetTypes()
 
                             'Make a reference to the extension extension class.
-                            If GetType(ApplicationExtension).IsAssignableFrom(_configType) Then
+                            ' Asked of the base classes only: the assembly's views don't load where WPF is missing (Mono).
+                            If _configType.IsSubclassOf(GetType(ApplicationExtension)) Then
 
                                 'Find the 1 parameter constructor.
                                 Dim _constructorInfos = _configType.GetConstructors()

@@ -33,6 +33,25 @@ Namespace SolbeLia.Library.Application
             _filter = filter
         End Sub
 
+        ''' <summary>
+        ''' Offers the modes an assembly declares, of the types the runtime can load.
+        ''' </summary>
+        Public Sub AddModes(modeAssembly As Reflection.Assembly)
+            Dim types As Type()
+            Try
+                types = modeAssembly.GetTypes()
+            Catch ex As Reflection.ReflectionTypeLoadException
+                ' Types over a framework the runtime lacks (workflow designers) can't be offered.
+                types = ex.Types.Where(Function(t) t IsNot Nothing).ToArray()
+            End Try
+            For Each modeType In types
+                Try
+                    AddMode(modeType)
+                Catch ex As TypeLoadException
+                End Try
+            Next
+        End Sub
+
         Protected Sub AddMode(modeType As Type)
             If _modeTypes.Contains(modeType) OrElse modeType.IsAbstract OrElse Not GetType(IApplicationMode).IsAssignableFrom(modeType) Then Return
             If Not modeType.IsDefined(GetType(ModeAttribute), False) Then Return
@@ -54,29 +73,35 @@ Namespace SolbeLia.Library.Application
     End Class
 
     ''' <summary>
-    ''' Offers the modes declared in the application's own assembly.
+    ''' Offers the modes declared in the application's own assembly and, given the attribute that marks
+    ''' mode assemblies (ObveVik's ModeAssemblyAttribute), those of the assemblies beside the
+    ''' attribute's own that carry it.
     ''' </summary>
     Public Class CallingAssemblyModeFactory
         Inherits ModeFactory
 
-        Public Sub New(application As IApplication)
+        Private ReadOnly _modeAssemblyAttribute As Type
+
+        Public Sub New(application As IApplication, Optional modeAssemblyAttribute As Type = Nothing)
             MyBase.New(application)
+            _modeAssemblyAttribute = modeAssemblyAttribute
         End Sub
 
         Public Overrides Sub Initialize(filter As String)
             MyBase.Initialize(filter)
-            Dim types As Type()
-            Try
-                types = Application.GetType().Assembly.GetTypes()
-            Catch ex As Reflection.ReflectionTypeLoadException
-                ' Types over a framework the runtime lacks (workflow designers) can't be offered.
-                types = ex.Types.Where(Function(t) t IsNot Nothing).ToArray()
-            End Try
-            For Each modeType In types
+            AddModes(Application.GetType().Assembly)
+            If _modeAssemblyAttribute Is Nothing Then Return
+            ' As ObveVik's ModeFactory finds them: each DLL of the folder that carries the attribute.
+            For Each dll In IO.Directory.GetFiles(IO.Path.GetDirectoryName(_modeAssemblyAttribute.Assembly.Location), "*.dll")
+                Dim modeAssembly As Reflection.Assembly
                 Try
-                    AddMode(modeType)
-                Catch ex As TypeLoadException
+                    modeAssembly = Reflection.Assembly.LoadFrom(dll)
+                    If Not modeAssembly.IsDefined(_modeAssemblyAttribute, False) Then Continue For
+                Catch ex As Exception
+                    ' Not an assembly (native libraries), or one the runtime can't load.
+                    Continue For
                 End Try
+                AddModes(modeAssembly)
             Next
         End Sub
 

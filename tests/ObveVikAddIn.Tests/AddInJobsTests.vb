@@ -4,6 +4,8 @@ Imports SolbeLia.Interfaces.Application
 Imports SolbeLia.Interfaces.Cad
 Imports SolbeLia.ObveVik
 Imports SolbeLia.ObveVik.SolidWorksAddin
+Imports SolbeLia.ObveVik.SoveliaConnectorExtension
+Imports SolbeLia.Security.Licenses
 Imports SolbeLia.SolidWorks.AddIn
 Imports SolidWorks.Interop.sldworks
 Imports Xunit
@@ -20,6 +22,7 @@ Public Class AddInJobsTests
 
     Private Const Cookie As Integer = 1
     Private Const GeneralSettingsKey As String = "Software\GarneRia Software\ObveVik 6\General"
+    Private Const SoveliaExtensionKey As String = "Software\GarneRia Software\ObveVik 6\Extensions\SolbeLia.ObveVik.SoveliaConnectorExtension"
 
     Private ReadOnly _sampleProfile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Sample.cwpx")
     Private ReadOnly _previousProfile As Object
@@ -152,6 +155,58 @@ Public Class AddInJobsTests
         Finally
             File.Delete(copy)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The copy and export modes ([L10] jobs 4, 5) of the modes assembly beside the add-in: the add-in's mode factory
+    ''' finds the assembly by its ModeAssemblyAttribute and offers them; export mode activates and reads the document
+    ''' contexts the application registered in the program's container.
+    ''' </summary>
+    <Fact>
+    Public Sub OffersTheCopyAndExportModesOfTheModesAssemblyBesideIt()
+        Dim app = Connect()
+
+        Assert.Contains(app.AvailableModes, Function(d) d.ModeType Is GetType(CopyMode))
+        app.ActivateMode(app.AvailableModes.Single(Function(d) d.ModeType Is GetType(ExportMode)))
+
+        Dim mode = Assert.IsType(Of ExportMode)(app.ActiveMode)
+        Assert.Same(_addIn.GetService(Of IDocumentContextService)(), mode.DocumentContextService)
+    End Sub
+
+    ''' <summary>
+    ''' [L11] job 6 through the add-in's extension loading: the Sovelia Connector extension, enabled under ObveVik's
+    ''' extension key and lying beside the add-in, is created as the add-in starts and its mode joins the available modes.
+    ''' Under Mono the start stops at the extension's notice of the first mode change, and each mode change after it, once
+    ''' the mode is active: the notice's toast goes through WPF (Application.Current, DispatcherOperation(Of T)), which
+    ''' Mono lacks. The licence stand-ins refuse the extension's licence, so its mode shows the licence error; behind that
+    ''' check (Connect, as a licensed activation does) the user logs in to the Sovelia stand-in.
+    ''' </summary>
+    <Fact>
+    Public Sub LoadsTheSoveliaExtensionWhoseModeLogsInToThePlmSystem()
+        Using server As New SoveliaStandIn(), key = Registry.CurrentUser.CreateSubKey(SoveliaExtensionKey)
+            key.SetValue("IsEnabled", 1, RegistryValueKind.DWord)
+            server.Users("designer") = "s3cret"
+            Try
+                Assert.False(_addIn.ConnectToSW(_sw, Cookie))
+                Assert.Contains("NotificationsPresenter.Notify", _addIn.Failure.StackTrace)
+                Dim app = _addIn.Application
+                Dim extension = Assert.IsType(Of SoveliaConnectorExtension)(app.Extensions.Single())
+                Dim section As New SoveliaConnectorModeSection With {.BaseAddress = server.Address, .CacheFolder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))}
+                Dim notice = Record.Exception(Sub() app.ActivateMode(extension.GetImplementedModes()(GetType(SoveliaConnectorModeSection)), New Object() {section}))
+                Assert.Contains("NotificationsPresenter.Notify", notice.StackTrace)
+
+                Dim mode = Assert.IsType(Of SoveliaConnectorMode)(app.ActiveMode)
+                Assert.IsType(Of LicenseException)(Assert.IsType(Of SoftwareErrorPresenter)(mode.Presenter).Exception)
+                mode.Connect()
+                Dim login = Assert.IsType(Of LoginPresenter)(mode.Presenter)
+                login.Username = "designer"
+                login.Password = "s3cret"
+                login.LoginCommand.Execute(Nothing)
+                Assert.IsType(Of CreateNewItemPresenter)(mode.Presenter)
+            Finally
+                Registry.CurrentUser.DeleteSubKeyTree(SoveliaExtensionKey, False)
+            End Try
+        End Using
     End Sub
 
     ''' <summary>

@@ -5,8 +5,8 @@ Imports SolbeLia.Library.Application
 
 ''' <summary>
 ''' The host of ObveVik run from the command line: it offers the modes of the application's
-''' assembly, the document contexts and the licence manager, no views and no windows. Feeds are
-''' written to the console; errors are counted.
+''' assembly and of the modes assemblies beside it, the document contexts and the licence manager,
+''' no views and no windows. Feeds are written to the console; errors are counted.
 ''' </summary>
 Public Class ConsoleHost
     Implements IApplicationHost
@@ -70,7 +70,7 @@ Public Class ConsoleHost
             Return CType(CObj(Me), T)
         ElseIf GetType(T) Is GetType(IApplicationModeFactory) Then
             If _modeFactory Is Nothing Then
-                _modeFactory = New CallingAssemblyModeFactory(Application)
+                _modeFactory = New CallingAssemblyModeFactory(Application, GetType(SolbeLia.ObveVik.ModeAssemblyAttribute))
                 _modeFactory.Initialize(HostType.ToString())
             End If
             Return CType(CObj(_modeFactory), T)

@@ -3,8 +3,9 @@ Imports SolbeLia.ObveVik
 
 ''' <summary>
 ''' ObveVikCommandLine.exe -Profile "x.cwpx" [-Mode Name] [-Document "x.sldprt"] [-SynchronizeLists
-''' [-SynchronizationModes A;B]]: creates the application in a console host and hands the arguments
-''' to the standalone sequencer. Exits with 0 when the run ended without an error, else 1.
+''' [-SynchronizationModes A;B]], or ObveVikCommandLine.exe Copy|Export -SourceDocument "x.sldasm" ...:
+''' creates the application in a console host and hands the arguments to the standalone sequencer,
+''' or to the one the verb names. Exits with 0 when the run ended without an error, else 1.
 ''' </summary>
 Public Module Program
 
@@ -27,11 +28,14 @@ Public Module Program
         Try
             host.InitializeServices()
             application.InitializeApplication()
-            Dim sequencer As New StandaloneApplicationSequencer(application)
-            Using sequencer.Subscribe(host)
+            Dim sequencer = CreateSequencer(application, args)
+            Dim running As New Windows.Threading.DispatcherFrame()
+            Using feeds = sequencer.Subscribe(host), ending = sequencer.Subscribe(Sub(feed) Return, Sub(ex) running.Continue = False, Sub() running.Continue = False)
                 sequencer.Initialize(ParseArguments(args))
                 sequencer.Start()
                 application.RunPendingTasks()
+                ' A verb's sequencer (copy, export) goes on working on the dispatcher until it ends.
+                If TypeOf sequencer IsNot StandaloneApplicationSequencer Then Windows.Threading.Dispatcher.PushFrame(running)
             End Using
             Return If(host.Failures = 0, 0, 1)
         Catch ex As Exception
@@ -40,6 +44,36 @@ Public Module Program
         Finally
             application.TerminateApplication()
             host.TerminateServices()
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The sequencer a leading verb names by its key ("Copy", "Export", as the CAD command runner
+    ''' starts the program), from the assemblies of the application's modes; without a verb the
+    ''' standalone sequencer.
+    ''' </summary>
+    Public Function CreateSequencer(application As Application, args As String()) As IApplicationSequencer
+        If args.Length = 0 OrElse args(0).StartsWith("-") Then Return New StandaloneApplicationSequencer(application)
+        For Each modeAssembly In application.AvailableModes.Select(Function(d) d.ModeType.Assembly).Distinct()
+            Dim types As Type()
+            Try
+                types = modeAssembly.GetTypes()
+            Catch ex As Reflection.ReflectionTypeLoadException
+                types = ex.Types.Where(Function(t) t IsNot Nothing).ToArray()
+            End Try
+            Dim sequencerType = types.FirstOrDefault(Function(t) IsSequencer(t, args(0)))
+            If sequencerType IsNot Nothing Then Return CType(Activator.CreateInstance(sequencerType, application), IApplicationSequencer)
+        Next
+        Throw New ArgumentException("Unknown command: " & args(0))
+    End Function
+
+    Private Function IsSequencer(t As Type, key As String) As Boolean
+        Try
+            Return GetType(IApplicationSequencer).IsAssignableFrom(t) AndAlso
+                   t.GetCustomAttributes(GetType(ApplicationSequencerAttribute), False).Cast(Of ApplicationSequencerAttribute)().Any(Function(a) a.Key = key)
+        Catch ex As TypeLoadException
+            ' Types over a framework the runtime lacks (workflow activities) can't be sequencers.
+            Return False
         End Try
     End Function
 
