@@ -26,7 +26,7 @@ Public Class CommandLineTests
     ''' translator from the program's container. An unknown verb is refused.
     ''' </summary>
     <Fact>
-    Public Sub RunsTheCopyAndExportVerbsFromTheModesAssembly()
+    Public Sub FindsTheCopyAndExportVerbsInTheModesAssemblyAndGatesThem()
         Dim document = Path.Combine(Path.GetTempPath(), "main.sldasm")
         Dim output As New StringWriter(), errors As New StringWriter()
         Dim standardOutput = Console.Out, standardError = Console.Error
@@ -40,8 +40,9 @@ Public Class CommandLineTests
             Console.SetOut(standardOutput)
             Console.SetError(standardError)
         End Try
-        Assert.Contains("Starting export sequence...", output.ToString())
-        Assert.Contains("Activating Copy Mode...", output.ToString())
+        Assert.Contains("Activating Export Mode...", output.ToString())
+        Assert.Contains("The licence is not valid: ExportMode can't be activated.", errors.ToString())
+        Assert.Contains("The licence is not valid: CopyMode can't be activated.", errors.ToString())
         Assert.Contains("Unknown command: Print", errors.ToString())
     End Sub
 
