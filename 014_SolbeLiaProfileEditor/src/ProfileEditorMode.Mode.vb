@@ -70,10 +70,11 @@ Public Class ProfileEditorMode
 
     ''' <summary>
     ''' Activated with a profile file name the mode opens that profile; without one it starts a new
-    ''' profile.
+    ''' profile. The application menu's recent files are this mode's from then on.
     ''' </summary>
     Public Overrides Sub Activate(parameters As Object())
         MyBase.Activate()
+        CType(Application.Presenter, ApplicationPresenter).RecentFiles = RecentFiles
         Dim fileName As String = Nothing
         If parameters IsNot Nothing AndAlso parameters.Length > 0 Then fileName = TryCast(parameters(0), String)
         If String.IsNullOrEmpty(fileName) Then

@@ -161,6 +161,8 @@ Public Class MoveToNewFolderMenuItem
         Dim newFolder = feature.AddChild(Of UserDefinedFeatureSection)(Nothing, Nothing, Nothing)
         ' The date part follows the current culture's DateTime formatting.
         newFolder.Name = $"Features moved {DateTime.Now} by {Environment.UserName}"
+        ' Once read, the node's children have no node for the new folder until it is added.
+        Me.SectionPresenter.AddMissingChildren()
         Dim newFolderPresenter = Me.SectionPresenter.RootSectionPresenter.FindPresenter(newFolder)
         ' The header shows Name, which is set only after AddChild, so it must be refreshed
         ' here.

@@ -31,10 +31,10 @@ Public Class VariableSectionPresenter
 End Class
 
 ''' <summary>
-''' The editor of a variable: its type, targets and validations.
+''' The editor of a variable: its name, key, description, behaviour and data type.
 ''' </summary>
 Public Class VariableEditorPresenter
-    Inherits EditorPresenter(Of VariableSectionPresenter)
+    Inherits GenericEditorPresenter(Of VariableSectionPresenter)
 
     Friend Sub New(section As VariableSectionPresenter, editorClosed As EditorClosedDelegate)
         MyBase.New(section, editorClosed)

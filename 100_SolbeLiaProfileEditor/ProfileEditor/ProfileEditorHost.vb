@@ -159,8 +159,13 @@ Public Class ProfileEditorModeFactory
 
     Public Sub Initialize(filter As String) Implements IApplicationModeFactory.Initialize
         _filter = filter
-        Dim candidates = _application.GetType().Assembly.GetTypes().Concat({GetType(ActivationMode)})
-        For Each modeType In candidates
+        Dim types As Type()
+        Try
+            types = _application.GetType().Assembly.GetTypes()
+        Catch ex As Reflection.ReflectionTypeLoadException
+            types = ex.Types.Where(Function(t) t IsNot Nothing).ToArray()
+        End Try
+        For Each modeType In types.Concat({GetType(ActivationMode)})
             Try
                 If modeType.IsAbstract OrElse Not GetType(IApplicationMode).IsAssignableFrom(modeType) Then Continue For
             Catch ex As TypeLoadException

@@ -42,6 +42,8 @@ Partial Public Class EditorJobsTests
 
         Dim text = System.Windows.Clipboard.GetText()
         Assert.StartsWith("""", text)
+        ' ObveVikCommandLine.exe, which the command names, is beside the editor.
+        Assert.True(IO.File.Exists(text.Split(""""c)(1)), text)
         Assert.Contains($"-profile ""{mode.Profile.FullPath}""", text)
         Assert.Contains($" {action.CommandLineApplicationCommand} ", text)
         Assert.EndsWith($"-profile ""{action.Id}""", text)

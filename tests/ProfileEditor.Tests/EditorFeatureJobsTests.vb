@@ -8,12 +8,15 @@ Partial Public Class EditorJobsTests
     Public Sub MoveToNewFolderAddsUserDefinedFeatureHoldingTheFeatures()
         Dim mode = OpenInEditor(CopyOfProfile("Sample.cwpx"))
         Dim features = mode.Profile.Root.Features
-        Dim menu = mode.Presenter.Root.FindPresenter(features).InternalCreateContextMenu()
+        Dim node = mode.Presenter.Root.FindPresenter(features)
+        ' The Features node expanded: the tree has read its children.
+        Assert.Equal(3, node.Children.Count)
 
-        menu.Children.OfType(Of MoveToNewFolderMenuItem)().Single().Execute(Nothing)
+        node.InternalCreateContextMenu().Children.OfType(Of MoveToNewFolderMenuItem)().Single().Execute(Nothing)
 
         Dim folder = Assert.IsType(Of UserDefinedFeatureSection)(Assert.Single(features.Children))
         Assert.Equal(3, folder.Children.OfType(Of CreateSectionFeatureSection)().Count())
+        Assert.Same(folder, Assert.Single(node.Children).Section)
         Assert.Contains("Description", mode.Profile.Root.Variables.AllVariables.Select(Function(v) v.Name))
     End Sub
 

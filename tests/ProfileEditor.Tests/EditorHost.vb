@@ -4,7 +4,7 @@ Imports SolbeLia.Interfaces.Security
 
 ''' <summary>
 ''' A standalone host for the Profile Editor as ProfileEditor.exe has it, without windows or views:
-''' the licence manager of the Reprise stand-in (which refuses).
+''' the program's mode factory and the licence manager of the Reprise stand-in (which refuses).
 ''' </summary>
 Public Class EditorHost
     Implements IApplicationHost
@@ -13,7 +13,9 @@ Public Class EditorHost
 
     Public ReadOnly Property Errors As New List(Of Exception)
 
-    Public Property ModeFactory As IApplicationModeFactory
+    Private _modeFactory As Global.ProfileEditor.ProfileEditorModeFactory
+
+    Public Property Application As SolbeLia.ProfileEditor.Application
 
     Public ReadOnly Property HostType As ApplicationHostType Implements IApplicationHost.HostType
         Get
@@ -45,7 +47,13 @@ Public Class EditorHost
 
     Public Function GetService(Of T As Class)() As T Implements IApplicationHost.GetService
         If GetType(T) Is GetType(IApplicationHost) Then Return CType(CObj(Me), T)
-        If GetType(T) Is GetType(IApplicationModeFactory) Then Return CType(CObj(ModeFactory), T)
+        If GetType(T) Is GetType(IApplicationModeFactory) Then
+            If _modeFactory Is Nothing Then
+                _modeFactory = New Global.ProfileEditor.ProfileEditorModeFactory(Application)
+                _modeFactory.Initialize(String.Empty)
+            End If
+            Return CType(CObj(_modeFactory), T)
+        End If
         If GetType(T) Is GetType(ILicenseManager) Then
             If _licenseManager Is Nothing Then _licenseManager = New SolbeLia.Security.RepriseImplementation.LicenseManager()
             Return CType(CObj(_licenseManager), T)

@@ -23,8 +23,7 @@ Partial Public Class EditorJobsTests
     Private Shared Function StartEditor() As SolbeLia.ProfileEditor.Application
         Dim host As New EditorHost()
         Dim application As New SolbeLia.ProfileEditor.Application(host)
-        host.ModeFactory = New SolbeLia.Library.Application.CallingAssemblyModeFactory(application)
-        host.ModeFactory.Initialize(String.Empty)
+        host.Application = application
         application.InitializeServices()
         Return application
     End Function

@@ -121,6 +121,26 @@ Public Class ProfileEditorClassicTests
     End Sub
 
     ''' <summary>
+    ''' A new user's first start (an empty application data folder): the editor copies its string table from beside
+    ''' the program, where 075 ships it, into the user's folder and reads it.
+    ''' </summary>
+    <Fact>
+    Public Sub NewUsersFirstStartCopiesTheStringTable()
+        Dim appData = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME")
+        Dim newUser = Directory.CreateDirectory(Path.Combine(_folder, "new user")).FullName
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", newUser)
+        Try
+            Dim editor As New ProfileEditor()
+
+            Dim copied = Assert.Single(Directory.GetFiles(newUser, "ProfileEditor.xml", SearchOption.AllDirectories))
+            Assert.Equal(IO.File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Resources", "ProfileEditor.xml")), IO.File.ReadAllText(copied))
+            Assert.NotNull(editor.Strings)
+        Finally
+            Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", appData)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' The drag-and-drop and delete rules: no element drops into itself or below itself; the root's children are
     ''' neither dragged nor deleted.
     ''' </summary>
