@@ -141,6 +141,8 @@ Public MustInherit Class ProfileSectionPresenter
     ''' Moves the section under the section of the other node, and this node under that node.
     ''' </summary>
     Public Sub MoveTo(newParent As ProfileSectionPresenter)
+        ' The new parent's nodes are read before the move, or they would hold the moved section twice.
+        Dim unused = newParent.Children
         _section.MoveTo(newParent.Section)
         If _parent IsNot Nothing Then _parent.Children.Remove(Me)
         newParent.AddChild(Me)

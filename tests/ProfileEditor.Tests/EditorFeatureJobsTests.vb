@@ -16,7 +16,9 @@ Partial Public Class EditorJobsTests
 
         Dim folder = Assert.IsType(Of UserDefinedFeatureSection)(Assert.Single(features.Children))
         Assert.Equal(3, folder.Children.OfType(Of CreateSectionFeatureSection)().Count())
-        Assert.Same(folder, Assert.Single(node.Children).Section)
+        Dim folderNode = Assert.Single(node.Children)
+        Assert.Same(folder, folderNode.Section)
+        Assert.Equal(3, folderNode.Children.Count)
         Assert.Contains("Description", mode.Profile.Root.Variables.AllVariables.Select(Function(v) v.Name))
     End Sub
 
