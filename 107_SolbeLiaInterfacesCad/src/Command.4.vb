@@ -2,52 +2,7 @@ Imports System.Runtime.Serialization
 Imports System.ComponentModel
 
 <DataContract()>
-<KnownType(GetType(RunCommand))>
-<KnownType(GetType(DocumentPrefixCommand))>
-<KnownType(GetType(DocumentCommand))>
-<KnownType(GetType(OpenDocumentCommand))>
-<KnownType(GetType(CloseDocumentCommand))>
-<KnownType(GetType(SaveDocumentAsCommand))>
-<KnownType(GetType(ModelingCommand))>
-<KnownType(GetType(RebuildCommand))>
-<KnownType(GetType(DimensionCommand))>
-<KnownType(GetType(SelectionCommand))>
-<KnownType(GetType(ConfigurationCommand))>
-<KnownType(GetType(SuppressCommand))>
-<KnownType(GetType(CommandSourceInfo))>
-<KnownType(GetType(SetCustomPropertyCommand))>
-<KnownType(GetType(ExcelCommandSourceInfo))>
-<KnownType(GetType(ReadDimensionCommand))>
-<KnownType(GetType(ReadCustomPropertyCommand))>
-<KnownType(GetType(PdmCheckOutFilesCommand))>
-<KnownType(GetType(RunSolidWorksMacroCommand))>
-<KnownType(GetType(ShowNamedViewCommand))>
-<KnownType(GetType(SendKeysCommand))>
-<KnownType(GetType(SetDensityCommand))>
-<KnownType(GetType(SetViewScaleCommand))>
-<KnownType(GetType(SetMaterialCommand))>
-<KnownType(GetType(InsertComponentCommand))>
-<KnownType(GetType(ReplaceComponentCommand))>
-<KnownType(GetType(PackAndGoCommand))>
-<KnownType(GetType(PurgeCommand))>
-<KnownType(GetType(PdmLoginCommand))>
-<KnownType(GetType(PdmLoginExCommand))>
-<KnownType(GetType(PdmLoginWindowsCommand))>
-<KnownType(GetType(PdmAddFilesCommand))>
-<KnownType(GetType(PdmCheckOutFileCommand))>
-<KnownType(GetType(PdmSetFileVariablesCommand))>
-<KnownType(GetType(PdmExecuteTemplateCommand))>
-<KnownType(GetType(PdmCheckInFileCommand))>
-<KnownType(GetType(PdmAddFileCommand))>
-<KnownType(GetType(PdmSetFileVariableCommand))>
-<KnownType(GetType(PdmSetFolderVariableCommand))>
-<KnownType(GetType(PdmSetFolderVariablesCommand))>
-<KnownType(GetType(SetComponentReferenceCommand))>
-<KnownType(GetType(MateComponentsCommand))>
-<KnownType(GetType(PdmCheckInFilesCommand))>
-<KnownType(GetType(PdmCreateFolderCommand))>
-<KnownType(GetType(UploadDirectoryCommand))>
-<KnownType(GetType(UploadFileCommand))>
+<KnownType("GetConcreteSubClasses")>
 Partial Public MustInherit Class Command
   Implements INotifyPropertyChanged
 
@@ -55,14 +10,13 @@ Partial Public MustInherit Class Command
 #Region "Add Command"
 
   ''' <summary>
-  ''' Yields every type in this assembly that can be assigned to Command, including Command itself
-  ''' and MustInherit types such as PdmPathCommand; types in other assemblies are not found. Being
-  ''' an iterator, the scan reruns on each enumeration, and GetTypes throws
-  ''' ReflectionTypeLoadException if any type fails to load.
+  ''' The known types of a step's data contract (saved steps, the engine's channel): every class of
+  ''' this assembly that can be created and assigned to Command; types in other assemblies are not
+  ''' found. GetTypes throws ReflectionTypeLoadException if any type fails to load.
   ''' </summary>
   Private Shared Iterator Function GetConcreteSubClasses() As IEnumerable(Of Type)
     For Each t As Type In GetType(Command).Assembly.GetTypes()
-      If GetType(Command).IsAssignableFrom(t) Then
+      If GetType(Command).IsAssignableFrom(t) AndAlso Not t.IsAbstract Then
         Yield t
       End If
     Next

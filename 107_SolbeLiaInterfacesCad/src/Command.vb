@@ -499,7 +499,6 @@ Public Class ReplaceComponentCommand
   ''' </summary>
   ''' <remarks>The actual filename used for this command when performing this replacement.</remarks>
 
-  <DataMember()>
   <CommandArgument()>
   <Category("Behavior")>
   <DisplayName("Effective filename")>
@@ -603,7 +602,6 @@ Public Class ReplaceAllComponentsCommand
   ''' </summary>
   ''' <remarks>The actual filename used for this command when performing this replacement.</remarks>
 
-  <DataMember()>
   <CommandArgument()>
   <Category("Behavior")>
   <DisplayName("Effective filename")>
@@ -639,7 +637,6 @@ Public Class ReplaceAllComponentsCommand
   ''' </summary>
   ''' <remarks>True to replace all instances of the component. False to replace only selected instance.</remarks>
 
-  <DataMember()>
   <CommandArgument()>
   <Category("Behavior")>
   <DisplayName("Replace all instances")>
@@ -1078,6 +1075,7 @@ End Class
 ''' state this base class serializes.
 ''' </summary>
 <DataContract()>
+<KnownType(GetType(ExcelCommandSourceInfo))>
 Public MustInherit Class CommandSourceInfo
   <DataMember()>
   Public Property RootDirectoryName As String

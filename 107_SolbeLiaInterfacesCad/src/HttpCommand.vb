@@ -512,7 +512,6 @@ Public Class HttpPostFileCommand
     ''' Response is not parsed.
     ''' </summary>
     ''' 
-    <DataMember()>
     <CommandArgument(True)>
     Public ReadOnly Property ParseResponse As Boolean
         Get
