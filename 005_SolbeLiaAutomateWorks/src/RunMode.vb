@@ -20,6 +20,7 @@ Public Class RunMode
     Private _cancellation As CancellationTokenSource
     Private _tasks As Task()
     Private _showProgress As Boolean
+    Private _completed As CommandEngineCompletedEventArgs
 
     Public Sub New(application As Application)
         MyBase.New(application)
@@ -36,6 +37,15 @@ Public Class RunMode
     Public ReadOnly Property Engine As CommandEngine
         Get
             Return _engine
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' How the current run ended; Nothing until it has.
+    ''' </summary>
+    Public ReadOnly Property Completed As CommandEngineCompletedEventArgs
+        Get
+            Return _completed
         End Get
     End Property
 
@@ -93,6 +103,7 @@ Public Class RunMode
         Dim settings = TryCast(application.Settings, RegistrySettings)
         Dim source As New ExcelCommandSource(_workbook, ExcelCommandSource.CommandSheetName, rows, settings Is Nothing OrElse settings.UpdateExcelStatusColumn)
         _engine = application.CreateEngine(source)
+        AddHandler _engine.Completed, Sub(sender, e) _completed = e
         OnPropertyChanged(New PropertyChangedEventArgs(NameOf(Engine)))
         _cancellation = New CancellationTokenSource()
         _tasks = _engine.RunTasks(_cancellation.Token)

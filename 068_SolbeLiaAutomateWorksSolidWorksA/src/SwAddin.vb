@@ -24,6 +24,7 @@ Public Class SwAddin
     Private _services As Services
     Private _viewFactory As ViewFactory
     Private _modeFactory As ModeFactory
+    Private _rpcServiceHost As RpcServiceHost
 
 #End Region
 
@@ -118,11 +119,15 @@ Public Class SwAddin
         _modeFactory = New CallingAssemblyModeFactory(Application)
         _modeFactory.Initialize("AddIn")
         MyBase.InitializeServices()
+        ' While connected, the add-in runs the steps the stand-alone and command-line programs send.
+        _rpcServiceHost = New RpcServiceHost(Application)
+        _rpcServiceHost.Open()
 
     End Sub
 
     Public Overrides Sub TerminateServices()
 
+        _rpcServiceHost?.Close()
         ' The base tears down first, while _services is still live; it is disposed only
         ' afterwards.
         MyBase.TerminateServices()

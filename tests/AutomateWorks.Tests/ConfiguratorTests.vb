@@ -72,6 +72,24 @@ Public Class ConfiguratorTests
     End Sub
 
     ''' <summary>
+    ''' The command line the Excel add-in hands to the CAD add-in's ExecuteCommand for its run buttons ends with the bare
+    ''' switch "-ShowProgress": the run shows its progress.
+    ''' </summary>
+    <Fact>
+    Public Sub RunCommandLineTakesTheBareShowProgressSwitch()
+        Dim folder = TestSetup.NewFolder()
+        Dim application = TestHost.Start(Of AutomateWorksApplication)(ApplicationHostType.AddIn)
+        application.ConfiguratorFileName = TestSetup.WriteConfigurator(Path.Combine(folder, "progress.xlsx"), {"Comment", "first step"})
+
+        application.ExecuteCommand("-Mode RunConfigurator -ShowProgress")
+
+        Dim run = Assert.IsType(Of RunMode)(application.ActiveMode)
+        Assert.True(run.ShowProgress)
+        Assert.True(run.Wait(TimeSpan.FromSeconds(30)))
+        application.TerminateApplication()
+    End Sub
+
+    ''' <summary>
     ''' Cancelling a run kills the program that is running and runs no further step.
     ''' </summary>
     <Fact>

@@ -26,22 +26,22 @@ Public Module Program
         Dim application As New AutomateWorksApplication(host)
         host.Application = application
 
-        Dim completed As CommandEngineCompletedEventArgs = Nothing
         Try
             application.InitializeApplication()
-            application.ExecuteCommand(String.Join(" ", args))
-            Dim runMode = TryCast(application.ActiveMode, RunMode)
-            If runMode Is Nothing Then
-                Console.Error.WriteLine("The configurator was not run.")
-                Return 1
-            End If
-            AddHandler runMode.Engine.Completed, Sub(sender, e) completed = e
-            If Not runMode.Wait(Threading.Timeout.InfiniteTimeSpan) OrElse runMode.IsCanceled Then Return 1
-            If completed IsNot Nothing AndAlso Not completed.Success Then
-                Console.Error.WriteLine(completed.Message)
-                Return 1
-            End If
-            Return If(host.Failures = 0, 0, 1)
+            Using application.Subscribe(host)
+                application.ExecuteCommand(String.Join(" ", args))
+                Dim runMode = TryCast(application.ActiveMode, RunMode)
+                If runMode Is Nothing Then
+                    Console.Error.WriteLine("The configurator was not run.")
+                    Return 1
+                End If
+                If Not runMode.Wait(Threading.Timeout.InfiniteTimeSpan) OrElse runMode.IsCanceled Then Return 1
+                If runMode.Completed IsNot Nothing AndAlso Not runMode.Completed.Success Then
+                    Console.Error.WriteLine(runMode.Completed.Message)
+                    Return 1
+                End If
+                Return If(host.Failures = 0, 0, 1)
+            End Using
         Catch ex As Exception
             Console.Error.WriteLine(ex.Message)
             Return 1

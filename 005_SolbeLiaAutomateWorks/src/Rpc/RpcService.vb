@@ -25,6 +25,17 @@ Public Class RpcService
         Return ConfigurationManager.OpenExeConfiguration(GetType(RpcService).Assembly.Location)
     End Function
 
+    ''' <summary>
+    ''' The binding of the given kind ("netTcpBinding") with the named binding configuration of the section applied.
+    ''' </summary>
+    Friend Shared Function CreateBinding(section As System.ServiceModel.Configuration.ServiceModelSectionGroup, bindingName As String, bindingConfiguration As String) As Channels.Binding
+        Dim bindings = section.Bindings(bindingName)
+        Dim binding = DirectCast(Activator.CreateInstance(bindings.BindingType), Channels.Binding)
+        Dim configured = bindings.ConfiguredBindings.FirstOrDefault(Function(b) b.Name = bindingConfiguration)
+        If configured IsNot Nothing Then configured.ApplyConfiguration(binding)
+        Return binding
+    End Function
+
     Private Shared ReadOnly Property Callback As Rpc.Interfaces.ICallback
         Get
             Return OperationContext.Current.GetCallbackChannel(Of Rpc.Interfaces.ICallback)()
@@ -52,6 +63,23 @@ Public Class RpcService
 End Class
 
 ''' <summary>
+''' The add-in's host of the service: its endpoints come from the same configuration file as the
+''' callers' (RpcService.GetConfiguration), not from the CAD program's.
+''' </summary>
+Public Class RpcServiceHost
+    Inherits ServiceHost
+
+    Public Sub New(application As Application)
+        MyBase.New(New RpcService(application))
+        Dim section = System.ServiceModel.Configuration.ServiceModelSectionGroup.GetSectionGroup(RpcService.GetConfiguration())
+        For Each endpoint As System.ServiceModel.Configuration.ServiceEndpointElement In section.Services.Services(GetType(RpcService).FullName).Endpoints
+            AddServiceEndpoint(endpoint.Contract, RpcService.CreateBinding(section, endpoint.Binding, endpoint.BindingConfiguration), endpoint.Address)
+        Next
+    End Sub
+
+End Class
+
+''' <summary>
 ''' A duplex channel factory whose endpoint is read from the given configuration instead of the
 ''' application's configuration file.
 ''' </summary>
@@ -74,11 +102,7 @@ Public Class ConfigurationDuplexChannelFactory(Of TChannel)
         Dim section = System.ServiceModel.Configuration.ServiceModelSectionGroup.GetSectionGroup(_configuration)
         Dim endpoint = section.Client.Endpoints.Cast(Of System.ServiceModel.Configuration.ChannelEndpointElement)().FirstOrDefault(Function(e) e.Name = configurationName)
         If endpoint Is Nothing Then Throw New InvalidOperationException(String.Format("No endpoint named {0} is configured.", configurationName))
-        Dim bindings = section.Bindings(endpoint.Binding)
-        Dim binding = DirectCast(Activator.CreateInstance(bindings.BindingType), Channels.Binding)
-        Dim configured = bindings.ConfiguredBindings.FirstOrDefault(Function(b) b.Name = endpoint.BindingConfiguration)
-        If configured IsNot Nothing Then configured.ApplyConfiguration(binding)
-        Me.Endpoint.Binding = binding
+        Me.Endpoint.Binding = RpcService.CreateBinding(section, endpoint.Binding, endpoint.BindingConfiguration)
         Me.Endpoint.Address = New EndpointAddress(endpoint.Address)
     End Sub
 
