@@ -90,6 +90,15 @@ Public MustInherit Class Application
         End Get
     End Property
 
+    ''' <summary>
+    ''' The views' markup finds the host's view factory in the container (081's ViewConverter).
+    ''' </summary>
+    Public Overrides Sub InitializeServices()
+        MyBase.InitializeServices()
+        Dim viewFactory = GetService(Of IViewFactory)()
+        If viewFactory IsNot Nothing Then Microsoft.Practices.Unity.UnityContainerExtensions.RegisterInstance(SolbeLia.EnterpriseLibrary.Unity.CurrentContainer, viewFactory)
+    End Sub
+
     Public Overrides Function CreateSettings() As IApplicationSettings
         Dim settings As New RegistrySettings With {.RegistryKeyName = RegistryKeyName}
         settings.ReadFromRegistry()
@@ -199,7 +208,8 @@ Public MustInherit Class Application
 
     ''' <summary>
     ''' Carries out a command line handed over by the spreadsheet add-in, for example
-    ''' "-Mode RunConfigurator -SelectedRowsOnly True -ShowProgress" or "-Mode Link".
+    ''' "-Mode RunConfigurator -SelectedRowsOnly True -ShowProgress", "-Mode Link" or, in the worker,
+    ''' "-Mode SubmitJob".
     ''' </summary>
     Public Overridable Sub ExecuteCommand(argument As String)
         Dim parser As New Library.CommandLineParser()
@@ -212,6 +222,8 @@ Public MustInherit Class Application
                 ActivateRunMode(IsSet(result, "SelectedRowsOnly"), IsSet(result, "ShowProgress"))
             Case "Link"
                 ActivateLinkMode()
+            Case "SubmitJob"
+                ActivateMode(GetType(CreateJobMode))
             Case Else
                 ActivateHomeMode()
         End Select

@@ -22,6 +22,7 @@ Namespace Global.SolbeLia.AutomateWorks
         Private WithEvents _application As Application
         Private _revisionResolver As SolidWorksRevisionResolver
         Private _solidWorks As SldWorks
+        Private _disabledAddins As IEnumerable(Of String)
 
         Private _documentContextService As SolbeLia.SolidWorks.CadSession.DocumentContextService
         Private _materialDatabaseService As SolidWorksMaterialDatabaseService
@@ -75,6 +76,9 @@ Namespace Global.SolbeLia.AutomateWorks
 
             _watchDog = New SolidWorksWatchDog(6000, _revisionResolver.DefaultRevision)
             UpdateWatchdogRevision()
+            ' The worker keeps the add-ins that load with SolidWorks off while it runs (its DisableAddins setting).
+            Dim workerSettings = TryCast(If(_application.Settings, _application.CreateSettings()), WorkerSettings)
+            If workerSettings IsNot Nothing AndAlso workerSettings.DisableAddins Then _disabledAddins = _watchDog.DisableAddins()
 
             If _solidWorks Is Nothing Then
                 If Not _watchDog.TryConnectToSolidWorks(False) AndAlso _application.Host.HostType <> ApplicationHostType.Standalone Then
@@ -104,6 +108,7 @@ Namespace Global.SolbeLia.AutomateWorks
                 _materialDatabaseService = Nothing
 
                 If _watchDog IsNot Nothing Then
+                    If _disabledAddins IsNot Nothing Then _watchDog.EnableAddins(_disabledAddins)
                     _watchDog.Dispose()
                     _watchDog = Nothing
                 End If

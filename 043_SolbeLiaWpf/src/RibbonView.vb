@@ -175,6 +175,7 @@ Inherits Ribbon
     End If
 
     Dim imageResource As IImageResource = presenter.Application.GetService(Of IImageResource)()
+    ' An application without a string file (AutomateWorks) has no translator: the buttons keep their own screen tips.
     Dim translationProvider As ITranslationProvider = presenter.Application.GetService(Of ITranslationProvider)()
 
     For Each tabPresenter As IMenuItemPresenter In CommandTabsPresenter.Children
@@ -219,7 +220,7 @@ Inherits Ribbon
 
             panel.Children.Add(inputBox)
 
-            Dim screenTipHeader As String = translationProvider.Translate(String.Format("{0}.ScreenTipHeader", controlPresenter.LocalizationPath))
+            Dim screenTipHeader As String = translationProvider?.Translate(String.Format("{0}.ScreenTipHeader", controlPresenter.LocalizationPath))
 
             ' Only override the screen tip header when a translation exists; otherwise the
             ' control's default is kept.
@@ -247,7 +248,7 @@ Inherits Ribbon
 
             Dim commandButton As New Button() With {.Label = controlPresenter.Header, .ScreenTipDescription = controlPresenter.ToolTip, .Command = controlPresenter}
 
-            Dim screenTipHeader As String = translationProvider.Translate(String.Format("{0}.ScreenTipHeader", controlPresenter.LocalizationPath))
+            Dim screenTipHeader As String = translationProvider?.Translate(String.Format("{0}.ScreenTipHeader", controlPresenter.LocalizationPath))
 
             If Not String.IsNullOrEmpty(screenTipHeader) Then
               commandButton.ScreenTipHeader = screenTipHeader

@@ -127,6 +127,53 @@ Public Class WorkerTests
     End Sub
 
     ''' <summary>
+    ''' The Excel add-in's Submit Job button starts the worker with "-Mode SubmitJob": it opens the job of the active
+    ''' workbook, with the workbook's input fields.
+    ''' </summary>
+    <Fact>
+    Public Sub SubmitJobCommandLineOpensTheJobOfTheActiveWorkbook()
+        TestSetup.Initialize()
+        TestSetup.RunningExcel = New Excel.Application()
+        Dim sheet = DirectCast(TestSetup.RunningExcel.Workbooks.Add().Worksheets(1), Excel.Worksheet)
+        sheet.Range("B2").Value = 20
+        sheet.Range("B2").Name = "Width"
+        Dim application = StartWorker("http://127.0.0.1:9/")
+
+        application.ExecuteCommand("-Mode SubmitJob")
+
+        Assert.IsType(Of CreateJobMode)(application.ActiveMode)
+        Assert.Equal(20.0, DirectCast(application.ActiveMode.Presenter, CreateJobModePresenter).InputFieldValues.Single(Function(field) field.Key = "Width").Value)
+        application.TerminateApplication()
+        TestSetup.RunningExcel = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' The worker program's services (its host's, as WorkerApplication.exe starts them before its window) keep the
+    ''' add-ins that load with SolidWorks off while the worker runs, as its DisableAddins setting says, and turn the same
+    ''' ones on again when they end.
+    ''' </summary>
+    <Fact>
+    Public Sub WorkerKeepsStartupAddinsOffWhileItRuns()
+        TestSetup.Initialize()
+        Dim addin = Guid.NewGuid().ToString("B")
+        Using startup = Registry.CurrentUser.CreateSubKey("Software\SolidWorks\AddInsStartup")
+            startup.CreateSubKey(addin).SetValue(String.Empty, 1, RegistryValueKind.DWord)
+        End Using
+        Using general = Registry.CurrentUser.CreateSubKey(TestSetup.ProductKeyName & "\General")
+            general.SetValue("DisableAddins", "True")
+        End Using
+        Dim host As New AutomateWorksCommandLine.ProgramHost(ApplicationHostType.Standalone, "WorkerApplication")
+        host.Application = New WorkerApplication(host)
+
+        host.InitializeServices()
+        Assert.Equal(0, CInt(Registry.CurrentUser.OpenSubKey("Software\SolidWorks\AddInsStartup\" & addin).GetValue(String.Empty)))
+        host.TerminateServices()
+
+        Assert.Equal(1, CInt(Registry.CurrentUser.OpenSubKey("Software\SolidWorks\AddInsStartup\" & addin).GetValue(String.Empty)))
+        Registry.CurrentUser.DeleteSubKey("Software\SolidWorks\AddInsStartup\" & addin)
+    End Sub
+
+    ''' <summary>
     ''' Credentials the server refuses keep the worker at the login, with the reason in its messages.
     ''' </summary>
     <Fact>

@@ -53,6 +53,21 @@ Public Class AddInTests
     End Sub
 
     ''' <summary>
+    ''' What the task pane's markup (WPF, not run here) binds: the active mode's presenter, which its view converter turns
+    ''' into the mode's view through the view factory it finds in the container, the add-in's own.
+    ''' </summary>
+    <Fact>
+    Public Sub TaskPaneFindsTheActiveModesPresenterAndTheAddInsViewFactory()
+        Dim addIn As New TestSwAddin()
+        Assert.True(addIn.ConnectToSW(New SldWorks(), Cookie), addIn.Failure?.ToString())
+
+        Dim application = DirectCast(addIn.Application, AutomateWorksApplication)
+        Assert.Same(application.ActiveMode.Presenter, application.Presenter.ActiveModePresenter)
+        Assert.Same(addIn.GetService(Of IViewFactory)(), Microsoft.Practices.Unity.UnityContainerExtensions.Resolve(Of IViewFactory)(SolbeLia.EnterpriseLibrary.Unity.CurrentContainer))
+        Assert.True(addIn.DisconnectFromSW())
+    End Sub
+
+    ''' <summary>
     ''' A SolidWorks older than 2011 (revision 19) is refused: the add-in reports it, creates no application and puts
     ''' nothing into SolidWorks' menus.
     ''' </summary>

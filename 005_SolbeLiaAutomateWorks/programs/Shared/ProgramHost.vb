@@ -7,7 +7,8 @@ Imports SolbeLia.Interfaces.Security
 ''' <summary>
 ''' The host of an AutomateWorks program of its own (stand-alone, worker or command line): it offers
 ''' the modes of the application's assembly, the views of the given filter found next to the
-''' program, WPF windows and the licence manager. A console host offers no views and no windows.
+''' program, WPF windows, the licence manager and, once InitializeServices made them, the CAD
+''' services. A console host offers no views and no windows.
 ''' Feeds are traced; the failures among them are counted.
 ''' </summary>
 Public Class ProgramHost
@@ -20,6 +21,7 @@ Public Class ProgramHost
     Private _licenseManager As SolbeLia.Security.RepriseImplementation.LicenseManager
     Private _userInterfaceFactory As WindowUserInterfaceFactory
     Private _failures As Integer
+    Private _services As Services
 
     Public Sub New(hostType As ApplicationHostType, viewFilter As String)
         _hostType = hostType
@@ -52,9 +54,12 @@ Public Class ProgramHost
     Public Event Closing As EventHandler Implements IApplicationHost.Closing
 
     Public Sub InitializeServices() Implements IApplicationHost.InitializeServices
+        _services = New Services(Application)
     End Sub
 
     Public Sub TerminateServices() Implements IApplicationHost.TerminateServices
+        _services?.Dispose()
+        _services = Nothing
         If _licenseManager IsNot Nothing Then
             _licenseManager.Dispose()
             _licenseManager = Nothing
@@ -99,7 +104,7 @@ Public Class ProgramHost
             If _userInterfaceFactory Is Nothing Then _userInterfaceFactory = New WindowUserInterfaceFactory()
             Return CType(CObj(_userInterfaceFactory), T)
         End If
-        Return Nothing
+        Return _services?.GetService(Of T)()
     End Function
 
     Public Function CanActivateMode(descriptor As IApplicationModeDescriptor) As Boolean Implements IApplicationHost.CanActivateMode

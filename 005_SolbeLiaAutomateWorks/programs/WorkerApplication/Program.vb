@@ -20,6 +20,7 @@ Public Module Program
         Dim application As New Global.SolbeLia.AutomateWorks.WorkerApplication(host)
         host.Application = application
 
+        host.InitializeServices()
         application.InitializeApplication()
         If args.Length > 0 Then application.ExecuteCommand(String.Join(" ", args))
         If application.MainUserInterface Is Nothing Then
@@ -29,6 +30,7 @@ Public Module Program
             wpfApplication.Run()
         End If
         application.TerminateApplication()
+        host.TerminateServices()
         SolbeLia.AutomateWorks.UsageProxy.AutomateWorksWorker.EndSession()
     End Sub
 
