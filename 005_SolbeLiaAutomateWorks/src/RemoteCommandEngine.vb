@@ -125,14 +125,14 @@ Public Class RemoteCommandEngine
 
     ''' <summary>
     ''' The exception arrives as a serialized string and is attached to the command before the
-    ''' failure event is raised.
+    ''' waiting ExecuteCommand is signalled and the failure event is raised.
     ''' </summary>
     Private Sub Failed(ByVal info As Command, ByVal exceptionTypeName As String, ByVal serializedException As String) Implements Rpc.Interfaces.ICallback.Failed
         Trace.WriteLine("Remote run failed: " & info.ToString(), Me.GetType.Name)
         _currentCommand = info
-        _failed.Set()
         Dim ex = Rpc.Interfaces.Serializer.Deserialize(Of Exception)(serializedException)
         info.Exception = ex
+        _failed.Set()
         OnCommandFailed(New CommandFailedEventArgs(info, ex))
     End Sub
 
