@@ -10,6 +10,7 @@ Namespace SolbeLia.ObveVik
     Partial Public Class Application
 
         Private Const RegistryKeyName As String = "Software\GarneRia Software\ObveVik 6"
+        Private Const OnlineHelpAddress As String = "https://help.vendor.example/cw/index.html?"
 
         Private _profile As New Profile()
         Private _activeDocument As IDocument
@@ -28,6 +29,37 @@ Namespace SolbeLia.ObveVik
         Protected Overrides Function CreatePresenter() As IApplicationPresenter
             Return New ApplicationPresenter(Me)
         End Function
+
+        ''' <summary>
+        ''' Hosted by the CAD system, ObveVik shows itself in a task pane of the host.
+        ''' </summary>
+        Protected Overrides Function CreateMainUserInterface() As IUserInterface
+            Dim factory = GetService(Of IUserInterfaceFactory)()
+            If factory Is Nothing Then Return Nothing
+            Dim ui = factory.CreateUserInterface(UserInterfaceType.TaskPane)
+            If Presenter IsNot Nothing Then ui.View = Presenter.CreateView()
+            ui.Initialize()
+            Return ui
+        End Function
+
+        ''' <summary>
+        ''' The UI strings, shipped beside the application.
+        ''' </summary>
+        Public Overrides ReadOnly Property StringResourcePath As String
+            Get
+                Return "Resources\ObveVikStrings.xml"
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The online help when the settings ask for it (the default), else the help file beside the application.
+        ''' </summary>
+        Public Overrides ReadOnly Property HelpFileName As String
+            Get
+                If Settings IsNot Nothing AndAlso Settings.UseOnlineHelp Then Return OnlineHelpAddress
+                Return Path.Combine(Path.GetDirectoryName(Me.GetType().Assembly.Location), "Documentation\ObveVik.chm")
+            End Get
+        End Property
 
         ''' <summary>
         ''' The ObveVik settings, kept under HKCU\Software\GarneRia Software\ObveVik 6.
@@ -303,7 +335,7 @@ Namespace SolbeLia.ObveVik
         ''' save-as mode is activated first, which then shows the dialog.
         ''' </summary>
         Public Sub ShowSaveDocumentAsDialogWithNewNumber(activateSaveAsMode As Boolean)
-            If activateSaveAsMode AndAlso _profile IsNot Nothing Then
+            If activateSaveAsMode AndAlso _profile IsNot Nothing AndAlso _profile.Root IsNot Nothing Then
                 Dim section = _profile.Root.FindChildren(Of SaveAsModeSection)().FirstOrDefault()
                 If section IsNot Nothing Then
                     ActivateMode(New ApplicationModeDescriptor(Me, GetType(SaveAsMode)), New Object() {section})

@@ -33,7 +33,7 @@ Public Class ProfileEditor
     Inherits Wpf.CommandSink
     Implements INotifyPropertyChanged
 
-    Private Const c_obveVikClassName As String = "{981344C5-D5E0-4783-BBC6-BDE2E5D47108}"
+    Public Const c_obveVikClassName As String = "{AF2B721A-8CFC-4C3E-B861-6ED0A083CDF6}"
 
     ''' <summary>
     ''' The counter gives the default names Profile1.xml, Profile2.xml, and so on. It is never reset

@@ -32,6 +32,7 @@ Namespace SolbeLia.Library.Application
         Private ReadOnly _releaseCommand As ReleaseLicenseCommand
         Private ReadOnly _roamCommand As RoamCommand
         Private ReadOnly _openLicenseDirectoryToExplorerCommand As OpenLicenseDirectoryToExplorerCommand
+        Private ReadOnly _portConfigurationTest As PortConfigurationTestViewPresenter
         Private _exception As SecurityException
         Private WithEvents _licenseManager As ILicenseManager
         Private WithEvents _license As ILicense
@@ -59,6 +60,7 @@ Namespace SolbeLia.Library.Application
             _roamCommand = New RoamCommand(Me)
             _browseForLicenseFile = New BrowseForLicenseFileDirectoryCommand(Me)
             _openLicenseDirectoryToExplorerCommand = New OpenLicenseDirectoryToExplorerCommand(Me)
+            _portConfigurationTest = New PortConfigurationTestViewPresenter(application)
             If _licenseManager IsNot Nothing Then _copyHostIdToClipboard.Value = _licenseManager.HostId
             AddHandler NetworkChange.NetworkAddressChanged, AddressOf NetworkAddressChanged
         End Sub
@@ -110,6 +112,12 @@ Namespace SolbeLia.Library.Application
         Public ReadOnly Property OpenLicenseDirectoryToExplorer As ICommandPresenter Implements IActivationManagerPresenter.OpenLicenseDirectoryToExplorer
             Get
                 Return _openLicenseDirectoryToExplorerCommand
+            End Get
+        End Property
+
+        Public ReadOnly Property PortConfigurationTest As PortConfigurationTestViewPresenter
+            Get
+                Return _portConfigurationTest
             End Get
         End Property
 

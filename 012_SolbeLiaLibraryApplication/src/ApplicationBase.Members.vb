@@ -499,10 +499,14 @@ Namespace SolbeLia.Library.Application
 
         Public Overridable Sub InitializeServices() Implements IApplication.InitializeServices
             _settings = CreateSettings()
+            ' The views, markup extensions and rules resolve the host's view factory and the strings from the container.
+            Dim viewFactory = GetService(Of IViewFactory)()
+            If viewFactory IsNot Nothing Then Global.Microsoft.Practices.Unity.UnityContainerExtensions.RegisterInstance(EnterpriseLibrary.Unity.CurrentContainer, viewFactory)
             If Not String.IsNullOrEmpty(StringResourcePath) Then
                 Dim resource As New StringResource()
                 resource.Load(Path.Combine(Path.GetDirectoryName(Me.GetType().Assembly.Location), StringResourcePath))
                 _translationProvider = resource
+                Global.Microsoft.Practices.Unity.UnityContainerExtensions.RegisterInstance(Of ITranslationProvider)(EnterpriseLibrary.Unity.CurrentContainer, resource)
             End If
             _license = CreateLicense()
             _presenter = CreatePresenter()
@@ -554,8 +558,11 @@ Namespace SolbeLia.Library.Application
             Return factory.CreateUserInterface(UserInterfaceType.Dialog)
         End Function
 
+        ''' <summary>
+        ''' The help is a file that exists or an online address.
+        ''' </summary>
         Public Function CanShowHelp() As Boolean Implements IApplication.CanShowHelp
-            Return Not String.IsNullOrEmpty(HelpFileName) AndAlso File.Exists(HelpFileName)
+            Return Not String.IsNullOrEmpty(HelpFileName) AndAlso (File.Exists(HelpFileName) OrElse HelpFileName.StartsWith(Uri.UriSchemeHttp, StringComparison.OrdinalIgnoreCase))
         End Function
 
         Public Sub ShowHelp() Implements IApplication.ShowHelp

@@ -20,6 +20,7 @@ Partial Public Class ActivationManagerView2
       ' The presenter becomes DataContext, so it is the source for the XAML bindings such as
       ' IsActivationServerSelected, Url and Port.
       Me.DataContext = Value
+      _testConnectionView.Presenter = TryCast(Value, ActivationManagerPresenter)?.PortConfigurationTest
     End Set
   End Property
 #End Region
@@ -31,6 +32,9 @@ Partial Public Class ActivationManagerView2
     InitializeComponent()
 
     ' Add any initialization after the InitializeComponent() call.
+    ' The licence server's port test, shown under the options.
+    _testConnectionView = New PortConfigurationTestView2()
+    TestConnectionHost.Content = _testConnectionView
 
   End Sub
 #End Region

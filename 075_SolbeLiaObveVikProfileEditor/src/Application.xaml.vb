@@ -98,7 +98,7 @@ Partial Public Class Application
             swApp = Marshal.GetActiveObject("SldWorks.Application")
             If swApp Is Nothing Then Exit Sub
 
-            Dim swMyDocAddinId As String = "{981344C5-D5E0-4783-BBC6-BDE2E5D47108}"
+            Dim swMyDocAddinId As String = ProfileEditor.c_obveVikClassName
             Dim cwInterop As SolbeLia.ObveVik.SolidWorksAddin.IObveVikAddIn
 
             ' Looks the add-in up by its CLSID. A failing cast to IObveVikAddIn is caught

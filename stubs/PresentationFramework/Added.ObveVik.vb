@@ -9,3 +9,15 @@ Namespace System.Windows.Data
     End Interface
 
 End Namespace
+
+' Stands in for System.Windows.WindowState of WPF's PresentationFramework (Mono), as the state IUserInterface (041) names,
+' so the add-in's task pane (055 TaskPaneUserInterface) loads.
+Namespace System.Windows
+
+    Public Enum WindowState
+        Normal = 0
+        Minimized = 1
+        Maximized = 2
+    End Enum
+
+End Namespace

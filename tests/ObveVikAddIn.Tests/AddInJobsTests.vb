@@ -1,7 +1,11 @@
 Imports System.IO
+Imports System.Windows.Input
+Imports Microsoft.Practices.Unity
 Imports Microsoft.Win32
 Imports SolbeLia.Interfaces.Application
 Imports SolbeLia.Interfaces.Cad
+Imports LibraryApplication = SolbeLia.Library.Application
+Imports SolbeLia.Library.Resources
 Imports SolbeLia.ObveVik
 Imports SolbeLia.ObveVik.SolidWorksAddin
 Imports SolbeLia.SolidWorks.AddIn
@@ -20,6 +24,7 @@ Public Class AddInJobsTests
 
     Private Const Cookie As Integer = 1
     Private Const GeneralSettingsKey As String = "Software\GarneRia Software\ObveVik 6\General"
+    Private Const ObveVikSecurityKey As String = "Software\Garneria Software\ObveVik\Security"
 
     Private ReadOnly _sampleProfile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Sample.cwpx")
     Private ReadOnly _previousProfile As Object
@@ -43,6 +48,8 @@ Public Class AddInJobsTests
 
     ''' <summary>Connects the add-in and lets SolidWorks go idle until the application's queued tasks have run.</summary>
     Private Function Connect() As SolbeLia.ObveVik.Application
+        ' SolidWorks knows the add-in object by the class id it was registered under.
+        _sw.RegisterAddInObject(GetType(SwAddin).GUID.ToString("B"), _addIn)
         Assert.True(_addIn.ConnectToSW(_sw, Cookie), _addIn.Failure?.ToString())
         Idle()
         Return _addIn.Application
@@ -129,8 +136,9 @@ Public Class AddInJobsTests
     End Sub
 
     ''' <summary>
-    ''' Job 4: the Profile Editor reaches the running add-in through IObveVikAddIn: it loads another profile, and
-    ''' reloads the active one from its file after saving it.
+    ''' Job 4: the Profile Editor reaches the running add-in through IObveVikAddIn, asking SolidWorks for it by the class id
+    ''' the editor names (010, which 075's start uses; issue 22 item 5): it loads another profile, and reloads the active
+    ''' one from its file after saving it.
     ''' </summary>
     <Fact>
     Public Sub LoadsAndReloadsAProfileForTheProfileEditor()
@@ -138,7 +146,7 @@ Public Class AddInJobsTests
         Dim copy = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".cwpx")
         File.Copy(_sampleProfile, copy)
         Try
-            Dim editorsView As IObveVikAddIn = _addIn
+            Dim editorsView = DirectCast(_sw.GetAddInObject(SolbeLia.ObveVik.ProfileEditor.ProfileEditor.c_obveVikClassName), IObveVikAddIn)
             editorsView.LoadProfile(copy)
             Idle()
             Assert.Equal(copy, app.Profile.FullPath)
@@ -152,6 +160,118 @@ Public Class AddInJobsTests
         Finally
             File.Delete(copy)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Issue 22 item 1: the application shows itself in a task pane of SolidWorks, which holds the add-in's element host;
+    ''' the root view shows the active mode's view through the view factory it finds in the container, the add-in's.
+    ''' Under Mono the WPF views themselves don't load, so the host shows none.
+    ''' </summary>
+    <Fact>
+    Public Sub ShowsItselfInASolidWorksTaskPane()
+        Dim app = Connect()
+
+        Dim pane = Assert.IsType(Of TaskPaneUserInterface)(app.MainUserInterface)
+        Assert.IsType(Of SolbeLia.Forms.Controls.ElementHost2)(pane.TaskPaneView.GetControl())
+        Assert.Same(_addIn.GetService(Of IViewFactory)(), SolbeLia.EnterpriseLibrary.Unity.CurrentContainer.Resolve(Of IViewFactory)())
+    End Sub
+
+    ''' <summary>
+    ''' Issue 22 item 3: the Activation command opens the activation mode; its texts come from the string file beside the
+    ''' add-in, which the application also puts in the container for the views and rules.
+    ''' </summary>
+    <Fact>
+    Public Sub ActivationCommandOpensTheActivationModeWithTheStringsBesideTheAddIn()
+        Dim app = Connect()
+
+        _addIn.Modes_ActivationMode_Invoke()
+
+        Assert.Null(_addIn.Failure)
+        Assert.IsType(Of LibraryApplication.ActivationMode)(app.ActiveMode)
+        Dim strings = Assert.IsType(Of StringResource)(SolbeLia.EnterpriseLibrary.Unity.CurrentContainer.Resolve(Of ITranslationProvider)())
+        Assert.Same(app.GetService(Of ITranslationProvider)(), strings)
+        Assert.StartsWith(Path.GetDirectoryName(GetType(SwAddin).Assembly.Location), strings.FileName)
+        Assert.True(File.Exists(strings.FileName))
+    End Sub
+
+    ''' <summary>
+    ''' Issue 22 item 6: the programs the add-in starts are beside it: Edit profile is on (ProfileEditor.exe), and the
+    ''' licence activator that the ObveVik activation provider (057) runs answers (refused at the activation address of the
+    ''' settings, 127.0.0.1) instead of not being found.
+    ''' </summary>
+    <Fact>
+    Public Sub TheProgramsItStartsAreBesideIt()
+        Connect()
+
+        Assert.Equal(CInt(CommandItemState.Enabled), _addIn.MainUserInterface_SolidWorksAddinMenu_EditProfileCommand_Enable())
+
+        Dim licenses = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(licenses)
+        Try
+            Using key = Registry.CurrentUser.CreateSubKey(ObveVikSecurityKey)
+                key.SetValue("LicenseFileDirectoryName", licenses)
+                key.SetValue("ActivationServerUrl", "http://127.0.0.1:9/")
+                key.SetValue("ActivationKey", "ABCD-EFGH")
+            End Using
+            Dim result = New SolbeLia.Security.RlmProvider().ActivateSingle()
+
+            Assert.False(result.Valid)
+            Assert.Contains("Connection refused", result.Message)
+        Finally
+            Registry.CurrentUser.DeleteSubKeyTree(ObveVikSecurityKey, False)
+            Directory.Delete(licenses, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Issue 22 item 7: Save with new number while no profile is loaded does what it does with nothing to save: nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub SaveWithNewNumberWithoutAProfileDoesNothing()
+        Using key = Registry.CurrentUser.CreateSubKey(GeneralSettingsKey)
+            key.DeleteValue("ActiveProfile", False)
+        End Using
+        Dim app = Connect()
+        Assert.Null(app.Profile.Root)
+        Assert.Equal(CInt(CommandItemState.Enabled), _addIn.MainUserInterface_SolidWorksAddinMenu_SaveWithNewNumberCommand_Enable())
+
+        _addIn.MainUserInterface_SolidWorksAddinMenu_SaveWithNewNumberCommand_Invoke()
+
+        Assert.Null(_addIn.Failure)
+        Assert.IsType(Of HomeMode)(app.ActiveMode)
+    End Sub
+
+    ''' <summary>
+    ''' Issue 22 item 8: the activation mode offers the licence server's port test, on the host and port of the settings.
+    ''' </summary>
+    <Fact>
+    Public Sub ActivationModeOffersTheLicenceServerPortTest()
+        Dim app = Connect()
+        app.Settings.LicenseManagerHostName = "127.0.0.1"
+        app.Settings.LicenseManagerPort = 5053
+
+        _addIn.Modes_ActivationMode_Invoke()
+
+        Dim modePresenter = DirectCast(app.ActiveMode.Presenter, LibraryApplication.ActivationModePresenter)
+        Dim portTest = DirectCast(modePresenter.ActivationManager, LibraryApplication.ActivationManagerPresenter).PortConfigurationTest
+        Assert.Equal("127.0.0.1", portTest.Host)
+        Assert.Equal("5053", portTest.Ports)
+        Assert.True(DirectCast(portTest.TestConnectionCommand, ICommand).CanExecute(Nothing))
+    End Sub
+
+    ''' <summary>
+    ''' Issue 22 item 9: Help is on and opens the online help, unless the settings turn it off: then the help file beside
+    ''' the add-in, which is not in the repository.
+    ''' </summary>
+    <Fact>
+    Public Sub HelpOpensTheOnlineHelpOrTheHelpFile()
+        Dim app = Connect()
+
+        Assert.Equal(CInt(CommandItemState.Enabled), _addIn.MainUserInterface_SolidWorksHelpMenu_ShowHelpCommand_Enable())
+        Assert.Equal("https://help.vendor.example/cw/index.html?", app.HelpFileName)
+        app.Settings.UseOnlineHelp = False
+        Assert.Equal(Path.Combine(Path.GetDirectoryName(GetType(SolbeLia.ObveVik.Application).Assembly.Location), "Documentation\ObveVik.chm"), app.HelpFileName)
+        Assert.False(app.CanShowHelp())
     End Sub
 
     ''' <summary>
@@ -171,9 +291,9 @@ Public Class AddInJobsTests
 End Class
 
 ''' <summary>
-''' The ObveVik 6 add-in as SolidWorks loads it, less what needs WPF under Mono: its screens (the user interface factory
-''' is not offered, so the task pane is not made) and the document feed it observes on the WPF dispatcher while it starts
-''' (Mono's DispatcherSynchronizationContext is not implemented); a failure is kept instead of shown in a message box.
+''' The ObveVik 6 add-in as SolidWorks loads it, less the document feed it observes on the WPF dispatcher while it starts
+''' (Mono's DispatcherSynchronizationContext is not implemented); its task pane hosts no view under Mono (WPF's views don't
+''' load); a failure is kept instead of shown in a message box.
 ''' </summary>
 Public Class TestSwAddin
     Inherits SwAddin
@@ -196,7 +316,6 @@ Public Class TestSwAddin
     End Sub
 
     Public Overrides Function GetService(Of T As Class)() As T
-        If GetType(T) Is GetType(IUserInterfaceFactory) Then Return Nothing
         If _initializing AndAlso GetType(T) Is GetType(IDocumentContextService) Then Return Nothing
         Return MyBase.GetService(Of T)()
     End Function

@@ -145,15 +145,15 @@ Namespace SolidWorks.Interop.sldworks
             Dim guid As Guid
             Dim isGuid = Guid.TryParse(ProgId, guid)
             For Each assembly In AppDomain.CurrentDomain.GetAssemblies()
-                Dim types As Type()
+                Dim match As Type
+                ' An assembly whose types or attributes name types the runtime lacks is skipped.
                 Try
-                    types = assembly.GetTypes()
-                Catch ex As Reflection.ReflectionTypeLoadException
+                    match = assembly.GetTypes().FirstOrDefault(Function(t) t.IsClass AndAlso Not t.IsAbstract AndAlso
+                        ((isGuid AndAlso t.GUID = guid AndAlso t.IsDefined(GetType(Runtime.InteropServices.GuidAttribute), False)) OrElse
+                         t.GetCustomAttributes(GetType(Runtime.InteropServices.ProgIdAttribute), False).Cast(Of Runtime.InteropServices.ProgIdAttribute)().Any(Function(a) a.Value = ProgId)))
+                Catch ex As Exception When TypeOf ex Is Reflection.ReflectionTypeLoadException OrElse TypeOf ex Is TypeLoadException
                     Continue For
                 End Try
-                Dim match = types.FirstOrDefault(Function(t) t.IsClass AndAlso Not t.IsAbstract AndAlso
-                    ((isGuid AndAlso t.GUID = guid AndAlso t.IsDefined(GetType(Runtime.InteropServices.GuidAttribute), False)) OrElse
-                     t.GetCustomAttributes(GetType(Runtime.InteropServices.ProgIdAttribute), False).Cast(Of Runtime.InteropServices.ProgIdAttribute)().Any(Function(a) a.Value = ProgId)))
                 If match IsNot Nothing Then
                     _control = Activator.CreateInstance(match)
                     Return _control
