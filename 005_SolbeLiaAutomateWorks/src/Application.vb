@@ -90,15 +90,6 @@ Public MustInherit Class Application
         End Get
     End Property
 
-    ''' <summary>
-    ''' The views' markup finds the host's view factory in the container (081's ViewConverter).
-    ''' </summary>
-    Public Overrides Sub InitializeServices()
-        MyBase.InitializeServices()
-        Dim viewFactory = GetService(Of IViewFactory)()
-        If viewFactory IsNot Nothing Then Microsoft.Practices.Unity.UnityContainerExtensions.RegisterInstance(SolbeLia.EnterpriseLibrary.Unity.CurrentContainer, viewFactory)
-    End Sub
-
     Public Overrides Function CreateSettings() As IApplicationSettings
         Dim settings As New RegistrySettings With {.RegistryKeyName = RegistryKeyName}
         settings.ReadFromRegistry()

@@ -1,5 +1,3 @@
-Imports System.Globalization
-Imports System.Windows.Data
 Imports SolbeLia.Interfaces.Application
 Imports SolbeLia.ProfileEditor
 
@@ -19,21 +17,5 @@ Public Class ApplicationView
             DataContext = value
         End Set
     End Property
-
-End Class
-
-''' <summary>
-''' The view of a presenter, made by the view factory of the presenter's services.
-''' </summary>
-Public Class PresenterViewConverter
-    Implements IValueConverter
-
-    Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
-        Return TryCast(value, IPresenter)?.CreateView()
-    End Function
-
-    Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return Binding.DoNothing
-    End Function
 
 End Class
