@@ -89,7 +89,7 @@ Namespace SolbeLia.ObveVik
 
         Private Shared Function KeyOf(target As VariableTargetSection) As String
             Dim path = target.ParameterPath
-            Return target.GetType().Name & ":" & If(String.IsNullOrEmpty(path), target.Id, path)
+            Return If(String.IsNullOrEmpty(path), target.Id, path)
         End Function
 
         ''' <summary>

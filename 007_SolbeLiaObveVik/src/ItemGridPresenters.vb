@@ -16,6 +16,7 @@ Namespace SolbeLia.ObveVik
             Me.New(mode)
             _tableDefinition = table
             _createRootRow = createRootRow
+            UpdateColumns()
         End Sub
 
         ''' <summary>

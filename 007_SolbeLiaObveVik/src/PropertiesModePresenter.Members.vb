@@ -12,6 +12,10 @@ Namespace SolbeLia.ObveVik
             MyBase.New(mode)
         End Sub
 
+        Protected Overrides Function CreateTableViewPresenter() As TableViewPresenter
+            Return New PropertiesTableViewPresenter(Me)
+        End Function
+
         Public ReadOnly Property Title As String Implements IPropertiesModePresenter.Title
             Get
                 Dim section = Mode.ModeSection

@@ -176,7 +176,7 @@ Namespace SolbeLia.ObveVik
         ''' Takes the values (by variable id) as the initial values of the variables not made yet.
         ''' </summary>
         Friend Sub SetInitialVariables(values As IDictionary(Of String, Object))
-            If values Is Nothing Then Return
+            If values Is Nothing OrElse values Is _initialValues Then Return
             For Each pair In values
                 _initialValues(pair.Key) = pair.Value
             Next

@@ -48,6 +48,7 @@ Public Class FormatVariableTypeSection
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
+    <IsProfileSectionReference>
     <PropertyCategory("Behavior")>
     Public Property FormatVariable As VariableSection
         Get
@@ -95,6 +96,7 @@ Public Class FormatVariableTypeSection
     ''' Property for variable reference.
     ''' </summary>
     ''' <returns></returns>
+    <IsProfileSectionReference>
     <PropertyCategory("Behavior")>
     Public Property CustomExpressionVariable As VariableSection
         Get

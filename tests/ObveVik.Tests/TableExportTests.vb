@@ -7,9 +7,8 @@ Namespace J3
 
     ''' <summary>
     ''' Exporting a table of a properties mode (job 6) through Application.ExportTable, as the
-    ''' AutomateWorks ExportTable command and the table's export command start it. The rows of the
-    ''' item grid are WPF presenters (brushes), which do not load under Mono: the tests cover the way
-    ''' to the grid, the exporters are joined and not run.
+    ''' AutomateWorks ExportTable command and the table's export command start it. The export of a
+    ''' filled table is in ConsoleJobsTests.
     ''' </summary>
     Public Class TableExportTests
 
