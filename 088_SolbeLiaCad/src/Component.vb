@@ -774,6 +774,21 @@ Partial Public Class Component
 
 				Next
 
+			Case DocumentType.Assembly
+				' The components of an assembly are the documents its configuration references.
+				For Each reference In CType(configuration, Interfaces.Cad.IConfiguration).CreateReferenceReader().Read()
+					Dim referencedDocument As Document = _documents(reference.ReferencedDocumentPath)
+					Dim c As New Component(referencedDocument, Nothing, referencedDocument.GetConfiguration(reference.ReferencedConfigurationName))
+					c.IsSuppressed = reference.IsSuppressed
+					Dim existingComponent = _childComponents.Union(newChildComponents).FirstOrDefault(Function(ec) ec.Equals(c))
+					If existingComponent Is Nothing Then
+						newChildComponents.Add(c)
+					Else
+						oldChildComponents.Remove(c)
+						existingComponent.Count += 1
+					End If
+				Next
+
 			Case DocumentType.Drawing
 				For Each feature As FeatureDefinition In From f In featureDefinitions
 														Where f.Type = FeatureType.TopLevelWeldmentGroup

@@ -258,7 +258,7 @@ Partial Public MustInherit Class Document
             While Not currentFs Is Nothing AndAlso parts.Count <> 1
                 Dim name = parts.Pop
 
-                fi = currentFs(name)
+                currentFs.TryGetValue(name, fi)
                 If fi IsNot Nothing Then
                     currentFs = fi.ChildFeatures
                 Else

@@ -13,7 +13,7 @@ Partial Public Class DocumentCollection
         Else
             contextService = EnterpriseLibrary.Unity.CurrentContainer.Resolve(Of IDocumentContextService)()
         End If
-        Dim document As IDocument = contextService.GetDocument(fileName)
+        Dim document As IDocument = contextService.GetDocument(fileName).Read(Threading.CancellationToken.None)
         If TypeOf document Is DocumentProxy Then document = CType(document, DocumentProxy).WrappedDocument
         Dim result As Document = CType(document, Document)
         result.Documents = Me
