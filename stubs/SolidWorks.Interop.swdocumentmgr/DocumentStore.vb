@@ -21,7 +21,8 @@
 '       <Column type="swDmColumnTypeRevision"/> <Row><Cell>text</Cell></Row>
 '     </Table>
 '   </SwDMDocument>
-' Enumeration attributes take the member name or its number.
+' Enumeration attributes take the member name or its number; a property's type is written as its number, as the
+' SOLIDWORKS stand-in writes it.
 
 Imports System.Globalization
 Imports System.IO
@@ -127,7 +128,7 @@ Namespace SolidWorks.Interop.swdocumentmgr
             For Each p In Items
                 parent.Add(New XElement("Property",
                     New XAttribute("name", p.Name),
-                    New XAttribute("type", p.Type.ToString()),
+                    New XAttribute("type", CInt(p.Type)),
                     New XAttribute("value", If(p.Value, String.Empty)),
                     New XAttribute("linkedTo", If(p.LinkedTo, String.Empty))))
             Next
@@ -252,7 +253,8 @@ Namespace SolidWorks.Interop.swdocumentmgr
                     .ShowChildComponentsInBom = AttrInt(e, "showChildComponentsInBOM", swDmShowChildComponentsInBOMResult.swDmShowChildComponentsInBOM_TRUE),
                     .Preview = ChildBytes(e, "Preview")}
                 c.Properties.Read(e)
-                For Each ce In e.Elements("Component")
+                ' The SOLIDWORKS stand-in writes an assembly's components beside its configurations: the active one's.
+                For Each ce In e.Elements("Component").Concat(If(AttrText(e, "active") = "true", root.Elements("Component"), Enumerable.Empty(Of XElement)()))
                     c.Components.Add(New DmComponentData With {
                         .Name = AttrText(ce, "name"),
                         .Path = AttrText(ce, "path"),

@@ -73,7 +73,8 @@ Namespace SolidWorks.Interop.sldworks
         End Sub
 
         Protected Overrides Sub ReadContent(root As XElement)
-            For Each e In root.Elements("Component")
+            ' The Document Manager stand-in's form keeps the components in their configuration.
+            For Each e In root.Elements("Component").Concat(root.Elements("Configuration").Where(Function(c) CStr(c.Attribute("name")) = CStr(root.Attribute("activeConfiguration"))).Elements("Component"))
                 Components.Add(ComponentItem.FromXml(Me, Nothing, e))
             Next
         End Sub

@@ -1,7 +1,8 @@
 ' Stands in for the document objects behind SolidWorks.Interop.sldworks.ModelDoc2 (PartDoc, AssemblyDoc,
 ' DrawingDoc). A document is a file on disk: the stand-in reads what it wrote there (an XML file of
-' properties, configurations, features, components and sheets) and writes it back on save. A file it did
-' not write opens as an empty document with one configuration.
+' properties, configurations, features, components and sheets) and writes it back on save; it reads the
+' configurations and components of the Document Manager stand-in's form too (the same native file for both). Any
+' other file opens as an empty document with one configuration.
 Imports System.IO
 Imports System.Xml.Linq
 
@@ -103,15 +104,15 @@ Namespace SolidWorks.Interop.sldworks
             Try
                 root = XDocument.Load(fileName).Root
             Catch ex As Exception
-                ' A file this stand-in did not write opens as an empty document.
+                ' A file of neither stand-in's form opens as an empty document.
             End Try
-            If root Is Nothing OrElse root.Name.LocalName <> "StandInDocument" Then Return
+            If root Is Nothing OrElse (root.Name.LocalName <> "StandInDocument" AndAlso root.Name.LocalName <> "SwDMDocument") Then Return
             Configurations.Clear()
             ActiveConfig = Nothing
             For Each e In root.Elements("Configuration")
                 Dim configuration = AddConfiguration(CStr(e.Attribute("name")))
                 configuration.ReadXml(e)
-                If CStr(e.Attribute("active")) = "true" Then ActiveConfig = configuration
+                If CStr(e.Attribute("active")) = "true" OrElse configuration.Name = CStr(root.Attribute("activeConfiguration")) Then ActiveConfig = configuration
             Next
             If Configurations.Count = 0 Then AddConfiguration("Default")
             If ActiveConfig Is Nothing Then ActiveConfig = Configurations(0)
