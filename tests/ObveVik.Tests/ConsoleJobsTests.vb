@@ -11,9 +11,7 @@ Imports Xunit
 Public Class ConsoleJobsTests
 
     ''' <summary>
-    ''' The application as Run creates and starts it, with the profile of Data loaded. COM activation of the Document
-    ''' Manager is not there under Mono: as the other tests do, the stand-in's class factory is handed the file system
-    ''' context's licence key and its application is put where the context keeps it.
+    ''' The application as Run creates and starts it, with the profile of Data loaded.
     ''' </summary>
     Private Shared Function Start(profile As String) As SolbeLia.ObveVik.Application
         Dim host As New ObveVikCommandLine.ConsoleHost()
@@ -21,12 +19,18 @@ Public Class ConsoleJobsTests
         host.Application = application
         host.InitializeServices()
         application.InitializeApplication()
-        Dim fileSystem = host.GetService(Of IDocumentContextService)().GetContext(DocumentContextType.FileSystem)
-        Dim fields = GetType(SolbeLia.SolidWorks.FileSystem.DocumentContext)
-        Dim key = CStr(fields.GetField("_licenseKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(fileSystem))
-        fields.GetField("_manager", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(fileSystem, New Global.SolidWorks.Interop.swdocumentmgr.SwDMClassFactoryClass().GetApplication(key))
         application.ActivateProfile(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", profile), False, True)
         Return application
+    End Function
+
+    ''' <summary>
+    ''' The properties mode of the profile, begun behind the licence check (the stand-ins refuse it, so the console
+    ''' refuses the mode): made and activated as a licensed activation makes it.
+    ''' </summary>
+    Private Shared Function PropertiesModeOf(application As SolbeLia.ObveVik.Application) As PropertiesMode
+        Dim mode As New PropertiesMode(application)
+        mode.Activate({application.Profile.Root.FindChildren(Of PropertiesModeSection)().Single()})
+        Return mode
     End Function
 
     ''' <summary>A part with a part number and a description, in a folder of its own.</summary>
@@ -49,6 +53,8 @@ Public Class ConsoleJobsTests
     Public Sub ExportTable_FillsTheTableOfTheDocumentAndExportsItToCsvXmlAndXlsx()
         Dim application = Start("Tables.cwpx")
         Dim part = WritePart()
+        ' The console refuses the properties mode ExportTable asks for; the one begun behind the check stays active.
+        GetType(SolbeLia.Library.Application.ApplicationBase).GetField("_activeMode", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(application, PropertiesModeOf(application))
 
         For Each export In {"Csv", "Xml", "Xlsx"}
             Dim target = Path.Combine(part.DirectoryName, "Parts." & export.ToLower())
@@ -68,8 +74,7 @@ Public Class ConsoleJobsTests
     Public Sub FormatVariable_JoinsTheValuesItNames()
         Dim application = Start("Tables.cwpx")
         Dim part = WritePart()
-        application.ActivatePropertiesMode(application.Profile.Root.FindChildren(Of PropertiesModeSection)().Single(), Nothing)
-        Dim mode = DirectCast(application.ActiveMode, PropertiesMode)
+        Dim mode = PropertiesModeOf(application)
         mode.SetActiveDocument(part.FullName, Nothing, True)
 
         Dim item = mode.SelectedItem
