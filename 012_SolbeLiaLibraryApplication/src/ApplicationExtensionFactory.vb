@@ -62,7 +62,14 @@ Namespace SolbeLia.Library.Application
                         Dim _extensionAssembly As Assembly = Assembly.LoadFile(_extensionFile)
 
                         'Make a reference to all available types in the assembly.
-                        For Each _configType In _extensionAssembly.GetTypes()
+                        Dim _types As Type()
+                        Try
+                            _types = _extensionAssembly.GetTypes()
+                        Catch ex As ReflectionTypeLoadException
+                            ' Types over a framework the runtime lacks (WPF views under Mono) are skipped.
+                            _types = ex.Types.Where(Function(t) t IsNot Nothing).ToArray()
+                        End Try
+                        For Each _configType In _types
 
                             'Make a reference to the extension extension class.
                             ' Asked of the base classes only: the assembly's views don't load where WPF is missing (Mono).

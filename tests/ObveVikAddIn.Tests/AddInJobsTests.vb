@@ -196,7 +196,7 @@ Public Class AddInJobsTests
             server.Users("designer") = "s3cret"
             Try
                 Assert.False(_addIn.ConnectToSW(_sw, Cookie))
-                Assert.Contains("NotificationsPresenter.Notify", _addIn.Failure.ToString())
+                Assert.True(_addIn.Failure.ToString().Contains("NotificationsPresenter.Notify"), _addIn.Failure.ToString())
                 Dim app = _addIn.Application
                 Dim extension = Assert.IsType(Of SoveliaConnectorExtension)(app.Extensions.Single())
                 Dim section As New SoveliaConnectorModeSection With {.BaseAddress = server.Address, .CacheFolder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))}
