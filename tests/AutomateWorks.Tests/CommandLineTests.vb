@@ -35,7 +35,7 @@ Public Class CommandLineTests
             {"OpenDocument", Path.Combine(folder, "bracket.sldprt")})
         TestSetup.RunningExcel = New Excel.Application()
         Dim sheet = DirectCast(TestSetup.RunningExcel.Workbooks.Open(configurator).Worksheets("SolidWorks"), Excel.Worksheet)
-        Dim addIn As New ScreenlessAddIn()
+        Dim addIn As New TestSwAddin()
         Assert.True(addIn.ConnectToSW(New SldWorks(), 1), addIn.Failure?.ToString())
         Try
             Assert.Equal(1, AutomateWorksCommandLine.Program.Run({"-Mode", "RunConfigurator", "-ShowProgress"}))
@@ -48,25 +48,5 @@ Public Class CommandLineTests
             TestSetup.RunningExcel = Nothing
         End Try
     End Sub
-
-End Class
-
-''' <summary>
-''' The AutomateWorks add-in as SolidWorks loads it, less what needs WPF: its screen factory is not offered, and a
-''' failure is kept instead of shown in a message box.
-''' </summary>
-Friend Class ScreenlessAddIn
-    Inherits SolbeLia.AutomateWorks.SolidWorksAddin.SwAddin
-
-    Public Property Failure As Exception
-
-    Protected Overrides Sub HandleException(ex As Exception)
-        Failure = ex
-    End Sub
-
-    Public Overrides Function GetService(Of T As Class)() As T
-        If GetType(T) Is GetType(IUserInterfaceFactory) Then Return Nothing
-        Return MyBase.GetService(Of T)()
-    End Function
 
 End Class
