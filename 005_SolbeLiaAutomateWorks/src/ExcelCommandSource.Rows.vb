@@ -211,7 +211,7 @@ Public Class ExcelCommandSource
             Next
             Return
         End If
-        Dim marked = properties.FirstOrDefault(Function(p) p.GetCustomAttributes(markerType, True).Any())
+        Dim marked = properties.FirstOrDefault(Function(p) Attribute.IsDefined(p, markerType))
         If marked Is Nothing AndAlso markerType Is GetType(ValueAttribute) Then
             marked = properties.FirstOrDefault(Function(p) p.Name = "RawValue")
         End If

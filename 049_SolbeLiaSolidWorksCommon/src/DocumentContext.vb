@@ -53,10 +53,11 @@ Public MustInherit Class DocumentContext
     End Function
 
     ''' <summary>
-    ''' Reached by the commands that no derived context maps.
+    ''' Reached by the commands that no derived context maps: NotImplementedException, as the base
+    ''' throws, lets the document context service ask its next context.
     ''' </summary>
     Public Overrides Function CreateCommand(info As Command) As CommandImplementation
-        Throw New NotSupportedException($"{Me.ContextName} does not support {info.GetType.Name}.")
+        Throw New NotImplementedException($"{Me.ContextName} does not support {info.GetType.Name}.")
     End Function
 
     Public Overridable Function GetPreviewBitmapFile(documentPath As String, configurationName As String, outputFileName As String) As Boolean

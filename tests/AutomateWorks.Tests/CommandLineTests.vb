@@ -20,29 +20,31 @@ Public Class CommandLineTests
     End Sub
 
     ''' <summary>
-    ''' The run button while SolidWorks runs the AutomateWorks add-in: the command line runs the active workbook's file
-    ''' step itself and sends the CAD step to the add-in's RPC service, writes each step's state to its row, and exits
-    ''' with 1 because the add-in's CAD session failed the CAD step.
+    ''' The run button while SolidWorks runs the AutomateWorks add-in: the command line sends the CAD steps to the
+    ''' add-in's RPC service, whose CAD session opens the part, sets its custom property and saves it under a new name,
+    ''' and exits with 0; a configurator whose step opens a missing file exits with 1 and shows the failure in its row.
     ''' </summary>
     <Fact>
-    Public Sub CommandLineRunsStepsThroughTheAddInAndReportsAFailedStep()
+    Public Sub CommandLineRunsCadStepsThroughTheAddIn()
         TestSetup.Initialize()
         Dim folder = TestSetup.NewFolder()
-        Dim source = Path.Combine(folder, "part.txt")
-        File.WriteAllText(source, "part")
-        Dim configurator = TestSetup.WriteConfigurator(Path.Combine(folder, "run.xlsx"),
-            {"CopyFile", source, Path.Combine(folder, "copy.txt")},
-            {"OpenDocument", Path.Combine(folder, "bracket.sldprt")})
+        Dim part = Path.Combine(folder, "bracket.SLDPRT")
+        File.WriteAllText(part, String.Empty)
         TestSetup.RunningExcel = New Excel.Application()
-        Dim sheet = DirectCast(TestSetup.RunningExcel.Workbooks.Open(configurator).Worksheets("SolidWorks"), Excel.Worksheet)
+        TestSetup.RunningExcel.Workbooks.Open(TestSetup.WriteConfigurator(Path.Combine(folder, "run.xlsx"),
+            {"OpenDocument", part},
+            {"SetCustomProperty", "Designer@@bracket", "J. Smith"},
+            {"SaveDocumentAs", Path.Combine(folder, "bracket-2.SLDPRT")}))
         Dim addIn As New TestSwAddin()
         Assert.True(addIn.ConnectToSW(New SldWorks(), 1), addIn.Failure?.ToString())
         Try
-            Assert.Equal(1, AutomateWorksCommandLine.Program.Run({"-Mode", "RunConfigurator", "-ShowProgress"}))
+            Assert.Equal(0, AutomateWorksCommandLine.Program.Run({"-Mode", "RunConfigurator", "-ShowProgress"}))
+            Assert.Contains("J. Smith", File.ReadAllText(Path.Combine(folder, "bracket-2.SLDPRT")))
 
-            Assert.True(File.Exists(Path.Combine(folder, "copy.txt")))
-            Assert.Equal({"Executed", "Failed"}, {CStr(sheet.Range("D2").Value), CStr(sheet.Range("D3").Value)})
-            Assert.Contains("does not support OpenDocumentCommand", CStr(sheet.Range("E3").Value))
+            Dim sheet = DirectCast(TestSetup.RunningExcel.Workbooks.Open(TestSetup.WriteConfigurator(Path.Combine(folder, "missing.xlsx"),
+                {"OpenDocument", Path.Combine(folder, "missing.SLDPRT")})).Worksheets("SolidWorks"), Excel.Worksheet)
+            Assert.Equal(1, AutomateWorksCommandLine.Program.Run({"-Mode", "RunConfigurator", "-ShowProgress"}))
+            Assert.Equal("Failed", CStr(sheet.Range("D2").Value))
         Finally
             addIn.DisconnectFromSW()
             TestSetup.RunningExcel = Nothing

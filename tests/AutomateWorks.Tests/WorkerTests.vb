@@ -174,6 +174,21 @@ Public Class WorkerTests
     End Sub
 
     ''' <summary>
+    ''' WorkerApplication.exe started without arguments (as the worker settings start it with Windows): its empty
+    ''' command line reaches the worker's ExecuteCommand, which shows the worker's home mode (the program's window is
+    ''' WPF, which Mono lacks).
+    ''' </summary>
+    <Fact>
+    Public Sub WorkerStartedWithoutArgumentsShowsItsHomeMode()
+        Dim application = StartWorker("http://127.0.0.1:9/")
+
+        application.ExecuteCommand(String.Join(" ", New String() {}))
+
+        Assert.IsType(Of WorkerHomeMode)(application.ActiveMode)
+        application.TerminateApplication()
+    End Sub
+
+    ''' <summary>
     ''' Credentials the server refuses keep the worker at the login, with the reason in its messages.
     ''' </summary>
     <Fact>

@@ -18,7 +18,7 @@ Public Module Program
         host.Application = application
 
         application.InitializeApplication()
-        If args.Length > 0 Then application.ExecuteCommand(String.Join(" ", args))
+        application.ExecuteCommand(String.Join(" ", args))
         If application.MainUserInterface Is Nothing Then
             Console.Error.WriteLine("No main window: the host has no user interface for the application.")
         Else

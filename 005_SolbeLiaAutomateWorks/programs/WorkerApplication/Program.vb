@@ -22,7 +22,7 @@ Public Module Program
 
         host.InitializeServices()
         application.InitializeApplication()
-        If args.Length > 0 Then application.ExecuteCommand(String.Join(" ", args))
+        application.ExecuteCommand(String.Join(" ", args))
         If application.MainUserInterface Is Nothing Then
             Console.Error.WriteLine("No main window: the host has no user interface for the application.")
         Else
