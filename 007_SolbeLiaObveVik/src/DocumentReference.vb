@@ -254,8 +254,8 @@ Namespace SolbeLia.ObveVik
             Dim references = DocumentReferences
             Dim components As New List(Of Component)
 
-            If _configuration IsNot Nothing AndAlso _configuration.ReferencedDocuments IsNot Nothing Then
-                For Each reference In _configuration.ReferencedDocuments
+            If _configuration IsNot Nothing Then
+                For Each reference In _configuration.CreateReferenceReader().Read(cancellationToken)
                     If cancellationToken.IsCancellationRequested Then Return
                     If skipExcludeFromBom AndAlso reference.ExcludeFromBom Then Continue For
                     Dim child = references.GetReference(reference.ReferencedDocumentPath, reference.ReferencedConfigurationName)

@@ -189,8 +189,8 @@ Namespace SolbeLia.ObveVik
             Dim columnNames As IEnumerable(Of String) = Me.Columns.Select(Function(c) c.ColumnName)
             ' HasColumn guards items that lack a column. They yield Nothing and are written as a
             ' styled blank cell.
-            Dim headers As IEnumerable(Of Func(Of ItemItemPresenter, Object)) = Me.Columns.Select(Function(c) Function(ip As ItemItemPresenter) If(c.HasColumn(ip), c.Getter(ip), Nothing))
-            Dim backgrounds As IEnumerable(Of Func(Of ItemItemPresenter, System.Windows.Media.Brush)) = Me.Columns.Select(Function(c) Function(ip As ItemItemPresenter) If(c.HasColumn(ip), ip.CellBackgroundColor(c.VariableId), Nothing))
+            Dim headers As IEnumerable(Of Func(Of ItemItemPresenter, Object)) = Me.Columns.Select(Of Func(Of ItemItemPresenter, Object))(Function(c) Function(ip As ItemItemPresenter) If(c.HasColumn(ip), c.Getter(ip), Nothing))
+            Dim backgrounds As IEnumerable(Of Func(Of ItemItemPresenter, System.Windows.Media.Brush)) = Me.Columns.Select(Of Func(Of ItemItemPresenter, System.Windows.Media.Brush))(Function(c) Function(ip As ItemItemPresenter) If(c.HasColumn(ip), ip.CellBackgroundColor(c.VariableId), Nothing))
 
             'Setup helpers to calculate positions
             Dim topLeft As TargetRange = currentRange

@@ -61,7 +61,7 @@ Namespace SolbeLia.ObveVik
         ''' </summary>
         Public Sub Update(token As CancellationToken)
             If String.IsNullOrEmpty(_documentPath) Then
-                UpdateActiveDocument(token)
+                MyBase.UpdateActiveDocument(token)
             End If
             If token.IsCancellationRequested Then Return
 
@@ -76,6 +76,13 @@ Namespace SolbeLia.ObveVik
                 SelectItems({New Item(Nothing, row.Key, row)})
             End If
             Presenter?.UpdateUserInterface()
+        End Sub
+
+        ''' <summary>
+        ''' The active document changed, or the application opened one (-Document): the mode shows it.
+        ''' </summary>
+        Public Overrides Sub UpdateActiveDocument(token As CancellationToken)
+            Update(token)
         End Sub
 
         ''' <summary>

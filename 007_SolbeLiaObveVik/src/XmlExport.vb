@@ -141,7 +141,7 @@ Namespace SolbeLia.ObveVik
       ' Cloning gives a writable culture, so the separator changes without touching the thread's
       ' culture. With "," the value 3.5 is written as "3,5".
       Dim FixedFormatProvider = CType(CultureInfo.CurrentCulture.Clone(), CultureInfo)
-      FixedFormatProvider.NumberFormat.NumberDecimalSeparator = ExportSection.DecimalSeparator
+      If Not String.IsNullOrEmpty(ExportSection.DecimalSeparator) Then FixedFormatProvider.NumberFormat.NumberDecimalSeparator = ExportSection.DecimalSeparator
 
       For Each asm As ItemItemPresenter In items
 
@@ -182,7 +182,7 @@ Namespace SolbeLia.ObveVik
 
       Dim itemElements As New List(Of XElement)
       Dim FixedFormatProvider = CType(CultureInfo.CurrentCulture.Clone(), CultureInfo)
-      FixedFormatProvider.NumberFormat.NumberDecimalSeparator = ExportSection.DecimalSeparator
+      If Not String.IsNullOrEmpty(ExportSection.DecimalSeparator) Then FixedFormatProvider.NumberFormat.NumberDecimalSeparator = ExportSection.DecimalSeparator
       Dim itemTableSection = ExportSection.FindParent(Of ItemTableSection)
 
       ' Mass properties are read only when a parent ItemTableSection exists and enables them.
