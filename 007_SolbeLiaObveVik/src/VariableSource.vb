@@ -8,10 +8,11 @@ Namespace SolbeLia.ObveVik
     ''' <summary>
     ''' What BOM rows and items share: the profile's variables of one selection, each made on first
     ''' use from its definition and the value the selection was read with, the selection's
-    ''' classification, and the feed of its value changes.
+    ''' classification, and the feed of its value changes. As a dictionary (IItem.Variables, the
+    ''' parameters of a custom expression) it holds the variables' values by their equation names.
     ''' </summary>
     Public MustInherit Class VariableSource
-        Implements IVariableSource, INotifyPropertyChanged, IDisposable, IObservable(Of FeedBase)
+        Implements IVariableSource, INotifyPropertyChanged, IDisposable, IObservable(Of FeedBase), IDictionary
 
         Private ReadOnly _mode As DocumentManagerMode
         Private ReadOnly _initialValues As IDictionary(Of String, Object)
@@ -193,6 +194,105 @@ Namespace SolbeLia.ObveVik
 
         Public Sub ResetInitialValue(id As String) Implements IVariableSource.ResetInitialValue
             _initialValues.Remove(id)
+        End Sub
+
+#End Region
+
+#Region "Values by name"
+
+        Private Function FindDefinitionByName(key As Object) As VariableSection
+            Dim profile = _mode?.Profile
+            If profile Is Nothing OrElse profile.Root Is Nothing OrElse key Is Nothing Then Return Nothing
+            Return profile.Root.Variables.FindVariableByEquationName(key.ToString())
+        End Function
+
+        Private Function ValuesByName() As Hashtable
+            Dim values As New Hashtable(StringComparer.OrdinalIgnoreCase)
+            If _mode?.Profile?.Root Is Nothing Then Return values
+            For Each definition In _mode.Profile.Root.Variables.AllVariables
+                values(definition.EquationVariableName) = Variable(definition.Id)?.Value
+            Next
+            Return values
+        End Function
+
+        Private Property IDictionary_Item(key As Object) As Object Implements IDictionary.Item
+            Get
+                Dim definition = FindDefinitionByName(key)
+                Return If(definition Is Nothing, Nothing, Variable(definition.Id)?.Value)
+            End Get
+            Set(value As Object)
+                Throw New NotSupportedException()
+            End Set
+        End Property
+
+        Private ReadOnly Property IDictionary_Keys As ICollection Implements IDictionary.Keys
+            Get
+                Return ValuesByName().Keys
+            End Get
+        End Property
+
+        Private ReadOnly Property IDictionary_Values As ICollection Implements IDictionary.Values
+            Get
+                Return ValuesByName().Values
+            End Get
+        End Property
+
+        Private ReadOnly Property IDictionary_IsReadOnly As Boolean Implements IDictionary.IsReadOnly
+            Get
+                Return True
+            End Get
+        End Property
+
+        Private ReadOnly Property IDictionary_IsFixedSize As Boolean Implements IDictionary.IsFixedSize
+            Get
+                Return True
+            End Get
+        End Property
+
+        Private ReadOnly Property ICollection_Count As Integer Implements ICollection.Count
+            Get
+                Return ValuesByName().Count
+            End Get
+        End Property
+
+        Private ReadOnly Property ICollection_SyncRoot As Object Implements ICollection.SyncRoot
+            Get
+                Return Me
+            End Get
+        End Property
+
+        Private ReadOnly Property ICollection_IsSynchronized As Boolean Implements ICollection.IsSynchronized
+            Get
+                Return False
+            End Get
+        End Property
+
+        Private Function IDictionary_Contains(key As Object) As Boolean Implements IDictionary.Contains
+            Return FindDefinitionByName(key) IsNot Nothing
+        End Function
+
+        Private Sub IDictionary_Add(key As Object, value As Object) Implements IDictionary.Add
+            Throw New NotSupportedException()
+        End Sub
+
+        Private Sub IDictionary_Clear() Implements IDictionary.Clear
+            Throw New NotSupportedException()
+        End Sub
+
+        Private Sub IDictionary_Remove(key As Object) Implements IDictionary.Remove
+            Throw New NotSupportedException()
+        End Sub
+
+        Private Function IDictionary_GetEnumerator() As IDictionaryEnumerator Implements IDictionary.GetEnumerator
+            Return ValuesByName().GetEnumerator()
+        End Function
+
+        Private Function IEnumerable_GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return ValuesByName().GetEnumerator()
+        End Function
+
+        Private Sub ICollection_CopyTo(array As Array, index As Integer) Implements ICollection.CopyTo
+            ValuesByName().CopyTo(array, index)
         End Sub
 
 #End Region

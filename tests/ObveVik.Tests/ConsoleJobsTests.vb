@@ -84,4 +84,18 @@ Public Class ConsoleJobsTests
         Assert.Equal("100-002-Bracket", label.Value)
     End Sub
 
+    ' Issue 30 item 5: an inline custom expression reads the item's variables by their names.
+    <Fact>
+    Public Sub CustomExpression_JoinsTheValuesItNames()
+        Dim application = Start("CustomExpression.cwpx")
+        Dim mode = PropertiesModeOf(application)
+        mode.SetActiveDocument(WritePart().FullName, Nothing, True)
+
+        Dim item = mode.SelectedItem
+        Dim label = item.Variable("Label")
+        item.Variable("PartNo").Value = "100-002"
+
+        Assert.Equal("Bracket 100-002", label.Value)
+    End Sub
+
 End Class
