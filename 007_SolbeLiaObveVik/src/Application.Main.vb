@@ -52,6 +52,15 @@ Namespace SolbeLia.ObveVik
         End Property
 
         ''' <summary>
+        ''' ObveVik is licensed, and its settings keep its activation, under this assembly's product name.
+        ''' </summary>
+        Protected Overrides ReadOnly Property AssemblyInfo As Microsoft.VisualBasic.ApplicationServices.AssemblyInfo
+            Get
+                Return New Microsoft.VisualBasic.ApplicationServices.AssemblyInfo(GetType(Application).Assembly)
+            End Get
+        End Property
+
+        ''' <summary>
         ''' The online help when the settings ask for it (the default), else the help file beside the application.
         ''' </summary>
         Public Overrides ReadOnly Property HelpFileName As String

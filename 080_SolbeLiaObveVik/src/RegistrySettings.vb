@@ -73,8 +73,8 @@ Public Class RegistrySettings : Inherits SettingResource : Implements IApplicati
         End Get
         Set(value As Uri)
             ' Stored as AbsoluteUri, the full escaped form, which New Uri in the getter reads
-            ' back.
-            Me.Sections("Security").Settings("ActivationServerUrl").Value = value.AbsoluteUri
+            ' back; Nothing (no address yet) as empty text, which the getter reads as Nothing.
+            Me.Sections("Security").Settings("ActivationServerUrl").Value = If(value Is Nothing, String.Empty, value.AbsoluteUri)
         End Set
     End Property
 

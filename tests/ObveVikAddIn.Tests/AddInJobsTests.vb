@@ -315,6 +315,22 @@ Public Class AddInJobsTests
     End Sub
 
     ''' <summary>
+    ''' Issue 30 item 6: leaving the activation mode keeps its settings under the product ObveVik is licensed as; the
+    ''' add-in returns home and unloads.
+    ''' </summary>
+    <Fact>
+    Public Sub LeavingTheActivationModeKeepsItsSettingsAndGoesHome()
+        Dim app = Connect()
+        _addIn.Modes_ActivationMode_Invoke()
+
+        _addIn.Modes_HomeMode_Invoke()
+
+        Assert.Null(_addIn.Failure)
+        Assert.IsType(Of HomeMode)(app.ActiveMode)
+        Assert.True(_addIn.DisconnectFromSW())
+    End Sub
+
+    ''' <summary>
     ''' Issue 22 item 9: Help is on and opens the online help, unless the settings turn it off: then the help file beside
     ''' the add-in, which is not in the repository.
     ''' </summary>
