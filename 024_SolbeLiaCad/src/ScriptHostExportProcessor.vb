@@ -158,6 +158,10 @@ Public Class ScriptHostExportProcessor
             Dim objectRef As New ObjectReference("CustomExport", New LegacyExportApi())
 
             Me._scriptHost.ObjectReferences.Add(objectRef)
+            ' The script class the host generates names the object's type and, in its constructor, the
+            ' collection of object references: the compile is given both assemblies.
+            Me._scriptHost.AssemblyReferences.Add(New AssemblyReference(GetType(LegacyExportApi).Assembly))
+            Me._scriptHost.AssemblyReferences.Add(New AssemblyReference(GetType(ObjectReferenceCollection).Assembly))
 
             Logging.LogVerbose("Compiling script...")
             Me._scriptHost.Compile()
