@@ -6,13 +6,15 @@ Public Class PropertiesModeTests
 
     ' The properties mode as the add-in shows it: the profile's properties mode is activated on the document open in
     ' SOLIDWORKS, its variables read the document's custom properties; an edit is pending until the mode applies it.
+    ' The part is in the Document Manager's form, its properties' types named (issue 30 item 8).
     <Fact>
     Public Sub ReadEditAndApplyTheActiveDocumentsProperties()
         Dim part = Path.Combine(DocumentJobsHost.NewFolder(), "Bracket.SLDPRT")
-        File.WriteAllText(part, <StandInDocument type="1">
-                                    <Property name="Description" type="30" value="Bracket"/>
-                                    <Property name="PartNo" type="30" value="100-001"/>
-                                </StandInDocument>.ToString())
+        File.WriteAllText(part, <SwDMDocument activeConfiguration="Default">
+                                    <Property name="Description" type="swDmCustomInfoText" value="Bracket"/>
+                                    <Property name="PartNo" type="swDmCustomInfoText" value="100-001"/>
+                                    <Configuration name="Default"/>
+                                </SwDMDocument>.ToString())
         Dim host = DocumentJobsHost.WithProfile()
         Dim errors, warnings As Integer
         Dim document = host.SolidWorks.OpenDoc6(part, 1, 0, "", errors, warnings)

@@ -212,9 +212,23 @@ Namespace SolidWorks.Interop.sldworks
 
         Friend Sub ReadXml(parent As XElement)
             For Each e In parent.Elements("Property")
-                _entries.Add(New Entry With {.Name = CStr(e.Attribute("name")), .Type = CInt(e.Attribute("type")), .Value = CStr(e.Attribute("value"))})
+                _entries.Add(New Entry With {.Name = CStr(e.Attribute("name")), .Type = ReadType(CStr(e.Attribute("type"))), .Value = CStr(e.Attribute("value"))})
             Next
         End Sub
+
+        ''' <summary>
+        ''' A property's type as a number (this stand-in's form) or as the Document Manager's member name (its form,
+        ''' swDmCustomInfoText); none is text, as the Document Manager stand-in reads it.
+        ''' </summary>
+        Private Shared Function ReadType(text As String) As Integer
+            Dim names As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase) From {
+                {"swDmCustomInfoUnknown", 0}, {"swDmCustomInfoNumber", 3}, {"swDmCustomInfoDouble", 5},
+                {"swDmCustomInfoYesOrNo", 11}, {"swDmCustomInfoText", 30}, {"swDmCustomInfoDate", 64}}
+            Dim type As Integer
+            If String.IsNullOrEmpty(text) Then Return 30
+            If Integer.TryParse(text, type) OrElse names.TryGetValue(text, type) Then Return type
+            Throw New FormatException("Unknown custom property type " & text)
+        End Function
 
         Friend Sub WriteXml(parent As XElement)
             For Each entry In _entries
