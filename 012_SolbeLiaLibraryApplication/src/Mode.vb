@@ -145,11 +145,12 @@ Public Class Mode
 
     Protected Overridable Sub OnPropertyChanged(e As PropertyChangedEventArgs)
         ' On the dispatcher thread the event fires at once. From any other thread it is queued and
-        ' fires after the caller returns. The queued call passes this check, so it does not loop.
+        ' fires after the caller returns (at Normal priority, the overload Mono's WindowsBase implements). The queued call
+        ' passes this check, so it does not loop.
         If VerifyAccess() Then
             RaiseEvent PropertyChanged(Me, e)
         Else
-            Dispatcher.BeginInvoke(New Action(Of PropertyChangedEventArgs)(AddressOf OnPropertyChanged), e)
+            Dispatcher.BeginInvoke(DispatcherPriority.Normal, New Action(Of PropertyChangedEventArgs)(AddressOf OnPropertyChanged), e)
         End If
     End Sub
 

@@ -13,7 +13,7 @@ Imports SolbeLia.Library.Application
 Public Class ProfileEditorMode
     Inherits Mode
 
-    Private _profile As Profile
+    Private WithEvents _profile As Profile
     Private _targetFeatureRef As String
     Private _suppressValidation As Integer
     Private _recentFiles As ProfileEditorModeRecentFilesPresenter
@@ -122,6 +122,7 @@ Public Class ProfileEditorMode
         loaded.Load(fileName)
         SetProfile(loaded)
         RecentFiles.NotifyDocumentOpened?.Invoke(fileName)
+        RecentFiles.SaveSettings()
     End Sub
 
     Private Sub SetProfile(profile As Profile)
@@ -136,6 +137,13 @@ Public Class ProfileEditorMode
     End Sub
 
     Private Sub OnPropertyChanging(propertyName As String)
+    End Sub
+
+    ''' <summary>
+    ''' The file commands follow the profile's unsaved changes.
+    ''' </summary>
+    Private Sub Profile_HasChangesChanged(sender As Object, e As EventArgs) Handles _profile.HasChangesChanged
+        OnPropertyChanged(New PropertyChangedEventArgs(NameOf(Profile.HasChanges)))
     End Sub
 
     Friend ReadOnly Property RecentFiles As ProfileEditorModeRecentFilesPresenter
@@ -163,6 +171,7 @@ Public Class ProfileEditorMode
         If String.IsNullOrEmpty(fileName) Then Return
         _profile.SaveAs(fileName)
         RecentFiles.NotifyDocumentOpened?.Invoke(fileName)
+        RecentFiles.SaveSettings()
     End Sub
 
     Public Sub OpenProfileFolder()

@@ -353,9 +353,9 @@ Public MustInherit Class ProfileSectionPresenter
         Dim dropped = DirectCast(other, ProfileSectionPresenter)
         Dim target = GetActualDropTarget(dropped.Section.GetType(), keyStates)
         If target Is Me Then
-            dropped.Section.MoveTo(_section)
+            dropped.MoveTo(Me)
         Else
-            dropped.Section.MoveAfter(_section)
+            dropped.MoveAfter(Me)
         End If
         ProfileEditorModePresenter?.RebuildAndEnqueueValidation()
     End Sub

@@ -39,4 +39,24 @@ Partial Public Class EditorJobsTests
         Assert.Equal(0, CInt(materialLists.CanDrop(dragged, Move, 0)))
     End Sub
 
+    ''' <summary>
+    ''' A feature dragged with Shift onto another folder goes into it, and its node shows once, in that folder.
+    ''' </summary>
+    <Fact>
+    Public Sub FeatureDraggedIntoAnotherFolderShowsOnceThere()
+        Dim mode = OpenInEditor(CopyOfProfile("CleanUp.cwpx"))
+        Dim folders = mode.Profile.Root.Features.Children.OfType(Of UserDefinedFeatureSection)().ToArray()
+        Dim feature = folders(0).Children.OfType(Of CreateSectionFeatureSection)().Last()
+        Dim source = mode.Presenter.Root.FindPresenter(folders(0))
+        Dim target As Object = mode.Presenter.Root.FindPresenter(folders(1))
+        Assert.Equal(2, source.Children.Count)
+        Const Move = 2, Shift = 4
+
+        target.Drop(mode.Presenter.Root.FindPresenter(feature), Move, Shift)
+        mode.Application.RunPendingTasks()
+
+        Assert.Same(target, Assert.Single(AllPresenters(mode.Presenter.Root).Where(Function(p) p.Section Is feature)).Parent)
+        Assert.Same(folders(1), feature.Parent)
+    End Sub
+
 End Class

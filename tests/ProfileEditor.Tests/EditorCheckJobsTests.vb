@@ -42,8 +42,11 @@ Partial Public Class EditorJobsTests
 
         Dim text = System.Windows.Clipboard.GetText()
         Assert.StartsWith("""", text)
-        ' ObveVikCommandLine.exe, which the command names, is beside the editor.
-        Assert.True(IO.File.Exists(text.Split(""""c)(1)), text)
+        ' ObveVikCommandLine.exe, which the command names, is beside the editor and runs the profile there.
+        Using program = Process.Start(New ProcessStartInfo("mono", $"""{text.Split(""""c)(1)}"" -Profile ""{mode.Profile.FullPath}""") With {.UseShellExecute = False})
+            Assert.True(program.WaitForExit(120000))
+            Assert.Equal(0, program.ExitCode)
+        End Using
         Assert.Contains($"-profile ""{mode.Profile.FullPath}""", text)
         Assert.Contains($" {action.CommandLineApplicationCommand} ", text)
         Assert.EndsWith($"-profile ""{action.Id}""", text)
