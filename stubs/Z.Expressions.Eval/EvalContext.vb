@@ -41,9 +41,10 @@ Namespace Z.Expressions
         ''' Compiles the expression with the given variables (name and type). The delegate takes the
         ''' values of the variables the expression uses, by name; a missing value or one that does not
         ''' convert to the variable's type gives the type's default. Without case sensitivity, names
-        ''' that differ only in case are one variable.
+        ''' that differ only in case are one variable. An empty expression gives Nothing and reads no variable.
         ''' </summary>
         Public Function Compile(code As String, parameterTypes As IDictionary(Of String, Type)) As Func(Of IDictionary, Object)
+            If String.IsNullOrWhiteSpace(code) Then Return Function(values As IDictionary) Nothing
             Dim interpreter = CreateInterpreter()
             Dim nameComparer = If(IsCaseSensitive, StringComparer.Ordinal, StringComparer.OrdinalIgnoreCase)
             Dim declared = If(parameterTypes, New Dictionary(Of String, Type)).

@@ -123,18 +123,26 @@ Public Class ConsoleJobsTests
         Assert.Equal("100-002-Bracket", label.Value)
     End Sub
 
-    ' Issue 30 item 5: an inline custom expression reads the item's variables by their names.
+    ' Issue 30 item 5: an inline custom expression reads the item's variables by their names. Issue 34: Code runs the
+    ' custom expression that ExprRule holds (empty at first), once ExprRule is edited and applied.
     <Fact>
     Public Sub CustomExpression_JoinsTheValuesItNames()
         Dim application = Start("CustomExpression.cwpx")
         Dim mode = PropertiesModeOf(application)
-        mode.SetActiveDocument(WritePart().FullName, Nothing, True)
+        Dim part = WritePart()
+        mode.SetActiveDocument(part.FullName, Nothing, True)
 
         Dim item = mode.SelectedItem
         Dim label = item.Variable("Label")
+        Dim code = item.Variable("Code")
         item.Variable("PartNo").Value = "100-002"
 
         Assert.Equal("Bracket 100-002", label.Value)
+
+        item.Variable("ExprRule").Value = "PartNo + ""+"" + Description"
+        mode.ApplyChanges()
+        Assert.Equal("100-002+Bracket", code.Value)
+        Assert.Equal("100-002+Bracket", XDocument.Load(part.FullName).<SwDMDocument>.<Property>.Single(Function(p) p.@name = "Code").@value)
     End Sub
 
 End Class
