@@ -10,8 +10,8 @@ Partial Friend Class CommandRow
             ResolveCommandTypes()
         End If
         For Each cmd As Type In _types
-            ' False means attributes inherited from base types are ignored.
-            Dim attributes As Object() = cmd.GetCustomAttributes(GetType(Interfaces.Cad.SelectionTypeAttribute), False)
+            ' True means attributes inherited from base types are matched too.
+            Dim attributes As Object() = cmd.GetCustomAttributes(GetType(Interfaces.Cad.SelectionTypeAttribute), True)
             For Each t As Interfaces.Cad.SelectionTypeAttribute In attributes
                 ' This is a bitwise flag test, so any shared flag matches. A type with several
                 ' matching attributes is yielded once per attribute.

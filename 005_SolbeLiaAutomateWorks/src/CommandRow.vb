@@ -40,9 +40,9 @@ Partial Class CommandRow
     End If
 
     For Each type In _types
-      ' Inherit is False here, so a type cached only through an inherited attribute yields
-      ' nothing.
-      Dim attrs = type.GetCustomAttributes(GetType(SelectionTypeAttribute), False)
+      ' Inherit is True here, so a type cached only through an inherited attribute is still
+      ' matched.
+      Dim attrs = type.GetCustomAttributes(GetType(SelectionTypeAttribute), True)
       For i = 0 To attrs.Length - 1
         Dim attribute = CType(attrs(i), SelectionTypeAttribute)
         ' Matches on any shared flag bit; Exit For yields each type once even when several
