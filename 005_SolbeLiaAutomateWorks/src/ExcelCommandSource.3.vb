@@ -5,7 +5,7 @@ Imports SolbeLia.Interfaces.Cad
 ''' <summary>
 ''' Acts both as a command source and as a command factory.
 ''' </summary>
-Public Class ExcelCommandSource
+Partial Public Class ExcelCommandSource
     Inherits CommandSource
     Implements ICommandFactory
 
