@@ -74,8 +74,9 @@ Public Class LoggedInUserPresenter
                                                 Me.OnPropertyChanged("CurrentUser")
                                             End Sub))
         Catch ex As Exception
-            ' Any failure clears the field without raising a change notification.
-            Me._currentUser = Nothing
+            ' Any failure clears the user, raises the change notification and passes the error on.
+            Me.CurrentUser = Nothing
+            Throw
         End Try
     End Sub
     Public Sub Logout()
