@@ -84,12 +84,13 @@ Public Class WorkbookPresenter
 
                 _workbook.Dispose()
                 _workbook = Nothing
+                _dataAdapter = Nothing
             End If
 
             Dim dataAdapter As Interfaces.AutomateWorks.IDataAdapter = ServiceContainer.GetService(Of Interfaces.AutomateWorks.IDataAdapter)()
             _workbook = dataAdapter.GetWorkbook(_fileName)
 
-            ' When no workbook is returned, _dataAdapter is left unchanged.
+            ' When no workbook is returned, _dataAdapter stays Nothing.
             If _workbook IsNot Nothing Then
                 _dataAdapter = _workbook.DataAdapter
             End If
