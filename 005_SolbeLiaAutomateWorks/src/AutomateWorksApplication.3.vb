@@ -17,7 +17,7 @@ Public Class AutomateWorksApplication
                 Trace.TraceInformation("Sending usae data succeeded.", GetType(SolbeLia.Library.Application.Application).Name)
             End If
         Catch ex As Exception
-            Trace.TraceError("Failed to send usage data: " & ex.Message, GetType(SolbeLia.Library.Application.Application).Name)
+            Trace.TraceError("Failed to send usage data: {0}", ex.Message, GetType(SolbeLia.Library.Application.Application).Name)
         End Try
     End Sub
 
