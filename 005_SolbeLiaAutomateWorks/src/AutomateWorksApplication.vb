@@ -41,7 +41,7 @@ Public Class AutomateWorksApplication : Inherits Application
 
         Catch ex As Exception
 
-            Trace.TraceError("Failed to send usage data: " & ex.Message, GetType(Application).Name)
+            Trace.TraceError("Failed to send usage data: {0}", ex.Message, GetType(Application).Name)
 
         End Try
 

@@ -42,7 +42,7 @@ Partial Public Class WorkerApplication
         Trace.TraceInformation("Sending usae data succeeded.", GetType(Library.Application.Application).Name)
       End If
     Catch e As Exception
-      Trace.TraceError("Failed to send usage data: " + e.Message, GetType(Library.Application.Application).Name)
+      Trace.TraceError("Failed to send usage data: {0}", e.Message, GetType(Library.Application.Application).Name)
     End Try
   End Function
 

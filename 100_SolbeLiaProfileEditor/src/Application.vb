@@ -410,7 +410,7 @@ Partial Public Class Application
                                        GetType(Application).Name)
             End If
         Catch ex As Exception
-            Trace.TraceError("Failed to send usage data: " & ex.Message,
+            Trace.TraceError("Failed to send usage data: {0}", ex.Message,
                              GetType(Application).Name)
         End Try
     End Sub
