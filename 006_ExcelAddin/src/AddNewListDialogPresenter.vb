@@ -209,7 +209,7 @@ Public Class AddNewListDialogPresenter
 			builder.AppendLine(stringResource.Translate("AddNewListDialogPresenter.ValidationErrorMessageBox.SheetNameIsEmptyStringMessage"))
 		End If
 
-		If (_sheetNames.Contains(_listName)) Then
+		If (_sheetNames.Contains(_listName, StringComparer.CurrentCultureIgnoreCase)) Then
 			result = False
 			builder.AppendLine(String.Format(stringResource.Translate("AddNewListDialogPresenter.ValidationErrorMessageBox.SheetAlreadyExistsMessage"), _listName))
 		End If
@@ -247,14 +247,19 @@ Public Class AddNewListDialogPresenter
 								   Dim itemCount2 = Int32.Parse(_itemCount)
 
 								   If (_addListBox And itemCount2 > 0) Then
-									   ' Plus one turns the zero-based index into Excel's
-									   ' one-based sheet index. The dropdown is added and that
+									   ' The index selects a name in SheetNames, and the sheet
+									   ' is found by that name. The dropdown is added and that
 									   ' sheet activated before the list cells below are
 									   ' written.
-									   _workbook.UsingWorksheet(_addListBoxToSheetIndex + 1, Sub(selectedSheet As Excel.Worksheet)
-																								 LateBoundFunctions.CreateDropdown(selectedSheet, _listName, itemCount2)
-																								 selectedSheet.Activate()
-																							 End Sub
+									   Dim selectedSheetName = _sheetNames.ElementAtOrDefault(_addListBoxToSheetIndex)
+									   _workbook.ForEachWorksheet(Function(selectedSheet As Excel.Worksheet)
+																	  If (String.Equals(selectedSheet.Name, selectedSheetName)) Then
+																		  LateBoundFunctions.CreateDropdown(selectedSheet, _listName, itemCount2)
+																		  selectedSheet.Activate()
+																		  Return False
+																	  End If
+																	  Return True
+																  End Function
 																)
 								   End If
 
@@ -345,7 +350,7 @@ Public Class AddNewListDialogPresenter
 		Do
 			name = String.Format(newListName, index)
 			index = index + 1
-		Loop While (_sheetNames.Contains(name))
+		Loop While (_sheetNames.Contains(name, StringComparer.CurrentCultureIgnoreCase))
 		Return name
 	End Function
 

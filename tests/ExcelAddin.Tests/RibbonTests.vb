@@ -83,6 +83,25 @@ Public Class RibbonTests
         Assert.Equal("'Colors'!$A$1", dropDown.LinkedCell)
     End Sub
 
+    ''' <summary>
+    ''' The sheet offered for the drop-down lies behind the command sheet, which the dialog does not offer.
+    ''' </summary>
+    <Fact>
+    Public Sub AddNewList_WithListBox_BehindTheCommandSheet_PutsTheDropDownOnTheChosenSheet()
+        Dim wb = NewWorkbook()
+        Host.Click("AddSolidWorksSheetButton")
+        DirectCast(wb.Worksheets.Add(After:=Sheet(wb, "SolidWorks")), Excel.Worksheet).Name = "Data"
+        Dim presenter As New ExcelAddin.AddNewListDialogPresenter(wb) With {
+            .ListName = "Sizes", .ItemCount = "2", .AddListBox = True, .AddListBoxToSheetIndex = 1}
+        Assert.Equal({"Sheet1", "Data"}, presenter.SheetNames)
+
+        DirectCast(presenter.OkCommand, ICommand).Execute(Nothing)
+
+        Dim dropDown = DirectCast(Sheet(wb, "Data").DropDowns(1), Excel.DropDown)
+        Assert.Equal("'Sizes'!$A$3:$A$4", dropDown.ListFillRange)
+        Assert.Equal(0, DirectCast(Sheet(wb, "Sizes").DropDowns(), Excel.DropDowns).Count)
+    End Sub
+
     <Fact>
     Public Sub GoToFirstAndCommandPage_ActivateThoseSheets()
         Dim wb = NewWorkbook()
