@@ -50,6 +50,9 @@ Partial Public Class ExcelAdapter
             Return visible
         End Get
         Set(ByVal value As Boolean)
+            If (_excel Is Nothing) Then
+                Throw New InvalidOperationException("Connection to Excel is not open.")
+            End If
             Using helper As New ExcelHelper()
                 Try
                     If (value) Then
@@ -371,6 +374,8 @@ Partial Public Class ExcelAdapter
                     Dim fileName As String = nativeWorkbook.FullName
                     If _excel.Dialogs(Microsoft.Office.Interop.Excel.XlBuiltInDialog.xlDialogSaveAs).Show = True Then
                         Dim newFileName As String = nativeWorkbook.FullName
+                        ' The dialog has already saved the workbook, so Excel's own save is cancelled.
+                        cancel = True
                         ' After a confirmed Save As, the tracked wrapper is renamed and moved to
                         ' the new key, so later lookups by the new full name find it.
                         If _workbooks.ContainsKey(fileName) Then

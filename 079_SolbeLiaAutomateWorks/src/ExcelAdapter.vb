@@ -167,6 +167,9 @@ Partial Public Class ExcelAdapter
             End If
         End Get
         Set(value As Boolean)
+            If _excel Is Nothing Then
+                Throw New InvalidOperationException("Connection to Excel is not open.")
+            End If
             Using New ExcelHelper
                 Try
                     If value Then
