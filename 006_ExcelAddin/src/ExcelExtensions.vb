@@ -260,12 +260,12 @@ Module ExcelExtensions
         Finally
             Marshal.ReleaseComObject(sheet)
             sheet = Nothing
-        End Try
 
-        ' Released only after the new sheet, so the sheet never outlives a live handle to its
-        ' collection.
-        Marshal.ReleaseComObject(sheets)
-        sheets = Nothing
+            ' Released only after the new sheet, so the sheet never outlives a live handle to its
+            ' collection.
+            Marshal.ReleaseComObject(sheets)
+            sheets = Nothing
+        End Try
     End Sub
 
     <Runtime.CompilerServices.Extension()>
@@ -284,7 +284,7 @@ Module ExcelExtensions
 
     <Runtime.CompilerServices.Extension()>
     Public Sub UsingActiveWorksheet(wb As Excel.Workbook, callback As Action(Of Excel.Worksheet))
-        Dim worksheet = DirectCast(wb.ActiveSheet, Excel.Worksheet)
+        Dim worksheet = TryCast(wb.ActiveSheet, Excel.Worksheet)
         If worksheet IsNot Nothing Then
             Try
                 callback(worksheet)
@@ -301,14 +301,20 @@ Module ExcelExtensions
         ' The selection can be a shape or chart instead of cells. The callback runs only when it
         ' is a Range.
         If selection IsNot Nothing Then
-            Dim range = TryCast(selection, Excel.Range)
-            If range IsNot Nothing Then
-                callback(range)
-                Marshal.ReleaseComObject(range)
-                range = Nothing
-            End If
-            Marshal.ReleaseComObject(selection)
-            selection = Nothing
+            Try
+                Dim range = TryCast(selection, Excel.Range)
+                If range IsNot Nothing Then
+                    Try
+                        callback(range)
+                    Finally
+                        Marshal.ReleaseComObject(range)
+                        range = Nothing
+                    End Try
+                End If
+            Finally
+                Marshal.ReleaseComObject(selection)
+                selection = Nothing
+            End Try
         End If
     End Sub
 
@@ -340,17 +346,19 @@ Module ExcelExtensions
     <Runtime.CompilerServices.Extension()>
     Public Sub UsingWorksheet(workbook As Excel.Workbook, sheetName As String, callback As Action(Of Excel.Worksheet))
         Dim sheets = workbook.Worksheets
-        Dim sheet = DirectCast(sheets(sheetName), Excel.Worksheet) '.Net changes ByRef objects to something stupid. Reported and was answered "By design"
-
         Try
-            callback(sheet)
-        Finally
-            Marshal.ReleaseComObject(sheet)
-            sheet = Nothing
-        End Try
+            Dim sheet = DirectCast(sheets(sheetName), Excel.Worksheet) '.Net changes ByRef objects to something stupid. Reported and was answered "By design"
 
-        Marshal.ReleaseComObject(sheets)
-        sheets = Nothing
+            Try
+                callback(sheet)
+            Finally
+                Marshal.ReleaseComObject(sheet)
+                sheet = Nothing
+            End Try
+        Finally
+            Marshal.ReleaseComObject(sheets)
+            sheets = Nothing
+        End Try
     End Sub
 
     ''' <summary>
@@ -359,17 +367,19 @@ Module ExcelExtensions
     <Runtime.CompilerServices.Extension()>
     Public Sub UsingWorksheet(workbook As Excel.Workbook, sheetIndex As Integer, callback As Action(Of Excel.Worksheet))
         Dim sheets = workbook.Worksheets
-        Dim sheet = DirectCast(sheets(sheetIndex), Excel.Worksheet) '.Net treats ByRef objects stupidly
-
         Try
-            callback(sheet)
-        Finally
-            Marshal.ReleaseComObject(sheet)
-            sheet = Nothing
-        End Try
+            Dim sheet = DirectCast(sheets(sheetIndex), Excel.Worksheet) '.Net treats ByRef objects stupidly
 
-        Marshal.ReleaseComObject(sheets)
-        sheets = Nothing
+            Try
+                callback(sheet)
+            Finally
+                Marshal.ReleaseComObject(sheet)
+                sheet = Nothing
+            End Try
+        Finally
+            Marshal.ReleaseComObject(sheets)
+            sheets = Nothing
+        End Try
     End Sub
 
     ''' <summary>

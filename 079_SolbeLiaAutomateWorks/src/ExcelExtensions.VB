@@ -193,9 +193,8 @@ Friend Module ExcelExtensions
             callback(temp)
         Finally
             Marshal.ReleaseComObject(temp) : temp = Nothing
+            Marshal.ReleaseComObject(sheets) : sheets = Nothing
         End Try
-
-        Marshal.ReleaseComObject(sheets) : sheets = Nothing
     End Sub
 
     <Runtime.CompilerServices.Extension()>
@@ -212,7 +211,7 @@ Friend Module ExcelExtensions
 
     <Runtime.CompilerServices.Extension()>
     Public Sub UsingActiveWorksheet(wb As Excel.Workbook, callback As Action(Of Excel.Worksheet))
-        Dim sheet As Excel.Worksheet = wb.ActiveSheet
+        Dim sheet As Excel.Worksheet = TryCast(wb.ActiveSheet, Excel.Worksheet)
         If Not Object.ReferenceEquals(sheet, Nothing) Then
             Try
                 callback(sheet)
@@ -227,13 +226,18 @@ Friend Module ExcelExtensions
     Public Sub UsingSelection(excel As Excel.Application, callback As Action(Of Excel.Range))
         Dim selection As Object = excel.Selection
         If Not Object.ReferenceEquals(selection, Nothing) Then
-            Dim range As Excel.Range = TryCast(selection, Excel.Range)
-            If Not Object.ReferenceEquals(range, Nothing) Then
-                callback(range)
-                Marshal.ReleaseComObject(range) : range = Nothing
-            End If
-
-            Marshal.ReleaseComObject(selection) : selection = Nothing
+            Try
+                Dim range As Excel.Range = TryCast(selection, Excel.Range)
+                If Not Object.ReferenceEquals(range, Nothing) Then
+                    Try
+                        callback(range)
+                    Finally
+                        Marshal.ReleaseComObject(range) : range = Nothing
+                    End Try
+                End If
+            Finally
+                Marshal.ReleaseComObject(selection) : selection = Nothing
+            End Try
         End If
     End Sub
 
@@ -259,29 +263,33 @@ Friend Module ExcelExtensions
     <Runtime.CompilerServices.Extension()>
     Public Sub UsingWorksheet(workbook As Excel.Workbook, sheetName As String, callback As Action(Of Excel.Worksheet))
         Dim sheets As Excel.Sheets = workbook.Worksheets
-        Dim sheet As Excel.Worksheet = sheets(sheetName)
-
         Try
-            callback(sheet)
-        Finally
-            Marshal.ReleaseComObject(sheet) : sheet = Nothing
-        End Try
+            Dim sheet As Excel.Worksheet = sheets(sheetName)
 
-        Marshal.ReleaseComObject(sheets) : sheets = Nothing
+            Try
+                callback(sheet)
+            Finally
+                Marshal.ReleaseComObject(sheet) : sheet = Nothing
+            End Try
+        Finally
+            Marshal.ReleaseComObject(sheets) : sheets = Nothing
+        End Try
     End Sub
 
     <Runtime.CompilerServices.Extension()>
     Public Sub UsingWorksheet(workbook As Excel.Workbook, sheetIndex As Integer, callback As Action(Of Excel.Worksheet))
         Dim sheets As Excel.Sheets = workbook.Worksheets
-        Dim sheet As Excel.Worksheet = sheets(sheetIndex)
-
         Try
-            callback(sheet)
-        Finally
-            Marshal.ReleaseComObject(sheet) : sheet = Nothing
-        End Try
+            Dim sheet As Excel.Worksheet = sheets(sheetIndex)
 
-        Marshal.ReleaseComObject(sheets) : sheets = Nothing
+            Try
+                callback(sheet)
+            Finally
+                Marshal.ReleaseComObject(sheet) : sheet = Nothing
+            End Try
+        Finally
+            Marshal.ReleaseComObject(sheets) : sheets = Nothing
+        End Try
     End Sub
 
     <Runtime.CompilerServices.Extension()>
