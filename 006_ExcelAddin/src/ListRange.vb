@@ -113,6 +113,8 @@ Class ListRange
                         _itm = _getRange.Value
                     End If
 
+                    _shouldUpddateOnCalculate = _shouldUpddateOnCalculate Or CBool(_getRange.HasFormula)
+
                 End If
 
                 _items.Add(_itm)

@@ -137,8 +137,6 @@ Friend Class ListRange
                         Else
                             cellArray.Add(o1.Value)
                         End If
-                        ' Only lines with more than one cell add to this flag. A list one cell
-                        ' wide never sets it, so NotifyCalculated raises nothing for it.
                         _shouldUpddateOnCalculate = _shouldUpddateOnCalculate Or CBool(o1.HasFormula)
                     Next
                     o = cellArray.ToArray
@@ -158,6 +156,7 @@ Friend Class ListRange
                     Else
                         o = o1.Value
                     End If
+                    _shouldUpddateOnCalculate = _shouldUpddateOnCalculate Or CBool(o1.HasFormula)
 
                 End If
                 retVal.Add(o)

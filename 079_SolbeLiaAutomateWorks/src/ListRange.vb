@@ -11,7 +11,7 @@ Friend Class ListRange
 
     Private _containedRanges As New List(Of String)
     ''' <summary>
-    ''' Set by GetList when a cell it reads inside an array item has a formula. NotifyCalculated
+    ''' Set by GetList when a cell it reads has a formula. NotifyCalculated
     ''' raises a Value change only while this is True.
     ''' </summary>
     Private _shouldUpddateOnCalculate As Boolean
@@ -112,6 +112,7 @@ Friend Class ListRange
                     Else
                         v = c.Value
                     End If
+                    _shouldUpddateOnCalculate = _shouldUpddateOnCalculate Or CBool(c.HasFormula)
                 End If
                 lst.Add(v)
             Next
