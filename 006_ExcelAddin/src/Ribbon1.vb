@@ -508,11 +508,16 @@ Public Class Ribbon1
             If waitForExit Then
                 ' The wait happens on a background task so Excel stays responsive. The run buttons
                 ' are enabled again when the process exits.
+                Dim uiContext As System.Threading.SynchronizationContext = If(System.Threading.SynchronizationContext.Current, New System.Windows.Forms.WindowsFormsSynchronizationContext())
                 Task.Factory.StartNew(Sub()
                                           startedProcess.WaitForExit()
-                                          UpdateRunButtonControls(True)
+                                          startedProcess.Dispose()
+                                          uiContext.Post(Sub(state) UpdateRunButtonControls(True), Nothing)
                                       End Sub)
             Else
+                If startedProcess IsNot Nothing Then
+                    startedProcess.Dispose()
+                End If
                 ' Without a wait, the run buttons are disabled only while the process is being
                 ' launched.
                 UpdateRunButtonControls(True)
