@@ -71,9 +71,9 @@ Public Class StringResource
     ''' </summary>
     Public ReadOnly Property HasChanges() As Boolean
         Get
-            ' XDeclaration is not a node, so FirstNode is the root element unless something
-            ' comes before it. DeepEquals compares the whole element tree.
-            If Not XNode.DeepEquals(_xmlDocument.FirstNode, _originalXmlDocument.FirstNode) Then
+            ' XDeclaration is not a node, so it is not compared. DeepEquals on the documents
+            ' compares every top-level node and the whole element tree.
+            If Not XNode.DeepEquals(_xmlDocument, _originalXmlDocument) Then
                 Return True
             End If
 
@@ -91,6 +91,8 @@ Public Class StringResource
         ' The copy constructor clones the tree, so edits to the working document never reach
         ' the snapshot.
         Me._xmlDocument = New XDocument(Me._originalXmlDocument)
+        Me._languages = Nothing
+        Me._currentLanguage = Nothing
     End Sub
 
     Sub Load(ByVal fileName As String)
@@ -104,6 +106,8 @@ Public Class StringResource
 
         Me._originalXmlDocument = XDocument.Load(fileName)
         Me._xmlDocument = New XDocument(Me._originalXmlDocument)
+        Me._languages = Nothing
+        Me._currentLanguage = Nothing
     End Sub
 
     ''' <summary>
@@ -268,12 +272,12 @@ Partial Public Class LanguageCollection
     Private _stringResource As StringResource
 
     ''' <summary>
-    ''' The name match is exact and case-sensitive. An unknown name creates and adds a language,
+    ''' The name match ignores letter case. An unknown name creates and adds a language,
     ''' which also appends its element to the root.
     ''' </summary>
     Default Public Overloads ReadOnly Property Item(ByVal name As String) As Language
         Get
-            Dim languages = From language In Me Where language.Name.Equals(name) Select language
+            Dim languages = From language In Me Where String.Equals(language.Name, name, StringComparison.OrdinalIgnoreCase) Select language
             Dim language_ As Language = Nothing
 
             If languages.Count > 0 Then
@@ -306,8 +310,8 @@ Partial Public Class LanguageCollection
                 Next
 
             Case NotifyCollectionChangedAction.Reset
-                ' Removes every child element of the root, not only Language elements.
-                _rootElement.Elements.Remove()
+                ' Removes only the Language elements of the root.
+                _rootElement.<res:Language>.Remove()
 
             Case NotifyCollectionChangedAction.Replace
             Case NotifyCollectionChangedAction.Move

@@ -40,12 +40,12 @@ Partial Public Class LanguageCollection
 
 
     ''' <summary>
-    ''' Matching uses ordinal String.Equals, so case must match. An unknown name creates and
+    ''' Matching ignores letter case, as the stored name is the culture's. An unknown name creates and
     ''' attaches a new language. A name that is not a valid culture makes CultureInfo throw.
     ''' </summary>
     Default Public Overloads ReadOnly Property Item(ByVal name As String) As Language
         Get
-            Dim sectionGroup = From s In Me Where s.Name.Equals(name)
+            Dim sectionGroup = From s In Me Where s.Name.Equals(name, StringComparison.OrdinalIgnoreCase)
             Dim createdNodes = From s In sectionGroup Select s
 
             Dim node As Language = Nothing

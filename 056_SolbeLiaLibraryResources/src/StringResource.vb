@@ -68,9 +68,9 @@ Public Class StringResource
 
     Public ReadOnly Property HasChanges As Boolean
         Get
-            ' Compares the first top-level node of the working copy with the snapshot taken at
-            ' the last Load or Save.
-            If Not XNode.DeepEquals(_xmlDocument.FirstNode, _originalXmlDocument.FirstNode) Then
+            ' Compares every top-level node of the working copy with the snapshot taken at the
+            ' last Load or Save.
+            If Not XNode.DeepEquals(_xmlDocument, _originalXmlDocument) Then
                 Return True
             End If
             Return False
@@ -85,6 +85,8 @@ Public Class StringResource
             ' The working copy is a deep copy, so edits never reach the snapshot used by
             ' HasChanges.
             _xmlDocument = New XDocument(_originalXmlDocument)
+            _languages = Nothing
+            _currentLanguage = Nothing
         Catch ex As Exception
             StructuredTraceSource.Instance.TraceInformation(ex.Message)
             StructuredTraceSource.Instance.TraceInformation(ex.StackTrace)
@@ -103,6 +105,8 @@ Public Class StringResource
         Try
             _originalXmlDocument = XDocument.Load(fileName)
             _xmlDocument = New XDocument(_originalXmlDocument)
+            _languages = Nothing
+            _currentLanguage = Nothing
         Catch ex As Exception
             StructuredTraceSource.Instance.TraceInformation(ex.Message)
             StructuredTraceSource.Instance.TraceInformation(ex.StackTrace)
