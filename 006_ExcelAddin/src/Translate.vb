@@ -60,7 +60,7 @@ Public Class Translate
     ''' </summary>
     Private ReadOnly Property ShortKey As String
         Get
-            If Not Me._key.Contains(".") Then
+            If Me._key Is Nothing OrElse Not Me._key.Contains(".") Then
                 Return Me._key
             End If
             Dim parts As String() = Me.Key.Split(New Char() {"."c})
@@ -125,6 +125,9 @@ Public Class Translate
 
     Private ReadOnly Property IsInDesignMode As Boolean
         Get
+            If _targetObject Is Nothing Then
+                Return DesignerProperties.GetIsInDesignMode(New DependencyObject())
+            End If
             Return DesignerProperties.GetIsInDesignMode(_targetObject)
         End Get
     End Property

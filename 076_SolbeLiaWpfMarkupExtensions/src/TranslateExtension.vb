@@ -298,7 +298,7 @@ Public Class Translate
     ''' </summary>
     Private ReadOnly Property ShortKey() As String
         Get
-            If Not _key.Contains(".") Then
+            If _key Is Nothing OrElse Not _key.Contains(".") Then
                 Return _key
             Else
                 Dim parts As String() = Key.Split(New Char() {"."c})
@@ -411,6 +411,9 @@ Public Class Translate
             ' GetIsInDesignMode reads a dependency property of the target. Off the owning
             ' thread, the read goes through Dispatcher.Invoke, which blocks until it
             ' completes.
+            If _targetObject Is Nothing Then
+                Return DesignerProperties.GetIsInDesignMode(New DependencyObject())
+            End If
             If CheckAccess() Then
                 Return DesignerProperties.GetIsInDesignMode(_targetObject)
             Else
