@@ -118,7 +118,7 @@ Public Class TranslateExtension
         If provideValueTarget Is Nothing Then
             Return Nothing
         End If
-        Return CType(provideValueTarget.TargetObject, FrameworkElement)
+        Return TryCast(provideValueTarget.TargetObject, FrameworkElement)
     End Function
 
     ''' <summary>
@@ -141,7 +141,7 @@ Public Class TranslateExtension
         If provideValueTarget.TargetProperty IsNot Nothing Then
             If provideValueTarget.TargetProperty.GetType().Equals(GetType(DependencyProperty)) Then
                 targetProperty = CType(provideValueTarget.TargetProperty, DependencyProperty).Name
-            ElseIf provideValueTarget.TargetProperty.GetType().Equals(GetType(PropertyInfo)) Then
+            ElseIf TypeOf provideValueTarget.TargetProperty Is PropertyInfo Then
                 targetProperty = CType(provideValueTarget.TargetProperty, PropertyInfo).Name
             ElseIf provideValueTarget.TargetProperty.GetType().Equals(GetType(PropertyDescriptor)) Then
                 targetProperty = CType(provideValueTarget.TargetProperty, PropertyDescriptor).Name

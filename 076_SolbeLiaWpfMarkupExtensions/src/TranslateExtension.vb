@@ -163,9 +163,8 @@ Public Class TranslateExtension
             Return Nothing
         End If
 
-        ' CType throws InvalidCastException for a target that is neither Nothing nor a
-        ' FrameworkElement. ResolveKey uses TryCast for the same object.
-        Return CType(target.TargetObject, FrameworkElement)
+        ' A target that is not a FrameworkElement gives Nothing, as in ResolveKey.
+        Return TryCast(target.TargetObject, FrameworkElement)
     End Function
 
     ''' <summary>
@@ -188,7 +187,7 @@ Public Class TranslateExtension
         If target.TargetProperty IsNot Nothing Then
             If target.TargetProperty.[GetType]().Equals(GetType(DependencyProperty)) Then
                 translationKeyPropertyName = DirectCast(target.TargetProperty, DependencyProperty).Name
-            ElseIf target.TargetProperty.[GetType]().Equals(GetType(PropertyInfo)) Then
+            ElseIf TypeOf target.TargetProperty Is PropertyInfo Then
                 translationKeyPropertyName = DirectCast(target.TargetProperty, PropertyInfo).Name
             ElseIf target.TargetProperty.[GetType]().Equals(GetType(PropertyDescriptor)) Then
                 translationKeyPropertyName = DirectCast(target.TargetProperty, PropertyDescriptor).Name
