@@ -267,10 +267,10 @@ Partial Public Class Workbook
         If _worksheets IsNot Nothing Then
             Marshal.ReleaseComObject(_worksheets)
             _worksheets = Nothing
-            _names = Nothing
         End If
         If _names IsNot Nothing Then
             Marshal.ReleaseComObject(_names)
+            _names = Nothing
         End If
         If _workbook IsNot Nothing Then
             Dim releasedWorkbook = _workbook
