@@ -171,7 +171,12 @@ Namespace SolbeLia.ObveVik.Activities
             ' Contents is written before any nested step runs, so text from WriteContents always
             ' comes after it.
             If value IsNot Nothing Then
-                streamWriter.Append(value)
+                Try
+                    streamWriter.Append(value)
+                Catch
+                    streamWriter.Close()
+                    Throw
+                End Try
 
             End If
 
@@ -183,19 +188,35 @@ Namespace SolbeLia.ObveVik.Activities
                 Return
             End If
 
-            ' The writer stays open across the nested steps and is closed in OnContentsCompleted.
+            ' The writer stays open across the nested steps and is closed when they finish or fault.
             ' The "StringBuilder" key is reused, so the nested steps write straight into the file.
             _streamWriter.Set(context, streamWriter)
             Dim variables As New Dictionary(Of String, Object) From {{"StringBuilder", streamWriter}}
-            context.ScheduleDelegate(Me.WriteContents, variables, AddressOf OnContentsCompleted)
+            context.ScheduleDelegate(Me.WriteContents, variables, AddressOf OnContentsCompleted, AddressOf OnContentsFaulted)
 
         End Sub
 
         Private Sub OnContentsCompleted(context As NativeActivityContext, instance As ActivityInstance, result As IDictionary(Of String, Object))
 
             ' Closing flushes everything the nested steps wrote and releases the file handle.
-            _streamWriter.Get(context).Close()
+            CloseStreamWriter(context)
             OnCompleted(context)
+
+        End Sub
+
+        Private Sub OnContentsFaulted(faultContext As NativeActivityFaultContext, propagatedException As Exception, propagatedFrom As ActivityInstance)
+
+            CloseStreamWriter(faultContext)
+
+        End Sub
+
+        Private Sub CloseStreamWriter(context As NativeActivityContext)
+
+            Dim writer = _streamWriter.Get(context)
+            If writer IsNot Nothing Then
+                _streamWriter.Set(context, Nothing)
+                writer.Close()
+            End If
 
         End Sub
 
