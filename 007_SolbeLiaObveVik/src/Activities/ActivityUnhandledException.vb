@@ -16,7 +16,7 @@ Public Class ActivityUnhandledException
     Public Sub New(ByVal workwlowState As Stack(Of Activity), ByVal exception As Exception)
         MyBase.New(ComposeMessage(workwlowState, exception), exception)
         _workflowState = workwlowState
-        _activity = Activity
+        _activity = If(workwlowState.Count > 0, workwlowState.Peek(), Nothing)
     End Sub
 
     Public ReadOnly Property WorkflowState() As Stack(Of Activity)
