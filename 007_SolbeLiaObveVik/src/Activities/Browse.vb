@@ -178,7 +178,7 @@ Namespace SolbeLia.ObveVik.Activities
 
             Using dialog = Me.CreateDialog(fileName)
 
-                ' With the default True, a save dialog also accepts only existing files.
+                ' A save dialog defaults this to False, so new file names are accepted.
                 dialog.CheckFileExists = Me.CheckFileExists.Get(context)
                 dialog.CheckPathExists = Me.CheckPathExists.Get(context)
                 dialog.InitialDirectory = Me.InitialDirectory.Get(context)
@@ -227,6 +227,10 @@ Namespace SolbeLia.ObveVik.Activities
     <ToolboxBitmap(GetType(ShowOpenFileDialog), "Folder_32x32.png")>
     Public Class ShowSaveFileDialog
         Inherits BrowseForFileActivity
+
+        Public Sub New()
+            Me.CheckFileExists = New Literal(Of Boolean)(False)
+        End Sub
 
         Protected Overrides Function CreateDialog(proposedFileName As String) As FileDialog
             Return New SaveFileDialog
