@@ -401,7 +401,9 @@ Public Class SubroutineOutArgumentsFactory
             Dim profile As ActivitySection = Nothing
             designer.Context.Services.Subscribe(SubroutineInArgumentsFactory.DesignerHelperType,
                 Sub(serviceType As Type, helper As Object)
-                    profile = CType(helper.ModeSection.Activities, ProfileSection).FindChild(Of ActivitySection)(useProfile.Value)
+                    If helper.ModeSection IsNot Nothing Then
+                        profile = CType(helper.ModeSection.Activities, ProfileSection).FindChild(Of ActivitySection)(useProfile.Value)
+                    End If
                 End Sub)
 
             If profile IsNot Nothing Then
