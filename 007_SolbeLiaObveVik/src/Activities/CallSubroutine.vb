@@ -521,6 +521,8 @@ Namespace SolbeLia.ObveVik.Activities
                     dic.Add("MaxLevel", activityInfo.TotalLevels)
 
                     context.ScheduleDelegate(ForEachChild, dic, AddressOf InternalExecute)
+                Else
+                    MyBase.OnCompleted(context, activity)
                 End If
             Else
                 MyBase.OnCompleted(context, activity)
