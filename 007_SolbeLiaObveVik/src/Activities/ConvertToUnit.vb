@@ -64,7 +64,8 @@ Namespace SolbeLia.ObveVik.Activities
         Private Function GetMultiplier(unit As MassUnit) As SIMultiplier
             Select Case unit
                 Case MassUnit.Kilogram : Return SIMultiplier.Unit
-                Case MassUnit.Pound : Return SIMultiplier.Kilo
+                ' A pound has no SI multiplier, so it is reported as not implemented.
+                Case MassUnit.Pound : Return Nothing
                 Case MassUnit.Gram : Return SIMultiplier.Milli
                 Case Else : Return Nothing
             End Select
@@ -87,7 +88,7 @@ Namespace SolbeLia.ObveVik.Activities
             ' the null check.
             Dim doc = DirectCast(Document.Get(context), DocumentReference)
             If doc Is Nothing Then
-                Throw New ArgumentNullException("Document is not set.")
+                Throw New ArgumentNullException("Document", "Document is not set.")
             End If
 
             Dim toConvert As Double = Value.Get(context)
