@@ -120,7 +120,7 @@ Public Class CreateItem
         ' A new item gets the offset and value source; an existing item with the same id is
         ' reused, only its offset is overwritten, and OnItemCreated is skipped.
         If newItem Is Nothing Then
-            newItem = table.CreateItem(id, row, True)
+            newItem = table.CreateItem(id, row, Me.CreateTableRow.Get(context))
             newItem.LevelOffset = offset
             newItem.ValueSource = VariableValueSource
             ' Result is set before the hooks so UpdateItem can read it.
