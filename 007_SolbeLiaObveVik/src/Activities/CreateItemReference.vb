@@ -117,6 +117,9 @@ Public Class CreateItemReference
                     OnItemCreatedCompleted(context, Nothing, Nothing)
                     Return
                 Else
+                    If child.IsParentOf(parent) Then
+                        Throw New InvalidOperationException($"Failed to create item reference {parent.Id}->{child.Id} as it would create circular reference.")
+                    End If
                     Dim requestedIndex As Int32 = parent.References.Count
                     Dim refResult As ItemGridPresenter.CreateItemReferenceResult = table.CreateItemReference(Nothing, parent, child, True, requestedIndex, Nothing, Nothing)
                     Result.Set(context, refResult.Result)
