@@ -21,7 +21,7 @@ Public Class CurrentWindowsUserName
         Dim implementation = GetObveVik(context)
         If implementation Is Nothing OrElse Not implementation.IsCancellationRequested Then
             MyBase.Execute(context)
-            If implementation.IsCancellationRequested Or Not IsEnabled.Get(context) Then
+            If (implementation IsNot Nothing AndAlso implementation.IsCancellationRequested) Or Not IsEnabled.Get(context) Then
                 OnCompleted(context)
                 Exit Sub
             End If
