@@ -109,7 +109,7 @@ Namespace SolbeLia.ObveVik.Activities
             End If
 
             'Determine target filename.
-            Dim target_filename As String = Me.FileName.Get(context)
+            Dim target_filename As String = If(Me.FileName Is Nothing, Nothing, Me.FileName.Get(context))
             Dim file_name_builder As New Api.StringBuilder(target_filename)
             Me._fileNameBuilder.Set(context, file_name_builder)
 
@@ -179,6 +179,7 @@ Namespace SolbeLia.ObveVik.Activities
             obvevik.ShowNotification("Started exporting document...")
             ' Document events are off only around the export call.
             obvevik.DisableDocumentEvents()
+            Try
 
             Dim is_active = Me.ActiveSheetOnly.Get(context)
             ' file_extension was taken before any extension was appended. Only a target that
@@ -201,7 +202,9 @@ Namespace SolbeLia.ObveVik.Activities
                                                    False)
             End If
 
+            Finally
             obvevik.EnableDocumentEvents()
+            End Try
             obvevik.ShowNotification("Finished exporting document.")
 
             ' FileInfo is built from the target path, not from anything the export returns.
