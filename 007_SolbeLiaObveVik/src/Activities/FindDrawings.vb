@@ -141,6 +141,7 @@ Namespace SolbeLia.ObveVik.Activities
             Else
                 ' Reached on cancellation or when the files run out, including when no file
                 ' matched.
+                e.Dispose()
                 Me.OnCompleted(context)
             End If
         End Sub
