@@ -19,7 +19,7 @@ Namespace SolbeLia.ObveVik.Activities
 				' A null code is hashed as empty text rather than failing.
 				If String.IsNullOrEmpty(code) Then code = String.Empty
 				Using hasher As SHA1 = SHA1.Create()
-					Dim hashBytes() As Byte = hasher.ComputeHash(Encoding.ASCII.GetBytes(code))
+					Dim hashBytes() As Byte = hasher.ComputeHash(Encoding.UTF8.GetBytes(code))
 					' The first four hash bytes are appended as unpadded decimals, so bytes 7,
 					' 200, 15, 3 give "7200153", which can be 4 to 12 digits long.
 					For i As Integer = 0 To 3
