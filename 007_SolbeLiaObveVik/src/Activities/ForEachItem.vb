@@ -64,7 +64,7 @@ Namespace SolbeLia.ObveVik.Activities
                 If obveVik.DocumentManagerMode.Presenter?.TableViewPresenter Is Nothing Then
                     grid = obveVik.DocumentManagerMode.DummyItemGrid
                 Else
-                    grid = (TryCast(obveVik.DocumentManagerMode.Presenter.TableViewPresenter.ActiveTab, ItemTabPresenter)).ContentPresenter
+                    grid = TryCast(obveVik.DocumentManagerMode.Presenter.TableViewPresenter.ActiveTab, ItemTabPresenter)?.ContentPresenter
                 End If
             End If
 
@@ -85,14 +85,15 @@ Namespace SolbeLia.ObveVik.Activities
         ''' <summary>
         ''' Advances the walk by one result. It is both the first call and the completion callback
         ''' of every scheduled delegate, so each handler finishes before the next result is
-        ''' produced. A result with no handler is passed over by calling itself directly.
+        ''' produced. A result with no handler is passed over by looping to the next result.
         ''' </summary>
         Private Sub InternalExecute(context As NativeActivityContext, activity As ActivityInstance, output As IDictionary(Of String, Object))
             Dim obveVik As ObveVikImplementation = Me.GetObveVik(context)
             Dim en = _items.[Get](context)
+            Do
             ' Cancellation or an exhausted iterator ends the activity.
             If obveVik.CancellationToken.IsCancellationRequested OrElse Not en.MoveNext Then
-                MyBase.OnCompleted(context, activity)
+                OnCompleted(context, activity)
                 Return
             End If
 
@@ -107,7 +108,7 @@ Namespace SolbeLia.ObveVik.Activities
                     If StartItem IsNot Nothing AndAlso StartItem.Handler IsNot Nothing Then
                         context.ScheduleDelegate(StartItem, args, New DelegateCompletionCallback(AddressOf InternalExecute))
                     Else
-                        InternalExecute(context, Nothing, Nothing)
+                        Continue Do
                     End If
                     Exit Sub
 
@@ -115,7 +116,7 @@ Namespace SolbeLia.ObveVik.Activities
                     If EndItem IsNot Nothing AndAlso EndItem.Handler IsNot Nothing Then
                         context.ScheduleDelegate(EndItem, args, New DelegateCompletionCallback(AddressOf InternalExecute))
                     Else
-                        InternalExecute(context, Nothing, Nothing)
+                        Continue Do
                     End If
                     Exit Sub
 
@@ -123,11 +124,12 @@ Namespace SolbeLia.ObveVik.Activities
                     If ForEachChild IsNot Nothing AndAlso ForEachChild.Handler IsNot Nothing Then
                         context.ScheduleDelegate(ForEachChild, args, New DelegateCompletionCallback(AddressOf InternalExecute))
                     Else
-                        InternalExecute(context, Nothing, Nothing)
+                        Continue Do
                     End If
                     Exit Sub
 
             End Select
+            Loop
         End Sub
 
         ''' <summary>
