@@ -60,6 +60,8 @@ Namespace SolbeLia.ObveVik.Activities
                 enumerator.Current.Dispose()
             End If
             If IsCancellationRequested(context) Then
+                enumerator.Dispose()
+                _enumerator.Set(context, Nothing)
                 Return
             End If
             ' Handlers run one after another; this method is their completion callback.
