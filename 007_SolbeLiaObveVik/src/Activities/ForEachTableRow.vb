@@ -103,6 +103,8 @@ Namespace SolbeLia.ObveVik.Activities
             Dim result = results.Current
 
             If UseResult Is Nothing OrElse UseResult.Handler Is Nothing Then
+               results.Dispose()
+               OnCompleted(context)
                Return
             End If
 
