@@ -141,7 +141,7 @@ Namespace SolbeLia.ObveVik.Activities
 				sectionPath = resource.Sections(SETTINGS_SECTION_NAME)
 			End If
 
-			Dim catName As String = Me.CategoryName.[Get](context)
+			Dim catName As String = If(Me.CategoryName Is Nothing, Nothing, Me.CategoryName.[Get](context))
 
 			' With an empty category, the setting is looked up directly under the profile, global
 			' or file section.
