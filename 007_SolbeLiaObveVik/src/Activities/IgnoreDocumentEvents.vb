@@ -47,10 +47,18 @@ Namespace SolbeLia.ObveVik.Activities
 			End If
 
 			' These events are enabled again in the OnCompleted override, which runs as the
-			' completion callback of the inner sequence.
+			' completion callback of the inner sequence, or in OnInnerFaulted if it faults.
 			obveVikImpl.DisableDocumentEvents()
 
-			context.ScheduleActivity(Me._InnerSequence, AddressOf Me.OnCompleted)
+			context.ScheduleActivity(Me._InnerSequence, AddressOf Me.OnCompleted, AddressOf Me.OnInnerFaulted)
+		End Sub
+
+		Private Sub OnInnerFaulted(
+		  faultContext As System.Activities.NativeActivityFaultContext,
+		  propagatedException As System.Exception,
+		  propagatedFrom As System.Activities.ActivityInstance)
+
+			GetObveVik(faultContext).EnableDocumentEvents()
 		End Sub
 
 		Protected Overrides Sub OnCompleted(
