@@ -65,10 +65,7 @@ Namespace SolbeLia.ObveVik.Activities
                     Throw New DirectoryNotFoundException("Failed to move file: target directory does not exist.")
                 End If
             End If
-            Dim file_Name = Path.GetFileName(target_Path)
-            If String.IsNullOrEmpty(file_Name) Then
-                file_Name = file_Info.Name
-            End If
+            Dim file_Name = file_Info.Name
 
             Dim target_File_Info = New FileInfo(String.Concat(directory_Info.FullName, Path.DirectorySeparatorChar, file_Name))
             ' An existing target is removed only when Overwrite is True. Otherwise MoveTo throws
