@@ -134,7 +134,7 @@ Namespace SolbeLia.ObveVik.Activities
 											ByVal instance As ActivityInstance,
 											ByVal previousResult As IDictionary(Of String, Object))
 			Dim implementation As ObveVikImplementation = GetObveVik(context)
-			If implementation.IsCancellationRequested Then
+			If implementation IsNot Nothing AndAlso implementation.IsCancellationRequested Then
 				MyBase.OnCompleted(context, instance)
 				Return
 			End If
