@@ -30,7 +30,7 @@ Namespace SolbeLia.ObveVik.Activities
 			End If
 
 			' The replacement applies to the current selection in the active document.
-			Dim currentDocument = t.DocumentManagerMode.ActiveDocument.Document
+			Dim currentDocument = t?.DocumentManagerMode.ActiveDocument.Document
 			If currentDocument Is Nothing Then
 				Throw New InvalidOperationException("Failed to replace component: no active document.")
 			End If
@@ -55,7 +55,7 @@ Namespace SolbeLia.ObveVik.Activities
 
 			' The arguments mean selected instance only (False) and reattach mates (True),
 			' matching the parameter order used by ReplaceComponents.
-			currentDocument.ReplaceComponents(newDocumentReference.Document.FullPath, newDocumentReference.Document.ActiveConfigurationName, False, True)
+			currentDocument.ReplaceComponents(newDocumentPath, newDocumentConfiguationName, False, True)
 
 			MyBase.OnCompleted(context)
 		End Sub
