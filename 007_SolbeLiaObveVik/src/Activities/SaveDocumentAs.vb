@@ -191,7 +191,7 @@ Namespace SolbeLia.ObveVik.Activities
             If document_reference.DocumentType <> DocumentType.Drawing And
                Me.IncludeDrawing = True Then
                 Dim drawing_file_extension = context_service.GetFileExtension(DocumentType.Drawing)
-                Dim drawing_filename As String = current_filename.Replace(current_file_extension, drawing_file_extension)
+                Dim drawing_filename As String = Path.ChangeExtension(current_filename, drawing_file_extension)
 
                 If context_service.DocumentExists(drawing_filename) Then
 
@@ -232,6 +232,9 @@ Namespace SolbeLia.ObveVik.Activities
 
                     If File.Exists(temp_drw) Then
                         ' File.Move throws if a file already exists at the destination.
+                        If File.Exists(drawing_folder) Then
+                            File.Delete(drawing_folder)
+                        End If
                         File.Move(temp_drw, drawing_folder)
                     End If
 
