@@ -24,7 +24,7 @@ Namespace SolbeLia.ObveVik.Activities
             Dim documentReference As DocumentReference = Document.Get(context)
             ' A missing document fails the workflow rather than skipping the step.
             If documentReference Is Nothing Then
-                Throw New ArgumentNullException("Document is not set.")
+                Throw New ArgumentNullException("Document", "Document is not set.")
             End If
 
             documentReference.Document.ZoomToFit()
@@ -52,7 +52,7 @@ Namespace SolbeLia.ObveVik.Activities
 
             Dim documentReference As DocumentReference = Document.Get(context)
             If documentReference Is Nothing Then
-                Throw New ArgumentNullException("Document is not set.")
+                Throw New ArgumentNullException("Document", "Document is not set.")
             End If
 
             ' ViewName is passed on without checks.
@@ -85,7 +85,7 @@ Namespace SolbeLia.ObveVik.Activities
 
             Dim documentReference As DocumentReference = Document.Get(context)
             If documentReference Is Nothing Then
-                Throw New ArgumentNullException("Document is not set.")
+                Throw New ArgumentNullException("Document", "Document is not set.")
             End If
 
             documentReference.Document.ShowDefaultView(View)

@@ -43,7 +43,7 @@ Namespace SolbeLia.ObveVik.Activities
       Dim pref As Integer = UserPreferenceRef.Get(context)
       Dim opt As Integer = UserPreferenceOptionRef.Get(context)
       ' A missing document fails the step instead of writing a default Value.
-      If doc Is Nothing Then Throw New ArgumentNullException("Document is not set.")
+      If doc Is Nothing Then Throw New ArgumentNullException("Document", "Document is not set.")
 
       Dim res As T = GetUserPreference(doc, pref, opt)
       Value.Set(context, res)

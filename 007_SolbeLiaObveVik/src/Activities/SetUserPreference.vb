@@ -51,7 +51,7 @@ Namespace SolbeLia.ObveVik.Activities
             Dim opt As Integer = Me.UserPreferenceOptionRef.Get(context)
 
             If document_reference Is Nothing Then
-                Throw New ArgumentNullException("Document is not set.")
+                Throw New ArgumentNullException("Document", "Document is not set.")
             End If
 
             Me.SetUserPreference(document_reference, value, pref, opt)
