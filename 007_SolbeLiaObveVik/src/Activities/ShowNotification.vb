@@ -50,7 +50,7 @@ Namespace SolbeLia.ObveVik.Activities
                 OnCompleted(context)
             ElseIf Me.BuildMessage Is Nothing OrElse Me.BuildMessage.Handler Is Nothing Then
                 OnCompleted(context)
-            ElseIf GetObveVik(context).IsCancellationRequested Then
+            ElseIf obveVik IsNot Nothing AndAlso obveVik.IsCancellationRequested Then
                 OnCompleted(context)
             Else
                 Dim Arguments As IDictionary(Of String, Object) = New Dictionary(Of String, Object)
@@ -82,7 +82,7 @@ Namespace SolbeLia.ObveVik.Activities
 
             Dim builder As Api.StringBuilder = _builder.Get(context)
             Dim obveVik As IObveVik = MyBase.ObveVik.Get(context)
-            If Not obveVik.IsCancellationRequested Then
+            If obveVik IsNot Nothing AndAlso Not obveVik.IsCancellationRequested Then
                 obveVik.ShowNotification(builder.ToString())
             End If
             MyBase.OnCompleted(context)
