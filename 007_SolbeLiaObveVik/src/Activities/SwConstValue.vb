@@ -59,7 +59,7 @@ Namespace SolbeLia.ObveVik.Activities
 
             Dim browser As AssyBrowser = New SwConstBrowser
 
-            Dim constOBJ = browser.GetEnumValues(typeRefStr, "").Where(Function(c) c.Name.Equals(valueRefInt)).FirstOrDefault()
+            Dim constOBJ = browser.GetEnumValues(typeRefStr, "").Where(Function(c) Convert.ToInt32(c.Value) = valueRefInt).FirstOrDefault()
 
             ' An unknown value stops the workflow with an exception instead of returning a
             ' default.
