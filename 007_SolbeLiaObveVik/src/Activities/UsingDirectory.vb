@@ -358,7 +358,7 @@ Namespace SolbeLia.ObveVik.Activities
                 Return
             End If
 
-            Dim id As String = Me.ItemId.Get(context)
+            Dim id As String = If(Me.ItemId Is Nothing, Nothing, Me.ItemId.Get(context))
             ' The builder starts from ItemId, which may be Nothing when only ComposeId is used.
             ' The text it holds after ComposeId finishes is the id that gets looked up.
             Dim idBuilder As New Api.StringBuilder(id)
