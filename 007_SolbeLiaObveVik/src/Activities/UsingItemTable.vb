@@ -40,6 +40,10 @@ Namespace SolbeLia.ObveVik.Activities
                 Throw New ArgumentException("ItemTableRef is not defined.")
             End If
 
+            If cw Is Nothing Then
+                Throw New InvalidOperationException("ObveVik host is not available.")
+            End If
+
             ' The lookup runs even when no body is attached.
             Dim grid = cw.DocumentManagerMode.GetItemTable(name)
 
