@@ -57,7 +57,7 @@ Public Class UsingVariableBase
             Dim id As String = VariableRef.Get(context)
             ' This profile lookup only shapes the message. It tells an unknown id apart from one
             ' the source lacks, and names the group and section.
-            Dim section = GetObveVik(context).DocumentManagerMode.Application.Profile.Root.FindChild(Of VariableSection)(id)
+            Dim section = implementation?.DocumentManagerMode.Application.Profile.Root.FindChild(Of VariableSection)(id)
             If section Is Nothing Then
                 Throw New InvalidOperationException($"Variable {VariableRef.Get(context)} not found.")
             Else
