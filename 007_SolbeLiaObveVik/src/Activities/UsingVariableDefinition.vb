@@ -44,6 +44,10 @@ Namespace SolbeLia.ObveVik.Activities
                     Throw New ArgumentException("VariableRef is not defined.")
                 End If
 
+                If cw Is Nothing Then
+                    Throw New InvalidOperationException("ObveVik host is not available.")
+                End If
+
                 Dim section = cw.DocumentManagerMode.Application.Profile.Root.Variables.FindChild(Of VariableSection)(id)
                 If section Is Nothing Then
                     Throw New ArgumentException(String.Format("Variable definition with id {0} is not found.", id))
