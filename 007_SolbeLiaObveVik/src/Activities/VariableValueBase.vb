@@ -62,7 +62,7 @@ Public Class VariableValueBase
         ' source lacks, and names the group and section.
         If proxy Is Nothing Then
             Dim id As String = VariableRef.Get(context)
-            Dim section = GetObveVik(context).DocumentManagerMode.Application.Profile.Root.FindChild(Of VariableSection)(id)
+            Dim section = implementation?.DocumentManagerMode.Application.Profile.Root.FindChild(Of VariableSection)(id)
             If section Is Nothing Then
                 Throw New InvalidOperationException($"Variable {VariableRef.Get(context)} not found.")
             Else
