@@ -307,7 +307,11 @@ Namespace SolbeLia.ObveVik.Activities
                 ElseIf String.IsNullOrEmpty(varValue) Then
                     typedVarValue = Activator.CreateInstance(Of T)()
                 Else
-                    typedVarValue = CType(Convert.ChangeType(varValue, GetType(T)), T)
+                    Dim tempVarValue = varValue
+                    If Information.IsNumeric(Activator.CreateInstance(Of T)()) Then
+                        tempVarValue = Replace(tempVarValue, ".", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
+                    End If
+                    typedVarValue = CType(Convert.ChangeType(tempVarValue, GetType(T)), T)
                 End If
 
                 ' Without a handler, the current value is read but nothing is written back.
