@@ -50,9 +50,9 @@ Public Class DirectoryInfoEnumeratorDelegate
     Inherits System.Activities.ActivityDelegate
 
     ''' <summary>
-    ''' Parameters: <see cref="System.IO.FileInfo"/>
+    ''' Parameters: <see cref="System.IO.DirectoryInfo"/>
     ''' </summary>
-    Public Property DirectoryInfo As System.Activities.DelegateInArgument(Of System.IO.FileInfo)
+    Public Property DirectoryInfo As System.Activities.DelegateInArgument(Of System.IO.DirectoryInfo)
 
     ''' <summary>
     ''' Return value: Boolean? - Set the flag to True to exit enumeration
