@@ -67,7 +67,7 @@ Namespace SolbeLia.ObveVik
             Dim works = stacks.ObveVik.Peek()
             ' Nothing is returned when cancellation was requested, so callers must check for it
             ' before using the row.
-            If works.CancellationToken.IsCancellationRequested Then
+            If works Is Nothing OrElse works.CancellationToken.IsCancellationRequested Then
                 Return Nothing
             End If
             Dim row = stacks.BomRow.Peek()
@@ -83,7 +83,7 @@ Namespace SolbeLia.ObveVik
         Protected Function GetCurrentDocumentReference(context As NativeActivityContext) As DocumentReference
             Dim stacks As New ResourceStacks(context)
             Dim works = stacks.ObveVik.Peek()
-            If works.CancellationToken.IsCancellationRequested Then
+            If works Is Nothing OrElse works.CancellationToken.IsCancellationRequested Then
                 Return Nothing
             End If
             Dim row = stacks.BomRow.Peek()
@@ -109,7 +109,7 @@ Namespace SolbeLia.ObveVik
             If works IsNot Nothing
                 ' A cancelled step is only traced and is never reported as progress.
                 If works.CancellationToken.IsCancellationRequested
-                     Trace.WriteLine(String.Format("Activity was cancelled."  , String.Format ("{0}({1})", Me.DisplayName, Me.Id)) )
+                     Trace.WriteLine(String.Format("Activity was cancelled: {0}"  , String.Format ("{0}({1})", Me.DisplayName, Me.Id)) )
                 Else
                     SetProgressMessage(context, string.Format ("Completed running activity {0}({1})", Me.DisplayName, Me.Id))
                 End If
