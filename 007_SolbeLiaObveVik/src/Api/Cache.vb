@@ -300,6 +300,7 @@ Namespace SolbeLia.ObveVik.Api
                         ' "CustomProperties" gives "Material@CustomProperties".
                         Dim target_Type = $"{parameter.Info.Name}@{parameter.Info.Feature.Name}"
                         Dim m_customProperty = New CustomProperty(target_Type, Me)
+                        _items.Add(m_customProperty.Id, m_customProperty)
                     End If
                 Next
             End If
@@ -313,6 +314,7 @@ Namespace SolbeLia.ObveVik.Api
                     If parameter IsNot Nothing Then
                         Dim target_Type = $"{parameter.Info.Name}@{parameter.Info.Feature.Name}"
                         Dim m_summaryInfo = New SummaryInfo(target_Type, Me)
+                        _items.Add(m_summaryInfo.Id, m_summaryInfo)
                     End If
                 Next
             End If
@@ -325,7 +327,8 @@ Namespace SolbeLia.ObveVik.Api
                     Dim parameter = Me.DocumentReference.Document.Parameters.Item(parameterInfo.Value, configuration)
                     If parameter IsNot Nothing Then
                         Dim target_Type = $"{parameter.Info.Name}@{parameter.Info.Feature.Name}"
-                        Dim m_summaryInfo = New SummaryInfo(target_Type, Me)
+                        Dim m_attribute = New Attribute(target_Type, Me)
+                        _items.Add(m_attribute.Id, m_attribute)
                     End If
                 Next
             End If
