@@ -53,8 +53,13 @@ Namespace SolbeLia.ObveVik.Api
                 If _isChangingValueByMyself Then Return
                 _isChangingValueByMyself = True
                 Try
-                    ' VB string comparison treats Nothing and "" as equal. Assigning "" to an
-                    ' unread item therefore changes nothing and does not mark it as read.
+                    ' An unread item first loads its value from the model, so the assignment is
+                    ' compared and tracked against the model value.
+                    If Not _hasBeenRead Then
+                        _value = ReadValue()
+                        _hasBeenRead = True
+                        _originalValue = _value
+                    End If
                     If _value <> value Then
                         _value = value
                         _hasBeenRead = True
