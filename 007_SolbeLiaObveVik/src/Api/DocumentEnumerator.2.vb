@@ -79,6 +79,7 @@ Partial Public Class DocumentEnumerator
                 End If
 
                 If (success) Then
+                    parent.Children.Clear()
                     For Each reference In parent.ReferencedConfiguration.ReferencedComponents
                         ' A reference that fails to read gets no row and no result.
                         If (Not reference.Read()) Then Continue For
@@ -116,11 +117,11 @@ Partial Public Class DocumentEnumerator
                                                 .ParentRow = _root
                                             }
                 End If
-            End If
 
-            ' Reached only when enumeration runs past this row; later passes then take the cached
-            ' branch.
-            parent.HasBeenRead = True
+                ' Reached only when enumeration runs past this row; later passes then take the cached
+                ' branch.
+                parent.HasBeenRead = True
+            End If
         End If
     End Function
 
