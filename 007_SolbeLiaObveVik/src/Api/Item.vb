@@ -32,7 +32,7 @@ Public Class Item
 
         _bomRowSubscription = _row.Subscribe(AddressOf NotifyOnNext)
         _itemCache = New Cache(row.ReferencedConfiguration.Cache)
-        _itemCache.Subscribe(AddressOf NotifyOnNext)
+        _itemVariableSubscription = _itemCache.Subscribe(AddressOf NotifyOnNext)
     End Sub
 
     ''' <summary>
@@ -44,7 +44,7 @@ Public Class Item
         _row = parent.BomRow
         _bomRowSubscription = _row.Subscribe(AddressOf NotifyOnNext)
         _itemCache = New Cache(parent.ItemCache)
-        _itemCache.Subscribe(AddressOf NotifyOnNext)
+        _itemVariableSubscription = _itemCache.Subscribe(AddressOf NotifyOnNext)
     End Sub
 
     Public Property ValueSource As VariableValueSource
