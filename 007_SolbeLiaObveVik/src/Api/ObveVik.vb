@@ -64,6 +64,7 @@ Public Class ObveVik
         _pushResourceCallbacks.Push(pushResources)
         _popResourceCallbacks.Push(popResources)
 
+        Try
         app = New WorkflowApplication(activity, args)
 
         ' Replace the default synchronization context (which schedules all work on a different thread)
@@ -95,8 +96,10 @@ Public Class ObveVik
             Trace.WriteLine("Finished running workflow activity.", traceSource)
         End If
 
+        Finally
         _pushResourceCallbacks.Pop()
         _popResourceCallbacks.Pop()
+        End Try
 
     End Sub
 
@@ -191,7 +194,9 @@ Public Class ObveVik
 
         For Each element In section.Elements
 
-            Dim elementValue As String = GetValueOf(element, selection, direcotryNameDefinitionRef)
+            Dim elementValue As String = If(element.GetType Is GetType(FileNameDefinitionSectionBase.ParentValue),
+                If(selection.Parent Is Nothing, String.Empty, GenerateDirectoryName(selection.Parent, direcotryNameDefinitionRef)),
+                GetValueOf(element, selection, direcotryNameDefinitionRef))
 
             Select Case element.GetType
                 Case GetType(FileNameDefinitionSectionBase.DirectorySeparator)
