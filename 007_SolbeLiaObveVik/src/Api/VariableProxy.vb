@@ -138,6 +138,8 @@ Public MustInherit Class VariableProxy
                                 Return VariableValueSource.Configuration
                             Case VariableValueSource.Item
                                 Return VariableValueSource.Item
+                            Case VariableValueSource.ItemReference
+                                Return VariableValueSource.ItemReference
                             ' Decide mode always returns on the first target in ReadValueFrom,
                             ' because every branch here returns. For temporary-variable targets
                             ' only the item cache is checked, not the item reference cache. An
@@ -516,6 +518,14 @@ Public Class BomrowVariableProxy
     Private _bomrowSubscription As IDisposable
     Private _bomRow As BomRow
 
+    Protected Overrides Sub Dispose(disposing As Boolean)
+        If disposing AndAlso _bomrowSubscription IsNot Nothing Then
+            _bomrowSubscription.Dispose()
+            _bomrowSubscription = Nothing
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
     ''' <summary>
     ''' With a configuration, errors come from the configuration's variable unless its value is
     ''' empty, in which case the document's variable supplies them.
@@ -554,6 +564,7 @@ Public Class BomrowVariableProxy
 
     Protected Overrides ReadOnly Property ConfigurationCaches As IEnumerable(Of Cache)
         Get
+            If _bomRow.ReferencedConfiguration Is Nothing Then Return {}
             Return {_bomRow.ReferencedConfiguration.Cache}
         End Get
     End Property
@@ -591,6 +602,16 @@ Public Class MultiSelectionVariableProxy
     End Sub
     Private _subscriptions As List(Of IDisposable) = New List(Of IDisposable)
     Private _selections As IEnumerable(Of Item)
+
+    Protected Overrides Sub Dispose(disposing As Boolean)
+        If disposing Then
+            For Each singleSubscription In _subscriptions
+                singleSubscription.Dispose()
+            Next
+            _subscriptions.Clear()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
     ''' <summary>
     ''' Old subscriptions are disposed before resubscribing, so each selected item feeds this proxy
     ''' once. ToArray takes a snapshot of the selections to subscribe to.
@@ -631,7 +652,7 @@ Public Class MultiSelectionVariableProxy
     ''' </summary>
     Protected Overrides ReadOnly Property ConfigurationCaches As IEnumerable(Of Cache)
         Get
-            Return _selections.Select(Function(s) s.BomRow.ReferencedConfiguration.Cache)
+            Return _selections.Where(Function(s) s.BomRow.ReferencedConfiguration IsNot Nothing).Select(Function(s) s.BomRow.ReferencedConfiguration.Cache)
         End Get
     End Property
 
@@ -741,6 +762,14 @@ Public Class ItemVariableProxy
 
     Private _itemSubscription As IDisposable
     Private _item As Item
+
+    Protected Overrides Sub Dispose(disposing As Boolean)
+        If disposing AndAlso _itemSubscription IsNot Nothing Then
+            _itemSubscription.Dispose()
+            _itemSubscription = Nothing
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
 
     ''' <summary>
     ''' ItemCaches maps to the item's ReferencedItemCache and ItemReferenceCaches to its ItemCache.
