@@ -117,7 +117,7 @@ Namespace SolbeLia.ObveVik
 
          UsageProxy.ObveVik6.Application.OpenProfile()
 
-         Dim version As Version
+         Dim version As Version = Nothing
 
          Using dialog As New Windows.Forms.OpenFileDialog()
 
@@ -137,9 +137,9 @@ Namespace SolbeLia.ObveVik
                Return
             End If
 
-            version = Profile.GetProfileVersion(dialog.FileName)
-
             Try
+               version = Profile.GetProfileVersion(dialog.FileName)
+
                ' Recorded before activation, so an open is counted even if loading then fails.
                UsageProxy.ObveVik6.Application.ProfileOpened(dialog.FileName)
 
@@ -189,6 +189,7 @@ Namespace SolbeLia.ObveVik
                errorMessage.AppendLine()
                errorMessage.AppendLine(ex.ToString())
 
+               Trace.TraceError(errorMessage.ToString())
                System.Windows.MessageBox.Show(ex.Message)
             End Try
          End Using
