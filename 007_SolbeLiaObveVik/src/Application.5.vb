@@ -28,11 +28,12 @@ Namespace SolbeLia.ObveVik
             Next
             Logging.LogVerbose(callStack.ToString(), Me.GetType().Name)
             Me._nextTasks.Enqueue(task)
+            Do
             ' A non-null token means a drain loop is already running. That loop will pick up the
             ' task just queued, so this call returns.
-            If Me._taskCancellationToken Is Nothing Then
-                Me._taskCancellationToken = New CancellationTokenSource
-            Else
+            Dim newToken As New CancellationTokenSource
+            If Interlocked.CompareExchange(Me._taskCancellationToken, newToken, Nothing) IsNot Nothing Then
+                newToken.Dispose()
                 Return
             End If
             Try
@@ -67,6 +68,7 @@ Namespace SolbeLia.ObveVik
                 Me._taskCancellationToken = Nothing
 
             End Try
+            Loop While Me._nextTasks.Count > 0
 
         End Sub
 
