@@ -12,7 +12,7 @@ Imports SolbeLia.Interfaces.Security
 
 Namespace SolbeLia.ObveVik
 
-    Public Class Application
+    Partial Public Class Application
         Inherits SolbeLia.Library.Application.ApplicationBase
 
         ''' <summary>
