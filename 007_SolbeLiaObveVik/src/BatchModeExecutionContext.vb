@@ -109,12 +109,15 @@ Namespace SolbeLia.ObveVik
 				If IO.File.Exists(filePath) Then
 					Dim configuration = If(itemRow.ReferencedConfiguration IsNot Nothing, itemRow.ReferencedConfiguration.ConfigurationName, Nothing)
 
-					_document = Me.Mode.DocumentReferences.GetReference(filePath, configuration, Nothing, False)
-					If _document IsNot Nothing AndAlso _document.Read() AndAlso _document.Document IsNot Nothing Then
+					Dim document = Me.Mode.DocumentReferences.GetReference(filePath, configuration, Nothing, False)
+					If document IsNot Nothing AndAlso document.Read() AndAlso document.Document IsNot Nothing Then
+						_document = document
 						_document.Document.OpenConnection(False)
 						_bomRow = New BomRow(Me.Mode, _document)
 						_item = New Item(, _bomRow.Key, _bomRow)
 						_selections = New Item() {_item}
+					ElseIf document IsNot Nothing AndAlso Not document.IsDisposed Then
+						document.Dispose()
 					End If
 				End If
 			End If
