@@ -241,6 +241,7 @@ Namespace SolbeLia.ObveVik
         ''' the steps array, depth first.
         ''' </summary>
         Public Iterator Function EnumerateSteps() As IEnumerable(Of BatchProcessStep)
+            If Steps Is Nothing Then Return
             For Each item In Steps
                 For Each substep In item.EnumerateSteps
                     Yield substep
