@@ -155,6 +155,7 @@ Namespace SolbeLia.ObveVik
         End Property
 
         Protected Sub StartExecution(ByVal context As BatchProcessExecutionContext, ByVal token As CancellationToken, ByVal startCallback As Action(Of BatchProcessStep))
+            DateStarted = Date.Now
             ' Task started
             OnStarted(New BatchProcessStepEventArgs(Me))
 
@@ -168,6 +169,7 @@ Namespace SolbeLia.ObveVik
         ''' </summary>
         Protected Sub EndExecution(ByVal context As BatchProcessExecutionContext, ByVal token As CancellationToken, ByVal endCallback As Action(Of BatchProcessStep))
             DateCompleted = Date.Now
+            DateFailed = Nothing
             ' Make the call-back to complete the command
             endCallback.Invoke(Me)
 
@@ -194,6 +196,7 @@ Namespace SolbeLia.ObveVik
             ErrorMessage = ex.Message
             StackTrace = ex.StackTrace
             DateFailed = Date.Now
+            DateCompleted = Nothing
             ' Make the call-back
             failCallback.Invoke(Me)
 

@@ -113,6 +113,25 @@ Namespace J3
             Assert.True(File.Exists(combined))
         End Sub
 
+        ' A step that failed in an earlier run and now succeeds is recorded as started and completed, no longer as failed.
+        <Fact>
+        Public Sub AStepThatFailedBeforeAndNowSucceedsIsNoLongerFailed()
+            Dim mode = StartPrintMode()
+            Dim folder = TestHost.NewFolder()
+            Dim batch As New BatchExport With {
+                .FullPath = Path.Combine(folder, "BatchExport-1.xml"),
+                .Steps = {ExportedDocument(WritePdf(Path.Combine(folder, "A.pdf"), 1, 100)),
+                          New CombinePdfFilesBatchProcessStep With {.DefinitionRef = CombinedOutputId, .TargetFileName = Path.Combine(folder, "Drawings.pdf"), .DateFailed = Date.Now}}}
+            Dim process = DirectCast(DirectCast(mode.Presenter, PrintModePresenter).CreateProcessStatePresenter(), PrintModeProcessStatePresenter)
+
+            Assert.True(process.Run(batch, mode, Nothing, CancellationToken.None))
+
+            Dim combine = BatchExport.Deserialize(batch.FullPath).Steps(1)
+            Assert.True(combine.IsCompleted)
+            Assert.False(combine.IsFailed)
+            Assert.True(combine.DateStarted.HasValue)
+        End Sub
+
     End Class
 
 End Namespace
