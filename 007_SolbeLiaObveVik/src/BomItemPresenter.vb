@@ -28,6 +28,14 @@ Namespace SolbeLia.ObveVik
             _items = New ObservableCollection(Of TableViewItemPresenter)
 
 
+            If component.Feature IsNot Nothing Then
+                IconResourceKey = "CutListItem"
+            ElseIf component.DocumentType = DocumentType.Assembly Then
+                IconResourceKey = "Assembly"
+            Else
+                IconResourceKey = "Part"
+            End If
+
             _modelPropertiesItem = New BomSubItemPresenter(parent, Me, IconResourceKey, String.Empty)
             ' The model-properties row is always added first, so Items always holds at least one
             ' entry.
@@ -35,16 +43,7 @@ Namespace SolbeLia.ObveVik
 
             ' A component with a feature is a cut-list item and gets no referenced-configuration
             ' row, so ReferencedConfigurationItem stays Nothing for it.
-            If component.Feature IsNot Nothing Then
-                IconResourceKey = "CutListItem"
-            Else
-                If component.DocumentType = DocumentType.Assembly Then
-                    IconResourceKey = "Assembly"
-                Else
-                    IconResourceKey = "Part"
-                End If
-
-
+            If component.Feature Is Nothing Then
                 _referencedConfigurationItem = New BomSubItemPresenter(parent, Me, "Configuration", _component.ReferencedConfigurationName)
                 _items.Add(ReferencedConfigurationItem)
 
