@@ -604,23 +604,22 @@ Partial Public Class BomRow
             staticClassificationBitmask = staticClassificationBitmask Or ClassificationBitmask.FileLevel
             Select Case ReferencedDocument.DocumentType
                 Case DocumentType.Part
-                    ' Xor toggles CommonPart, which is set here, so a single matching category
-                    ' below clears it.
+                    ' CommonPart is set here, and any matching category below clears it.
                     staticClassificationBitmask = staticClassificationBitmask Or ClassificationBitmask.PartLevel Or ClassificationBitmask.SubAssemblyLevel Or ClassificationBitmask.CommonPart
                     If ReferencedDocument.Document.IsWeldment Then
                         staticClassificationBitmask = staticClassificationBitmask Or ClassificationBitmask.Weldment
-                        staticClassificationBitmask = staticClassificationBitmask Xor ClassificationBitmask.CommonPart   'Only want to show one
+                        staticClassificationBitmask = staticClassificationBitmask And Not ClassificationBitmask.CommonPart   'Only want to show one
                     End If
                     If ReferencedDocument.Document.IsSheetMetal Then
                         staticClassificationBitmask = staticClassificationBitmask Or ClassificationBitmask.SheetMetal
-                        staticClassificationBitmask = staticClassificationBitmask Xor ClassificationBitmask.CommonPart   'Only want to show one
+                        staticClassificationBitmask = staticClassificationBitmask And Not ClassificationBitmask.CommonPart   'Only want to show one
                     End If
                     Dim referencedDocuments As String() = _referencedDocument.Document.GetReferencedDocuments
                     ' Reference coordinate systems and reference points are only recorded for
                     ' parts that reference other documents.
                     If referencedDocuments IsNot Nothing AndAlso referencedDocuments.Count > 0 Then
                         staticClassificationBitmask = staticClassificationBitmask Or ClassificationBitmask.EmbedPart
-                        staticClassificationBitmask = staticClassificationBitmask Xor ClassificationBitmask.CommonPart   'Only want to show one
+                        staticClassificationBitmask = staticClassificationBitmask And Not ClassificationBitmask.CommonPart   'Only want to show one
                         If _referencedDocument.Document.GetFeaturesByType(FeatureType.ReferenceCoordinateSystem).Count > 0 Then ' Reference coordinate systems
                             staticClassificationBitmask = staticClassificationBitmask Or ClassificationBitmask.ReferenceCoordinateSystem
                         End If

@@ -955,7 +955,7 @@ Namespace SolbeLia.ObveVik
                             bitmask = bitmask Or Interfaces.Cad.ClassificationBitmask.WeldmentPart
 
                             ' Patch to fix bad clasification bit water.
-                            bitmask = bitmask Xor Interfaces.Cad.ClassificationBitmask.RegularPart
+                            bitmask = bitmask And Not Interfaces.Cad.ClassificationBitmask.RegularPart
 
                         End If
 
@@ -964,7 +964,7 @@ Namespace SolbeLia.ObveVik
                             bitmask = bitmask Or Interfaces.Cad.ClassificationBitmask.SheetMetalPart
 
                             ' Patch to fix bad clasification bit water.
-                            bitmask = bitmask Xor Interfaces.Cad.ClassificationBitmask.RegularPart
+                            bitmask = bitmask And Not Interfaces.Cad.ClassificationBitmask.RegularPart
 
                         End If
 
@@ -974,7 +974,7 @@ Namespace SolbeLia.ObveVik
                             bitmask = bitmask Or Interfaces.Cad.ClassificationBitmask.ReferencingPart
 
                             ' Patch to fix bad clasification bit water.
-                            bitmask = bitmask Xor Interfaces.Cad.ClassificationBitmask.RegularPart
+                            bitmask = bitmask And Not Interfaces.Cad.ClassificationBitmask.RegularPart
 
                             ' Surfaces
                             If _referencedDocument.Document.GetFeaturesByType(FeatureType.MirroredPart).Count > 0 Then

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports SolbeLia.Interfaces.Cad
 Imports SolbeLia.ObveVik
 Imports Xunit
 
@@ -39,6 +40,26 @@ Public Class PropertiesModeTests
         host.SolidWorks.CloseDoc(part)
         document = host.SolidWorks.OpenDoc6(part, 1, 0, "", errors, warnings)
         Assert.Equal("Bracket, welded", document.CustomInfo2("", "Description"))
+    End Sub
+
+    ' A part that is a weldment and sheet metal is classified as both and as no regular part.
+    <Fact>
+    Public Sub AWeldedSheetMetalPartIsNoRegularPart()
+        Dim part = Path.Combine(DocumentJobsHost.NewFolder(), "Frame.SLDPRT")
+        File.WriteAllText(part, <StandInDocument type="1">
+                                    <Configuration name="Default"/>
+                                    <Feature name="Weldment" type="WeldmentFeature"/>
+                                    <Feature name="Sheet-Metal1" type="SheetMetal"/>
+                                </StandInDocument>.ToString())
+        Dim host = DocumentJobsHost.WithProfile()
+        Dim errors, warnings As Integer
+        host.SolidWorks.OpenDoc6(part, 1, 0, "", errors, warnings)
+        host.Application.ActivatePropertiesMode(host.Application.Profile.Root.FindChildren(Of PropertiesModeSection)().Single(), Nothing)
+        host.Application.RunPendingTasks()
+
+        Dim bits = DirectCast(host.Application.ActiveMode, PropertiesMode).SelectedItem.BomRow.ClassificationBitmask
+        Assert.Equal(ClassificationBitmask.WeldmentPart Or ClassificationBitmask.SheetMetalPart,
+                     bits And (ClassificationBitmask.WeldmentPart Or ClassificationBitmask.SheetMetalPart Or ClassificationBitmask.RegularPart))
     End Sub
 
 End Class
