@@ -457,19 +457,19 @@ Namespace SolbeLia.ObveVik
                             Or ClassificationBitmask.PartFeature
                         If ReferencedDocument.Document.IsWeldment Then
                             bitmask = bitmask Or ClassificationBitmask.Weldment
-                            ' Xor toggles the PartFeature bit that was set above.
-                            bitmask = bitmask Xor ClassificationBitmask.PartFeature
+                            ' Clears the PartFeature bit that was set above.
+                            bitmask = bitmask And Not ClassificationBitmask.PartFeature
                         End If
                         If ReferencedDocument.Document.IsSheetMetal Then
                             bitmask = bitmask Or ClassificationBitmask.SheetMetal
-                            bitmask = bitmask Xor ClassificationBitmask.PartFeature
+                            bitmask = bitmask And Not ClassificationBitmask.PartFeature
                         End If
                         ' A part that references other documents is classified as a flexible body,
                         ' and its flexible and non-flexible features add sub-body flags.
                         Dim subdocList = _referencedDocument.Document.GetReferencedDocuments
                         If Not subdocList Is Nothing AndAlso subdocList.Count > 0 Then
                             bitmask = bitmask Or ClassificationBitmask.BasicflexBody
-                            bitmask = bitmask Xor ClassificationBitmask.PartFeature
+                            bitmask = bitmask And Not ClassificationBitmask.PartFeature
                             If _referencedDocument.Document.GetFeaturesByType(Interfaces.Cad.FeatureType.BmsFlexible).Count > 0 Then
                                 bitmask = bitmask Or ClassificationBitmask.BasicflexFlexSubBody
                             End If
