@@ -74,10 +74,12 @@ Public Class BomRow
                 End Try
 
             End If
-            ' Only document-level rows subscribe to the document cache. Feature rows rely on the
+            ' Only document-level rows subscribe to the document cache. Feature rows and drawings rely on the
             ' configuration subscription below, because their document and configuration are the
             ' same reference.
-            Me._documentSubscription = Me._referencedDocument.Cache.Subscribe(AddressOf Me.NotifyOnNext)
+            If Not System.Object.ReferenceEquals(Me._referencedDocument, Me._referencedConfiguration) Then
+                Me._documentSubscription = Me._referencedDocument.Cache.Subscribe(AddressOf Me.NotifyOnNext)
+            End If
         Else
             Me._referencedDocument = reference
             Me._activeConfiguration = reference

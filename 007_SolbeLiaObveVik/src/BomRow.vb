@@ -250,7 +250,9 @@ Namespace SolbeLia.ObveVik
                         End Try
 
                     End If
-                    _documentSubscription = _referencedDocument.Cache.Subscribe(AddressOf Me.NotifyOnNext)
+                    If _referencedDocument IsNot _referencedConfiguration Then
+                        _documentSubscription = _referencedDocument.Cache.Subscribe(AddressOf Me.NotifyOnNext)
+                    End If
 
                 Else
 
@@ -395,7 +397,9 @@ Namespace SolbeLia.ObveVik
                     End If
 
                 End Try
-                _documentSubscription = _referencedDocument.Cache.Subscribe(AddressOf Me.NotifyOnNext)
+                If _referencedDocument IsNot _referencedConfiguration Then
+                    _documentSubscription = _referencedDocument.Cache.Subscribe(AddressOf Me.NotifyOnNext)
+                End If
 
             End If
 
