@@ -147,8 +147,12 @@ Namespace SolbeLia.ObveVik
                 End If
 
                 Using New TraceCategory
+                    If _definition.SourceVariable Is Nothing Then
+                        Return String.Empty
+                    End If
+
                     ' The getter looks on the row first and then on the item. The setter below
-                    ' uses the reverse order.
+                    ' uses the same order.
                     Dim variable As VariableProxy = _bomRow.Variable(_definition.SourceVariable.Id)
 
                     If variable Is Nothing Then
@@ -170,10 +174,14 @@ Namespace SolbeLia.ObveVik
                 Using New TraceCategory
                     ' The source variable must exist on the item or the row. With neither, proxy
                     ' stays Nothing when assigned below.
-                    Dim proxy As VariableProxy = Me.Item(_definition.SourceVariable.Id)
+                    If _definition.SourceVariable Is Nothing Then
+                        Return
+                    End If
+
+                    Dim proxy As VariableProxy = _bomRow.Variable(_definition.SourceVariable.Id)
 
                     If proxy Is Nothing Then
-                        proxy = _bomRow.Variable(_definition.SourceVariable.Id)
+                        proxy = Me.Item(_definition.SourceVariable.Id)
                     End If
 
                     proxy.Value = value
@@ -262,6 +270,10 @@ Namespace SolbeLia.ObveVik
                     ' variable is ignored.
                     If _hasBeenSet Then
                         Return GetValue()
+                    End If
+
+                    If _definition.SourceVariable Is Nothing Then
+                        Return String.Empty
                     End If
 
                     ' The lookup order is row, then item, then an empty string.
