@@ -31,8 +31,11 @@ Namespace SolbeLia.ObveVik
         '===========================================================================================
         Protected Overrides ReadOnly Property GlobalCaches() As IEnumerable(Of Cache)
             Get
-                ' This is the only cache property here that does not check _bomRow for Nothing
-                ' first.
+                ' Like the other cache properties here, this checks _bomRow for Nothing first.
+                If _bomRow Is Nothing Then
+                    Return {}
+                End If
+
                 Return {_bomRow.GlobalCache}
             End Get
         End Property
