@@ -23,7 +23,11 @@ Partial Public Class BomrowVariableProxy : Inherits VariableProxy
 
     Protected Overrides ReadOnly Property GlobalCaches As IEnumerable(Of Cache)
         Get
-            Return {_bomRow.GlobalCache}
+            If _bomRow Is Nothing Then
+                Return {}
+            Else
+                Return {_bomRow.GlobalCache}
+            End If
         End Get
     End Property
 
