@@ -41,7 +41,7 @@ inputStreams.Add(New FileStream(fileSection.FullPath, FileMode.Open, FileAccess.
      ' A ";"-separated list of output names matching the keys written by
      ' ExportPdfBatchProcessStep, for example "a;b". Names with no exported files are skipped.
      For Each pdfOutput In CType(outputSection, CombinedPdfOutputSection).IncludedPdfOutputs.Split(";"c)
-      If pdfFiles.ContainsKey(pdfOutput) Then combineFiles.AddRange(pdfFiles(pdfOutput))
+      If pdfFiles IsNot Nothing AndAlso pdfFiles.ContainsKey(pdfOutput) Then combineFiles.AddRange(pdfFiles(pdfOutput))
      Next
      ' Without name ordering, files keep the order of the list and then the export order.
      If outputSection.CombineOrder = PdfCombineOrder.Name Then files = combineFiles.OrderBy(Function(f) f.Name)
