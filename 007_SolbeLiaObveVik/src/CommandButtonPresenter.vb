@@ -134,8 +134,11 @@ Namespace SolbeLia.ObveVik
         Dim action As New CustomAction(definition)
         Dim context As New ApplicationExecutionContext(app, definition)
         app.EnqueueTask(Sub(token As Threading.CancellationToken)
-                          action.Execute(context, token)
-                          context.Dispose()
+                          Try
+                            action.Execute(context, token)
+                          Finally
+                            context.Dispose()
+                          End Try
                         End Sub, "Run custom action", Nothing, Nothing, False, False)
       End If
 

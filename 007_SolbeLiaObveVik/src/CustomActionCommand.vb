@@ -26,8 +26,11 @@ Namespace SolbeLia.ObveVik
             Dim action As New CustomAction(definition)
             Dim context As New ApplicationExecutionContext(Application, definition)
             Application.EnqueueTask(Sub(token As Threading.CancellationToken)
-                                        action.Execute(context, token)
-                                        context.Dispose()
+                                        Try
+                                            action.Execute(context, token)
+                                        Finally
+                                            context.Dispose()
+                                        End Try
                                     End Sub, "Run custom action")
         End Sub
 
