@@ -150,7 +150,7 @@ Namespace SolbeLia.ObveVik
 
                 ' The referenced configuration goes to index 1, right after the first row,
                 ' whatever its place in ConfigurationNames.
-                If configuration.Equals(Me.Component.ReferencedConfigurationName) AndAlso Items.Count >= 1 Then
+                If configuration IsNot Nothing AndAlso configuration.Equals(Me.Component.ReferencedConfigurationName) AndAlso Items.Count >= 1 Then
                     MyBase.Insert(1, viewItem)
                 Else
                     MyBase.AddItem(viewItem)

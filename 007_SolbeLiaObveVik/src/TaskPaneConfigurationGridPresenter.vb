@@ -184,7 +184,7 @@ Namespace SolbeLia.ObveVik
 
                 Dim viewItem = New TableViewItemPresenter(Me, iconResourceKey, level, configuration)
 
-                If configuration.Equals(Me.Component.ReferencedConfigurationName) AndAlso Items.Count >= 1 Then
+                If configuration IsNot Nothing AndAlso configuration.Equals(Me.Component.ReferencedConfigurationName) AndAlso Items.Count >= 1 Then
                     MyBase.Insert(1, viewItem)
                 Else
                     MyBase.AddItem(viewItem)
