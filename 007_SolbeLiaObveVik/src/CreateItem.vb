@@ -69,6 +69,7 @@ Namespace SolbeLia.ObveVik
             ' With no current row, no item is created and Activities do not run.
             If currentBomrow Is Nothing Then
                 resources.Item.Push(Nothing, Me)
+                resources.VariableSource.Push(Nothing, Me)
                 OnCompleted(context, Nothing)
                 Return
             End If
