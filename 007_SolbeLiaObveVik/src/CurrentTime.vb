@@ -17,7 +17,12 @@ Namespace SolbeLia.ObveVik
     Public Class TimeMeasure
         Inherits Composition.Api.ActivityBase
 
-        Private _startTime As DateTime
+        Private ReadOnly _startTime As New System.Activities.Variable(Of DateTime)
+
+        Protected Overrides Sub CacheMetadata(metadata As System.Activities.NativeActivityMetadata)
+            MyBase.CacheMetadata(metadata)
+            metadata.AddImplementationVariable(_startTime)
+        End Sub
 
         <ComponentModel.Browsable(False)>
         Public Property Begin As TimeMeasureDelegate
@@ -41,14 +46,14 @@ Namespace SolbeLia.ObveVik
             End If
             ' Runs Begin, then Measure, then End. A step that is Nothing is skipped straight to
             ' the next one.
-            _startTime = DateTime.Now
+            _startTime.Set(context, DateTime.Now)
             If Begin Is Nothing Then
                 OnBeginCompleted(context, Nothing, Nothing)
             Else
                 Dim arguments As New Dictionary(Of String, Object)
                 ' The dictionary keys must match the delegate argument property names, here
                 ' StartTime and Result.
-                arguments.Add("StartTime", _startTime)
+                arguments.Add("StartTime", _startTime.Get(context))
                 context.ScheduleDelegate(Begin, arguments, AddressOf OnBeginCompleted)
             End If
         End Sub
@@ -58,7 +63,7 @@ Namespace SolbeLia.ObveVik
                 OnMeasureCompleted(context, Nothing, Nothing)
             Else
                 Dim arguments As New Dictionary(Of String, Object)
-                arguments.Add("StartTime", _startTime)
+                arguments.Add("StartTime", _startTime.Get(context))
                 context.ScheduleDelegate(Measure, arguments, AddressOf OnMeasureCompleted)
             End If
         End Sub
@@ -68,10 +73,10 @@ Namespace SolbeLia.ObveVik
                 OnEndCompleted(context, Nothing, Nothing)
             Else
                 Dim arguments As New Dictionary(Of String, Object)
-                arguments.Add("StartTime", _startTime)
+                arguments.Add("StartTime", _startTime.Get(context))
                 ' Measured after Measure finishes, so Result includes Begin as well. For example,
                 ' start 10:00:00 and Measure done 10:00:02.5 give 2.5 seconds.
-                arguments.Add("Result", DateTime.Now - _startTime)
+                arguments.Add("Result", DateTime.Now - _startTime.Get(context))
                 context.ScheduleDelegate([End], arguments, AddressOf OnEndCompleted)
             End If
         End Sub
