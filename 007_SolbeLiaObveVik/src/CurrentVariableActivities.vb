@@ -110,7 +110,7 @@ Namespace SolbeLia.ObveVik
       Dim builder = resourceStacks.StringBuilder.Peek
       If builder IsNot Nothing Then
         Dim currentVariableValue = resourceStacks.Variable.Peek()
-        builder.Append(currentVariableValue.Definition.Name)
+        If currentVariableValue IsNot Nothing Then builder.Append(currentVariableValue.Definition.Name)
       End If
     End Sub
   End Class
@@ -145,7 +145,7 @@ Namespace SolbeLia.ObveVik
       Dim currentVariableValue As Api.VariableProxy = resourceStacks.Variable.Peek()
       Dim currentCondition As Condition = resourceStacks.Condition.Peek
       If currentCondition IsNot Nothing Then
-        Dim value As String = currentVariableValue.Value
+        Dim value As String = If(currentVariableValue IsNot Nothing, currentVariableValue.Value, Nothing)
         currentCondition.Value = String.IsNullOrEmpty(value)
       End If
       ' Completes here directly because no child is scheduled.
