@@ -83,6 +83,7 @@ Public Class CustomAction
     End Sub
 
     Public Overrides Sub Execute(context As CustomActionExecutionContext, token As CancellationToken)
+        If Me.Section Is Nothing Then Return
         CustomActionBase.Execute(context, Me.Steps, token, Me.Section.ApplyChanges)
     End Sub
 
