@@ -36,7 +36,7 @@ Public Structure DocumentReferenceVector
             Return Me._configurationName
         End Get
         Set(value As String)
-            Me._configurationName = value
+            Me._configurationName = If(value, String.Empty)
             Me._hash = Nothing
         End Set
     End Property
@@ -47,7 +47,7 @@ Public Structure DocumentReferenceVector
             Return Me._featureName
         End Get
         Set(value As String)
-            Me._featureName = value
+            Me._featureName = If(value, String.Empty)
             Me._hash = Nothing
         End Set
     End Property
@@ -73,6 +73,7 @@ Public Structure DocumentReferenceVector
 
 
     Public Overrides Function Equals(obj As Object) As Boolean
+        If Not TypeOf obj Is DocumentReferenceVector Then Return False
         Dim otherVector As DocumentReferenceVector = DirectCast(obj, DocumentReferenceVector)
         If Not String.Equals(Me._path, otherVector._path) Then Return False
         If Not String.Equals(Me._configurationName, otherVector._configurationName) Then Return False
