@@ -107,7 +107,7 @@ Namespace SolbeLia.ObveVik
             End If
             EnsurePath(fileName)
 
-            Dim document As SpreadsheetDocument
+            Dim document As SpreadsheetDocument = Nothing
             Dim templatePart As WorkbookPart
             Dim firstSheetPart As WorksheetPart
             ' Keys ignore case, so a configured range name matches a defined name in any casing.
@@ -115,6 +115,7 @@ Namespace SolbeLia.ObveVik
             Dim sharedStringsPart As SharedStringTablePart
             Dim worksheetName As String
 
+            Try
             If String.IsNullOrEmpty(templateFileName) Then
                 'Create a new workbook
                 document = SpreadsheetDocument.Create(fileName, SpreadsheetDocumentType.Workbook)
@@ -169,8 +170,8 @@ Namespace SolbeLia.ObveVik
                 If names IsNot Nothing Then
                     For Each currentName As DefinedName In names
                         ' The name's text is its reference formula, such as "Sheet1!$B$3". A name
-                        ' defined twice, for example once per sheet scope, makes Add throw.
-                        sheetDefinedNames.Add(currentName.Name, currentName.Text)
+                        ' defined twice, for example once per sheet scope, keeps its first reference.
+                        If Not sheetDefinedNames.ContainsKey(currentName.Name) Then sheetDefinedNames.Add(currentName.Name, currentName.Text)
                     Next
                 End If
             End If
@@ -287,6 +288,8 @@ Namespace SolbeLia.ObveVik
                         v = header(item)
                     Catch ex As Exception
                         Table.Mode.Application.SubmitError(Me, "Failed to read variable value: {0}", ex.Message)
+                        cellRange = cellRange.Offset(0, 1)
+                        formulaTopLeft = formulaTopLeft.Offset(0, 1)
                         Continue For
                     End Try
 
@@ -294,6 +297,8 @@ Namespace SolbeLia.ObveVik
                         h = backgroundGetter(item)
                     Catch ex As Exception
                         Table.Mode.Application.SubmitError(Me, "Failed to read cell color: {0}", ex.Message)
+                        cellRange = cellRange.Offset(0, 1)
+                        formulaTopLeft = formulaTopLeft.Offset(0, 1)
                         Continue For
                     End Try
 
@@ -365,6 +370,9 @@ Namespace SolbeLia.ObveVik
             document.Dispose()
 
             Return fileName
+            Finally
+                If document IsNot Nothing Then document.Dispose()
+            End Try
         End Function
 
         Private Function GetCellStyleIndex(wbPart As WorkbookPart, background As System.Windows.Media.Brush, copyStyleFrom As TargetRange) As UInteger?
@@ -489,9 +497,9 @@ Namespace SolbeLia.ObveVik
         End Function
 
         Private Function GetWorksheetByName(wbPart As WorkbookPart, name As String) As WorksheetPart
-            ' The sheet name must match exactly, including case. Nothing is returned when no sheet
+            ' The sheet name is matched without regard to case. Nothing is returned when no sheet
             ' matches.
-            Dim targetSheet = CType(wbPart.Workbook.Sheets.Where(Function(s) DirectCast(s, Sheet).Name = name).Select(Function(s) s).FirstOrDefault, Sheet)
+            Dim targetSheet = CType(wbPart.Workbook.Sheets.Where(Function(s) String.Equals(DirectCast(s, Sheet).Name.Value, name, StringComparison.CurrentCultureIgnoreCase)).Select(Function(s) s).FirstOrDefault, Sheet)
 
             If targetSheet Is Nothing Then
                 Return Nothing
@@ -602,7 +610,7 @@ Namespace SolbeLia.ObveVik
                 targetRow.RowIndex = address.RowNumber
 
                 If indexOfLastRow Is Nothing Then
-                    data.Append(targetRow)
+                    data.PrependChild(targetRow)
                 Else
                     data.InsertAfter(targetRow, indexOfLastRow)
                 End If
@@ -792,10 +800,10 @@ Namespace SolbeLia.ObveVik
             End Sub
 
             Public Sub New(definedNames As IDictionary(Of String, String), nameOrAddress As String, firstSheetName As String)
-                ' Accepts an optional sheet of letters and digits, optionally quoted, and an
-                ' address with optional "$" signs, such as "Sheet1!$B$3". Anything else is treated
-                ' as a range name.
-                If _addressRegex Is Nothing Then _addressRegex = New Regex("^\'?((?<sheet>[A-Za-z\d]*)\'?\!)?(?<address>\$?[A-Za-z]+\$?\d+)$")
+                ' Accepts an optional sheet name, optionally quoted, and an address with optional
+                ' "$" signs, such as "Sheet1!$B$3", or a range whose top-left cell is used. Anything
+                ' else is treated as a range name.
+                If _addressRegex Is Nothing Then _addressRegex = New Regex("^\'?((?<sheet>[^\!]*?)\'?\!)?(?<address>\$?[A-Za-z]+\$?\d+)(\:\$?[A-Za-z]+\$?\d+)?$")
                 Dim addressMatch = _addressRegex.Match(nameOrAddress)
                 If Not addressMatch.Success Then
                     'Assume a name
