@@ -82,11 +82,11 @@ Namespace SolbeLia.ObveVik
                     ' Shell execution lets the command be a document or other file opened by its
                     ' associated program, not only an executable.
                     startInfo.UseShellExecute = True
-                    Dim proc As Process = Process.Start(startInfo)
+                    Using proc As Process = Process.Start(startInfo)
                     ' Without WaitForPostProcessExit the process is left running and
                     ' PostProcessExitCode is not updated. PostProcessTimeout is in milliseconds;
                     ' zero or negative waits with no limit.
-                    If WaitForPostProcessExit Then
+                    If WaitForPostProcessExit AndAlso proc IsNot Nothing Then
                         If PostProcessTimeout > 0 Then
                             If Not proc.WaitForExit(PostProcessTimeout) Then
                                 proc.Kill()
@@ -106,6 +106,7 @@ Namespace SolbeLia.ObveVik
                             End If
                         End If
                     End If
+                    End Using
                 End If
             End If
         End Sub
@@ -186,7 +187,7 @@ Namespace SolbeLia.ObveVik
         Protected Sub EnsurePath(fullPath As String)
             Dim path As String = System.IO.Path.GetDirectoryName(fullPath)
             Try
-                If Not Directory.Exists(path) Then
+                If Not String.IsNullOrEmpty(path) AndAlso Not Directory.Exists(path) Then
                     Directory.CreateDirectory(path)
                 End If
             Catch ex As Exception
@@ -216,7 +217,7 @@ Namespace SolbeLia.ObveVik
                     If TypeOf _tableView Is ItemGridPresenter Then
                         item = DirectCast(_tableView, ItemGridPresenter).CurrentRoot
                     End If
-                Else
+                ElseIf rootItem IsNot Nothing Then
                     item = rootItem.Item
                 End If
                 ' The generated extension is removed and replaced below. For example, "Frame.dwg"
