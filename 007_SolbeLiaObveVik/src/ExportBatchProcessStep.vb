@@ -30,7 +30,7 @@ Namespace SolbeLia.ObveVik
             End If
             ' A key already in the "EportedKeys" set fails the step with DuplicateTaskException,
             ' before anything is published.
-            If keys.Contains(Me.Key) Then
+            If Not keys.Add(Me.Key) Then
                 Throw New DuplicateTaskException()
             End If
             context.SetObject(Of String)("ParentDocumentPath", Me.ParentDocumentPath)
