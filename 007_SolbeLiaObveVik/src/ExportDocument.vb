@@ -123,7 +123,7 @@ Namespace SolbeLia.ObveVik
             _fileFormats.Add(New FileFormatDefinition("CATIA Graphics (*.cgr)", ".cgr"))
             _fileFormats.Add(New FileFormatDefinition("ProE/Creo (*.prt, *.asm)", AddressOf GetExtension_ProE))
             _fileFormats.Add(New FileFormatDefinition("HCG (*.hcg)", ".hcg"))
-            _fileFormats.Add(New FileFormatDefinition("HOOPS HSF (*.hsf)", ".chsf"))
+            _fileFormats.Add(New FileFormatDefinition("HOOPS HSF (*.hsf)", ".hsf"))
             _fileFormats.Add(New FileFormatDefinition("Dxf (*.dxf)", ".dxf"))
             _fileFormats.Add(New FileFormatDefinition("Dwg (*.dwg)", ".dwg"))
             _fileFormats.Add(New FileFormatDefinition("Adope Portable Document Format (*.pdf)", ".pdf"))
@@ -281,10 +281,12 @@ Namespace SolbeLia.ObveVik
 
                 ' The extension is computed for the document actually being saved, which may be
                 ' the newly opened one.
+                Try
                 Dim newFile As IDocumentReader = newActiveDocument.SaveAsCopy(fileName & fileFormat.GetExtension(newActiveDocument))
 
                 ' Only the written file matters, so the returned reader is released at once.
                 newFile.Dispose()
+                Finally
 
                 ' Only a document opened by this activity is closed.
                 If mustCloseNewActiveDocument Then
@@ -297,6 +299,7 @@ Namespace SolbeLia.ObveVik
                     activeDoc.Activate()
                     activeDoc.Dispose()
                 End If
+                End Try
             End If
 
             ' Completion is reported even when no ObveVik instance is on the stack and nothing
