@@ -18,6 +18,7 @@ Namespace SolbeLia.ObveVik
         End Function
 
         Public Overrides Sub DoExecute(context As BatchProcessExecutionContext, token As Threading.CancellationToken)
+            Me.IgnoreMissingOutput(context) = False
             MyBase.DoExecute(context, token)
             ' Taken before the export runs, so Verify can tell a freshly written file from a stale
             ' one.
@@ -75,8 +76,8 @@ Namespace SolbeLia.ObveVik
             If doc.Type = DocumentType.Drawing AndAlso (oDef.ExportSheets And oDef.ExcludeEmptySheets) Then
                 Dim sheet As IDrawingSheet = TryCast(doc.ActiveSheet, IDrawingSheet)
                 If sheet IsNot Nothing AndAlso sheet.IsEmpty Then
-                    ' Set before skipping so Verify does not report the missing file. This step
-                    ' never clears the flag.
+                    ' Set before skipping so Verify does not report the missing file. Each export
+                    ' step clears the flag when it starts.
                     Me.IgnoreMissingOutput(context) = True
                     Throw New TaskSkippedException("Sheet is empty.")
                 End If
