@@ -205,7 +205,7 @@ Namespace SolbeLia.ObveVik
                         ' A Nothing container, whether new or cached, gives the variable no
                         ' editor.
                         If container IsNot Nothing Then
-                            expressionParts.Add(container.EditorPresenter.VariableSection.Id, container)
+                            expressionParts(container.EditorPresenter.VariableSection.Id) = container
                         End If
 
                     End If
