@@ -77,7 +77,7 @@ Namespace SolbeLia.ObveVik
 
             Dim caption As String = translator.Translate("Exceptions.UnknownDocumentException.Header")
             ' The same text goes to the trace log and the message box.
-            Trace.TraceError(errorMessage.ToString(), Me.GetType().Name)
+            Trace.TraceError("{0}", errorMessage.ToString(), Me.GetType().Name)
             System.Windows.MessageBox.Show(
               errorMessage.ToString(),
               caption,
@@ -87,7 +87,7 @@ Namespace SolbeLia.ObveVik
 
          Catch ex As System.IO.FileNotFoundException
             ' Can happen when user uses file menu to "Open" a profile not in profile path.
-            Trace.TraceError("Failed to load profile: " & ex.Message & ": " & ex.FileName, Me.GetType().Name)
+            Trace.TraceError("{0}", "Failed to load profile: " & ex.Message & ": " & ex.FileName, Me.GetType().Name)
             ' This case is not passed to the usage recorder.
             System.Windows.MessageBox.Show("Failed to load profile: " & ex.Message & ": " & ex.FileName)
             Return
@@ -103,7 +103,7 @@ Namespace SolbeLia.ObveVik
 
             ' The full text, including the stack trace, goes only to the trace log. The box shows
             ' just the exception message.
-            Trace.TraceError(errorMessage.ToString(), Me.GetType().Name)
+            Trace.TraceError("{0}", errorMessage.ToString(), Me.GetType().Name)
             System.Windows.MessageBox.Show(ex.Message)
          End Try
 
@@ -174,7 +174,7 @@ Namespace SolbeLia.ObveVik
                End If
 
                Dim caption As String = translator.Translate("Exceptions.UnknownDocumentException.Header")
-               Trace.TraceError(errorMessage.ToString(), Me.GetType().Name)
+               Trace.TraceError("{0}", errorMessage.ToString(), Me.GetType().Name)
                System.Windows.MessageBox.Show(
                  errorMessage.ToString(),
                  caption,
@@ -213,7 +213,7 @@ Namespace SolbeLia.ObveVik
             End If
 
          Catch ex As Exception
-            Trace.TraceError("Failed to send usage data: " & ex.Message, GetType(Application).Name)
+            Trace.TraceError("{0}", "Failed to send usage data: " & ex.Message, GetType(Application).Name)
 
          End Try
       End Function

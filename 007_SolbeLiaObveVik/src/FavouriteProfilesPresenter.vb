@@ -42,10 +42,10 @@ Namespace SolbeLia.ObveVik
                 End If
                 Dim header As String = translations.Translate("Exceptions.UnknownDocumentException.Header")
                 ' The trace log and the message box get the same text.
-                Trace.TraceError(sb.ToString, Me.GetType.Name)
+                Trace.TraceError("{0}", sb.ToString, Me.GetType.Name)
                 MessageBox.Show(sb.ToString, header, MessageBoxButton.OK, icon)
             Catch ex As FileNotFoundException
-                Trace.TraceError("Failed to load profile: " & ex.Message & ": " & ex.FileName, Me.GetType.Name)
+                Trace.TraceError("{0}", "Failed to load profile: " & ex.Message & ": " & ex.FileName, Me.GetType.Name)
                 MessageBox.Show("Failed to load profile: " & ex.Message & ": " & ex.FileName)
             Catch ex As Exception
                 ' The trace gets the hint and the full ex.ToString with stack trace, but the user
@@ -56,7 +56,7 @@ Namespace SolbeLia.ObveVik
                 sb.AppendLine("Please create a new profile and retry.")
                 sb.AppendLine()
                 sb.AppendLine(ex.ToString)
-                Trace.TraceError(sb.ToString, Me.GetType.Name)
+                Trace.TraceError("{0}", sb.ToString, Me.GetType.Name)
                 MessageBox.Show(ex.Message)
             End Try
         End Function

@@ -47,7 +47,7 @@ Partial Public Class FinishPagePresenter
                 End If
             End If
             title = translationProvider.Translate("Exceptions.UnknownDocumentException.Header")
-            Trace.TraceError(sb.ToString(), Me.GetType().Name)
+            Trace.TraceError("{0}", sb.ToString(), Me.GetType().Name)
             MessageBox.Show(sb.ToString(), title, MessageBoxButton.OK, icon)
         Catch fe As IO.FileNotFoundException
             Trace.TraceError("Failed to load profile: " & fe.Message & ": " & fe.FileName, Me.GetType().Name)
@@ -59,7 +59,7 @@ Partial Public Class FinishPagePresenter
             sb.AppendLine("Please create a new profile and retry.")
             sb.AppendLine()
             sb.AppendLine(e.ToString())
-            Trace.TraceError(sb.ToString(), Me.GetType().Name)
+            Trace.TraceError("{0}", sb.ToString(), Me.GetType().Name)
             ' The stack trace goes only to the trace output, not to the user.
             MessageBox.Show(e.Message)
         End Try

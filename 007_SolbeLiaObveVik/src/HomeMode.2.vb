@@ -50,7 +50,7 @@ Partial Public Class HomeMode
                     End If
                 End If
                 title = translationProvider.Translate("Exceptions.UnknownDocumentException.Header")
-                Trace.TraceError(sb.ToString(), Me.GetType().Name)
+                Trace.TraceError("{0}", sb.ToString(), Me.GetType().Name)
                 MessageBox.Show(sb.ToString(), title, MessageBoxButton.OK, icon)
             Catch fe As IO.FileNotFoundException
                 Trace.TraceError("Failed to load profile: " & fe.Message & ": " & fe.FileName, Me.GetType().Name)
@@ -62,7 +62,7 @@ Partial Public Class HomeMode
                 sb.AppendLine("Please create a new profile and retry.")
                 sb.AppendLine()
                 sb.AppendLine(e.ToString())
-                Trace.TraceError(sb.ToString(), Me.GetType().Name)
+                Trace.TraceError("{0}", sb.ToString(), Me.GetType().Name)
                 ' The full text with the stack trace goes only to the trace. The box shows just
                 ' e.Message.
                 MessageBox.Show(e.Message)

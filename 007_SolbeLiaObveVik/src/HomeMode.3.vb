@@ -64,7 +64,7 @@ Namespace SolbeLia.ObveVik
                 Dim messageTitle = translations.Translate("Exceptions.UnknownDocumentException.Header")
 
                 ' The same text goes to the trace log and to the message box.
-                Trace.TraceError(messageBuilder.ToString(), Me.GetType().Name)
+                Trace.TraceError("{0}", messageBuilder.ToString(), Me.GetType().Name)
                 MessageBox.Show(messageBuilder.ToString(), messageTitle, MessageBoxButton.OK, messageType)
 
             Catch fileError As FileNotFoundException
@@ -80,7 +80,7 @@ Namespace SolbeLia.ObveVik
                 messageBuilder.AppendLine()
                 messageBuilder.AppendLine(ex.ToString())
 
-                Trace.TraceError(messageBuilder.ToString(), Me.GetType().Name)
+                Trace.TraceError("{0}", messageBuilder.ToString(), Me.GetType().Name)
                 MessageBox.Show(ex.Message)
             End Try
         End Function

@@ -329,7 +329,7 @@ Namespace SolbeLia.ObveVik
 
                     Dim caption = translator.Translate("Exceptions.UnknownDocumentException.Header")
 
-                    Trace.TraceError(messageBuilder.ToString, Me.GetType.Name)
+                    Trace.TraceError("{0}", messageBuilder.ToString, Me.GetType.Name)
                     MessageBox.Show(messageBuilder.ToString, caption, MessageBoxButton.OK, imageIcon)
 
                 Catch ex As IO.FileNotFoundException
@@ -342,7 +342,7 @@ Namespace SolbeLia.ObveVik
                     sb.AppendLine("Please create a new profile and retry.")
                     sb.AppendLine()
                     sb.AppendLine(ex.ToString)
-                    Trace.TraceError(sb.ToString, Me.GetType.Name)
+                    Trace.TraceError("{0}", sb.ToString, Me.GetType.Name)
                     MessageBox.Show(ex.Message)
                 End Try
             End If

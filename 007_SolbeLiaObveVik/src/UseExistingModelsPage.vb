@@ -330,7 +330,7 @@ Public Class UseExistingModelsPage
             Catch ex As Exception
                 ' A file that fails is logged and skipped, and reading continues with the next
                 ' file.
-                Trace.TraceError(ex.ToString, Me.GetType.Name)
+                Trace.TraceError("{0}", ex.ToString, Me.GetType.Name)
             Finally
                 ' The connection is closed even when reading or processing fails.
                 If doc IsNot Nothing AndAlso doc.ConnectionIsOpen Then doc.CloseConnection()
