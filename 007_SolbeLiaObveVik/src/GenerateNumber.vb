@@ -40,6 +40,7 @@ Public NotInheritable Class GenerateNumber
         If builder Is Nothing Then Return
         
         Dim cw = resources.ObveVik.Peek
+        If cw Is Nothing Then Return
         
         builder.Append(
             cw.GetNextNumber(NumberGeneratorRef)
