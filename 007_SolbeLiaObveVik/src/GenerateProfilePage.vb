@@ -65,6 +65,7 @@ Namespace SolbeLia.ObveVik
             Dim _initial_directory As String = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
             ' With a count of 1 this gives "Generated Profile 1.cwpx".
             Dim _initial_file_name = String.Format("Generated Profile {0}.cwpx", _generatedProfileCount)
+            _generatedProfileCount += 1
 
             _saveAsCommand.InitialDirectory = _initial_directory
             _saveAsCommand.SelectedFileName = _initial_file_name
