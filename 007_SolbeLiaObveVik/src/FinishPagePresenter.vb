@@ -50,7 +50,7 @@ Partial Public Class FinishPagePresenter
             Trace.TraceError("{0}", sb.ToString(), Me.GetType().Name)
             MessageBox.Show(sb.ToString(), title, MessageBoxButton.OK, icon)
         Catch fe As IO.FileNotFoundException
-            Trace.TraceError("Failed to load profile: " & fe.Message & ": " & fe.FileName, Me.GetType().Name)
+            Trace.TraceError("Failed to load profile: {0}: {1}", fe.Message, fe.FileName, Me.GetType().Name)
             MessageBox.Show("Failed to load profile: " & fe.Message & ": " & fe.FileName)
         Catch e As Exception
             Dim sb = New StringBuilder()

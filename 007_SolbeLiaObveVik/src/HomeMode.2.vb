@@ -16,12 +16,13 @@ Partial Public Class HomeMode
         ' Runs only for a non-empty name of an existing file. Otherwise it returns silently with
         ' no message.
         If Not (String.IsNullOrEmpty(profileName) OrElse IO.File.Exists(profileName) = False) Then
-            ' The version is read before activation so the failure branch can compare it with this
-            ' assembly's file version.
-            Dim profileVersion = Profile.GetProfileVersion(profileName)
+            ' The version is read before activation, inside the Try, so the failure branch can
+            ' compare it with this assembly's file version.
+            Dim profileVersion As Version = Nothing
             Dim translationProvider = Application.GetService(Of ITranslationProvider)
 
             Try
+                profileVersion = Profile.GetProfileVersion(profileName)
                 Await Application.ActivateProfileAsync(profileName, False)
             Catch ue As UnknownDocumentException
                 Dim currentVersion = New Version(FileVersionInfo.GetVersionInfo(Me.GetType().Assembly.Location).FileVersion)
@@ -53,7 +54,7 @@ Partial Public Class HomeMode
                 Trace.TraceError("{0}", sb.ToString(), Me.GetType().Name)
                 MessageBox.Show(sb.ToString(), title, MessageBoxButton.OK, icon)
             Catch fe As IO.FileNotFoundException
-                Trace.TraceError("Failed to load profile: " & fe.Message & ": " & fe.FileName, Me.GetType().Name)
+                Trace.TraceError("Failed to load profile: {0}: {1}", fe.Message, fe.FileName, Me.GetType().Name)
                 MessageBox.Show("Failed to load profile: " & fe.Message & ": " & fe.FileName)
             Catch e As Exception
                 Dim sb = New Text.StringBuilder()

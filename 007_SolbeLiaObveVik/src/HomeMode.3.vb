@@ -20,11 +20,12 @@ Namespace SolbeLia.ObveVik
                 Return
             End If
 
-            ' This is read outside the Try, so a failure here is not caught by the handlers below.
-            Dim profileVersion = Profile.GetProfileVersion(fileName)
+            ' This is read inside the Try, so a failure here is caught by the handlers below.
+            Dim profileVersion As Version = Nothing
             Dim translations = Application.GetService(Of ITranslationProvider)()
 
             Try
+                profileVersion = Profile.GetProfileVersion(fileName)
                 Await Application.ActivateProfileAsync(fileName, False)
 
             Catch notSupported As UnknownDocumentException
@@ -69,7 +70,7 @@ Namespace SolbeLia.ObveVik
 
             Catch fileError As FileNotFoundException
                 ' This is caught before the general handler below, which would otherwise take it.
-                Trace.TraceError("Failed to load profile: " & fileError.Message & ": " & fileError.FileName, Me.GetType().Name)
+                Trace.TraceError("Failed to load profile: {0}: {1}", fileError.Message, fileError.FileName, Me.GetType().Name)
                 MessageBox.Show("Failed to load profile: " & fileError.Message & ": " & fileError.FileName)
             Catch ex As Exception
                 Dim messageBuilder As New System.Text.StringBuilder()

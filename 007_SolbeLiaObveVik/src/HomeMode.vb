@@ -293,13 +293,14 @@ Namespace SolbeLia.ObveVik
         Private Async Sub LoadProfile(path As String)
             ' An empty or missing path does nothing, with no message.
             If Not String.IsNullOrEmpty(path) AndAlso IO.File.Exists(path) Then
-                ' The version is read before the load attempt so the UnknownDocumentException
-                ' handler can compare it with the assembly version.
-                Dim documentVersion = Profile.GetProfileVersion(path)
+                ' The version is read before the load attempt, inside the Try, so the
+                ' UnknownDocumentException handler can compare it with the assembly version.
+                Dim documentVersion As Version = Nothing
                 Dim translator = Application.GetService(Of ITranslationProvider)()
 
                 ' Wrap whole cw mode creation to handle error.
                 Try
+                    documentVersion = Profile.GetProfileVersion(path)
                     Await Application.ActivateProfileAsync(path, False)
 
                 Catch ex As UnknownDocumentException
@@ -333,7 +334,7 @@ Namespace SolbeLia.ObveVik
                     MessageBox.Show(messageBuilder.ToString, caption, MessageBoxButton.OK, imageIcon)
 
                 Catch ex As IO.FileNotFoundException
-                    Trace.TraceError("Failed to load profile: " & ex.Message & ": " & ex.FileName, Me.GetType.Name)
+                    Trace.TraceError("Failed to load profile: {0}: {1}", ex.Message, ex.FileName, Me.GetType.Name)
                     MessageBox.Show("Failed to load profile: " & ex.Message & ": " & ex.FileName)
                 Catch ex As Exception
                     Dim sb As New Text.StringBuilder
