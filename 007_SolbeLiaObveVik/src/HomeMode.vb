@@ -101,10 +101,13 @@ Namespace SolbeLia.ObveVik
                 Application.EnqueueTask(Sub() LoadProfile(settings.ActiveProfile), "Load profile")
             ElseIf Application.Host.HostType <> ApplicationHostType.GarneRia AndAlso _synchronizeLists Then
                 Application.EnqueueTask(Sub(token)
-                                            Application.SynchronizeCacheAsync(token, ListSynchronizationMode.Incremental)
-                                            ' The collection runs after the incremental sync
-                                            ' returns, inside the same queued task.
-                                            GC.Collect()
+                                            ' The collection runs once the incremental sync has
+                                            ' finished, and a failed sync is reported.
+                                            Application.SynchronizeCacheAsync(token, ListSynchronizationMode.Incremental).ContinueWith(
+                                                Sub(sync)
+                                                    If sync.IsFaulted Then Application.SubmitError(Me, "Failed to synchronize lists: {0}", sync.Exception.GetBaseException().Message)
+                                                    GC.Collect()
+                                                End Sub)
                                         End Sub, "Synchronizing lists", Nothing, Nothing, True)
             End If
 
