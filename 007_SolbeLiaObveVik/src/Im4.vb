@@ -63,6 +63,7 @@ Namespace SolbeLia.ObveVik
                     wasClosed = True
                 End If
 
+                Try
                 Dim bytes() As Byte = _document.GetPreviewBitmapBytes()
                 Dim img As System.Windows.Media.Imaging.BitmapImage = Nothing
                 If bytes IsNot Nothing Then
@@ -84,8 +85,10 @@ Namespace SolbeLia.ObveVik
                     img.Freeze()
                     _previewBitmap = img
                 End If
+                Finally
                 If wasClosed Then _document.CloseConnection()
-                OnPropertyChanged(New System.ComponentModel.PropertyChangedEventArgs("PreviewBytes"))
+                End Try
+                OnPropertyChanged(New System.ComponentModel.PropertyChangedEventArgs("PreviewBitmap"))
             End If
         End Sub
 
