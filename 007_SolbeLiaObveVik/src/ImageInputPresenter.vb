@@ -48,6 +48,7 @@ Public Class ImageInputPresenter
                    ByVal variable As VariableProxy, keepUnchangedByUser As Boolean)
         MyBase.New(documentManagerModePresenter, variable, keepUnchangedByUser)
         _fileNameFormat = CType(variable.Definition.Type, ImageVariableTypeSection).FileNameFormat
+        _app = documentManagerModePresenter.Mode.Application
     End Sub
 
 #End Region ' Constructor(s)
