@@ -158,8 +158,9 @@ Namespace SolbeLia.ObveVik
                 If proxy Is Nothing Then Return VariableValueSource.Model
                 Dim docModePP = TryCast(InputPresenter.DocumentManagerModePresenter, PropertiesModePresenter)
                 ' The document mode's source overrides every other source, except when that mode
-                ' is Hybrid.
-                If docModePP IsNot Nothing AndAlso docModePP.VariableValueSource <> VariableValueSource.Hybrid Then
+                ' is Manual or Hybrid.
+                If docModePP IsNot Nothing AndAlso docModePP.VariableValueSource <> VariableValueSource.Hybrid AndAlso
+                    docModePP.VariableValueSource <> VariableValueSource.Manual Then
                     Return docModePP.VariableValueSource
                 End If
                 Dim inputValueSource As VariableValueSource? = InputPresenter.ValueSource
@@ -183,9 +184,9 @@ Namespace SolbeLia.ObveVik
                     'A manual value source is shown as a model property
                     Return VariableValueSource.Model
                 End If
-                ' Reaching this point requires the primary target to have a value source, because
-                ' .Value on an empty nullable throws.
-                Return defValueSource.Value
+                ' A primary target that is missing or has no value source yields Nothing, which
+                ' shows as unset.
+                Return defValueSource
             End Get
         End Property
 
