@@ -711,7 +711,7 @@ Partial Public Class Item
                 If _selectionInfo Is Nothing Then
                     Return _id.Equals(._id)
                 Else
-                    Return _id.Equals(._id) And _selectionInfo.Name.Equals(._selectionInfo.Name)
+                    Return ._selectionInfo IsNot Nothing AndAlso _id.Equals(._id) AndAlso _selectionInfo.Name.Equals(._selectionInfo.Name)
                 End If
 
             End With
@@ -725,16 +725,16 @@ Partial Public Class Item
         If _selectionInfo Is Nothing Then
             Return _id.GetHashCode()
         Else
-            ' Combines id and selection name with Or, matching the fields compared in Equals.
-            Return _id.GetHashCode() Or _selectionInfo.Name.GetHashCode()
+            ' Uses the id only, since items with equal ids may differ in selection info.
+            Return _id.GetHashCode()
         End If
     End Function
 
     Friend Function GetPotentialChildRows(parentRow As BomRow) As IEnumerable(Of BomRow)
 
-        Dim tableDefinition = DirectCast(Me.Definition, TableItemDefinitionSection)
+        Dim tableDefinition = TryCast(Me.Definition, TableItemDefinitionSection)
 
-        ' Without a definition, every child of the parent row is a candidate.
+        ' Without a table definition, every child of the parent row is a candidate.
         If tableDefinition Is Nothing Then Return parentRow.Children
 
         ' An item definition without a classification, or a top-level auxiliary one, takes no

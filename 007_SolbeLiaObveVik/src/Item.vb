@@ -826,11 +826,9 @@ Namespace SolbeLia.ObveVik
         ''' <returns></returns>
         ''' <remarks></remarks>
         Friend Function GetPotentialChildRows(parentRow As BomRow) As IEnumerable(Of BomRow)
-            ' The assignment converts Definition to TableItemDefinitionSection, so any other
-            ' definition type fails the conversion. Without a definition all children qualify. A
-            ' definition with no classification, or one marked as top-level auxiliary, yields
-            ' none.
-            Dim def As TableItemDefinitionSection = Me.Definition
+            ' Without a table definition all children qualify. A definition with no
+            ' classification, or one marked as top-level auxiliary, yields none.
+            Dim def = TryCast(Me.Definition, TableItemDefinitionSection)
             If def Is Nothing Then
                 Return parentRow.Children
             ElseIf def.Classification Is Nothing Then
