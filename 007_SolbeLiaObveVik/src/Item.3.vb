@@ -694,12 +694,12 @@ Partial Public Class Item
             Return False
         ElseIf TypeOf obj Is Item Then
             Dim other = DirectCast(obj, Item)
-            ' Equality uses the id, plus the selection name when this item has a selection.
+            ' Equality uses the id, plus the selection name when the items have a selection.
             ' GetHashCode uses the same fields so hashed collections agree with Equals.
             If _selectionInfo Is Nothing Then
-                Return _id.Equals(other._id)
+                Return other._selectionInfo Is Nothing AndAlso _id.Equals(other._id)
             Else
-                Return _id.Equals(other._id) And _selectionInfo.Name.Equals(other._selectionInfo.Name)
+                Return other._selectionInfo IsNot Nothing AndAlso _id.Equals(other._id) AndAlso _selectionInfo.Name.Equals(other._selectionInfo.Name)
             End If
         Else
             Return False
