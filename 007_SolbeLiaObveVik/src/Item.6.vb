@@ -134,6 +134,9 @@ Namespace SolbeLia.ObveVik
 
         Public Overrides ReadOnly Property DocumentType As Interfaces.Cad.DocumentType
             Get
+                If _internalRow Is Nothing Then
+                    Return Nothing
+                End If
                 Return _internalRow.DocumentType
             End Get
         End Property
@@ -287,6 +290,9 @@ Namespace SolbeLia.ObveVik
         End Property
         Private ReadOnly Property IItem_Document As IDocument Implements IItem.Document
             Get
+                If _internalRow Is Nothing Then
+                    Return Nothing
+                End If
                 Return _internalRow.ReferencedDocument
             End Get
         End Property
