@@ -152,6 +152,7 @@ Public Class Item
 
     Private ReadOnly Property IItem_Document As SolbeLia.ObveVik.Activities.Api.IDocument Implements IItem.Document
         Get
+            If Me._row Is Nothing Then Return Nothing
             Return Me._row.ReferencedDocument
         End Get
     End Property
