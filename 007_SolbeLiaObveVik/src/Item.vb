@@ -792,7 +792,7 @@ Namespace SolbeLia.ObveVik
                     If Me._selectionInfo Is Nothing Then
                         Return Me._id.Equals(other._id)
                     Else
-                        Return Me._id.Equals(other._id) And Me._selectionInfo.Name.Equals(other._selectionInfo.Name)
+                        Return Me._id.Equals(other._id) AndAlso other._selectionInfo IsNot Nothing AndAlso Me._selectionInfo.Name.Equals(other._selectionInfo.Name)
                     End If
                 Else
                     Return False
@@ -801,13 +801,13 @@ Namespace SolbeLia.ObveVik
         End Function
 
         ''' <summary>
-        ''' Combines the id hash with the selection info name's hash when selection info is present.
+        ''' Uses the id hash alone, since equal items always share the same id.
         ''' </summary>
         Public Overrides Function GetHashCode() As Integer
             If Me._selectionInfo Is Nothing Then
                 Return Me._id.GetHashCode
             Else
-                Return Me._id.GetHashCode Or Me._selectionInfo.Name.GetHashCode
+                Return Me._id.GetHashCode
             End If
         End Function
 
