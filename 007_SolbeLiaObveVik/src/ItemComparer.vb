@@ -25,13 +25,13 @@ Public Class ItemComparer
             level = InternalCompare(x.Item, y.Item)
         ElseIf x.Item.Root Is y.Item.Root Then
             ' Items in different branches of one root compare by their ancestors directly below
-            ' the root, so whole branches move together.
+            ' their nearest common ancestor, so whole branches move together.
             Dim xParent = x.Item
-            Do While xParent.Parent.Parent IsNot Nothing
+            Do While Not y.Item.IsDescendantOf(xParent.Parent)
                 xParent = xParent.Parent
             Loop
             Dim yParent = y.Item
-            Do While yParent.Parent.Parent IsNot Nothing
+            Do While yParent.Parent IsNot xParent.Parent
                 yParent = yParent.Parent
             Loop
             level = InternalCompare(xParent, yParent)
