@@ -240,7 +240,7 @@ Namespace SolbeLia.ObveVik
     ''' returned.
     ''' </summary>
     Public Overridable Function ResolveRootItems() As IEnumerable(Of Item)
-      Dim allItems = New List(Of Item)(_items.Values)
+      Dim allItems = New HashSet(Of Item)(_items.Values)
       For Each i In _items.Values
         For Each ref In i.References
           If allItems.Contains(ref.Value.ReferencedItem) Then
@@ -336,13 +336,13 @@ Namespace SolbeLia.ObveVik
       '#18843 Event can be fired by part getting added to the bom again. This was causing an exception as item 
       'with the same ID duplicated
       If definition Is Nothing Then
-        ' With a definition, row must not be Nothing: the ElseIf uses And, which evaluates row.Key
-        ' even for top-level auxiliary items. Without a definition, the item is also stored under
+        ' With a definition, row must not be Nothing unless the item is a top-level auxiliary
+        ' item. Without a definition, the item is also stored under
         ' the row key, or under its own id when there is no row. An existing entry for that key is
         ' kept.
         Dim key = If(row?.Key, item.Id)
         _items.GetOrAdd(key, Function(k) item)
-      ElseIf Not definition.IsTopLevelAuxiliaryItem And Not id = row.Key Then
+      ElseIf Not definition.IsTopLevelAuxiliaryItem AndAlso Not id = row.Key Then
         'we want the reference to the part components if the user wants them in the InnerItems collection
         If definition.IncludeComponents Then
           _items.GetOrAdd(row.Key, Function(k) item)
@@ -351,6 +351,11 @@ Namespace SolbeLia.ObveVik
       ' Adds the presenter as a top-level row and fills its column values before mapping it. This
       ' replaces any presenter already mapped for the item.
       If createItemPresenter Then
+        Dim previousIp As ItemItemPresenter = Nothing
+        If ItemRowMap.TryRemove(item, previousIp) Then
+          If Me.Items.Contains(previousIp) Then Me.Remove(previousIp)
+          previousIp.Dispose()
+        End If
         Dim ip As New ItemItemPresenter(Me, Nothing, 0, item, rowBackground)
         Me.AddItem(ip)
         ip.UpdateColumnValues(Threading.CancellationToken.None)
@@ -561,9 +566,8 @@ Namespace SolbeLia.ObveVik
         Dim ip = ItemRowMap.Item(item)
         Me.Remove(ip)
         Dim oldIp As ItemItemPresenter = Nothing
-        ' ContainsKey was checked above, so this loop retries until the concurrent removal
-        ' succeeds.
-        While Not _itemRowMap.TryRemove(item, oldIp)
+        ' This loop retries until the removal succeeds or the item is no longer in the map.
+        While Not _itemRowMap.TryRemove(item, oldIp) AndAlso _itemRowMap.ContainsKey(item)
           Trace.TraceError("Failed to remove item, retrying...")
         End While
       End If
