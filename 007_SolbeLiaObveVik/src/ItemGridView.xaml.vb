@@ -86,8 +86,11 @@ Namespace SolbeLia.ObveVik
                     ' The context is disposed inside the queued task, after the custom action
                     ' returns, because it must stay alive beyond this method.
                     application.EnqueueTask(Sub(token)
-                                                customAction.Execute(context, token)
-                                                context.Dispose()
+                                                Try
+                                                    customAction.Execute(context, token)
+                                                Finally
+                                                    context.Dispose()
+                                                End Try
                                             End Sub, "Run custom action", Nothing, Nothing, False, False)
                 End If
             Else
@@ -181,9 +184,9 @@ Namespace SolbeLia.ObveVik
             MyBase.New(mode.Application)
             _mode = mode
             _callback = callback
-            ' The sequence is deferred: every enumeration builds new UncommittedChangePresenter
-            ' instances from the current uncommitted cache items, ordered by cache key.
-            _uncommittedChanges = mode.DocumentReferences.UncommittedCacheItems.OrderBy(Function(ci) ci.Cache.Key).Select(Function(ci) New UncommittedChangePresenter(ServiceContainer, ci))
+            ' The presenters are built once here from the current uncommitted cache items,
+            ' ordered by cache key.
+            _uncommittedChanges = mode.DocumentReferences.UncommittedCacheItems.OrderBy(Function(ci) ci.Cache.Key).Select(Function(ci) New UncommittedChangePresenter(ServiceContainer, ci)).ToArray()
             _okCommand = New Library.SimpleCommand(mode.Application, Nothing) With {
                 .CanExecute = True,
                 .Header = "Ok"
@@ -311,7 +314,7 @@ Namespace SolbeLia.ObveVik
 
         Protected Overrides Sub Dispose(disposing As Boolean)
             MyBase.Dispose(disposing)
-            ' ToArray forces the deferred sequence once, so each presenter it yields is disposed.
+            ' Each presenter built in the constructor is disposed.
             If _uncommittedChanges IsNot Nothing Then
                 For Each uncommittedChange In _uncommittedChanges.ToArray()
                     uncommittedChange.Dispose()
