@@ -218,6 +218,11 @@ Public Class ItemReference
             s.Dispose()
         Next
 
+        If disposing AndAlso Me._referencedItem IsNot Nothing Then
+            RemoveHandler Me._referencedItem.PropertyChanged, AddressOf _referencedItem_PropertyChanged
+            RemoveHandler Me._referencedItem.VariableValueChanged, AddressOf _referencedItem_VariableValueChanged
+        End If
+
     End Sub
 
     Private Sub _referencedItem_PropertyChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs) Handles _referencedItem.PropertyChanged
