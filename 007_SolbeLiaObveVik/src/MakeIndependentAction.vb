@@ -278,7 +278,7 @@ Namespace SolbeLia.ObveVik
                                     ' The drawing is expected beside the model with the same base
                                     ' name, so "bolt.sldprt" is looked up as "bolt" plus the
                                     ' drawing extension.
-                                    Dim sourceDrawingPath As String = destinationPath.Replace(sourceDocumentExtension, drawingExtension)
+                                    Dim sourceDrawingPath As String = IO.Path.ChangeExtension(destinationPath, drawingExtension)
                                     'Quick save as only with drawing
                                     If IO.File.Exists(sourceDrawingPath) Then
                                         Using drawingReader = drawingContext.CreateDocumentReader(sourceDrawingPath)

@@ -477,7 +477,7 @@ Public Class MakeIndependentMode
                                 Dim sourcePartExtension = Path.GetExtension(sourceFileName)
                                 ' Example: C:\A\P1.sldprt becomes C:\A\P1 with the drawing
                                 ' extension. If no such file exists, no drawing is copied.
-                                Dim sourceAssemblyName = sourceFileName.Replace(sourcePartExtension, assemblyExtension)
+                                Dim sourceAssemblyName = Path.ChangeExtension(sourceFileName, assemblyExtension)
 
                                 If File.Exists(sourceAssemblyName) Then
                                     Using newAssembly As IDocument = assemblyContext.GetDocument(sourceAssemblyName)
