@@ -457,7 +457,7 @@ Public Class MakeIndependentMode
                             Using assemblyRow As BomRow = New BomRow(context.Mode, assemblyReference, Function(fn, cn) New DocumentReference(getMode, assemblyDocument, cn))
                                 Dim newModelData As New ModelData With {
                                     .FileInfo = New FileInfo(targetPath),
-                                    .ConfigurationName = item.ReferencedConfiguration.ConfigurationName,
+                                    .ConfigurationName = configurationName,
                                     .Variables = newFileName.VariableValues,
                                     .SelectionInfos = (From d In group Select d.SelectionInfo).ToArray
                                 }
