@@ -290,12 +290,15 @@ Namespace SolbeLia.ObveVik
             If service Is Nothing Then Return
             Dim document = If(Host?.HostType = ApplicationHostType.Console, service.GetDocument(fileName)?.Read(CancellationToken.None), service.OpenDocument(fileName))
 
+            Dim former = _activeDocument
             OnPropertyChanging(NameOf(ActiveDocument))
             _activeDocument = document
             OnPropertyChanged(NameOf(ActiveDocument))
 
             Dim mode = TryCast(ActiveMode, ModeBase)
             If mode IsNot Nothing Then mode.UpdateActiveDocument(CancellationToken.None)
+            ' The application owns the document it replaces; the modes release only what they loaded.
+            If former IsNot Nothing AndAlso former IsNot document Then former.Dispose()
         End Sub
 
         Public Sub DisableDocumentEvents()

@@ -21,6 +21,7 @@ Namespace SolbeLia.ObveVik
         ''' latter is disposed by this class.
         ''' </summary>
         Private _activeDocument As IDocument
+        Private _ownsActiveDocument As Boolean
 
 #Region "Constructors"
 
@@ -94,16 +95,17 @@ Namespace SolbeLia.ObveVik
         End Property
 
         ''' <summary>
-        ''' Drops the previous document first, disposing it only if it is not the application's
-        ''' ActiveDocument. Then it reuses the application's document, or loads one through the
+        ''' Drops the previous document first, disposing it only if this mode loaded it itself.
+        ''' Then it reuses the application's document, or loads one through the
         ''' context service.
         ''' </summary>
         Public Overridable Sub UpdateActiveDocument(token As Threading.CancellationToken)
             If Me._activeDocument IsNot Nothing Then
-                If Me._activeDocument IsNot Me.Application.ActiveDocument Then
+                If Me._ownsActiveDocument Then
                     Me._activeDocument.Dispose()
                 End If
                 Me._activeDocument = Nothing
+                Me._ownsActiveDocument = False
             End If
             If Me.Application.ActiveDocument Is Nothing Then
                 Dim documentInfo As IDocumentInfo = Nothing
@@ -122,6 +124,7 @@ Namespace SolbeLia.ObveVik
                 If documentInfo IsNot Nothing AndAlso (Not String.IsNullOrEmpty(documentInfo.Path)) AndAlso Me.IsValidActiveDocumentType(documentInfo).IsValid Then
                     Try
                         Me._activeDocument = Me.DocumentContextService.GetDocument(documentInfo.Path)
+                        Me._ownsActiveDocument = True
                         ' Only FileNotFoundException is handled below. Other exceptions from
                         ' GetDocument or Read go to the caller.
                         Me._activeDocument.Read(token)
@@ -133,7 +136,11 @@ Namespace SolbeLia.ObveVik
                         End If
 
                         ' A document whose loading failed is never kept as active.
+                        If Me._activeDocument IsNot Nothing Then
+                            Me._activeDocument.Dispose()
+                        End If
                         Me._activeDocument = Nothing
+                        Me._ownsActiveDocument = False
                     End Try
                 End If
             Else
@@ -165,10 +172,11 @@ Namespace SolbeLia.ObveVik
             ' Same ownership rule as UpdateActiveDocument: the application's ActiveDocument is
             ' never disposed here.
             If Me._activeDocument IsNot Nothing Then
-                If Me._activeDocument IsNot Me.Application.ActiveDocument Then
+                If Me._ownsActiveDocument Then
                     Me._activeDocument.Dispose()
                 End If
                 Me._activeDocument = Nothing
+                Me._ownsActiveDocument = False
             End If
 
             MyBase.Terminate()
