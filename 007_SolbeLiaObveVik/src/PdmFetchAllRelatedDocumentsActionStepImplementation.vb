@@ -25,9 +25,9 @@ Namespace SolbeLia.ObveVik
             Dim classification = context.Reference.Classification
             For Each selectedItem As Item In context.Selections
 
-                ' Without a classification no item is processed. Only items the classification
-                ' applies to reach the vault.
-                If classification IsNot Nothing AndAlso classification.AppliesTo(selectedItem, Nothing) Then
+                ' Without a classification every item is processed. Otherwise only items the
+                ' classification applies to reach the vault.
+                If classification Is Nothing OrElse classification.AppliesTo(selectedItem, Nothing) Then
                     Dim service = context.Application.GetService(Of IVaultService)()
                     ' Each Return below ends the whole loop, so one failure also skips the
                     ' remaining selections.
@@ -56,10 +56,10 @@ Namespace SolbeLia.ObveVik
                     End If
 
                     Dim path = selectedItem.InternalBomRow.FullPath
-                    ' The prefix test ignores case. An item outside the vault ends the run with no
-                    ' notice.
+                    ' The prefix test ignores case. An item outside the vault is skipped and the
+                    ' remaining selections are still processed.
                     If Not path.StartsWith(view.VaultPath, StringComparison.InvariantCultureIgnoreCase) Then
-                        Return
+                        Continue For
                     End If
 
                     Dim connection = service.GetConnection(name, vault.AutoLogin, vault.User, vault.Password)
