@@ -97,6 +97,13 @@ Namespace SolbeLia.ObveVik
                                                     End Function)
 
                     tasks.Add(fetchDrawingTask.ContinueWith(Sub(t)
+                                                                If t.IsFaulted OrElse t.IsCanceled Then
+                                                                    Dim reason = If(t.Exception IsNot Nothing, t.Exception.GetBaseException().Message, "cancelled")
+                                                                    uiDispatcher.BeginInvoke(Sub()
+                                                                                                 notifyHandler($"Failed to fetch drawings for {selection.Id}: {reason}")
+                                                                                             End Sub)
+                                                                    Return
+                                                                End If
                                                                 Dim drawings = t.Result
                                                                 For Each drawingFile In drawings
                                                                     fetchedDrawings.Add(drawingFile)
