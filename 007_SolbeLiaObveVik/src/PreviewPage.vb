@@ -64,7 +64,7 @@ Public Class PreviewPage
 
 
     ''' <summary>
-    ''' Each activation appends four more groups to Groups without clearing it.
+    ''' Each activation clears Groups and then adds the four groups again.
     ''' </summary>
     Public Overrides Sub Activate()
         MyBase.Activate()
@@ -106,6 +106,7 @@ Public Class PreviewPage
         ' The drawing group is filled from the drawing page's own list, shared names included.
         drawingProperties = drawingPropertiesPage.SortedProperties
 
+        Me._groups.Clear()
         Me._modelGroup = New UiGroupPresenter(Me)
         Me._modelGroup.Header = "Model properties"
         ' Only the model group starts visible.
