@@ -161,7 +161,7 @@ Namespace SolbeLia.ObveVik
                 optionsPresenter.EnableTrace = .EnableTrace
                 optionsPresenter.EnableLogging = .EnableLogging
                 optionsPresenter.LogDirectoryName = .LogDirectoryName
-                optionsPresenter.ShowListSynchronizationFailedMessage = .SuppressListSynchronizationFailedMessage
+                optionsPresenter.ShowListSynchronizationFailedMessage = Not .SuppressListSynchronizationFailedMessage
                 optionsPresenter.ShowCloseDocumentsWarningInExportMode = .ShowCloseDocumentsWarningInExportMode
                 optionsPresenter.SynchronizeListsAs32BitApplication = .SynchronizeListsAs32BitApplication
                 optionsPresenter.SetTextMode = .SaveAsDialogSetTextMode
@@ -191,7 +191,7 @@ Namespace SolbeLia.ObveVik
                 .EnableTrace = optionsPresenter.EnableTrace
                 .EnableLogging = optionsPresenter.EnableLogging
                 .LogDirectoryName = optionsPresenter.LogDirectoryName
-                .SuppressListSynchronizationFailedMessage = optionsPresenter.ShowListSynchronizationFailedMessage
+                .SuppressListSynchronizationFailedMessage = Not optionsPresenter.ShowListSynchronizationFailedMessage
                 .SynchronizeListsAs32BitApplication = optionsPresenter.SynchronizeListsAs32BitApplication
                 .SaveAsDialogSetTextMode = optionsPresenter.SetTextMode
                 .RecordUsageData = optionsPresenter.RecordUsageData

@@ -38,4 +38,13 @@ Public Class ModeTests
         Assert.False(New ActivateModeCommand(app, descriptor, app.License, True, section, True).CanExecute)
     End Sub
 
+    ' The options screen leaves the message of a failed list synchronization unticked while the settings suppress it.
+    <Fact>
+    Public Sub OptionsMode_DoesNotShowTheListSynchronizationMessageTheSettingsSuppress()
+        Dim app = StartAtHome()
+        app.Settings.SuppressListSynchronizationFailedMessage = True
+        app.ActivateMode(New ApplicationModeDescriptor(app, GetType(OptionsMode)))
+        Assert.False(Assert.IsType(Of OptionsModePresenter)(app.ActiveMode.Presenter).ShowListSynchronizationFailedMessage)
+    End Sub
+
 End Class
