@@ -421,8 +421,9 @@ Namespace SolbeLia.ObveVik
 
         Protected Overrides Sub Dispose(disposing As Boolean)
             MyBase.Dispose(disposing)
-            ' The row is released before the reference it was built on.
+            ' The item and row made in Selections are released before the reference they were built on.
             If _bomRow IsNot Nothing Then
+                _item.Dispose()
                 _bomRow.Dispose()
                 _bomRow = Nothing
             End If

@@ -36,9 +36,12 @@ Public Class SaveAsModeExecutionContext
 
     Protected Overrides Sub Dispose(disposing As Boolean)
         MyBase.Dispose(disposing)
-        ' Only the row and reference created in Selections are disposed; an item passed to the
+        ' Only the item, row and reference created in Selections are disposed; an item passed to the
         ' constructor is just released.
         If _bomRow IsNot Nothing Then
+            If _item IsNot Nothing Then
+                _item.Dispose()
+            End If
             _bomRow.Dispose()
             _bomRow = Nothing
         End If
