@@ -68,6 +68,7 @@ Namespace SolbeLia.ObveVik
                 row.Document.OpenConnection(False)
                 Dim references = row.Document.GetReferencedDocuments()
                 Dim activeDoc As IDocument = Nothing
+                Dim activeDocReader As IDisposable = Nothing
 
                 ' When a steel context exists, its active document is remembered so it can be
                 ' activated again after saving.
@@ -81,7 +82,9 @@ Namespace SolbeLia.ObveVik
 
                 Else
                     If Not String.IsNullOrEmpty(steelDocContext.ActiveDocumentPath) Then
-                        activeDoc = steelDocContext.CreateDocumentReader(steelDocContext.ActiveDocumentPath).Read()
+                        Dim steelReader = steelDocContext.CreateDocumentReader(steelDocContext.ActiveDocumentPath)
+                        activeDocReader = steelReader
+                        activeDoc = steelReader.Read()
                     End If
 
                     ' A document outside the steel context is opened for the save, and wasClosed
@@ -102,7 +105,7 @@ Namespace SolbeLia.ObveVik
                     Dim drawingExtension = contextService.GetFileExtension(DocumentType.Drawing)
                     ' The drawing is looked for at the source path with the drawing extension in
                     ' place of the document extension.
-                    Dim drawingFullPath = fullPath.Replace(extension, drawingExtension)
+                    Dim drawingFullPath = Path.ChangeExtension(fullPath, drawingExtension)
                     If contextService.DocumentExists(drawingFullPath) Then
                         Using documentReader = contextService.CreateDocumentReader(drawingFullPath)
                             Using drawing = documentReader.Read()
@@ -111,9 +114,9 @@ Namespace SolbeLia.ObveVik
                                     If drawing.Context.ContextType <> DocumentContextType.Steel Then
 
                                         ' Outside the steel context the saved drawing is repointed
-                                        ' from the old document path to the new prefix, then saved
-                                        ' again.
-                                        drawing.ReplaceReferencedDocument(fullPath, fileNamePrefix)
+                                        ' from the old document path to the new document path,
+                                        ' then saved again.
+                                        drawing.ReplaceReferencedDocument(fullPath, fileNamePrefix & extension)
                                         drawing.Save()
                                     End If
                                 End If
@@ -133,6 +136,9 @@ Namespace SolbeLia.ObveVik
                 If activeDoc IsNot Nothing Then
                     activeDoc.Activate()
                     activeDoc.Dispose()
+                End If
+                If activeDocReader IsNot Nothing Then
+                    activeDocReader.Dispose()
                 End If
             End If
             MyBase.OnCompleted(context, activity)
