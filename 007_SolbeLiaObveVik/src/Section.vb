@@ -63,6 +63,9 @@ Namespace SolbeLia.ObveVik
       Dim profile = stacks.ObveVik.Peek
       ' Cancelled after the name was built, so the activity completes without creating the file.
       If profile IsNot Nothing AndAlso profile.CancellationToken.IsCancellationRequested Then
+        stacks.StringBuilder.Pop(Me)
+        _fileNameComposer.Get(context).Dispose()
+        _fileNameComposer.Set(context, Nothing)
         MyBase.OnCompleted(context, activity)
         Exit Sub
       End If
@@ -348,12 +351,14 @@ Namespace SolbeLia.ObveVik
           transform.Load(xsltPath)
           ' The output overwrites any file at the composed name.
           transform.Transform(tempFileName, _path)
+          IO.File.Delete(tempFileName)
           Try
             _document = XDocument.Load(builder.ToString)
             ' Children see the transformed document, not the source.
             stacks.XDocument.Push(_document, Me)
             context.ScheduleActivity(_writeFileContents, AddressOf OnCompleted, AddressOf FaultHandler)
           Catch ex As Exception
+            Throw
           End Try
         Catch ex As Exception
           ' On failure the temp file is removed before the exception is rethrown.
@@ -669,9 +674,10 @@ Namespace SolbeLia.ObveVik
           'Take the reference off the queue and start validating the document
           Do
             ' Count was checked before dequeueing, but another consumer can take the item in
-            ' between. The loop retries every 10 ms until one is dequeued, holding the workflow
-            ' thread meanwhile.
+            ' between. If the queue is then empty the activity ends as for an empty queue;
+            ' otherwise the loop retries every 10 ms.
             If Not references.TryDequeue(currentReference) Then
+              If references.Count = 0 Then Return
               System.Threading.Thread.Sleep(10)
             Else
               Exit Do
