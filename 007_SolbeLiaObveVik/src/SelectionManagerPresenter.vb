@@ -280,6 +280,13 @@ Public Class SelectionManagerPresenter
                 Me.Details = "Multiple Configurations"
             End If
         Else
+            Dim remaining As Selection = _selections.First
+            If remaining.SelectionType = Cad.SelectionType.Feature Then
+                Me.Header = remaining.ReferencedFeature.Name
+            Else
+                Me.Header = remaining.Component.Document.FileName
+            End If
+
             Dim configuration As String = _selections.First.ConfigurationName
             If Not String.IsNullOrEmpty(configuration) Then
                 Me.Details = configuration
