@@ -46,10 +46,14 @@ Namespace SolbeLia.ObveVik
         ''' Cancels this instance.
         ''' </summary>
         Public Overrides Sub Cancel()
+            If Me._cancellationToken Is Nothing Then
+                Return
+            End If
             If (Me._cancellationToken.IsCancellationRequested) Then
                 OnNext(New ApplicationSequencerFeed("Already cancelled", Me))
                 Return
             End If
+            Me._cancellationToken.Cancel()
         End Sub
 
         ''' <summary>
