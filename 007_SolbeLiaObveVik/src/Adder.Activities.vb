@@ -50,7 +50,7 @@ Namespace SolbeLia.ObveVik
       resourceStacks.StringBuilder.Push(currentAdder, Me)
 
       ' Schedule inner activities
-      context.ScheduleActivity(_innerSequence, AddressOf OnCompleted)
+      context.ScheduleActivity(_innerSequence, AddressOf OnCompleted, AddressOf OnInnerFaulted)
     End Sub
 
     Protected Overrides Sub OnCompleted(ByVal context As NativeActivityContext, ByVal activity As ActivityInstance)
@@ -68,6 +68,13 @@ Namespace SolbeLia.ObveVik
       currentAdder.Dispose()
 
       MyBase.OnCompleted(context, activity)
+    End Sub
+
+    ' Takes the adder off the builder stack when an inner activity faults; the fault still propagates.
+    Private Sub OnInnerFaulted(ByVal faultContext As NativeActivityFaultContext, ByVal propagatedException As Exception, ByVal propagatedFrom As ActivityInstance)
+      Dim resourceStacks As ResourceStacks = New ResourceStacks(faultContext)
+      resourceStacks.StringBuilder.Pop(Me)
+      _adder.Get(faultContext).Dispose()
     End Sub
   End Class
 

@@ -46,7 +46,7 @@ Namespace SolbeLia.ObveVik
       resourceStacks.StringBuilder.Push(_multiplier, Me)
 
       ' Schedule inner activities
-      context.ScheduleActivity(Me._innerSequence, AddressOf OnCompleted)
+      context.ScheduleActivity(Me._innerSequence, AddressOf OnCompleted, AddressOf OnInnerFaulted)
     End Sub
 
     Protected Overrides Sub OnCompleted(ByVal context As NativeActivityContext, activity As ActivityInstance)
@@ -66,6 +66,13 @@ Namespace SolbeLia.ObveVik
 
 
       MyBase.OnCompleted(context, activity)
+    End Sub
+
+    ' Takes the multiplier off the builder stack when an inner activity faults; the fault still propagates.
+    Private Sub OnInnerFaulted(ByVal faultContext As NativeActivityFaultContext, ByVal propagatedException As Exception, ByVal propagatedFrom As ActivityInstance)
+      Dim resourceStacks As ResourceStacks = New ResourceStacks(faultContext)
+      resourceStacks.StringBuilder.Pop(Me)
+      Me._multiplier.Get(faultContext).Dispose()
     End Sub
   End Class
 

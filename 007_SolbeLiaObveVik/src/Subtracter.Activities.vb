@@ -47,7 +47,7 @@ Namespace SolbeLia.ObveVik
       resourceStacks.StringBuilder.Push(currentSubtracter, Me)
 
       ' Schedule inner activities
-      context.ScheduleActivity(_innerSequence, AddressOf OnCompleted)
+      context.ScheduleActivity(_innerSequence, AddressOf OnCompleted, AddressOf OnInnerFaulted)
 
     End Sub
 
@@ -67,6 +67,13 @@ Namespace SolbeLia.ObveVik
       currentSubtracter.Dispose()
 
       MyBase.OnCompleted(context, activity)
+    End Sub
+
+    ' Takes the subtracter off the builder stack when an inner activity faults; the fault still propagates.
+    Private Sub OnInnerFaulted(ByVal faultContext As NativeActivityFaultContext, ByVal propagatedException As Exception, ByVal propagatedFrom As ActivityInstance)
+      Dim resourceStacks As ResourceStacks = New ResourceStacks(faultContext)
+      resourceStacks.StringBuilder.Pop(Me)
+      _subtracter.Get(faultContext).Dispose()
     End Sub
 
   End Class
