@@ -83,7 +83,7 @@ Public Class InvalidOutputDirectoryNameCharactersMessage
         End If
         ' Only the part before the last separator is checked. Characters in the file name are left
         ' to InvalidOutputFileNameCharactersMessage.
-        Return p.FullPath.Substring(0, p.FullPath.LastIndexOf(System.IO.Path.DirectorySeparatorChar)).IndexOfAny(System.IO.Path.GetInvalidPathChars) = -1
+        Return p.DirectoryName.IndexOfAny(System.IO.Path.GetInvalidPathChars) = -1
     End Function
 
     Public Overrides ReadOnly Property Message As String
@@ -309,6 +309,7 @@ Public Class PrintModeOutputFilePresenter
 #Region "Fields "
 
     Private _fileName As String
+    Private _fileNameUpdateKey As String
 
 #End Region
 
@@ -329,6 +330,10 @@ Public Class PrintModeOutputFilePresenter
         ValidationMessages.Add(New InvalidOutputFileNameCharactersMessage(parent.TableView.Mode.Presenter, parent, Me))
         ValidationMessages.Add(New InvalidOutputDirectoryNameCharactersMessage(parent.TableView.Mode.Presenter, parent, Me))
         _fullPath = fullPath
+        Dim pendingStatus = parent.TableView.GetPendingOutputStatus(PresenterId)
+        ' A path reported before this presenter was built replaces the one passed in. It bypasses
+        ' the FullPath setter, so no change notices are raised here.
+        If pendingStatus IsNot Nothing Then _fullPath = pendingStatus.Item1
 
         Dim mode = CType(parent.TableView.Mode.Presenter, BatchModePresenter)
         ' idx > 0 means a separator at index 0 leaves the whole string as the file name. For
@@ -341,15 +346,8 @@ Public Class PrintModeOutputFilePresenter
         End If
         ' This handler is keyed by file name, not PresenterId. Updates addressed to the bare file
         ' name reach this presenter, log on the parent item and re-check the file on disk.
-        parent.TableView.RegisterOutputUpdateDelegate(_fileName, Sub(state, message)
-                                                                     parent.AddMessage(New InfoMessage(mode, parent, message), True)
-                                                                     Me.Messages.Add(message)
-                                                                     UpdateFile()
-                                                                 End Sub)
-        Dim pendingStatus = parent.TableView.GetPendingOutputStatus(PresenterId)
-        ' A path reported before this presenter was built replaces the one passed in. It bypasses
-        ' the FullPath setter, so no change notices are raised here.
-        If pendingStatus IsNot Nothing Then _fullPath = pendingStatus.Item1
+        _fileNameUpdateKey = _fileName
+        parent.TableView.RegisterOutputUpdateDelegate(_fileNameUpdateKey, AddressOf OnFileNameUpdate)
 
         ' Opening is offered only for a completed output whose file exists on disk.
         If Status = OutputTypeStatus.Complete Then
@@ -383,7 +381,9 @@ Public Class PrintModeOutputFilePresenter
     Public ReadOnly Property DirectoryName As String
         Get
             ' The result has no trailing separator, for example "C:\out" for "C:\out\a.pdf".
-            Return FullPath.Substring(0, FullPath.LastIndexOf(System.IO.Path.DirectorySeparatorChar))
+            Dim idx = FullPath.LastIndexOf(System.IO.Path.DirectorySeparatorChar)
+            If idx < 0 Then Return String.Empty
+            Return FullPath.Substring(0, idx)
         End Get
     End Property 'DirectoryName
 
@@ -406,13 +406,13 @@ Public Class PrintModeOutputFilePresenter
 
     Public Overrides ReadOnly Property DisplayName As String
         Get
-            Return _fileName
+            Return FileName
         End Get
     End Property
 
     Public ReadOnly Property Name As String
         Get
-            Return _fileName
+            Return FileName
         End Get
     End Property
 
@@ -420,10 +420,10 @@ Public Class PrintModeOutputFilePresenter
         Get
             ' The result includes the dot and is lower case, so "A.PDF" gives ".pdf". A name
             ' without a dot gives an empty string.
-            If String.IsNullOrEmpty(_fileName) Then Return String.Empty
-            Dim idx = _fileName.LastIndexOf("."c)
+            If String.IsNullOrEmpty(FileName) Then Return String.Empty
+            Dim idx = FileName.LastIndexOf("."c)
             If idx < 0 Then Return String.Empty
-            Return _fileName.Substring(idx).ToLowerInvariant()
+            Return FileName.Substring(idx).ToLowerInvariant()
         End Get
     End Property
 
@@ -486,13 +486,29 @@ Public Class PrintModeOutputFilePresenter
     End Sub
 
     ''' <summary>
-    ''' Unlike the FullPath setter, this keeps the cached _fileName and raises the change notices
+    ''' Unlike the FullPath setter, this clears the cached _fileName and raises the change notices
     ''' even when the path is unchanged.
     ''' </summary>
     Friend Sub UpdateFileName(newFilePath As String)
         _fullPath = newFilePath
+        _fileName = Nothing
         OnPropertyChanged("FileName")
         OnPropertyChanged("DirectoryName")
+    End Sub
+
+    Private Sub OnFileNameUpdate(state As OutputTypeStatus?, message As String)
+        Dim item = ParentItem
+        Dim mode = CType(item.TableView.Mode.Presenter, BatchModePresenter)
+        item.AddMessage(New InfoMessage(mode, item, message), True)
+        AddMessage(message)
+        UpdateFile()
+    End Sub
+
+    Protected Overrides Sub Dispose(disposing As Boolean)
+        If ParentItem IsNot Nothing AndAlso ParentItem.TableView IsNot Nothing Then
+            ParentItem.TableView.UnregisterOutputUpdateDelegate(_fileNameUpdateKey, AddressOf OnFileNameUpdate)
+        End If
+        MyBase.Dispose(disposing)
     End Sub
 
     ''' <summary>
