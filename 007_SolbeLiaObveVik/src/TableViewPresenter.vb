@@ -29,7 +29,7 @@ Public MustInherit Class TableViewPresenter
       Return MyBase.IsEnabled
     End Get
     Set
-      MyBase.IsEnabled = True
+      MyBase.IsEnabled = Value
 
     End Set
   End Property
