@@ -105,7 +105,7 @@ Namespace SolbeLia.ObveVik
 
         Friend Overrides Sub OnItemSelected(ByVal item As TableViewItemPresenter)
             Dim selectionManagerPresenter = TableView.DocumentManagerModePresenter.SelectionManagerPresenter
-            Dim _selection = selectionManagerPresenter.AddSelection(_component.Id, item.Id)
+            _selection = selectionManagerPresenter.AddSelection(_component.Id, item.Id)
 
             NotifySelectedItemsChanged()
         End Sub
