@@ -104,6 +104,8 @@ Namespace SolbeLia.ObveVik
       If enumerator.MoveNext Then
         ' The same child instance runs once per configuration. The loop ends when MoveNext returns
         ' False.
+        ' A configuration is no variable source; the empty entry pairs with the Pop of the next pass.
+        stacks.VariableSource.Push(Nothing, Me)
         context.ScheduleActivity(_callSubroutine, AddressOf Me.InternalExecute)
       Else
         MyBase.OnCompleted(context, instance)
