@@ -300,12 +300,16 @@ Public Class UseExistingModelsPage
         Dim selectedFiles As String()
         ' Files are gathered in three passes, so the order is all parts, then all assemblies, then
         ' all drawings.
-        selectedFiles = IO.Directory.GetFiles(Me.ModelFolder, "*.sldprt", [option])
-        allFiles.AddRange(selectedFiles)
-        selectedFiles = IO.Directory.GetFiles(Me.ModelFolder, "*.sldasm", [option])
-        allFiles.AddRange(selectedFiles)
-        selectedFiles = IO.Directory.GetFiles(Me.ModelFolder, "*.slddrw", [option])
-        allFiles.AddRange(selectedFiles)
+        Try
+            selectedFiles = IO.Directory.GetFiles(Me.ModelFolder, "*.sldprt", [option])
+            allFiles.AddRange(selectedFiles)
+            selectedFiles = IO.Directory.GetFiles(Me.ModelFolder, "*.sldasm", [option])
+            allFiles.AddRange(selectedFiles)
+            selectedFiles = IO.Directory.GetFiles(Me.ModelFolder, "*.slddrw", [option])
+            allFiles.AddRange(selectedFiles)
+        Catch ex As Exception
+            Trace.TraceError("{0}", ex.ToString, Me.GetType.Name)
+        End Try
         Me.DocumentCount = allFiles.Count
         ' The index starts at 1 and advances after each read or failed file but not after a
         ' skipped "~$" file; with 10 files and none skipped it ends at 11.
