@@ -175,8 +175,8 @@ Namespace SolbeLia.ObveVik
         Private Sub _toggleValueSource_Executed(sender As Object, e As EventArgs) Handles _toggleValueSource.Executed
 
             ' This matches the disabled state set in the constructor, and toggling does nothing
-            ' when there is no parameter path.
-            If String.IsNullOrEmpty(Me._columnDefinition.Variable.PrimaryTarget.ParameterPath) Then
+            ' when there is no variable or no parameter path.
+            If Me._columnDefinition.Variable Is Nothing OrElse String.IsNullOrEmpty(Me._columnDefinition.Variable.PrimaryTarget.ParameterPath) Then
                 Return
             End If
 
@@ -399,6 +399,9 @@ Namespace SolbeLia.ObveVik
 
                                  'parent before this
                                  ip = TryCast(eParent.Current, ItemItemPresenter)
+                                 If ip Is Nothing Then
+                                     Exit Do
+                                 End If
 
                                  ' ParentItem returns the parent's value even when it is empty,
                                  ' and never climbs further.
