@@ -238,13 +238,12 @@ Namespace SolbeLia.ObveVik
                                 cacheItems = cacheItems.Concat(ModelCaches.GetItems(targetSection))
 
                             Case Activities.Api.VariableValueSource.ItemProperty
-                                cacheItems = cacheItems.Concat(ItemCaches.GetItems(targetSection))
+                                Return cacheItems.Concat(ItemCaches.GetItems(targetSection))
 
                             Case Activities.Api.VariableValueSource.ItemReferenceProperty
-                                ' In this walk only an ItemReferenceProperty section returns
-                                ' early, and it keeps the items gathered so far. An ItemProperty
-                                ' section goes on to the next section here, unlike in the two flag
-                                ' walks.
+                                ' In this walk an ItemProperty or ItemReferenceProperty section
+                                ' returns early, as in the two flag walks, and it keeps the items
+                                ' gathered so far.
                                 Return cacheItems.Concat(ItemReferenceCaches.GetItems(targetSection))
 
                             ' These are the same five caches the flag walks use for unmatched
