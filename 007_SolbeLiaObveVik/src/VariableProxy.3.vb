@@ -133,6 +133,7 @@ Namespace SolbeLia.ObveVik
                                 ConfigurationCaches.SetValue(variableTarget, value)
                             Case VariableValueSource.AllConfigurations
                                 ModelCaches.SetValue(variableTarget, Nothing)
+                                ConfigurationCaches.SetValue(variableTarget, value)
                                 AllConfigurationsCaches.SetValue(variableTarget, value)
                             Case VariableValueSource.DerivedConfiguration
                                 ModelCaches.SetValue(variableTarget, Nothing)
