@@ -69,7 +69,7 @@ Namespace SolbeLia.ObveVik
 
                     ' The variable type proxy is disposed by its variable before the reference is
                     ' dropped.
-                    _variableType.Dispose()
+                    If _variableType IsNot Nothing Then _variableType.Dispose()
                     _variableType = Nothing
                 End If
             End If
@@ -571,7 +571,7 @@ Namespace SolbeLia.ObveVik
                         End If
                     ElseIf value.ToUpper = Me.Definition.TrueValue.ToUpper Then
                         Return True
-                    ElseIf value.ToUpper = Me.Definition.FalseValue.ToUpper Then
+                    ElseIf Me.Definition.FalseValue IsNot Nothing AndAlso value.ToUpper = Me.Definition.FalseValue.ToUpper Then
                         Return False
                     Else
                         Return Nothing
