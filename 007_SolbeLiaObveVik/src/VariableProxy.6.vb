@@ -398,9 +398,9 @@ Namespace SolbeLia.ObveVik
 						' element. A missing or empty element gives an empty string.
 						Return firstChild.OuterXml
 					Catch
-						' text holds the upgraded document here if only the lookup failed, or an
-						' empty string if the upgrade itself failed.
-						Return text
+						' A failed upgrade, parse or lookup gives an empty string, the same as
+						' when no element matches.
+						Return String.Empty
 					End Try
 				End If
 				Return text
