@@ -268,6 +268,7 @@ Public Class AssignmentVariableProxy : Inherits ItemVariableProxy
                 ' Reads prefer the row's variable and fall back to the item's. The setter below
                 ' uses the opposite order. An empty string is returned when neither has the
                 ' variable.
+                If _definition.SourceVariable Is Nothing Then Return String.Empty
                 Dim variable = _bomRow.Variable(_definition.SourceVariable.Id)
                 If variable Is Nothing Then variable = Me.Item(_definition.SourceVariable.Id)
                 If variable Is Nothing Then Return String.Empty
@@ -280,6 +281,7 @@ Public Class AssignmentVariableProxy : Inherits ItemVariableProxy
                 ' none.
                 Dim variable = Me.Item(_definition.SourceVariable.Id)
                 If variable Is Nothing Then variable = _bomRow.Variable(_definition.SourceVariable.Id)
+                If variable Is Nothing Then Return
                 variable.Value = value
             End Using
         End Set
