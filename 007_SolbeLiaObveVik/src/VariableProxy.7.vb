@@ -36,6 +36,7 @@ Public Class BomrowVariableProxy : Inherits VariableProxy
 
     Protected Overrides ReadOnly Property GlobalCaches As IEnumerable(Of Cache)
         Get
+            If _bomRow Is Nothing Then Return {}
             Return {_bomRow.GlobalCache}
         End Get
     End Property
@@ -265,9 +266,8 @@ Public Class AssignmentVariableProxy : Inherits ItemVariableProxy
         Get
             If InitialValue IsNot Nothing Then Return InitialValue
             Using New TraceCategory()
-                ' Reads prefer the row's variable and fall back to the item's. The setter below
-                ' uses the opposite order. An empty string is returned when neither has the
-                ' variable.
+                ' Reads prefer the row's variable and fall back to the item's, as the setter
+                ' below does. An empty string is returned when neither has the variable.
                 If _definition.SourceVariable Is Nothing Then Return String.Empty
                 Dim variable = _bomRow.Variable(_definition.SourceVariable.Id)
                 If variable Is Nothing Then variable = Me.Item(_definition.SourceVariable.Id)
@@ -277,10 +277,11 @@ Public Class AssignmentVariableProxy : Inherits ItemVariableProxy
         End Get
         Set(value As String)
             Using New TraceCategory()
-                ' Writes go to the item's variable first and to the row's only when the item has
-                ' none.
-                Dim variable = Me.Item(_definition.SourceVariable.Id)
-                If variable Is Nothing Then variable = _bomRow.Variable(_definition.SourceVariable.Id)
+                ' Writes go to the row's variable first and to the item's only when the row has
+                ' none, so the getter reads back what was written.
+                If _definition.SourceVariable Is Nothing Then Return
+                Dim variable = _bomRow.Variable(_definition.SourceVariable.Id)
+                If variable Is Nothing Then variable = Me.Item(_definition.SourceVariable.Id)
                 If variable Is Nothing Then Return
                 variable.Value = value
             End Using
@@ -353,6 +354,7 @@ Public Class ReadonlyAssignmentVariableProxy : Inherits ItemVariableProxy
                 ' Once a value has been set, the stored value is returned and the source variable
                 ' is no longer followed.
                 If _hasBeenSet Then Return MyBase.GetValue()
+                If _definition.SourceVariable Is Nothing Then Return String.Empty
                 Dim variable = _bomRow.Variable(_definition.SourceVariable.Id)
                 If variable Is Nothing Then variable = Me.Item(_definition.SourceVariable.Id)
                 If variable Is Nothing Then Return String.Empty

@@ -151,6 +151,9 @@ Partial Public Class AssignmentVariableProxy
     ''' </summary>
     Public Overrides Property Value As String
         Get
+            If _definition.SourceVariable Is Nothing Then
+                Return String.Empty
+            End If
             Dim variable = _bomRow.Variable(_definition.SourceVariable.Id)
             If variable Is Nothing Then
                 variable = Item(_definition.SourceVariable.Id)
@@ -162,10 +165,10 @@ Partial Public Class AssignmentVariableProxy
             End If
         End Get
         Set(value As String)
-            ' Writing uses the reverse order of the getter: the item first, then the row.
-            Dim variable = Item(_definition.SourceVariable.Id)
+            ' Writing uses the same order as the getter: the row first, then the item.
+            Dim variable = _bomRow.Variable(_definition.SourceVariable.Id)
             If variable Is Nothing Then
-                variable = _bomRow.Variable(_definition.SourceVariable.Id)
+                variable = Item(_definition.SourceVariable.Id)
             End If
             variable.Value = value
         End Set
@@ -224,6 +227,9 @@ Partial Public Class ReadonlyAssignmentVariableProxy
             If _hasBeenSet Then
                 Return MyBase.GetValue()
             Else
+                If _definition.SourceVariable Is Nothing Then
+                    Return String.Empty
+                End If
                 Dim variable = _bomRow.Variable(_definition.SourceVariable.Id)
                 If variable Is Nothing Then
                     variable = Item(_definition.SourceVariable.Id)
