@@ -245,7 +245,7 @@ Namespace SolbeLia.ObveVik
             ' later read of _validationErrors.
             If Not Object.Equals(_valueSource, _previousValidationValue) Then
                 _previousValidationValue = varValue
-                _validationErrors = validationTypes.Where(Function(vt) vt.IsEnabled AndAlso vt.IsEnabledWithValue(varValue) AndAlso vt.IsValid(varValue))
+                _validationErrors = validationTypes.Where(Function(vt) vt.IsEnabled AndAlso vt.IsEnabledWithValue(varValue) AndAlso Not vt.IsValid(varValue))
                 _validationMessage = String.Join(vbNewLine, _validationErrors.Select(Function(vt) vt.EffectiveInvalidMessage))
                 ' Levels are OR-combined as flags, starting from Information. One Warning type and
                 ' one Error type give Information Or Warning Or Error, and IsValid looks only at

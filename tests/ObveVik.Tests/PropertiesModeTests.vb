@@ -62,4 +62,27 @@ Public Class PropertiesModeTests
                      bits And (ClassificationBitmask.WeldmentPart Or ClassificationBitmask.SheetMetalPart Or ClassificationBitmask.RegularPart))
     End Sub
 
+    ' A rule of the profile checks the variable's value: a value that passes it is valid, an empty one fails it.
+    <Fact>
+    Public Sub AValueThatPassesTheProfilesValidationIsValid()
+        Dim part = Path.Combine(DocumentJobsHost.NewFolder(), "Bracket.SLDPRT")
+        File.WriteAllText(part, <SwDMDocument activeConfiguration="Default">
+                                    <Property name="Description" type="swDmCustomInfoText" value="Bracket"/>
+                                    <Configuration name="Default"/>
+                                </SwDMDocument>.ToString())
+        Dim host = DocumentJobsHost.WithProfile("Validation.cwpx")
+        Dim errors, warnings As Integer
+        host.SolidWorks.OpenDoc6(part, 1, 0, "", errors, warnings)
+        host.Application.ActivatePropertiesMode(host.Application.Profile.Root.FindChildren(Of PropertiesModeSection)().Single(), Nothing)
+        host.Application.RunPendingTasks()
+
+        Dim description = DirectCast(host.Application.ActiveMode, PropertiesMode).SelectedItem.Variable("Description")
+        Assert.True(description.IsValid)
+        Assert.Equal("", description.ValidationMessage)
+
+        description.Value = ""
+        Assert.False(description.IsValid)
+        Assert.Equal("Value cannot be empty.", description.ValidationMessage)
+    End Sub
+
 End Class
