@@ -36,7 +36,6 @@ Namespace SolbeLia.ObveVik
                             Dim secondaryVariable = VariableSection.Root.FindChild(Of VariableSection)(listFilter.VariableRef)
                             Dim secondaryVariableProxy = Variable.ProxySource.Item(secondaryVariable.Id)
                             If secondaryVariableProxy Is Nothing OrElse secondaryVariableProxy.IsDisposed Then
-                                hasUpdate = False
                                 Continue For
                             End If
                             Dim idVal = secondaryVariableProxy.Value

@@ -407,7 +407,6 @@ Public Class ListVariableTypeProxy
                     ' A missing or disposed filter variable leaves its current entry in _filters
                     ' unchanged.
                     If filterVariableProxy Is Nothing OrElse filterVariableProxy.IsDisposed Then
-                        shouldRefreshLists = False
                         Continue For
                     End If
                     Dim filterValue As String = filterVariableProxy.Value
