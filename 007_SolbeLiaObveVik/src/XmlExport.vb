@@ -106,6 +106,7 @@ Namespace SolbeLia.ObveVik
         ' The XML goes to a temporary file first because the transform reads its input from a path
         ' and writes its result to the target file name.
         Dim tempFileName As String = System.IO.Path.GetTempFileName()
+        Try
 
         document.Save(tempFileName)
 
@@ -114,6 +115,9 @@ Namespace SolbeLia.ObveVik
         ' Only the transformed output reaches fileName, so the untransformed XML is not saved
         ' there.
         xslt.Transform(tempFileName, fileName)
+        Finally
+          System.IO.File.Delete(tempFileName)
+        End Try
 
       End If
 
