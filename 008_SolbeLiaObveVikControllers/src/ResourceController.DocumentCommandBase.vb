@@ -162,7 +162,7 @@ Partial Public Class ResourceController
               Case ".SLDASM"
                 fd.Filter = "Assembly (*.sldasm)|*.sldasm"
               Case ".SLDDRW"
-                fd.Filter = "Drawing (*.slddrw)|*slddrw"
+                fd.Filter = "Drawing (*.slddrw)|*.slddrw"
             End Select
 
             ' A proposed folder is used only under an existing ProjectRootDirectory. For
@@ -267,6 +267,9 @@ Partial Public Class ResourceController
             Trace.WriteLine(ex.StackTrace)
             Return False
           End Try
+        Else
+          ' Looked up by the new path, so a saved copy is edited and not the original.
+          doc = docCol(newDrawingFileName)
         End If
         ' The overall result comes from this reference replacement alone.
         result = doc.ReplaceReferencedDocument(originalFileName, newFileName)
