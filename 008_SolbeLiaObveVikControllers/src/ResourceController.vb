@@ -407,6 +407,8 @@ End Function
     _modeSpecificCommands = Nothing
     _macroCommands.Dispose()
     _macroCommands = Nothing
+    _profileCommands.Dispose()
+    _profileCommands = Nothing
     _isInitialized = False
     _commandSink = Nothing
     _parameterScriptActions = Nothing
@@ -545,11 +547,11 @@ End Function
   ''' asking. The selection and the document cache are then cleared.
   ''' </summary>
   Protected Overridable Sub OnActiveDocumentChanged()
-    EnsureDocumentExists(_activeDocumentService.ActiveDocumentName)
     RollbackNumberGenerators()
     ResetChanges()
     ClearSelectedItems()
     ClearDocuments()
+    EnsureDocumentExists(_activeDocumentService.ActiveDocumentName)
     ResourceContainer.Message = Nothing
   End Sub
 
