@@ -161,7 +161,8 @@ Partial Public Class AssignVariableValueSection
             Try
                 _cachedDelegate = Z.Expressions.Eval.Compile(Me.Expression, varTypeDict)
             Catch ex As KeyNotFoundException
-                _cachedDelegate = Function(dict) Nothing
+                ' The delegate yields the error message, so the assignment shows it instead of Nothing.
+                _cachedDelegate = Function(dict) ex.Message
             End Try
         End If
         Return _cachedDelegate
