@@ -44,7 +44,7 @@ Public Class ClassificationRule
     Get
       If Me.Classification Is Nothing Then Return True
       Dim mode = Me.Classification.FindParent(Of ModeSection)()
-      If mode Is Nothing Then Return False
+      If mode Is Nothing Then Return True
       Dim c = mode.FindChild(Of ClassificationSection)(Me.ClassificationRef)
       If c Is Nothing Then Return True
       Return c.IsStatic
