@@ -77,7 +77,7 @@ Namespace SolbeLia.ObveVik
 
             ' Only a classification that sits under a ClassificationsSection is evaluated. A
             ' detached one makes the rule return False.
-            If Classification.FindParent(Of ClassificationsSection) Is Nothing Then
+            If Classification?.FindParent(Of ClassificationsSection)() Is Nothing Then
                 Return False
             End If
 
