@@ -123,9 +123,14 @@ Namespace SolbeLia.ObveVik
 		End Property
 
 		Friend Function GetReferencedClassifications() As IEnumerable(Of ClassificationSectionBase)
+			Return GetReferencedClassifications(New HashSet(Of ClassificationSection) From {Me})
+		End Function
+
+		Private Function GetReferencedClassifications(visited As HashSet(Of ClassificationSection)) As IEnumerable(Of ClassificationSectionBase)
 			Dim list As List(Of ClassificationSectionBase) = New List(Of ClassificationSectionBase)()
 			' Referenced classifications are collected transitively: each match's own references
-			' are appended after it. The same classification can appear more than once.
+			' are appended after its first appearance; later appearances are not followed again, so a
+			' cycle ends. The same classification can appear more than once.
 			For Each ruleElement As XElement In Element.<cw:ClassificationRule>
 				Dim refId = ruleElement.@ClassificationRef
 				' Only siblings under the same parent are matched, by Id against the
@@ -134,8 +139,8 @@ Namespace SolbeLia.ObveVik
 				For Each classification In classifications
 					list.Add(classification)
 					Dim section = TryCast(classification, ClassificationSection)
-					If section IsNot Nothing Then
-						list.AddRange(section.GetReferencedClassifications())
+					If section IsNot Nothing AndAlso visited.Add(section) Then
+						list.AddRange(section.GetReferencedClassifications(visited))
 					End If
 				Next
 			Next
