@@ -69,6 +69,7 @@ Public Class CommandSection
         ' Each new command gets a fresh GUID Id so it can be referenced on its own.
         Dim root As XElement = <Command <%= New XAttribute(XNamespace.Xmlns + "cw", ProfileSection.rootNameSpace.NamespaceName) %>
                                    Id=<%= Guid.NewGuid.ToString %>/>
+        root.Name = ProfileSection.rootNameSpace + "Command"
         Return root
     End Function
 
