@@ -39,10 +39,10 @@ Namespace SolbeLia.ObveVik
         ''' </summary>
         ''' <returns>XElement.</returns>
         Protected Overrides Function CreateElement() As XElement
-            ' Each call writes a new GUID into var:Id, so elements made here never share an Id.
+            ' Each call writes a new GUID into Id, so elements made here never share an Id.
             ' The element holds no other attributes, and users can neither create nor delete this
             ' type.
-            Return <Color var:Id=<%= Guid.NewGuid.ToString() %> xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
+            Return <var:Color Id=<%= Guid.NewGuid.ToString() %> xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
         End Function
     End Class
 End Namespace

@@ -57,7 +57,7 @@ Namespace SolbeLia.ObveVik
         Protected Overrides Function CreateElement() As XElement
             ' A new element holds only a fresh GUID Id, so the command has no activity until one
             ' is assigned. Users can neither create nor delete this type.
-            Return <Command var:Id=<%= Guid.NewGuid.ToString() %> xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
+            Return <var:Command Id=<%= Guid.NewGuid.ToString() %> xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
         End Function
     End Class
 End Namespace
