@@ -117,10 +117,15 @@ Public Class DatabaseConnectionSection
         ' The type needs a public parameterless constructor and must implement IDbConnection.
         ' Otherwise creation or the DirectCast throws.
         Dim result = DirectCast(Activator.CreateInstance(connType), IDbConnection)
-        result.ConnectionString = FormattedConnectionString
-        ' The connection is returned already open and is not disposed here, so the caller has to
-        ' close it.
-        result.Open()
+        Try
+            result.ConnectionString = FormattedConnectionString
+            ' On success the connection is returned already open and is not disposed here, so the
+            ' caller has to close it.
+            result.Open()
+        Catch
+            result.Dispose()
+            Throw
+        End Try
         Return result
     End Function
 End Class
