@@ -296,11 +296,13 @@ Namespace SolbeLia.ObveVik
         End Function
 
         Friend Overrides Function GetElementToSerialize() As XElement
-            ' The created section's element is appended after the base element is built, so it is
-            ' always serialized as a child.
+            ' The created section's element, when there is one, is appended after the base element
+            ' is built, so it is serialized as a child.
             Dim ele = MyBase.GetElementToSerialize
             Dim xml = Section
-            ele.Add(xml.GetElementToSerialize)
+            If xml IsNot Nothing Then
+                ele.Add(xml.GetElementToSerialize)
+            End If
             Return ele
         End Function
 

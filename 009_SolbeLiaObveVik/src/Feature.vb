@@ -475,10 +475,9 @@ Namespace SolbeLia.ObveVik
         Friend Overrides Function GetElementToSerialize() As XElement
             Dim e = MyBase.GetElementToSerialize()
             Dim section = Me.Section
-            ' Precondition: a created section exists. With Section Nothing, this call throws a
-            ' NullReferenceException. The created section is appended to the serialized feature
+            ' The created section, when there is one, is appended to the serialized feature
             ' element.
-            e.Add(section.GetElementToSerialize())
+            If section IsNot Nothing Then e.Add(section.GetElementToSerialize())
             Return e
         End Function
 
