@@ -254,7 +254,7 @@ Namespace SolbeLia.ObveVik
                     Return list
                 Case "EpdmCardButtonSection"
                     Dim list As New List(Of ProfileSection)
-                    AddSectionsOfType(RootSection.Connections, GetType(EpdmCardButtonSection), list)
+                    AddSectionsOfType(RootSection.Connections, GetType(EpdmCardButtonsSection), list)
                     Return list
 
                 Case "ActivitySection"

@@ -261,7 +261,7 @@ Partial Public Class CreateSectionFeatureSection
                 Return l
             Case NameOf(EpdmCardButtonSection)
                 Dim l = New List(Of ProfileSection)
-                AddDescendants(Me.RootSection.Connections, GetType(EpdmCardButtonSection), l)
+                AddDescendants(Me.RootSection.Connections, GetType(EpdmCardButtonsSection), l)
                 Return l
 
             Case NameOf(ActivitySection)

@@ -246,7 +246,7 @@ Public Class CreateSectionFeatureSection
                 Return connections
             Case "EpdmCardButtonSection"
                 Dim connections As New List(Of ProfileSection)
-                addDescendants(RootSection.Connections, GetType(EpdmCardButtonSection), connections)
+                addDescendants(RootSection.Connections, GetType(EpdmCardButtonsSection), connections)
                 Return connections
             Case "ActivitySection"
                 Dim connections As New List(Of ProfileSection)

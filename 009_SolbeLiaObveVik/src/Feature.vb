@@ -438,7 +438,7 @@ Namespace SolbeLia.ObveVik
                     Return list
                 Case "EpdmCardButtonSection"
                     Dim list = New List(Of ProfileSection)
-                    listChildrenOf(Me.RootSection.Connections, GetType(EpdmCardButtonSection), list)
+                    listChildrenOf(Me.RootSection.Connections, GetType(EpdmCardButtonsSection), list)
                     Return list
                 Case "ActivitySection"
                     Dim list As New List(Of ProfileSection)
