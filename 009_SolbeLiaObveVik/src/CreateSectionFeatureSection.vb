@@ -279,7 +279,7 @@ Public Class CreateSectionFeatureSection
         Dim manifest = MyBase.GetElementToSerialize
         Dim section = Me.Section
         ' The created section's element is appended after the base manifest content.
-        manifest.Add(section.GetElementToSerialize)
+        If section IsNot Nothing Then manifest.Add(section.GetElementToSerialize)
         Return manifest
     End Function
 
