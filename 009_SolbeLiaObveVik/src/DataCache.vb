@@ -60,12 +60,12 @@ Public Class DataRow
     End Function
 
     Public Overrides Function GetHashCode() As Integer
-        ' Equals compares only the display column. When a display value exists its hash replaces
-        ' the id hash, so rows that are equal also hash equally.
+        ' Equals compares only the display column. When the display column exists its value's hash
+        ' replaces the id hash, so rows that are equal also hash equally.
         Dim key = _id.GetHashCode 'Initialize with the primary key
 
         'Then update with the display column value (if there is one)
-        If _fields.ContainsKey(_displayColumnRef) AndAlso Me.Fields(_displayColumnRef) IsNot Nothing Then key = _fields(_displayColumnRef).GetHashCode
+        If _fields.ContainsKey(_displayColumnRef) Then key = If(_fields(_displayColumnRef) Is Nothing, 0, _fields(_displayColumnRef).GetHashCode)
 
         Return key
     End Function
