@@ -239,7 +239,7 @@ Public Class SerializedProfileSection
         Dim sectionType = Me.ProfileSectionType
         ' GetConstructor only finds public constructors, so section types need a public
         ' (ProfileSection, SerializedProfileSection) constructor.
-        Dim constructor = sectionType.GetConstructor(New Type() {GetType(ProfileSection), GetType(SerializedProfileSection)})
+        Dim constructor = If(sectionType Is Nothing, Nothing, sectionType.GetConstructor(New Type() {GetType(ProfileSection), GetType(SerializedProfileSection)}))
         If constructor Is Nothing Then Throw New SerializedProfileElementConstructorNotFoundException(sectionType, parentSection.GetType)
 
         Dim result = CType(constructor.Invoke(New Object() {parentSection, Me}), ProfileSection)
