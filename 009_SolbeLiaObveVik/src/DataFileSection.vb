@@ -106,7 +106,9 @@ Namespace SolbeLia.ObveVik
                     End If
                     Dim i = line.IndexOf(separator, index)
                     If i < 0 Then
-                        Yield line.Substring(index)
+                        Dim last = line.Substring(index)
+                        If separator = limiter AndAlso last.EndsWith("""") Then last = last.Substring(0, last.Length - 1)
+                        Yield last
                         Exit Do
                     End If
                     Yield line.Substring(index, i - index)
@@ -154,9 +156,9 @@ Namespace SolbeLia.ObveVik
                     ' A separator line changes the separator for all later lines. The second pass
                     ' reads the whole file with the value left by the last such line.
                     If line.ToLower.StartsWith("set separator ") Then
-                        s = line.ToLower.TrimStart("set separator ").Trim
+                        s = line.ToLower.Substring("set separator ".Length).Trim
                     ElseIf line.ToLower.StartsWith("'set separator ") Then
-                        s = line.ToLower.TrimStart("'set separator ").Trim
+                        s = line.ToLower.Substring("'set separator ".Length).Trim
                     ElseIf (TreatFirstRowAsColumnHeaders Or line.StartsWith("'")) And i = 0 Then
                         firstline = SplitLine(line, s).ToArray
                         If line.StartsWith("'") Then
@@ -216,14 +218,20 @@ Namespace SolbeLia.ObveVik
                         Dim count = 0
                         Using r = New IO.StreamReader(fileNameString, System.Text.Encoding.Default, True)
                             Dim line = r.ReadLine
-                            ' count is still 0 here, so with headers on the first physical line is
-                            ' skipped. A header taken from a ' line is skipped as a comment below.
-                            If count = 0 And TreatFirstRowAsColumnHeaders Then line = r.ReadLine
+                            ' count is still 0 here, so with headers on the separator lines before the
+                            ' header and the header line itself are skipped. A header taken from a '
+                            ' line is skipped as a comment below.
+                            If count = 0 And TreatFirstRowAsColumnHeaders Then
+                                While line IsNot Nothing AndAlso (line.ToLower.StartsWith("set separator ") OrElse line.ToLower.StartsWith("'set separator "))
+                                    line = r.ReadLine
+                                End While
+                                If line IsNot Nothing Then line = r.ReadLine
+                            End If
                             While line IsNot Nothing
                                 ' Returning here skips Commit, so the drop and the inserts of this
                                 ' call are not committed.
                                 If cancellationToken.IsCancellationRequested Then Return
-                                If Not String.IsNullOrEmpty(line.Trim) And Not line.StartsWith("'") Then
+                                If Not String.IsNullOrEmpty(line.Trim) And Not line.StartsWith("'") And Not line.ToLower.StartsWith("set separator ") Then
                                     Dim row = SplitLine(line, s).ToArray
                                     ' Missing or blank fields set their parameter to Nothing.
                                     ' Fields beyond the parameter count are ignored.

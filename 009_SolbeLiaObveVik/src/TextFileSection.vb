@@ -214,9 +214,9 @@ Namespace SolbeLia.ObveVik
                     ' A "set separator" line, optionally preceded by a quote, changes the
                     ' separator for the lines after it. The value is lowercased.
                     If line.ToLower.StartsWith("set separator ") Then
-                        sep = line.ToLower.TrimStart("set separator ".ToCharArray).Trim()
+                        sep = line.ToLower.Substring("set separator ".Length).Trim()
                     ElseIf line.ToLower.StartsWith("'set separator ") Then
-                        sep = line.ToLower.TrimStart("'set separator ".ToCharArray).Trim()
+                        sep = line.ToLower.Substring("'set separator ".Length).Trim()
                     ElseIf ((
                                 TreatFirstRowAsColumnHeaders = True) Or (line.StartsWith("'"))) And (rowIndex = 0) Then
                         headers = SolbeLia.ObveVik.TextFileSection.SplitLine(line, sep).ToArray
@@ -279,14 +279,19 @@ Namespace SolbeLia.ObveVik
                         Using st = New StreamReader(textFileName, textEncoding, encodingAutoDetect)
 
                             Dim line = st.ReadLine()
-                            ' rowCount is still 0 here, so this only skips the header row. A
-                            ' header taken from a line starting with a quote is skipped by the
-                            ' comment check below instead.
-                            If (rowCount = 0) And Me.TreatFirstRowAsColumnHeaders Then line = st.ReadLine
+                            ' rowCount is still 0 here, so this skips the separator lines before
+                            ' the header and the header row. A header taken from a line starting
+                            ' with a quote is skipped by the comment check below instead.
+                            If (rowCount = 0) And Me.TreatFirstRowAsColumnHeaders Then
+                                Do While line IsNot Nothing AndAlso (line.ToLower.StartsWith("set separator ") Or line.ToLower.StartsWith("'set separator "))
+                                    line = st.ReadLine
+                                Loop
+                                If line IsNot Nothing Then line = st.ReadLine
+                            End If
                             Do Until line Is Nothing
                                 If cancellationToken.IsCancellationRequested Then Exit Sub
 
-                                If (Not String.IsNullOrEmpty(line.Trim)) And (Not line.StartsWith("'")) Then
+                                If (Not String.IsNullOrEmpty(line.Trim)) And (Not line.StartsWith("'")) And (Not line.ToLower.StartsWith("set separator ")) Then
                                     Dim colvalues = SolbeLia.ObveVik.TextFileSection.SplitLine(line, sep).ToArray
                                     ' One parameter per column. Cells are trimmed, and missing or
                                     ' blank cells get Nothing.
