@@ -73,9 +73,14 @@ Namespace SolbeLia.ObveVik
         Dim cs = Me.ConnectionString
         ' The profile's directory fills "{0}". For example, "Data Source={0}\db.mdb" with
         ' directory C:\P gives "Data Source=C:\P\db.mdb". Any other brace is then also read by
-        ' String.Format.
+        ' String.Format ("{{" gives "{"); where that fails, as with "{SQL Server}", only "{0}" is
+        ' replaced and the other braces are left as they are.
         If cs.IndexOf("{0}") >= 0 Then
-          Return String.Format(cs, Me.RootSection.Profile.DirectoryName)
+          Try
+            Return String.Format(cs, Me.RootSection.Profile.DirectoryName)
+          Catch ex As FormatException
+            Return cs.Replace("{0}", Me.RootSection.Profile.DirectoryName)
+          End Try
         Else
           Return cs
         End If
@@ -123,10 +128,15 @@ Namespace SolbeLia.ObveVik
       ' this line throws.
       Dim conn As IDbConnection = CType(Activator.CreateInstance(connType), IDbConnection)
 
-      conn.ConnectionString = Me.FormattedConnectionString
+      Try
+        conn.ConnectionString = Me.FormattedConnectionString
 
-      ' If Open throws, the exception reaches the caller and no connection is returned.
-      conn.Open()
+        ' If Open throws, the exception reaches the caller and no connection is returned.
+        conn.Open()
+      Catch
+        conn.Dispose()
+        Throw
+      End Try
 
       Return conn
     End Function
