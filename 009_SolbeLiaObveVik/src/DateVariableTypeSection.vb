@@ -77,7 +77,7 @@ Namespace SolbeLia.ObveVik
         Protected Overrides Function CreateElement() As XElement
             ' The Format attribute is written but left empty, and each new element gets a fresh
             ' GUID Id.
-            Return <DateTime var:Id=<%= Guid.NewGuid.ToString %> Format="" xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
+            Return <var:DateTime Id=<%= Guid.NewGuid.ToString %> Format="" xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
         End Function
 
     End Class
