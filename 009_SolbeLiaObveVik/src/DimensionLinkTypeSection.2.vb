@@ -728,14 +728,14 @@ Namespace SolbeLia.ObveVik
 
       ' Every upgraded filter and distinct column is attached with this same feature section.
       Dim uds = Me.CreatedByFeature.FindParent(Of UserDefinedFeatureSection)()
-      For Each filterElement In Me.Element.Elements(list_filter_name)
+      For Each filterElement In Me.Element.Elements(list_filter_name).ToList()
         filterElement.Remove()
         If Not ListFilterSection.IsEmptyDefinition(filterElement) Then
           Me.AddChild(Of ListFilterSection)(Function() uds, Nothing, filterElement)
         End If
       Next
 
-      For Each columnElement In Me.Element.Elements(distinct_column_name)
+      For Each columnElement In Me.Element.Elements(distinct_column_name).ToList()
         columnElement.Remove()
         If Not DistinctColumnSection.IsEmptyDefinition(columnElement) Then
           Me.AddChild(Of DistinctColumnSection)(Function() uds, Nothing, columnElement)
