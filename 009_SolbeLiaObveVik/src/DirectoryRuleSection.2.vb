@@ -95,7 +95,7 @@ Namespace SolbeLia.ObveVik
             ' The directory text, the path preparer and the test are built on the first evaluation
             ' and are reused for every later selection.
             If _testFunc Is Nothing Then
-                _directoryName = IO.Path.GetFullPath(DirectoryName)
+                _directoryName = If(DirectoryName, String.Empty)
                 If _directoryName.Contains("%"c) Then
                     _directoryName = Environment.ExpandEnvironmentVariables(_directoryName)
                 End If

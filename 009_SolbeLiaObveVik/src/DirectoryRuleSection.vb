@@ -101,8 +101,8 @@ Partial Public Class DirectoryRuleSection
             Return False
         Else
             If _testFunc Is Nothing Then
-                ' Resolved to a full path and expanded once, when the test is first built.
-                _directoryName = IO.Path.GetFullPath(DirectoryName)
+                ' Expanded once, when the test is first built.
+                _directoryName = If(DirectoryName, String.Empty)
                 If _directoryName.Contains("%"c) Then
                     _directoryName = Environment.ExpandEnvironmentVariables(_directoryName)
                 End If
