@@ -40,8 +40,9 @@ Namespace SolbeLia.ObveVik
 			Set(value As IEnumerable(Of EpdmFolderData))
 				' The setter refills the existing list, so the object returned by Folders stays
 				' the same instance.
+				Dim items As New List(Of EpdmFolderData)(value)
 				_folders.Clear()
-				_folders.AddRange(value)
+				_folders.AddRange(items)
 			End Set
 		End Property
 
