@@ -250,7 +250,9 @@ Namespace SolbeLia.ObveVik
                         End Try
 
                     End If
-                    _documentSubscription = _referencedDocument.Cache.Subscribe(AddressOf Me.NotifyOnNext)
+                    If _referencedDocument IsNot _referencedConfiguration Then
+                        _documentSubscription = _referencedDocument.Cache.Subscribe(AddressOf Me.NotifyOnNext)
+                    End If
 
                 Else
 
@@ -395,7 +397,9 @@ Namespace SolbeLia.ObveVik
                     End If
 
                 End Try
-                _documentSubscription = _referencedDocument.Cache.Subscribe(AddressOf Me.NotifyOnNext)
+                If _referencedDocument IsNot _referencedConfiguration Then
+                    _documentSubscription = _referencedDocument.Cache.Subscribe(AddressOf Me.NotifyOnNext)
+                End If
 
             End If
 
@@ -955,7 +959,7 @@ Namespace SolbeLia.ObveVik
                             bitmask = bitmask Or Interfaces.Cad.ClassificationBitmask.WeldmentPart
 
                             ' Patch to fix bad clasification bit water.
-                            bitmask = bitmask Xor Interfaces.Cad.ClassificationBitmask.RegularPart
+                            bitmask = bitmask And Not Interfaces.Cad.ClassificationBitmask.RegularPart
 
                         End If
 
@@ -964,7 +968,7 @@ Namespace SolbeLia.ObveVik
                             bitmask = bitmask Or Interfaces.Cad.ClassificationBitmask.SheetMetalPart
 
                             ' Patch to fix bad clasification bit water.
-                            bitmask = bitmask Xor Interfaces.Cad.ClassificationBitmask.RegularPart
+                            bitmask = bitmask And Not Interfaces.Cad.ClassificationBitmask.RegularPart
 
                         End If
 
@@ -974,7 +978,7 @@ Namespace SolbeLia.ObveVik
                             bitmask = bitmask Or Interfaces.Cad.ClassificationBitmask.ReferencingPart
 
                             ' Patch to fix bad clasification bit water.
-                            bitmask = bitmask Xor Interfaces.Cad.ClassificationBitmask.RegularPart
+                            bitmask = bitmask And Not Interfaces.Cad.ClassificationBitmask.RegularPart
 
                             ' Surfaces
                             If _referencedDocument.Document.GetFeaturesByType(FeatureType.MirroredPart).Count > 0 Then

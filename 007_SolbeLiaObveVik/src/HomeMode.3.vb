@@ -20,11 +20,12 @@ Namespace SolbeLia.ObveVik
                 Return
             End If
 
-            ' This is read outside the Try, so a failure here is not caught by the handlers below.
-            Dim profileVersion = Profile.GetProfileVersion(fileName)
+            ' This is read inside the Try, so a failure here is caught by the handlers below.
+            Dim profileVersion As Version = Nothing
             Dim translations = Application.GetService(Of ITranslationProvider)()
 
             Try
+                profileVersion = Profile.GetProfileVersion(fileName)
                 Await Application.ActivateProfileAsync(fileName, False)
 
             Catch notSupported As UnknownDocumentException
@@ -64,12 +65,12 @@ Namespace SolbeLia.ObveVik
                 Dim messageTitle = translations.Translate("Exceptions.UnknownDocumentException.Header")
 
                 ' The same text goes to the trace log and to the message box.
-                Trace.TraceError(messageBuilder.ToString(), Me.GetType().Name)
+                Trace.TraceError("{0}", messageBuilder.ToString(), Me.GetType().Name)
                 MessageBox.Show(messageBuilder.ToString(), messageTitle, MessageBoxButton.OK, messageType)
 
             Catch fileError As FileNotFoundException
                 ' This is caught before the general handler below, which would otherwise take it.
-                Trace.TraceError("Failed to load profile: " & fileError.Message & ": " & fileError.FileName, Me.GetType().Name)
+                Trace.TraceError("Failed to load profile: {0}: {1}", fileError.Message, fileError.FileName, Me.GetType().Name)
                 MessageBox.Show("Failed to load profile: " & fileError.Message & ": " & fileError.FileName)
             Catch ex As Exception
                 Dim messageBuilder As New System.Text.StringBuilder()
@@ -80,7 +81,7 @@ Namespace SolbeLia.ObveVik
                 messageBuilder.AppendLine()
                 messageBuilder.AppendLine(ex.ToString())
 
-                Trace.TraceError(messageBuilder.ToString(), Me.GetType().Name)
+                Trace.TraceError("{0}", messageBuilder.ToString(), Me.GetType().Name)
                 MessageBox.Show(ex.Message)
             End Try
         End Function

@@ -101,10 +101,13 @@ Namespace SolbeLia.ObveVik
                 Application.EnqueueTask(Sub() LoadProfile(settings.ActiveProfile), "Load profile")
             ElseIf Application.Host.HostType <> ApplicationHostType.GarneRia AndAlso _synchronizeLists Then
                 Application.EnqueueTask(Sub(token)
-                                            Application.SynchronizeCacheAsync(token, ListSynchronizationMode.Incremental)
-                                            ' The collection runs after the incremental sync
-                                            ' returns, inside the same queued task.
-                                            GC.Collect()
+                                            ' The collection runs once the incremental sync has
+                                            ' finished, and a failed sync is reported.
+                                            Application.SynchronizeCacheAsync(token, ListSynchronizationMode.Incremental).ContinueWith(
+                                                Sub(sync)
+                                                    If sync.IsFaulted Then Application.SubmitError(Me, "Failed to synchronize lists: {0}", sync.Exception.GetBaseException().Message)
+                                                    GC.Collect()
+                                                End Sub)
                                         End Sub, "Synchronizing lists", Nothing, Nothing, True)
             End If
 
@@ -293,13 +296,14 @@ Namespace SolbeLia.ObveVik
         Private Async Sub LoadProfile(path As String)
             ' An empty or missing path does nothing, with no message.
             If Not String.IsNullOrEmpty(path) AndAlso IO.File.Exists(path) Then
-                ' The version is read before the load attempt so the UnknownDocumentException
-                ' handler can compare it with the assembly version.
-                Dim documentVersion = Profile.GetProfileVersion(path)
+                ' The version is read before the load attempt, inside the Try, so the
+                ' UnknownDocumentException handler can compare it with the assembly version.
+                Dim documentVersion As Version = Nothing
                 Dim translator = Application.GetService(Of ITranslationProvider)()
 
                 ' Wrap whole cw mode creation to handle error.
                 Try
+                    documentVersion = Profile.GetProfileVersion(path)
                     Await Application.ActivateProfileAsync(path, False)
 
                 Catch ex As UnknownDocumentException
@@ -329,11 +333,11 @@ Namespace SolbeLia.ObveVik
 
                     Dim caption = translator.Translate("Exceptions.UnknownDocumentException.Header")
 
-                    Trace.TraceError(messageBuilder.ToString, Me.GetType.Name)
+                    Trace.TraceError("{0}", messageBuilder.ToString, Me.GetType.Name)
                     MessageBox.Show(messageBuilder.ToString, caption, MessageBoxButton.OK, imageIcon)
 
                 Catch ex As IO.FileNotFoundException
-                    Trace.TraceError("Failed to load profile: " & ex.Message & ": " & ex.FileName, Me.GetType.Name)
+                    Trace.TraceError("Failed to load profile: {0}: {1}", ex.Message, ex.FileName, Me.GetType.Name)
                     MessageBox.Show("Failed to load profile: " & ex.Message & ": " & ex.FileName)
                 Catch ex As Exception
                     Dim sb As New Text.StringBuilder
@@ -342,7 +346,7 @@ Namespace SolbeLia.ObveVik
                     sb.AppendLine("Please create a new profile and retry.")
                     sb.AppendLine()
                     sb.AppendLine(ex.ToString)
-                    Trace.TraceError(sb.ToString, Me.GetType.Name)
+                    Trace.TraceError("{0}", sb.ToString, Me.GetType.Name)
                     MessageBox.Show(ex.Message)
                 End Try
             End If

@@ -278,7 +278,7 @@ Namespace SolbeLia.ObveVik
                                     ' The drawing is expected beside the model with the same base
                                     ' name, so "bolt.sldprt" is looked up as "bolt" plus the
                                     ' drawing extension.
-                                    Dim sourceDrawingPath As String = destinationPath.Replace(sourceDocumentExtension, drawingExtension)
+                                    Dim sourceDrawingPath As String = IO.Path.ChangeExtension(destinationPath, drawingExtension)
                                     'Quick save as only with drawing
                                     If IO.File.Exists(sourceDrawingPath) Then
                                         Using drawingReader = drawingContext.CreateDocumentReader(sourceDrawingPath)
@@ -421,8 +421,9 @@ Namespace SolbeLia.ObveVik
 
         Protected Overrides Sub Dispose(disposing As Boolean)
             MyBase.Dispose(disposing)
-            ' The row is released before the reference it was built on.
+            ' The item and row made in Selections are released before the reference they were built on.
             If _bomRow IsNot Nothing Then
+                _item.Dispose()
                 _bomRow.Dispose()
                 _bomRow = Nothing
             End If

@@ -105,7 +105,7 @@ Namespace SolbeLia.ObveVik
 
         Friend Overrides Sub OnItemSelected(ByVal item As TableViewItemPresenter)
             Dim selectionManagerPresenter = TableView.DocumentManagerModePresenter.SelectionManagerPresenter
-            Dim _selection = selectionManagerPresenter.AddSelection(_component.Id, item.Id)
+            _selection = selectionManagerPresenter.AddSelection(_component.Id, item.Id)
 
             NotifySelectedItemsChanged()
         End Sub
@@ -184,7 +184,7 @@ Namespace SolbeLia.ObveVik
 
                 Dim viewItem = New TableViewItemPresenter(Me, iconResourceKey, level, configuration)
 
-                If configuration.Equals(Me.Component.ReferencedConfigurationName) AndAlso Items.Count >= 1 Then
+                If configuration IsNot Nothing AndAlso configuration.Equals(Me.Component.ReferencedConfigurationName) AndAlso Items.Count >= 1 Then
                     MyBase.Insert(1, viewItem)
                 Else
                     MyBase.AddItem(viewItem)

@@ -246,7 +246,7 @@ Public Class CreateSectionFeatureSection
                 Return connections
             Case "EpdmCardButtonSection"
                 Dim connections As New List(Of ProfileSection)
-                addDescendants(RootSection.Connections, GetType(EpdmCardButtonSection), connections)
+                addDescendants(RootSection.Connections, GetType(EpdmCardButtonsSection), connections)
                 Return connections
             Case "ActivitySection"
                 Dim connections As New List(Of ProfileSection)
@@ -279,7 +279,7 @@ Public Class CreateSectionFeatureSection
         Dim manifest = MyBase.GetElementToSerialize
         Dim section = Me.Section
         ' The created section's element is appended after the base manifest content.
-        manifest.Add(section.GetElementToSerialize)
+        If section IsNot Nothing Then manifest.Add(section.GetElementToSerialize)
         Return manifest
     End Function
 

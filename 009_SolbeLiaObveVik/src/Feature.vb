@@ -438,7 +438,7 @@ Namespace SolbeLia.ObveVik
                     Return list
                 Case "EpdmCardButtonSection"
                     Dim list = New List(Of ProfileSection)
-                    listChildrenOf(Me.RootSection.Connections, GetType(EpdmCardButtonSection), list)
+                    listChildrenOf(Me.RootSection.Connections, GetType(EpdmCardButtonsSection), list)
                     Return list
                 Case "ActivitySection"
                     Dim list As New List(Of ProfileSection)
@@ -475,10 +475,9 @@ Namespace SolbeLia.ObveVik
         Friend Overrides Function GetElementToSerialize() As XElement
             Dim e = MyBase.GetElementToSerialize()
             Dim section = Me.Section
-            ' Precondition: a created section exists. With Section Nothing, this call throws a
-            ' NullReferenceException. The created section is appended to the serialized feature
+            ' The created section, when there is one, is appended to the serialized feature
             ' element.
-            e.Add(section.GetElementToSerialize())
+            If section IsNot Nothing Then e.Add(section.GetElementToSerialize())
             Return e
         End Function
 
