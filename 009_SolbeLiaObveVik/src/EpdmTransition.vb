@@ -33,8 +33,9 @@ Public Class EpdmTransition
         Set(ByVal value As IEnumerable(Of Integer))
             ' Copies into the existing list, so a reference obtained from the getter sees the new
             ' ids.
+            Dim copy As New List(Of Integer)(value)
             _ids.Clear()
-            _ids.AddRange(value)
+            _ids.AddRange(copy)
         End Set
     End Property
 
