@@ -86,10 +86,10 @@ Public Class ExpressionGroupSection
     ''' </summary>
     Protected Overrides Sub ParseLegacyData()
 
-        ' Expects the legacy element to carry a Header attribute.
+        ' The legacy element may carry a Header attribute.
         Dim att = Element.Attribute( "Header" )
 
-        If Not String.IsNullOrEmpty(att.Value ) Then
+        If att IsNot Nothing AndAlso Not String.IsNullOrEmpty(att.Value ) Then
             Dim t = "ExpressionGroup"
             If att.Value.StartsWith( t ) Then
                 Dim dig = att.Value.Substring(t.Length)
