@@ -128,11 +128,11 @@ Namespace SolbeLia.ObveVik
         Dim activityTarget As ActivitySection = DirectCast(target, ActivitySection)
         ' For an activity, the candidates are the activity types whose ActivityType equals the
         ' activity's Type.
-        Dim validTypes As IEnumerable(Of ActivityTypeSection) = _referredTargetSection.RootSection.FindChildren(Of ActivityTypeSection)(Nothing).Where(Function(activityType) activityType.ActivityType = activityTarget.Type)
+        Dim validTypes As IEnumerable(Of ActivityTypeSection) = _rootSection.FindChildren(Of ActivityTypeSection)(Nothing).Where(Function(activityType) activityType.ActivityType = activityTarget.Type)
         Return validTypes.[Select](Function(activityType As ActivityTypeSection) activityType)
       ElseIf GetType(ActivityTypeSection).IsAssignableFrom(targetType) Then
         Dim activityTypeTarget As ActivityTypeSection = DirectCast(target, ActivityTypeSection)
-        Dim validTypes As IEnumerable(Of ActivityTypeSection) = _referredTargetSection.RootSection.FindChildren(Of ActivityTypeSection)(Nothing).Where(Function(activityType) activityType.ActivityType = activityTypeTarget.ActivityType)
+        Dim validTypes As IEnumerable(Of ActivityTypeSection) = _rootSection.FindChildren(Of ActivityTypeSection)(Nothing).Where(Function(activityType) activityType.ActivityType = activityTypeTarget.ActivityType)
         Return validTypes.[Select](Function(activityType As ActivityTypeSection) activityType)
       Else
         If GetType(XmlElementSectionBase).IsAssignableFrom(targetType) Then
@@ -143,7 +143,7 @@ Namespace SolbeLia.ObveVik
             targetType = targetType.BaseType
           End While
         End If
-        Return _referredTargetSection.RootSection.FindChildren(targetType)
+        Return _rootSection.FindChildren(targetType)
       End If
     End Function
   End Class
@@ -157,13 +157,11 @@ Namespace SolbeLia.ObveVik
       For Each attribute As XAttribute In RefAttributes
         Dim refValue As String = attribute.Value
         ' Only the parent part is swapped: "x@p" with "q" becomes "x@q", and "p.x" with "q"
-        ' becomes "q.x". Replace substitutes every occurrence of the parent text in the value.
+        ' becomes "q.x". Only the parent segment itself is substituted.
         If refValue.Contains("@") AndAlso Not newReference.Contains("@") Then
-          Dim commonParent As String = refValue.Substring(refValue.IndexOf("@"c) + 1)
-          refValue = refValue.Replace(commonParent, newReference)
+          refValue = refValue.Substring(0, refValue.LastIndexOf("@"c) + 1) & newReference
         ElseIf refValue.Contains(".") AndAlso Not newReference.Contains(".") Then
-          Dim commonParent As String = refValue.Substring(0, refValue.IndexOf("."c))
-          refValue = refValue.Replace(commonParent, newReference)
+          refValue = newReference & refValue.Substring(refValue.IndexOf("."c))
         Else
           ' A new reference that already contains the separator is treated as complete and
           ' replaces the whole value.
