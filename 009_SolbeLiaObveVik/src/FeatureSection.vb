@@ -202,7 +202,9 @@ Namespace SolbeLia.ObveVik
     End Function
 
     Friend Overridable Function GetFeatureReferences(includeInternalReferences As Boolean, includeExternalReferences As Boolean) As IEnumerable(Of ProfileSectionReference)
-      Dim references As List(Of ProfileSectionReference) = GetReferences()
+      ' GetReferences also takes in the children, which the loop below adds; a leaf keeps what its
+      ' override adds, such as a created section's references.
+      Dim references As List(Of ProfileSectionReference) = If(Children.Any(), MyBase.GetReferences(), GetReferences())
       For Each child As FeatureSection In Children
         If Not child.IsSuppressed Then
           references.AddRange(child.GetFeatureReferences(includeInternalReferences, includeExternalReferences))
