@@ -57,7 +57,11 @@ Public MustInherit Class FixedClassificationSection
     End Function
 
     Public Overrides Function ToString() As String
-        Return String.Format("{0} / {1}", Me.FindParent(Of ClassificationsSection)().DisplayName, Me.Element.Name.LocalName)
+        Dim parent = Me.FindParent(Of ClassificationsSection)()
+        If parent Is Nothing Then
+            Return Me.Element.Name.LocalName
+        End If
+        Return String.Format("{0} / {1}", parent.DisplayName, Me.Element.Name.LocalName)
     End Function
 
     ''' <summary>
