@@ -422,8 +422,8 @@ Namespace SolbeLia.ObveVik
 
                 ' Points the reference at the mode's classifications section. For example, "X@M1"
                 ' becomes "X@C7" when mode M1 holds classifications with Id "C7".
-                brokenSection.ClassificationRef = classificationReference.Replace(classsificationId,
-                        modeClassifications.Id)
+                brokenSection.ClassificationRef = classificationReference.Substring(0, classificationReference.LastIndexOf("@"c) + 1) &
+                        modeClassifications.Id
             End If
         End Sub
     End Class

@@ -33,7 +33,7 @@ Public Class GlobalClassificationsSection
     Dim classifications = mode.GetClassifications
     If classifications Is Nothing Then Return
     ' The mode ID is swapped for the Id of that mode's classifications.
-    brokenSection.ClassificationRef = r.Replace(classificationID, classifications.Id)
+    brokenSection.ClassificationRef = r.Substring(0, r.LastIndexOf("@"c) + 1) & classifications.Id
   End Sub
 End Class
 
