@@ -244,9 +244,9 @@ Partial Public MustInherit Class ListSection
                 builder.Append(tempTableName)
                 builder.Append(""";")
                 cmd.CommandText = builder.ToString
-                ' Insert parameters are bound by position. Reader field i goes to parameter
-                ' @col(i-1), which is the column at position i-1 in Columns, not to a column
-                ' matched by name.
+                ' Insert parameters are named by position in Columns. Reader field i goes to the
+                ' parameter of the column whose Id matches the field name.
+                Dim columnIds = Me.Columns.Select(Function(c) c.Id).ToList()
                 Using cmd2 = CreateInsertCommand(connection)
                     Using reader = cmd.ExecuteReader
                         ' A field count of 1 means only id was selected because no old column is
@@ -255,7 +255,7 @@ Partial Public MustInherit Class ListSection
                         If reader.FieldCount > 1 Then
                             While reader.Read
                                 For i = 1 To reader.FieldCount - 1
-                                    CType(cmd2.Parameters(i - 1), System.Data.IDbDataParameter).Value = reader.GetValue(i)
+                                    CType(cmd2.Parameters(columnIds.IndexOf(reader.GetName(i))), System.Data.IDbDataParameter).Value = reader.GetValue(i)
                                 Next
                                 cmd2.ExecuteNonQuery()
                             End While
@@ -810,7 +810,8 @@ Partial Public MustInherit Class ListSection
         End Using
 
         Dim filePath = System.IO.Path.GetDirectoryName(fileName) & System.IO.Path.DirectorySeparatorChar
-        ' Paths under the profile directory are stored relative to it. An empty result is matched
+        Dim fullPath = filePath
+        ' Paths under the profile directory are made relative to it. An empty result is matched
         ' only to a folder whose Path is Nothing.
         If filePath.StartsWith(Me.RootSection.Profile.DirectoryName) Then
             filePath = filePath.Substring(Me.RootSection.Profile.DirectoryName.Length)
@@ -826,7 +827,7 @@ Partial Public MustInherit Class ListSection
                     Exit For
                 End If
             Else
-                If folder.Path IsNot Nothing AndAlso folder.Path.FullName = filePath Then
+                If folder.Path IsNot Nothing AndAlso folder.Path.FullName = fullPath Then
                     newFolder = folder
                     Exit For
                 End If
@@ -837,7 +838,7 @@ Partial Public MustInherit Class ListSection
             newFolder = Me.RootSection.Lists.FileLists.AddChild(Of DataFolderSection)(AddressOf GetTargetFeatureForNewSection)
             newFolder.Name = "Profile folder"
             newFolder.Description = "Text files in profile folder"
-            newFolder.Path = New System.IO.DirectoryInfo(filePath)
+            newFolder.Path = New System.IO.DirectoryInfo(fullPath)
         End If
 
         ' Create text file from list

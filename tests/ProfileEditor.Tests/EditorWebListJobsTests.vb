@@ -69,6 +69,23 @@ Partial Public Class EditorJobsTests
     End Sub
 
     <Fact>
+    Public Sub JsonListPreviewKeepsCachedValuesInTheirColumnsAfterTheColumnsChange()
+        Using server As New WebServiceStandIn("designer", "secret")
+            server.Lists("finishes") = "[{""Code"":""F1"",""Finish"":""Zinc plated""}]"
+            Dim mode = OpenWebList(server)
+            Dim list = mode.Profile.Root.Lists.HttpLists.FindChildren(Of JsonHttpListSection)().Single()
+            list.SynchronizeTable(CancellationToken.None, Nothing)
+
+            ' Code is moved after Finish and a column is added: the cached rows are copied into the new table.
+            list.Columns.Single(Function(c) c.Name = "Code").MoveAfter(list.Columns.Single(Function(c) c.Name = "Finish"))
+            list.AddChild(Of DataColumnSection)().Name = "Grade"
+            Dim listEditor = PreviewJsonList(mode)
+
+            Assert.Equal({"F1|Zinc plated|"}, listEditor.DataTable.Rows.Cast(Of Data.DataRow)().Select(Function(r) $"{r("Code")}|{r("Finish")}|{r("Grade")}"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub HttpConnectionAndJsonListReportARefusedLogin()
         Using server As New WebServiceStandIn("designer", "another password")
             server.Lists("finishes") = "[]"
