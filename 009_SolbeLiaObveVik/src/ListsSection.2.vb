@@ -112,7 +112,7 @@ Namespace SolbeLia.ObveVik
                    End Function
             Dim errors As New List(Of Exception)
             Try
-                OpenConnection()
+                OpenConnection().Dispose()
                 ' The Synchronization table must exist before any list synchronizes.
                 CreateSynchronizationTable()
                 For Each lstSection As RegularListSection In Me.RegularLists.Children
