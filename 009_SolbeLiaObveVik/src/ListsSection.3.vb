@@ -99,7 +99,7 @@ Namespace SolbeLia.ObveVik
                        If((mode And ListSynchronizationMode.Manual) <> ListSynchronizationMode.Manual, ls.NeedsSynchronization, True)
             Dim exceptions As New List(Of Exception)
             Try
-                OpenConnection()
+                OpenConnection().Dispose()
                 CreateSynchronizationTable()
                 For Each lr As RegularListSection In RegularLists.Children
                     If cancellationToken.IsCancellationRequested Then
