@@ -115,7 +115,7 @@ Namespace SolbeLia.ObveVik
 				If(((mode And ListSynchronizationMode.Manual) = ListSynchronizationMode.Manual) OrElse ls.NeedsSynchronization, True, False)
 			Dim exceptions As New List(Of Exception)()
 			Try
-				Call OpenConnection()
+				Call OpenConnection().Dispose()
 				' IF NOT EXISTS lets this run before every synchronization without failing on an
 				' existing table.
 				Call CreateSynchronizationTable()
