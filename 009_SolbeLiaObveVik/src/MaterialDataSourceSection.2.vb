@@ -238,12 +238,12 @@ Public Class MaterialListSection
         'Add custom properties as columns.
         Dim props As New List(Of String)
 
-        ' Only included databases add columns; duplicate names are added once, matching case
-        ' exactly.
+        ' Only included databases add columns; duplicate names are added once, ignoring case the
+        ' same way the sync does.
         For Each db In dbs
             If (db.IsIncluded) Then
                 For Each prop In db.CustomProperties
-                    If Not props.Contains(prop.Name) Then
+                    If Not props.Exists(Function(p) p.ToUpper() = prop.Name.ToUpper()) Then
                         props.Add(prop.Name)
                     End If
                 Next
@@ -459,7 +459,7 @@ Public Class MaterialListSection
                     'Add data to the table.
                     For Each db In files
                         ' Exit For leaves only the innermost loop; the outer loops stop on their
-                        ' own check. The rows inserted before cancellation are still committed.
+                        ' own check. The rows inserted before cancellation are not committed.
                         If cancellationToken.IsCancellationRequested Then
                             Exit For
                         End If
@@ -510,6 +510,10 @@ Public Class MaterialListSection
                         Next
                     Next
                 End Using
+
+                If cancellationToken.IsCancellationRequested Then
+                    Return
+                End If
 
                 transaction.Commit()
             End Using
