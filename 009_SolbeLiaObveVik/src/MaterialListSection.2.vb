@@ -163,10 +163,10 @@ Namespace SolbeLia.ObveVik
                 dictionary.Add(db.NameWithExtension, db)
             Next
 
-            ' Only sections whose FileName matches a found file name, ignoring case, are returned,
-            ' in section order. A section naming a file that was not found is skipped without
-            ' error.
-            Return From dbSection In FindChildren(Of MaterialDatabaseSection)(Nothing) Where dictionary.ContainsKey(dbSection.FileName) Select dictionary(dbSection.FileName)
+            ' Only sections whose FileName, without any path, matches a found file name, ignoring
+            ' case, are returned, in section order. A section naming a file that was not found is
+            ' skipped without error.
+            Return From dbSection In FindChildren(Of MaterialDatabaseSection)(Nothing) Let fileName = System.IO.Path.GetFileName(dbSection.FileName) Where dictionary.ContainsKey(fileName) Select dictionary(fileName)
         End Function
 
 
@@ -310,6 +310,10 @@ Namespace SolbeLia.ObveVik
                                 Next
                             Next
                         End Using
+
+                        If cancellationToken.IsCancellationRequested Then
+                            Exit Sub
+                        End If
 
                         transaction.Commit()
                     End Using

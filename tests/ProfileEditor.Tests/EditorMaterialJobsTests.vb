@@ -60,4 +60,20 @@ Partial Public Class EditorJobsTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MaterialListListsMaterialsOfADatabaseNamedWithItsFolder()
+        Dim databaseFile = RegisterMaterialDatabase()
+        Try
+            Dim mode = OpenInEditor(CopyOfProfile("Materials.cwpx"))
+            Dim list = mode.Profile.Root.AllSections.OfType(Of MaterialListSection)().Single()
+            list.AddChild(Of MaterialDatabaseSection)().FileName = databaseFile
+
+            Dim editor = ReadMaterialList(mode, list)
+            Assert.True(editor.IsValid, editor.ErrorMessage)
+            Assert.Equal({"Plain Carbon Steel", "Stainless Steel"}, editor.DataTable.Rows.Cast(Of Global.System.Data.DataRow)().Select(Function(r) CStr(r("Material Name"))))
+        Finally
+            Registry.CurrentUser.DeleteSubKeyTree(MaterialsVersionKey, False)
+        End Try
+    End Sub
+
 End Class
