@@ -117,8 +117,8 @@ Public Class MaterialListSection
     End Sub
 
     ''' <summary>
-    ''' Only included databases contribute. Names are compared exactly and numbered in first-seen
-    ''' order. For example, "Cost" then "Vendor" become PropertyColumn1 and PropertyColumn2.
+    ''' Only included databases contribute. Names are compared by their upper-case form and numbered
+    ''' in first-seen order. For example, "Cost" then "Vendor" become PropertyColumn1 and PropertyColumn2.
     ''' </summary>
     Private Sub AddPropertyColumns(dbs As List(Of SolidWorksMaterialDatabaseSection))
         Dim names As New List(Of String)
@@ -128,7 +128,7 @@ Public Class MaterialListSection
         For Each db In dbs
             If (db.IsIncluded) Then
                 For Each cp In db.CustomProperties
-                    If Not names.Contains(cp.Name) Then
+                    If Not names.Exists(Function(x) x.ToUpper() = cp.Name.ToUpper()) Then
                         names.Add(cp.Name)
                     End If
                 Next
