@@ -144,7 +144,7 @@ Namespace SolbeLia.ObveVik
       Next
 
 
-      Return FindChildren(Of MaterialDatabaseSection)(Nothing).Where(Function(s) databases.ContainsKey(s.FileName)).Select(Function(s) databases(s.FileName))
+      Return FindChildren(Of MaterialDatabaseSection)(Nothing).Where(Function(s) databases.ContainsKey(Path.GetFileName(s.FileName))).Select(Function(s) databases(Path.GetFileName(s.FileName)))
     End Function
 
     ''' <summary>
@@ -257,6 +257,9 @@ Namespace SolbeLia.ObveVik
                 Next
               Next
             End Using
+            If cancellationToken.IsCancellationRequested Then
+              Return
+            End If
             transaction.Commit()
           End Using
           connection.Close()
