@@ -94,7 +94,7 @@ Namespace SolbeLia.ObveVik
             For Each db In dbs
                 If db.IsIncluded Then
                     For Each prop In db.CustomProperties
-                        If Not propsList.Contains(prop.Name) Then
+                        If Not propsList.Exists(Function(p) p.ToUpper() = prop.Name.ToUpper()) Then
                             propsList.Add(prop.Name)
                         End If
                     Next
@@ -277,8 +277,8 @@ Namespace SolbeLia.ObveVik
                             MyBase.VerifyTableExists(database)
                             Using inCmd As IDbCommand = MyBase.CreateInsertCommand(database)
                                 For Each db As MaterialDataBase In includedDatabases
-                                    ' Cancellation only ends these loops. The transaction below
-                                    ' still commits the rows inserted so far.
+                                    ' Cancellation ends these loops. The transaction below is
+                                    ' then not committed, so the old table is kept.
                                     If cancellationToken.IsCancellationRequested Then
                                         Exit For
                                     End If
@@ -321,6 +321,9 @@ Namespace SolbeLia.ObveVik
                                     Next
                                 Next
                             End Using
+                            If cancellationToken.IsCancellationRequested Then
+                                Return
+                            End If
                             dbTransaction.Commit()
                         End Using
                         database.Close()
