@@ -28,10 +28,10 @@ Namespace SolbeLia.ObveVik
             Get
                 Dim element As XElement = Nothing
 
-                ' Matching is case-sensitive, and every descendant needs an Id attribute, since
-                ' Equals is called on its value.
+                ' Matching is case-sensitive, and a descendant without an Id attribute never
+                ' matches a given Id.
                 Dim codeElements As IEnumerable(Of XElement) = From descendant As XElement In NumberGeneratorsElement.Descendants()
-                                                               Where descendant.@Id.Equals(Id)
+                                                               Where String.Equals(descendant.@Id, Id)
 
                 ' With duplicate Ids, the first in document order is returned.
                 If codeElements.Count > 0 Then
