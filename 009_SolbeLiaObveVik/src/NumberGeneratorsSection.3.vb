@@ -212,11 +212,11 @@ Namespace SolbeLia.ObveVik
             End If
 
             'Find or create counter file
-            Dim counterFileName As String = Me.FileName.FullName
+            Dim counterFileName As String = Me.FileName.ToString()
             ' A relative name is joined to the profile directory, with a separator added first:
             ' "C:\Profiles" becomes "C:\Profiles\". With no profile directory, the name is used as
             ' is.
-            If Not System.IO.Path.IsPathRooted(Me.FileName.FullName) Then
+            If Not System.IO.Path.IsPathRooted(counterFileName) Then
                 Dim profileDirectory = Me.RootSection.Profile.DirectoryName
                 If Not String.IsNullOrEmpty(profileDirectory) Then
                     If Not profileDirectory.EndsWith(System.IO.Path.DirectorySeparatorChar) Then
@@ -259,7 +259,7 @@ Namespace SolbeLia.ObveVik
             'as a single file without having to include the external file.
             If Me.FileName IsNot Nothing Then
 
-                Dim counterFileName As String = Me.FileName.FullName
+                Dim counterFileName As String = Me.FileName.ToString()
                 ' Same path resolution as in CreateCounterDocument. Both must stay in step so that
                 ' the file being embedded is the same one the counter reads.
                 If Not System.IO.Path.IsPathRooted(counterFileName) Then
