@@ -211,8 +211,8 @@ Namespace SolbeLia.ObveVik
         Return New SimpleCounterDocument()
       End If
 
-      Dim fullFilename = Me.FileName.FullName
-      If IO.Path.IsPathRooted(Me.FileName.FullName) = False Then
+      Dim fullFilename = Me.FileName.ToString()
+      If IO.Path.IsPathRooted(fullFilename) = False Then
         Dim directory As String = Me.RootSection.Profile.DirectoryName
         If Not String.IsNullOrEmpty(directory) AndAlso Not directory.EndsWith(IO.Path.DirectorySeparatorChar) Then
           directory &= IO.Path.DirectorySeparatorChar
@@ -224,9 +224,9 @@ Namespace SolbeLia.ObveVik
       If IO.File.Exists(fullFilename) = True Then
         Return CounterDocument.Load(fullFilename, Me.CounterRef)
       Else
-        ' The first child element of this section is written out as the counter file and then
-        ' loaded, so later calls find the file on disk.
-        Dim counterDocElement As XElement = Me.Element.Elements().FirstOrDefault()
+        ' The first child element of this section other than the number format is written out as
+        ' the counter file and then loaded, so later calls find the file on disk.
+        Dim counterDocElement As XElement = Me.Element.Elements().FirstOrDefault(Function(x) x.Name <> GetXmlNamespace(cw) + "NumberFormat")
         If counterDocElement Is Nothing Then
           Return New SimpleCounterDocument()
         Else
@@ -269,7 +269,7 @@ Namespace SolbeLia.ObveVik
       ' missing, nothing is embedded.
       Dim e As XElement = MyBase.GetElementToSerialize()
       If Not Me.FileName Is Nothing Then
-        Dim fullFilename As String = Me.FileName.FullName
+        Dim fullFilename As String = Me.FileName.ToString()
         If IO.Path.IsPathRooted(fullFilename) = False Then
           Dim directory As String = Me.RootSection.Profile.DirectoryName
           If Not String.IsNullOrEmpty(directory) AndAlso Not directory.EndsWith(IO.Path.DirectorySeparatorChar) Then
