@@ -89,6 +89,7 @@ Public Class NumberSequenceVariableTypeSection
         If (_valueProvider Is Nothing) Then
             CreateProvider()
         End If
+        If _valueProvider Is Nothing Then Return Nothing
         Return _valueProvider.GetNextNumber()
     End Function
 

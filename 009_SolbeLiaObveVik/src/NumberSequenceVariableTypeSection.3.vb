@@ -74,6 +74,7 @@ Namespace SolbeLia.ObveVik
 			If _valueProvider Is Nothing Then
 				CreateProvider()
 			End If
+			If _valueProvider Is Nothing Then Return Nothing
 			Return _valueProvider.GetNextNumber
 		End Function
 

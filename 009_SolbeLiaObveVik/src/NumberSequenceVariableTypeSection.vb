@@ -76,6 +76,7 @@ Partial Public Class NumberSequenceVariableTypeSection
     ''' </summary>
     Public Function GetNextNumber() As String Implements INumberSequenceDefaultValueProvider.GetNextNumber
         If _valueProvider Is Nothing Then CreateProvider()
+        If _valueProvider Is Nothing Then Return Nothing
 
         Return _valueProvider.GetNextNumber()
     End Function
