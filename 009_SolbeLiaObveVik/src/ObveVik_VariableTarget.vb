@@ -135,7 +135,7 @@ Namespace SolbeLia.ObveVik
 
             Dim replacement As VariableTargetSection = Nothing
 
-            ' Child names not listed here, Setting among them, leave replacement as Nothing. Only
+            ' Child names not listed here leave replacement as Nothing. Only
             ' the base parsing then runs for this section.
             Select Case child.Name.LocalName
                 Case "TemporaryVariable"
@@ -154,6 +154,8 @@ Namespace SolbeLia.ObveVik
                     replacement = ReplaceWith(Of SolidWorksMaterialDataVariableTargetSection)(child)
                 Case "ActivityVariable"
                     replacement = ReplaceWith(Of ActivityVariableTargetSection)(child)
+                Case "Setting"
+                    replacement = ReplaceWith(Of SettingVariableTargetSection)(child)
             End Select
 
             ' On the subclass this reaches the base parsing only, because its base type is not
@@ -507,7 +509,7 @@ Namespace SolbeLia.ObveVik
         Private _path As String
 
         Protected Overrides Function CreateElement() As XElement
-            Dim result As XElement = <var:ActivityVariable/>
+            Dim result As XElement = <var:ActivityVariable Id=<%= Guid.NewGuid.ToString %>/>
             Return result
         End Function
     End Class

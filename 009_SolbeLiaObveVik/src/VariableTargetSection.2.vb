@@ -470,6 +470,8 @@ Public Class VariablesSection
           targetVariable = ReplaceWith(Of SolidWorksMaterialDataVariableTargetSection)(ActualTarget)
         Case "ActivityVariable"
           targetVariable = ReplaceWith(Of ActivityVariableTargetSection)(ActualTarget)
+        Case "Setting"
+          targetVariable = ReplaceWith(Of SettingVariableTargetSection)(ActualTarget)
       End Select
 
       If targetVariable IsNot Nothing Then

@@ -153,6 +153,8 @@ Public Class VariableTargetSection
                 convertedValueTarget = ReplaceWith(Of SolidWorksMaterialDataVariableTargetSection)(legacyTargetElement)
             Case "ActivityVariable"
                 convertedValueTarget = ReplaceWith(Of ActivityVariableTargetSection)(legacyTargetElement)
+            Case "Setting"
+                convertedValueTarget = ReplaceWith(Of SettingVariableTargetSection)(legacyTargetElement)
         End Select
 
         If convertedValueTarget IsNot Nothing Then

@@ -157,6 +157,8 @@ Public Class VariableTargetSection
                 newVar = ReplceWith(Of SolidWorksMaterialDataVariableTargetSection)(innerVar)
             Case "ActivityVariable"
                 newVar = ReplceWith(Of ActivityVariableTargetSection)(innerVar)
+            Case "Setting"
+                newVar = ReplceWith(Of SettingVariableTargetSection)(innerVar)
         End Select
 
         If newVar IsNot Nothing Then

@@ -144,6 +144,8 @@ Public Class VariableTargetSection
                 newTarget = ReplaceWith(Of SolidWorksMaterialDataVariableTargetSection)(original)
             Case "ActivityVariable"
                 newTarget = ReplaceWith(Of ActivityVariableTargetSection)(original)
+            Case "Setting"
+                newTarget = ReplaceWith(Of SettingVariableTargetSection)(original)
             ' Unrecognized element names produce no replacement.
             Case Else
         End Select
