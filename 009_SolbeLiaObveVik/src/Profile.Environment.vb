@@ -51,9 +51,9 @@ Namespace SolbeLia.ObveVik
             End Get
 
             Set(value As Boolean)
-                ' The setter requires the section to be attached: only Profile is null-checked
-                ' here, not RootSection.
-                Dim currentProfile = Me.RootSection.Profile
+                ' RootSection may be Nothing for a detached environment, so the setter does
+                ' nothing in that case.
+                Dim currentProfile = Me.RootSection?.Profile
                 If currentProfile Is Nothing Then Exit Property
                 ' The profile holds a single reference, so activating this environment deactivates
                 ' any other.
