@@ -866,6 +866,10 @@ Namespace SolbeLia.ObveVik
                     Sub(section)
                         If section Is Nothing OrElse cancellationToken.IsCancellationRequested Then Exit Sub
 
+                        For Each reference In section.GetReferences()
+                            references.Add(reference)
+                        Next
+
                         For Each child In section.Children.ToArray()
                             If cancellationToken.IsCancellationRequested Then Exit For
                             visitor.Invoke(child)
@@ -1325,7 +1329,7 @@ Namespace SolbeLia.ObveVik
         End Property
 
         Private Sub Detach()
-            _allSections.Remove(Me)
+            _root._allSections.Remove(Me.Id)
             _parent = Nothing
             _createdByFeature = Nothing
             _root = Nothing
@@ -1638,13 +1642,13 @@ Namespace SolbeLia.ObveVik
                 Next
             End If
 
-            _allSections.Remove(Me.Id)
+            _root._allSections.Remove(Me.Id)
             index = 0
-            For Each section In _allSections.Values
+            For Each section In _root._allSections.Values
                 index += 1
                 If section Is other Then Exit For
             Next
-            _allSections.Insert(index, Me.Id, Me)
+            _root._allSections.Insert(index, Me.Id, Me)
 
         End Sub
 
@@ -1663,14 +1667,14 @@ Namespace SolbeLia.ObveVik
                 Me.CreatedByFeature.Target = newParent
                 Me.CreatedByFeature.Index = _parent._actualChildren.IndexOf(Me)
             End If
-            _allSections.Remove(Me.Id)
+            _root._allSections.Remove(Me.Id)
 
             Dim index = 0
-            For Each section In _allSections.Values
+            For Each section In _root._allSections.Values
                 index += 1
                 If section Is lastSibling Then Exit For
             Next
-            _allSections.Insert(index, Me.Id, Me)
+            _root._allSections.Insert(index, Me.Id, Me)
 
 
         End Sub
