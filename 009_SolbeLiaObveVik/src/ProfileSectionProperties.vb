@@ -76,7 +76,7 @@ Namespace SolbeLia.ObveVik
                         Try
                             currentValue = CType(marginsConverter.ConvertFromString(Nothing, CultureInfo.InvariantCulture, s), T)
                         Catch ex As Exception
-                            Throw New ValueParseException(String.Format("Could not parse value '{0}' of type '{1}': {2}", value, GetType(T).Name, ex.Message, ex))
+                            Throw New ValueParseException(String.Format("Could not parse value '{0}' of type '{1}': {2}", value, GetType(T).Name, ex.Message), ex)
                         End Try
                         Return currentValue
                     End If
@@ -91,7 +91,7 @@ Namespace SolbeLia.ObveVik
                                     GetType(T).GetProperty(propertyNames(i)).SetValue(currentValue, toSet)
                                 Next
                             Catch ex As Exception
-                                Throw New ValueParseException(String.Format("Could not parse value '{0}' of type '{1}': {2}", value, GetType(T).Name, ex.Message, ex))
+                                Throw New ValueParseException(String.Format("Could not parse value '{0}' of type '{1}': {2}", value, GetType(T).Name, ex.Message), ex)
                             End Try
                         Else
                             Throw New ValueParseException($"Could not parse value '{value}' of type '{GetType(T).Name}'. Value count does not match parsed property count.")
