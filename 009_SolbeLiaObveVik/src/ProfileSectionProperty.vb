@@ -170,7 +170,7 @@ Namespace SolbeLia.ObveVik
                 Return sb.ToString
             End Get
             Set(value As String)
-                _cachedValue = value
+                _cachedValue = Nothing
                 Me.Expression = value
             End Set
         End Property
@@ -243,18 +243,18 @@ Namespace SolbeLia.ObveVik
                     If endIndex >= 0 Then
                         Dim contentStart = i
                         Dim entry As String = expressionText.Substring(contentStart + 1, endIndex - contentStart - 1)
-                        Dim parsedGuid As Guid = Nothing
-                        If Guid.TryParse(entry, parsedGuid) = False Then
-                            i = i + 1
-                            Continue Do
-                        End If
-
                         Dim formatSepIndex As Integer = entry.IndexOf(":"c)
                         Dim format As String = "{0}"
                         If formatSepIndex >= 0 Then
                             format = entry.Substring(formatSepIndex + 1)
                             format = $"{{0:{format}}}"
                             entry = entry.Substring(0, formatSepIndex)
+                        End If
+
+                        Dim parsedGuid As Guid = Nothing
+                        If Guid.TryParse(entry, parsedGuid) = False Then
+                            i = i + 1
+                            Continue Do
                         End If
 
                         onStringValue(expressionText.Substring(startIndex, i - startIndex))
@@ -289,7 +289,7 @@ Namespace SolbeLia.ObveVik
 
                 If c = "$"c Then
                     Dim endIndex = expressionText.IndexOf(":"c, i + 1)
-                    If endIndex >= 0 Then
+                    If endIndex = i + 4 AndAlso String.Compare(expressionText, i, "$env:", 0, 5, StringComparison.OrdinalIgnoreCase) = 0 Then
                         Dim varEndIndex = expressionText.IndexOf(";"c, endIndex + 1)
                         If varEndIndex >= 0 Then
                             onStringValue(expressionText.Substring(startIndex, i - startIndex))
@@ -521,6 +521,7 @@ Namespace SolbeLia.ObveVik
             If String.IsNullOrEmpty(value) Then Return Nothing
 
             If System.IO.Path.IsPathRooted(value) Then Return New System.IO.DirectoryInfo(value)
+            If Me.Section.RootSection Is Nothing Then Return Nothing
 
             Dim profileDir = Me.Section.RootSection.Profile.DirectoryName
             Return New System.IO.DirectoryInfo($"{profileDir}{value}")

@@ -46,4 +46,20 @@ Public Class ProfileTests
         Assert.Same(active, app.Profile)
     End Sub
 
+    Private Shared Function SettingsGroupName(id As String) As String
+        Dim app = CreateApplication()
+        app.ActivateProfile(DataFile("Settings.cwpx"), False, False)
+        Return app.Profile.Root.Variables.FindChildren(Of UserVariableGroupSection)().Single(Function(g) g.Id = id).Name
+    End Function
+
+    <Fact>
+    Public Sub ActivateProfile_FillsInAFeatureSettingAlsoWhereItIsFormatted()
+        Assert.Equal("Metric True, imperial False", SettingsGroupName("7f000000-0000-0000-0000-000000001002"))
+    End Sub
+
+    <Fact>
+    Public Sub ActivateProfile_KeepsADollarSignThatStartsNoEnvironmentVariable()
+        Assert.Equal("Cost $5 at 10:30; net", SettingsGroupName("7f000000-0000-0000-0000-000000001003"))
+    End Sub
+
 End Class
