@@ -72,9 +72,9 @@ Namespace SolbeLia.ObveVik
     End Function
 
     Protected Overrides Sub ParseLegacyData()
-      ' The legacy element must carry a Header attribute, since its Value is read without a check.
+      ' The legacy element may lack a Header attribute, in which case no rename is done.
       Dim h = Me.Element.Attribute("Header")
-      If Not String.IsNullOrEmpty(h.Value) Then
+      If h IsNot Nothing AndAlso Not String.IsNullOrEmpty(h.Value) Then
         Const REP As String = "ExpressionGroup"
         ' An old generated header is renamed: "ExpressionGroup3" becomes "DynamicGroup3", but
         ' "ExpressionGroupMain" stays unchanged because its suffix is not numeric.
