@@ -45,7 +45,12 @@ Namespace SolbeLia.ObveVik
     End Function
 
     Public Overrides Function ToString() As String
-      Return $"{Me.FindParent(Of UserInterfaceSection)().Name} / Tabs {Me.Name}"
+      Dim u = Me.FindParent(Of UserInterfaceSection)()
+      Dim un As String = "?"
+      If u IsNot Nothing Then
+        un = u.Name
+      End If
+      Return $"{un} / Tabs {Me.Name}"
     End Function
   End Class
 
@@ -94,7 +99,12 @@ Namespace SolbeLia.ObveVik
     End Function
 
     Public Overrides Function ToString() As String
-      Return $"{Me.FindParent(Of UserInterfaceSection)().Name} / Tab {Me.Header}"
+      Dim u = Me.FindParent(Of UserInterfaceSection)()
+      Dim un As String = "?"
+      If u IsNot Nothing Then
+        un = u.Name
+      End If
+      Return $"{un} / Tab {Me.Header}"
     End Function
   End Class
 

@@ -72,8 +72,9 @@ Partial Public Class TabsSection
 
 	'--------------------------------------------------------------------------------------------------------------------------
 	Public Overrides Function ToString() As String
-		' Expects a UserInterfaceSection ancestor; there is no "?" fallback here.
-		Return String.Format("{0} / Tabs {1}", FindParent(Of UserInterfaceSection)().Name, Name)
+		' Without a UserInterfaceSection ancestor, "?" stands in for its name.
+		Dim uiParent = FindParent(Of UserInterfaceSection)()
+		Return String.Format("{0} / Tabs {1}", If(uiParent Is Nothing, "?", uiParent.Name), Name)
 	End Function
 
 #End Region
