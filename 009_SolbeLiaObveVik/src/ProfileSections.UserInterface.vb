@@ -89,7 +89,7 @@ Namespace SolbeLia.ObveVik
       Dim rec As Action(Of ProfileSection)
       rec = Sub(s)
               Dim v = TryCast(s, ClassificationVariableSection)
-              If v IsNot Nothing AndAlso v.Variable Is Me.Variable Then
+              If v IsNot Nothing AndAlso Me.Variable IsNot Nothing AndAlso v.Variable Is Me.Variable Then
                 Dim c = v.FindParent(Of ClassificationSectionBase)()
                 ' Each classification is listed once, in the order first found.
                 If c IsNot Nothing AndAlso Not refs.Contains(c) Then

@@ -549,7 +549,7 @@ Namespace SolbeLia.ObveVik
                                Dim clv = CType(s, ClassificationVariableSection)
                                ' This is a reference comparison against the same VariableSection
                                ' instance, not a comparison by name.
-                               If clv.Variable Is Variable Then
+                               If Variable IsNot Nothing AndAlso clv.Variable Is Variable Then
                                    Dim clf = clv.FindParent(Of ClassificationSectionBase)
                                    If clf IsNot Nothing Then
                                        ' A classification with several matching classification

@@ -211,7 +211,7 @@ Namespace SolbeLia.ObveVik
                  For Each variable In c.Variables
                    ' The Contains check lists a classification once, even when several of its
                    ' variables reference the same variable.
-                   If variable.VariableRef = VariableRef AndAlso Not classifications.Contains(c) Then
+                   If Not String.IsNullOrEmpty(VariableRef) AndAlso variable.VariableRef = VariableRef AndAlso Not classifications.Contains(c) Then
                      classifications.Add(c)
                    End If
                  Next

@@ -100,9 +100,8 @@ Partial Public Class VariableInputSection
 			If TypeOf s Is ClassificationVariableSection Then
 				Dim cvs = DirectCast(s, ClassificationVariableSection)
 
-				' Reference comparison. While Variable is Nothing, this matches classification
-				' variables that are also unbound.
-				If cvs.Variable Is Variable Then
+				' Reference comparison. An input without a Variable matches nothing.
+				If Variable IsNot Nothing AndAlso cvs.Variable Is Variable Then
 					' Assumes a ClassificationVariableSection sits directly under a
 					' ClassificationSectionBase; any other parent makes the cast throw.
 					Dim cs = DirectCast(cvs.Parent, ClassificationSectionBase)
