@@ -36,7 +36,7 @@ Namespace SolbeLia.ObveVik
     End Function
 
     Public Overrides Function ToString() As String
-      Return $"{Me.FindParent(Of ModeSection)().DisplayName} / User Interfaces"
+      Return $"{Me.FindParent(Of ModeSection)()?.DisplayName} / User Interfaces"
     End Function
   End Class
 End Namespace

@@ -42,8 +42,8 @@ Partial Public Class UserInterfacesSection
 
 	'--------------------------------------------------------------------------------------------------------------------------
 	Public Overrides Function ToString() As String
-		' Expects a ModeSection ancestor; there is no "?" fallback.
-		Return String.Format("{0} / User Interfaces", FindParent(Of ModeSection)().DisplayName)
+		' Without a ModeSection ancestor the mode name is left empty.
+		Return String.Format("{0} / User Interfaces", FindParent(Of ModeSection)()?.DisplayName)
 	End Function
 End Class
 End Namespace
