@@ -230,10 +230,10 @@ readBase64:
                                 Dim buffer(0 To bufSize) As Byte
                                 Do
                                     Dim l2 = gz.Read(buffer, 0, bufSize)
-                                    f.Write(buffer, 0, l2)
-                                    If l2 < bufSize Then
+                                    If l2 <= 0 Then
                                         Exit Do
                                     End If
+                                    f.Write(buffer, 0, l2)
                                 Loop
                             End Using
                         End Using
@@ -344,6 +344,9 @@ readBase64:
                             Exit For
                         End If
                     Next
+                    While en.MoveNext
+                        CType(en.Current, IDataParameter).Value = DBNull.Value
+                    End While
                     c.ExecuteNonQuery()
                 Next
             End Using
