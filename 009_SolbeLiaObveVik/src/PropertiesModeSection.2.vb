@@ -189,7 +189,7 @@ Public Class PropertiesModeSection
 
             ' Add attributes
             For Each xatt As XAttribute In Me.Element.Attributes
-                .Add(New XAttribute(xatt))
+                If .Attribute(xatt.Name) Is Nothing Then .Add(New XAttribute(xatt))
             Next
 
             ' Set name and id
