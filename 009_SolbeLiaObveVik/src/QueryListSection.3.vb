@@ -58,7 +58,7 @@ Public Class QueryListSection
                     existingColumnCount = Me.Children.Count
                     changedColumnCount = table.Rows.Count
 
-                    For n = changedColumnCount To existingColumnCount - 1
+                    For n = existingColumnCount - 1 To changedColumnCount Step -1
                         If cancellationToken.IsCancellationRequested Then
                             Return
                         End If
