@@ -72,7 +72,7 @@ Public Class QueryListSection
 
                     ' This loop only runs when the section had more columns than the query
                     ' returns.
-                    For i = fieldCount To originalCount - 1
+                    For i = originalCount - 1 To fieldCount Step -1
                         If (cancellationToken.IsCancellationRequested) Then
                             Return
                         End If
