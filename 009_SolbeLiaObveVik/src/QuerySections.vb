@@ -186,10 +186,13 @@ Namespace SolbeLia.ObveVik
 				pi.FileName = listEditorExecutable
 				result = New TextFileEditorListener(FileName.FullName)
 				' The listener is disposed when the editor process raises Exited.
-				AddHandler Process.Start(pi).Exited, Sub()
+				Dim p As Process = Process.Start(pi)
+				AddHandler p.Exited, Sub()
 														  result.Dispose()
 														  result = Nothing
+														  p.Dispose()
 													  End Sub
+				p.EnableRaisingEvents = True
 				Return result
 			Else
 				Return Nothing
