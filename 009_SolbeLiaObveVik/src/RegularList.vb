@@ -288,7 +288,7 @@ Public Class RegularListSection
 
                                     Dim read = gzip.Read(dataBuffer, 0, buffer)
                                     dest.Write(dataBuffer, 0, read)
-                                    If read < buffer Then
+                                    If read <= 0 Then
                                         Exit While
                                     End If
                                 End While
