@@ -450,6 +450,9 @@ Public Class RegularListSection
                     Dim p = CType(enumerator.Current, IDataParameter)
                     p.Value = el.Value
                 Next
+                While enumerator.MoveNext
+                    CType(enumerator.Current, IDataParameter).Value = DBNull.Value
+                End While
 
                 cmd.ExecuteNonQuery()
             Next

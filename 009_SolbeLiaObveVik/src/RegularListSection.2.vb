@@ -73,6 +73,10 @@ Namespace SolbeLia.ObveVik
                     For Each rowElement As XElement In legacyDataElement.Elements("{http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd}LegacyDataRow")
                         Dim paramIndex As Integer = 0
 
+                        For i As Integer = 0 To insertCmd.Parameters.Count - 1
+                            insertCmd.Parameters(i).Value = DBNull.Value
+                        Next
+
                         For Each column As XElement In rowElement.Elements("{http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd}Data")
                             ' Data values map to insert parameters by position, not by column
                             ' name. Data elements beyond the parameter count are dropped.

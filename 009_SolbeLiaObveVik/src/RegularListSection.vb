@@ -473,6 +473,9 @@ Public Class RegularListSection
                     End If
                     CType(paramEnumerator.Current, IDataParameter).Value = dataElement2.Value
                 Next
+                While paramEnumerator.MoveNext
+                    CType(paramEnumerator.Current, IDataParameter).Value = DBNull.Value
+                End While
                 insertCommand.ExecuteNonQuery()
 
             Next

@@ -148,6 +148,30 @@ Public Class ListCacheTests
         Assert.Equal(2, ReadCache(SuppliersId, "id").Count)
     End Sub
 
+    <Fact>
+    Public Sub SynchronizeLists_LeavesTheMissingValuesOfAnEmbeddedRowEmpty()
+        Const GradesId As String = "11000000-0000-0000-0000-000000001021"
+        Dim profileFile = Me.ProfileFile()
+        IO.File.WriteAllText(profileFile, IO.File.ReadAllText(profileFile).Replace("</cw:Feature>",
+            $"<cw:CreateSectionFeature Id=""11000000-0000-0000-0000-000000000021"" SectionTypeName=""RegularListSection"" ParentRef=""RegularLists@Lists@Root"" Index=""0"">
+               <cw:List Id=""{GradesId}"" Name=""Grades""><cw:LegacyDataRows>
+                 <cw:LegacyDataRow><cw:Data>S235</cw:Data><cw:Data>Structural</cw:Data></cw:LegacyDataRow>
+                 <cw:LegacyDataRow><cw:Data>X1</cw:Data></cw:LegacyDataRow>
+               </cw:LegacyDataRows></cw:List>
+             </cw:CreateSectionFeature>
+             <cw:CreateSectionFeature Id=""11000000-0000-0000-0000-000000000022"" SectionTypeName=""DataColumnSection"" ParentRef=""{GradesId}"" Index=""0"">
+               <cw:Column Id=""11000000-0000-0000-0000-000000001022"" Name=""Code"" />
+             </cw:CreateSectionFeature>
+             <cw:CreateSectionFeature Id=""11000000-0000-0000-0000-000000000023"" SectionTypeName=""DataColumnSection"" ParentRef=""{GradesId}"" Index=""1"">
+               <cw:Column Id=""11000000-0000-0000-0000-000000001023"" Name=""Use"" />
+             </cw:CreateSectionFeature>
+            </cw:Feature>"))
+        Dim host = Synchronize(profileFile, "Automatic")
+
+        Assert.Empty(host.Errors)
+        Assert.Equal({"S235|Structural", "X1|"}, ReadCache(GradesId, "11000000-0000-0000-0000-000000001022", "11000000-0000-0000-0000-000000001023"))
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         _listener.Close()
         Try
