@@ -333,7 +333,7 @@ Public Class RegularListSection
                                 Do
                                     count = sourceStream.Read(buffer, 0, chunksize)
                                     decompressedStream.Write(buffer, 0, count)
-                                Loop While count >= chunksize
+                                Loop While count > 0
                                 Return
                             End Using
                         End Using
