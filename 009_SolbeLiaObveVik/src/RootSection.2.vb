@@ -312,7 +312,7 @@ Namespace SolbeLia.ObveVik
 			Dim profileValues = Function(ByVal ref As String)
 									Dim value As Object = Nothing
 									value = FindChild(ref, False)
-									Return Nothing
+									Return value
 								End Function
 
 			Dim converters = CreateExpressionConverters()

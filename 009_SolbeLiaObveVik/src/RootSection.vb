@@ -280,8 +280,7 @@ Namespace SolbeLia.ObveVik
           Return availableParts
         End Function,
         Function(ref)
-          FindChild(ref, False)
-          Return Nothing
+          Return FindChild(ref, False)
         End Function, CreateExpressionConverters())
 
     End Function
