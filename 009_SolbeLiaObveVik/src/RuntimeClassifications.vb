@@ -78,7 +78,7 @@ Public Class RuntimeClassifications
     ''' </summary>
     Public Function HasVariable(ByVal variableRef As String) As Boolean
         ' Only variables referenced by a classification passed to the constructor are known here.
-        Return _allVariables.ContainsKey(variableRef)
+        Return _allVariables IsNot Nothing AndAlso _allVariables.ContainsKey(variableRef)
     End Function
 
     ''' <summary>
