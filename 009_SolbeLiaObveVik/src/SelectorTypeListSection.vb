@@ -65,6 +65,10 @@ Public Class SelectorTypeListSection
             Dim columns = Me.Columns
 
             Dim tableRowsXml = Me.Element.Elements(tableTag).FirstOrDefault
+            If tableRowsXml Is Nothing Then
+                tableRowsXml = New XElement(tableTag)
+                Me.Element.AddFirst(tableRowsXml)
+            End If
             ' Every existing row element is removed before the new rows are written, so only rows
             ' in the assigned list remain.
             tableRowsXml.RemoveNodes()
