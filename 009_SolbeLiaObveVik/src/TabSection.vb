@@ -73,9 +73,10 @@ Partial Public Class TabSection
 
     '--------------------------------------------------------------------------------------------------------------------------
     Public Overrides Function ToString() As String
-        ' Expects a UserInterfaceSection ancestor. Unlike GroupBoxSection.ToString there is no "?"
-        ' fallback. Example: "Main / Tab General".
-        Return String.Format("{0} / Tab {1}", FindParent(Of UserInterfaceSection)().Name, Header)
+        ' Expects a UserInterfaceSection ancestor. Like GroupBoxSection.ToString, "?" stands in
+        ' when there is none. Example: "Main / Tab General".
+        Dim uiParent = FindParent(Of UserInterfaceSection)()
+        Return String.Format("{0} / Tab {1}", If(uiParent Is Nothing, "?", uiParent.Name), Header)
     End Function
 
 #End Region

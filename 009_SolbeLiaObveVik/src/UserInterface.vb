@@ -252,7 +252,7 @@ Namespace SolbeLia.ObveVik
         End Sub
 
         Public Overrides Function ToString() As String
-            Return $"{FindParent(Of UserInterfaceSection).Name} / Tab {Header}"
+            Return $"{If(FindParent(Of UserInterfaceSection)()?.Name, "?")} / Tab {Header}"
         End Function
     End Class
 
@@ -299,7 +299,7 @@ Namespace SolbeLia.ObveVik
         End Function
 
         Public Overrides Function ToString() As String
-            Return $"{FindParent(Of UserInterfaceSection).Name} / Tabs {Name}"
+            Return $"{If(FindParent(Of UserInterfaceSection)()?.Name, "?")} / Tabs {Name}"
         End Function
     End Class
 
@@ -454,7 +454,7 @@ Namespace SolbeLia.ObveVik
         End Function
 
         Public Overrides Function ToString() As String
-            Return $"{FindParent(Of ModeSection).DisplayName} / User Interfaces"
+            Return $"{If(FindParent(Of ModeSection)()?.DisplayName, "?")} / User Interfaces"
         End Function
     End Class
 
