@@ -138,7 +138,11 @@ Public Class TextFileSection
         End If
         Dim ix = line.IndexOf(sepToken, oldSepStart)
         If ix < 0 Then
-          Yield line.Substring(oldSepStart)
+          Dim rest = line.Substring(oldSepStart)
+          If sepToken = quoteToken AndAlso rest.EndsWith("""") Then
+            rest = rest.Substring(0, rest.Length - 1)
+          End If
+          Yield rest
           Exit Do
         Else
           Yield line.Substring(oldSepStart, ix - oldSepStart)
@@ -147,6 +151,11 @@ Public Class TextFileSection
         pos = ix + sepToken.Length
       Loop While pos < line.Length
     End If
+  End Function
+
+  Private Shared Function IsSeparatorDirective(line As String) As Boolean
+    Dim lower = line.ToLower()
+    Return lower.StartsWith("set separator ") OrElse lower.StartsWith("'set separator ")
   End Function
 
   Public Overrides ReadOnly Property SupportsSynchronizationData As Boolean
@@ -231,9 +240,9 @@ Public Class TextFileSection
         ' the lines after it. The loading pass below uses whatever delimiter is left at the end of
         ' this scan for every row.
         If line.ToLower().StartsWith("set separator ") Then
-          delimiter = line.ToLower().TrimStart("set separator ".ToCharArray()).Trim()
+          delimiter = line.ToLower().Substring("set separator ".Length).Trim(" "c)
         ElseIf line.ToLower().StartsWith("'set separator ") Then
-          delimiter = line.ToLower().TrimStart("'set separator ".ToCharArray()).Trim()
+          delimiter = line.ToLower().Substring("'set separator ".Length).Trim(" "c)
         ElseIf (Me.TreatFirstRowAsColumnHeaders Or line.StartsWith("'")) And lineNumber = 0 Then
           columnHeaders = SplitLine(line, delimiter).ToArray()
           If line.StartsWith("'") Then
@@ -298,6 +307,9 @@ Public Class TextFileSection
             Dim line As String = f.ReadLine()
             ' Only the option skips a header here. A header that starts with an apostrophe is
             ' skipped by the comment check below.
+            While line IsNot Nothing AndAlso IsSeparatorDirective(line)
+              line = f.ReadLine()
+            End While
             If lineNumber = 0 And Me.TreatFirstRowAsColumnHeaders Then
               line = f.ReadLine()
             End If
@@ -307,7 +319,7 @@ Public Class TextFileSection
               If cancellationToken.IsCancellationRequested Then
                 Return
               End If
-              If Not String.IsNullOrEmpty(line.Trim()) And Not line.StartsWith("'") Then
+              If Not String.IsNullOrEmpty(line.Trim()) And Not line.StartsWith("'") And Not IsSeparatorDirective(line) Then
                 Dim values = SplitLine(line, delimiter).ToArray()
                 For index As Integer = 0 To insertCmd.Parameters.Count - 1
                   Dim p As IDbDataParameter = DirectCast(insertCmd.Parameters(index), IDbDataParameter)

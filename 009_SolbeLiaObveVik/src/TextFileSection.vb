@@ -214,9 +214,9 @@ Namespace SolbeLia.ObveVik
                     ' A "set separator" line, optionally preceded by a quote, changes the
                     ' separator for the lines after it. The value is lowercased.
                     If line.ToLower.StartsWith("set separator ") Then
-                        sep = line.ToLower.Substring("set separator ".Length).Trim()
+                        sep = line.ToLower.Substring("set separator ".Length).Trim(" "c)
                     ElseIf line.ToLower.StartsWith("'set separator ") Then
-                        sep = line.ToLower.Substring("'set separator ".Length).Trim()
+                        sep = line.ToLower.Substring("'set separator ".Length).Trim(" "c)
                     ElseIf ((
                                 TreatFirstRowAsColumnHeaders = True) Or (line.StartsWith("'"))) And (rowIndex = 0) Then
                         headers = SolbeLia.ObveVik.TextFileSection.SplitLine(line, sep).ToArray

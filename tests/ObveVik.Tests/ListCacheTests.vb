@@ -126,6 +126,16 @@ Public Class ListCacheTests
     End Sub
 
     <Fact>
+    Public Sub SynchronizeLists_SplitsAtATabThatTheSeparatorLineNames()
+        IO.File.WriteAllText(Path.Combine(_folder, "materials.txt"), "set separator " & vbTab & vbCrLf & "Code" & vbTab & "Material" & vbTab & "Density" & vbCrLf & "S235" & vbTab & "Steel S235" & vbTab & "7850" & vbCrLf)
+        Dim host = Synchronize(ProfileFile(), "Automatic")
+
+        Dim materials = host.Application.Profile.Root.Lists.FileLists.FindChildren(Of TextFileSection)().Single()
+        Assert.Equal({"Code", "Material", "Density"}, materials.Columns.Select(Function(c) c.Name))
+        Assert.Equal({"S235|Steel S235|7850"}, ReadCache(materials.Id, materials.Columns.Select(Function(c) c.Id).ToArray()))
+    End Sub
+
+    <Fact>
     Public Sub SynchronizeLists_SkipsAnUnchangedFileListUnlessManualIsAsked()
         Dim profileFile = Me.ProfileFile()
         Synchronize(profileFile, "Automatic")
