@@ -101,7 +101,11 @@ Namespace SolbeLia.ObveVik
         End If
         Dim I = line.IndexOf(delimiter, cellStart)
         If I < 0 Then
-          Yield line.Substring(cellStart)
+          Dim lastCell = line.Substring(cellStart)
+          If cellStart > start AndAlso lastCell.EndsWith("""") Then
+            lastCell = lastCell.Substring(0, lastCell.Length - 1)
+          End If
+          Yield lastCell
           Exit Do
         End If
         Yield line.Substring(cellStart, I - cellStart)
@@ -193,9 +197,9 @@ Namespace SolbeLia.ObveVik
           If line.ToLower.StartsWith("set separator ") Then
             ' A control line only changes the separator. The last value seen here is the separator
             ' the insert pass uses for every row.
-            lineSeparator = line.ToLower.TrimStart("set separator ".ToCharArray).Trim
+            lineSeparator = line.ToLower.Substring("set separator ".Length).Trim(" "c)
           ElseIf line.ToLower.StartsWith("'set separator ") Then
-            lineSeparator = line.ToLower.TrimStart("'set separator ".ToCharArray).Trim
+            lineSeparator = line.ToLower.Substring("'set separator ".Length).Trim(" "c)
           ElseIf (TreatFirstRowAsColumnHeaders Or line.StartsWith("'")) And lineNumber = 0 Then
 
             ' We have an opportunity to take the last names of the columns
@@ -281,8 +285,11 @@ Namespace SolbeLia.ObveVik
             Using stream As StreamReader = New StreamReader(fullFileName, Encoding.Default, True)
 
               Dim line As String = stream.ReadLine
-              ' With the header option on, the first physical line is always skipped.
+              ' With the header option on, the first line after any leading control lines is skipped.
               If lineNumber = 0 And TreatFirstRowAsColumnHeaders Then
+                Do While line IsNot Nothing AndAlso (line.ToLower.StartsWith("set separator ") OrElse line.ToLower.StartsWith("'set separator "))
+                  line = stream.ReadLine
+                Loop
                 line = stream.ReadLine
               End If
 
@@ -292,8 +299,8 @@ Namespace SolbeLia.ObveVik
                   Return
                 End If
 
-                ' Blank lines and lines starting with a quote are not inserted.
-                If Not String.IsNullOrEmpty(line.Trim) And Not line.StartsWith("'") Then
+                ' Blank lines, control lines and lines starting with a quote are not inserted.
+                If Not String.IsNullOrEmpty(line.Trim) And Not line.StartsWith("'") And Not line.ToLower.StartsWith("set separator ") Then
 
                   Dim columns As String() = SplitLine(line, lineSeparator).ToArray
 
