@@ -156,11 +156,11 @@ Public Class TextFileSection
           ' lines after it.
           If line.ToLower.StartsWith("set separator ") Then
 
-            currentSeparator = line.ToLower.TrimStart("set separator ".ToCharArray).Trim
+            currentSeparator = line.ToLower.Substring("set separator ".Length).Trim(" "c)
 
           ElseIf line.ToLower.StartsWith("'set separator ") Then
 
-            currentSeparator = line.ToLower.TrimStart("'set separator ".ToCharArray).Trim
+            currentSeparator = line.ToLower.Substring("'set separator ".Length).Trim(" "c)
 
           ElseIf (TreatFirstRowAsColumnHeaders Or line.StartsWith("'")) And count = 0 Then
 
@@ -243,9 +243,7 @@ Public Class TextFileSection
               Dim line As String = sr.ReadLine
 
               ' Skip the header line if needed.
-              If index = 0 And TreatFirstRowAsColumnHeaders Then
-                line = sr.ReadLine
-              End If
+              Dim skipHeader As Boolean = index = 0 And TreatFirstRowAsColumnHeaders
               Do While Not line Is Nothing
                 If cancellationToken.IsCancellationRequested Then
                   ' Returning here leaves the transaction uncommitted.
@@ -253,7 +251,10 @@ Public Class TextFileSection
                 End If
                 ' Blank lines and ' lines are skipped, which also skips a ' header read without
                 ' the flag.
-                If Not String.IsNullOrEmpty(line.Trim) And Not line.StartsWith("'") Then
+                Dim isControlLine As Boolean = line.ToLower.StartsWith("set separator ") Or line.ToLower.StartsWith("'set separator ")
+                If skipHeader And Not isControlLine Then
+                  skipHeader = False
+                ElseIf Not isControlLine And Not String.IsNullOrEmpty(line.Trim) And Not line.StartsWith("'") Then
 
 
                   Dim columns As String() = SplitLine(line, currentSeparator).ToArray()
