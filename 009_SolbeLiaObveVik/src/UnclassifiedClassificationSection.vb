@@ -131,7 +131,7 @@ Public Class ModelsClassificationSection
         formats.Add(New FileFormat("3D Manufacturing Format", ".3mf", ""))
         formats.Add(New FileFormat("3D XML", ".3dxml", ""))
         formats.Add(New FileFormat("ACIS", ".sat", ""))
-        formats.Add(New FileFormat("Additive Manufacturing File", ".arnf", ""))
+        formats.Add(New FileFormat("Additive Manufacturing File", ".amf", ""))
         formats.Add(New FileFormat("CATIA Graphics", ".cgr", ""))
         formats.Add(New FileFormat("HCG", ".hcg", ""))
         formats.Add(New FileFormat("HOOPS HSF", ".hsf", ""))
