@@ -66,13 +66,13 @@ Namespace SolbeLia.ObveVik
                         End If
                     ElseIf TypeOf missing Is ClassificationDefaultValueSection Then
                         If targetRef.StartsWith("ClassificationDefaultValues") Then
-                            targetRef.Replace(Id, newClassifications.Id)
+                            newRef = targetRef.Replace(Id, newClassifications.Id)
                         Else
                             newRef = "ClassificationDefaultValues@" & targetRef.Replace(Id, newClassifications.Id)
                         End If
                     ElseIf TypeOf missing Is ClassificationVariableValidationSection Then
                         If targetRef.StartsWith("ClassificationVariableValidations") Then
-                            targetRef.Replace(Id, newClassifications.Id)
+                            newRef = targetRef.Replace(Id, newClassifications.Id)
                         Else
                             newRef = "ClassificationVariableValidations@" & targetRef.Replace(Id, newClassifications.Id)
                         End If
@@ -241,7 +241,7 @@ Namespace SolbeLia.ObveVik
             _tableViews = AddChild(Of TableViewsSection)(Element.<cw:TableViews>)
             _activities = AddChild(Of ModeActivitiesSection)(Element.<cw:Activities>)
 
-            _customActions = AddChild(Of CustomActionsSection)(Element.<cwActions>)
+            _customActions = AddChild(Of CustomActionsSection)(Element.<cw:CustomActions>)
 
             MyBase.CreateChildren()
         End Sub
