@@ -86,7 +86,7 @@ Namespace SolbeLia.ObveVik
 
             Dim head = MyBase.Element.Attribute("Header")
 
-            If Not String.IsNullOrEmpty(head.Value) Then
+            If head IsNot Nothing AndAlso Not String.IsNullOrEmpty(head.Value) Then
                 'old way had the dynamicgroup as an expression group - this didnt work
                 Dim matchText = "ExpressionGroup"
                 ' A legacy header such as "ExpressionGroup3" becomes "DynamicGroup3".
