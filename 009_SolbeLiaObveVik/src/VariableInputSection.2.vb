@@ -205,6 +205,10 @@ Namespace SolbeLia.ObveVik
       Dim classifications = New List(Of ClassificationSectionBase)()
       Dim parentMode = Me.FindParent(Of ModeSection)()
 
+      If parentMode Is Nothing Then
+        Return classifications
+      End If
+
       Dim helper As Action(Of ClassificationSectionBase)
       helper = Sub(c As ClassificationSectionBase)
                  Dim variable As ClassificationVariable
