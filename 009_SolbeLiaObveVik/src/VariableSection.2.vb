@@ -315,6 +315,8 @@ Public Class VariableSection
 
             Dim variable = srv.Variable
 
+            If variable Is Nothing Then Return Nothing
+
             Return ResolveValueTarget(variable.PrimaryTarget)
         End If
 
