@@ -345,6 +345,7 @@ Partial Public Class VariableSection
 
     Public ReadOnly Property ClassificationVariables As IEnumerable(Of ClassificationVariableSection)
         Get
+            If RootSection Is Nothing Then Return {}
             Return From v In RootSection.FindChildren(Of ClassificationVariableSection)
                    Where v.Variable Is Me
                    Select v
@@ -431,7 +432,8 @@ Partial Public Class VariableSection
             Dim referencedVariableTarget = DirectCast(variableTargetType, ReferencedVariableVariableTargetType)
             Dim sourceVariable = referencedVariableTarget.Variable
             ' Follows the chain of referenced variables through each one's PrimaryTarget until it
-            ' reaches a non-referenced target type.
+            ' reaches a non-referenced target type. A missing variable or target gives Nothing.
+            If sourceVariable Is Nothing OrElse sourceVariable.PrimaryTarget Is Nothing Then Return Nothing
             Return ResolveValueTarget(sourceVariable.PrimaryTarget.TargetType)
         Else
             Return variableTargetType
