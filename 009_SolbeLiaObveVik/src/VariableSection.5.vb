@@ -333,13 +333,15 @@ Public Class VariableSection
     Public Function ResolveLegacyDatas() As IEnumerable(Of VariableTargetType)
 
         Dim results As New List(Of VariableTargetType)
-        ' Unlike the other resolvers, an unknown referenced variable is not checked here and fails
-        ' on the cast result. A reference contributes only that variable's legacy data.
+        ' Like the other resolvers, an unknown referenced variable is skipped. A reference
+        ' contributes only that variable's legacy data.
         For Each ld In LegacyDatas
             If TypeOf ld.TargetType Is ReferencedVariableVariableTargetType Then
                 Dim rv = DirectCast(ld.TargetType, ReferencedVariableVariableTargetType)
                 Dim v = DirectCast(Root.Variables.FindChild(rv.VariableRef), VariableSection)
-                results.AddRange(v.ResolveLegacyDatas())
+                If v IsNot Nothing Then
+                    results.AddRange(v.ResolveLegacyDatas())
+                End If
             Else
                 results.Add(ld.TargetType)
             End If
@@ -417,6 +419,9 @@ Public Class VariableSection
         ' The variable type must be read before the default value, because DefaultValueType.Parse
         ' takes _variableType.
         Dim varType = Me.Element.<var:VariableType>.FirstOrDefault
+        If varType Is Nothing Then
+            Me.Element.AddFirst(<var:VariableType/>)
+        End If
 
         If varType Is Nothing OrElse varType.Elements.Count = 0 Then ' When VariableType is added using the user interface, and removed, it has no Child Elements.
 
@@ -427,6 +432,9 @@ Public Class VariableSection
         End If
 
         Dim defaultValueContainer = Me.Element.<var:DefaultValue>.FirstOrDefault
+        If defaultValueContainer Is Nothing Then
+            Me.Element.<var:VariableType>.First.AddAfterSelf(<var:DefaultValue/>)
+        End If
 
         If defaultValueContainer Is Nothing OrElse defaultValueContainer.Elements.Count = 0 Then ' When DefaultValueType  is added using the user interface, and removed, it has no Child Elements.
             ' Goes through the setter, so an empty container stays empty while the cached value is
