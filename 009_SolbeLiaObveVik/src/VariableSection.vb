@@ -255,6 +255,9 @@ Namespace SolbeLia.ObveVik
 	''' </summary>
 	Public ReadOnly Property ClassificationVariables As IEnumerable(Of ClassificationVariableSection)
 		Get
+			If RootSection Is Nothing Then
+				Return {}
+			End If
 			Return (From v In RootSection.FindChildren(Of ClassificationVariableSection)() Where v.Variable Is Me Select v)
 		End Get
 	End Property
@@ -371,6 +374,9 @@ Namespace SolbeLia.ObveVik
 		' for a referenced target, we want to resolve it to the primary target for the referenced
 		If TypeOf variableTargetType Is ReferencedVariableTargetSection Then
 			Dim referencedVariable = DirectCast(variableTargetType, ReferencedVariableTargetSection).Variable
+			If referencedVariable Is Nothing Then
+				Return Nothing
+			End If
 			' Follows a chain of referenced variables until it reaches a primary target that is
 			' not a reference.
 			Return ResolveValueTarget(referencedVariable.PrimaryTarget)
