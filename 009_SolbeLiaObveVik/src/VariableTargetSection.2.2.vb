@@ -51,9 +51,9 @@ Public Class SummaryInfoVariableTargetSection
     ''' </summary>
     ''' <returns>XElement.</returns>
     Protected Overrides Function CreateElement() As XElement
-        ' Every call writes a new GUID into var:Id, so no two elements made here share an Id. The
+        ' Every call writes a new GUID into Id, so no two elements made here share an Id. The
         ' default Field "Title" is one of the five values offered for Field below.
-        Return <SummaryInfo var:Id=<%= Guid.NewGuid.ToString %> Field="Title" xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
+        Return <SummaryInfo Id=<%= Guid.NewGuid.ToString %> Field="Title" xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
     End Function
 
     ''' <summary>
@@ -127,7 +127,7 @@ Public Class TemporaryVariableTargetSection
     ''' <returns>XElement.</returns>
     Protected Overrides Function CreateElement() As XElement
         ' Only an Id attribute is written, and the path above depends on nothing else.
-        Return <TemporaryVariable var:Id=<%= Guid.NewGuid.ToString %> xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
+        Return <TemporaryVariable Id=<%= Guid.NewGuid.ToString %> xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
     End Function
 End Class
 ''' <summary>
@@ -190,7 +190,7 @@ Public Class ReferencedVariableTargetSection
     ''' </summary>
     ''' <returns>XElement.</returns>
     Protected Overrides Function CreateElement() As XElement
-        Return <ReferencedVariable var:Id=<%= Guid.NewGuid.ToString %> xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd" />
+        Return <ReferencedVariable Id=<%= Guid.NewGuid.ToString %> xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd" />
     End Function
 End Class
 ''' <summary>
@@ -255,7 +255,7 @@ Public Class SolidWorksMaterialDataVariableTargetSection
     Protected Overrides Function CreateElement() As XElement
         ' Unlike the summary info target, no default PropertyName is written, so a new element
         ' holds only its Id.
-        Return <SolidWorksMaterialData var:Id=<%= Guid.NewGuid.ToString %> xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd" />
+        Return <SolidWorksMaterialData Id=<%= Guid.NewGuid.ToString %> xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd" />
     End Function
 
     ''' <summary>
@@ -331,7 +331,7 @@ Public Class SettingVariableTargetSection
     ''' </summary>
     ''' <returns>XElement.</returns>
     Protected Overrides Function CreateElement() As XElement
-        Return <Setting var:Id=<%= Guid.NewGuid.ToString %> xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd" />
+        Return <Setting Id=<%= Guid.NewGuid.ToString %> xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd" />
     End Function
 End Class
 ''' <summary>
@@ -394,7 +394,7 @@ Public Class AttributeVariableTargetSection
     ''' </summary>
     ''' <returns>XElement.</returns>
     Protected Overrides Function CreateElement() As XElement
-        Return <Attribute var:Id=<%= Guid.NewGuid.ToString %> xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd" />
+        Return <Attribute Id=<%= Guid.NewGuid.ToString %> xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd" />
     End Function
 End Class
 ''' <summary>
@@ -482,7 +482,7 @@ Public Class ActivityVariableTargetSection
     ''' </summary>
     ''' <returns>XElement.</returns>
     Protected Overrides Function CreateElement() As XElement
-        Return <ActivityVariable xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
+        Return <ActivityVariable Id=<%= Guid.NewGuid.ToString %> xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
     End Function
 
 End Class
@@ -525,7 +525,7 @@ Public Class EpdmVariableTargetSection
     ''' <returns>XElement.</returns>
     Protected Overrides Function CreateElement() As XElement
         ' A new element starts with Type "FileId" and a new GUID Id.
-        Return <EpdmVariable var:Id=<%= Guid.NewGuid.ToString %> Type="FileId" xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
+        Return <EpdmVariable Id=<%= Guid.NewGuid.ToString %> Type="FileId" xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
     End Function
 
 End Class

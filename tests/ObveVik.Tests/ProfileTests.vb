@@ -62,4 +62,19 @@ Public Class ProfileTests
         Assert.Equal("Cost $5 at 10:30; net", SettingsGroupName("7f000000-0000-0000-0000-000000001003"))
     End Sub
 
+    ''' <summary>
+    ''' A new temporary target takes an Id of its own, so two variables' values don't share one path.
+    ''' </summary>
+    <Fact>
+    Public Sub NewTemporaryTargetsOfTwoVariablesHaveTheirOwnPaths()
+        Dim app = CreateApplication()
+        app.ActivateProfile(DataFile("Sample.cwpx"), False, False)
+        Dim first = app.Profile.Root.Variables.AllVariables.Single()
+        Dim second = first.Parent.AddChild(Of VariableSection)()
+
+        Dim paths = {first, second}.Select(Function(v) v.AddChild(Of TemporaryVariableTargetSection)().ParameterPath).ToArray()
+
+        Assert.NotEqual(paths(0), paths(1))
+    End Sub
+
 End Class
