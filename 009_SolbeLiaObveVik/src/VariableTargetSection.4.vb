@@ -505,7 +505,7 @@ Public Class ActivityVariableTargetSection
 
     Private _path As String
     Protected Overrides Function CreateElement() As XElement
-        Dim target = <var:ActivityVariable xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
+        Dim target = <var:ActivityVariable Id=<%= Guid.NewGuid().ToString %> xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
         Return target
     End Function
 
