@@ -49,7 +49,7 @@ Public Class VariableTargetSection
                     Return String.Format("Read & Write{0}to {1}", columnName, targetName)
 
                 ElseIf Me.IsLegacyData Then
-                    Return String.Format("Read from{0}", targetName)
+                    Return String.Format("Read from {0}", targetName)
 
                 Else
                     Return String.Format("Write{0}to {1}", columnName, targetName)
