@@ -111,7 +111,8 @@ Namespace SolbeLia.ObveVik
         ''' <summary>
         ''' If the variable was created by a feature, the lookup starts from that feature. Inside a
         ''' FileBasedFeatureSection, reads and writes go through that section, keyed by the variable
-        ''' and attribute name. Otherwise the attribute on the given element is used directly.
+        ''' and attribute name. Otherwise the attribute on the given element, or on Element when none
+        ''' is given, is used directly.
         ''' </summary>
         Protected Default Property AttributeValue(attributeName As String, Optional element As XElement = Nothing) As String
             Get
@@ -121,6 +122,7 @@ Namespace SolbeLia.ObveVik
                 End If
                 Dim f As FileBasedFeatureSection = o.FindParent(Of FileBasedFeatureSection)
                 If f Is Nothing Then
+                    If element Is Nothing Then element = _element
                     Dim a As XAttribute = element.Attribute(attributeName)
                     If a Is Nothing Then
                         ' A missing attribute reads as an empty string, never Nothing.
@@ -138,6 +140,7 @@ Namespace SolbeLia.ObveVik
                 End If
                 Dim f As FileBasedFeatureSection = o.FindParent(Of FileBasedFeatureSection)
                 If f Is Nothing Then
+                    If element Is Nothing Then element = _element
                     Dim a As XAttribute = element.Attribute(attributeName)
                     If a Is Nothing Then
                         ' The attribute is created on first write. XAttribute throws if value is
