@@ -66,6 +66,7 @@ Public Class NumberSequenceVariableTypeSection
         End Get
         Set(ByVal value As NumberGeneratorSectionBase)
             TypedProperty(Of NumberGeneratorSectionBase)("NumberGenerator").TypedValue = value
+            _valueProvider = Nothing
         End Set
     End Property
 
@@ -82,8 +83,8 @@ Public Class NumberSequenceVariableTypeSection
 #End Region
 
     ''' <summary>
-    ''' The provider is created on the first call and then kept. Setting NumberGenerator afterwards
-    ''' does not rebuild it, so the old generator id stays in use.
+    ''' The provider is created on the first call and then kept until NumberGenerator is set
+    ''' again.
     ''' </summary>
     Public Function GetNextNumber() As String Implements INumberSequenceDefaultValueProvider.GetNextNumber
         If (_valueProvider Is Nothing) Then

@@ -53,6 +53,7 @@ Namespace SolbeLia.ObveVik
 			End Get
 			Set
 				TypedProperty(Of NumberGeneratorSectionBase)("NumberGenerator").TypedValue = Value
+				_valueProvider = Nothing
 			End Set
 		End Property
 

@@ -56,6 +56,7 @@ Partial Public Class NumberSequenceVariableTypeSection
         End Get
         Set(value As NumberGeneratorSectionBase)
             TypedProperty(Of NumberGeneratorSectionBase)("NumberGenerator").TypedValue = value
+            _valueProvider = Nothing
         End Set
     End Property
 

@@ -76,8 +76,8 @@ Namespace SolbeLia.ObveVik
                 If generator IsNot Nothing Then
                     generatorId = generator.Id
                 End If
-                ' The generator Id is captured here once. Because GetNextNumber reuses the cached
-                ' provider, a later change to NumberGenerator does not reach it.
+                ' The generator Id is captured here. Setting NumberGenerator drops the cached
+                ' provider, so the next request builds one with the new generator Id.
                 Me._valueProvider = New NumberSequenceValueProvider(generatorId, Me.Parent)
             End Using
         End Sub
@@ -99,6 +99,7 @@ Namespace SolbeLia.ObveVik
             End Get
             Set(value As NumberGeneratorSectionBase)
                 Me.TypedProperty(Of NumberGeneratorSectionBase)("NumberGenerator").TypedValue = value
+                Me._valueProvider = Nothing
             End Set
         End Property
 
@@ -114,7 +115,7 @@ Namespace SolbeLia.ObveVik
         End Property
 
         Public Function GetNextNumber() As String Implements INumberSequenceDefaultValueProvider.GetNextNumber
-            ' Created lazily on first request and then kept for every later number.
+            ' Created lazily on first request and then kept until NumberGenerator is set again.
             If _valueProvider Is Nothing Then
                 CreateProvider()
             End If
