@@ -340,14 +340,15 @@ Namespace SolbeLia.ObveVik
             End Get
             Set(ByVal value As String)
                 Element.@Value = value
+                _regex = Nothing
             End Set
         End Property
 
         Protected Overrides Function InternalIsValid(ByVal value As String) As Boolean
             If value Is Nothing Then value = String.Empty
             If _regex Is Nothing Then
-                ' The pattern is compiled on the first check, and the same Regex object serves
-                ' every later check. Match succeeds on a hit anywhere in the input unless the
+                ' The pattern is compiled on the first check after Value is set and serves later
+                ' checks until Value changes. Match succeeds on a hit anywhere in the input unless the
                 ' pattern has its own anchors. For example, "\d+" accepts "ab12", while "^\d+$"
                 ' requires the whole value to be digits.
                 _regex = New Regex(Me.Value, RegexOptions.Compiled)
