@@ -573,9 +573,9 @@ Namespace SolbeLia.ObveVik
                 comparison = StringComparison.CurrentCultureIgnoreCase
             End If
 
-            ' Contains, EndsWith and StartsWith throw ArgumentNullException when the rule value is
-            ' Nothing.
-            Dim ruleValue = Me.Value
+            ' A rule value that was never set is treated as empty text, like a missing variable
+            ' value.
+            Dim ruleValue = If(Me.Value, String.Empty)
             Select Case Me.Operator
                 Case VariableRuleOperator.Contains
                     ' IndexOf is used because String.Contains has no StringComparison overload on
