@@ -108,8 +108,11 @@ Public Class ProfileEditor
         Dim p As New Profile
         Dim mostRecentlyEditedProfileFullPath As String
         mostRecentlyEditedProfileFullPath = Me.RegistrySettings.Sections("General").Settings("PreviouslyEditedProfile").Value
-        If String.IsNullOrEmpty(mostRecentlyEditedProfileFullPath) Then mostRecentlyEditedProfileFullPath = My.Computer.FileSystem.SpecialDirectories.MyDocuments
-        p.DirectoryName = IO.Path.GetDirectoryName(mostRecentlyEditedProfileFullPath)
+        If String.IsNullOrEmpty(mostRecentlyEditedProfileFullPath) Then
+            p.DirectoryName = My.Computer.FileSystem.SpecialDirectories.MyDocuments
+        Else
+            p.DirectoryName = IO.Path.GetDirectoryName(mostRecentlyEditedProfileFullPath)
+        End If
         Me.SetValue(ProfileProperty, p)
         Me.Profile.FileName = String.Format("Profile{0}.xml", _createdProfileIndex)
         _createdProfileIndex += 1
@@ -257,7 +260,8 @@ Public Class ProfileEditor
     End Function
 
     Private Sub Ok(ByVal parameter As Object)
-        SaveProfile()
+        Apply(parameter)
+        If Me.Profile.HasChanges Then Return
         System.Windows.Application.Current.Shutdown()
     End Sub
 
@@ -285,6 +289,7 @@ Public Class ProfileEditor
         If Me.SelectedItem Is Nothing Then Return
 
         Dim node = Me.SelectedItem
+        If node.Parent Is Nothing Then Return
 
         ' If the selection is the only element inside a ContentRow, the ContentRow is deleted
         ' instead, so no empty wrapper remains.
@@ -616,8 +621,7 @@ Public Class ProfileEditor
 
     ''' <summary>
     ''' Answers are cached per target and per dropped element, keyed by element identity, and kept
-    ''' for the editor's lifetime. A cached answer is not recomputed when the target's children
-    ''' change later. A null target gives False and is not cached.
+    ''' until the profile document changes. A null target gives False and is not cached.
     ''' </summary>
     Private Function IsValidDropTarget(ByVal targetElement As XElement, ByVal elementToDrop As XElement) As Boolean
         Dim isValid As Boolean = False
@@ -699,7 +703,7 @@ Public Class ProfileEditor
             'The base command did not work, try the parent node if it exists.
             ret = CanDrop(targetElement, commandToDrop.ParentElement, Effects, keys)
 
-            If ret = DragDropEffects.None Then
+            If ret = DragDropEffects.None AndAlso Not targetElement.Parent Is Nothing Then
                 ret = CanDrop(targetElement.Parent, commandToDrop.Element, Effects, keys)
 
                 If ret = DragDropEffects.None Then
@@ -939,12 +943,14 @@ Public Class ProfileEditor
         RemoveHandler p.FileNameChanged, AddressOf FileNameChangedHandler
         RemoveHandler p.DirectoryNameChanged, AddressOf DirectoryNameChanged
         RemoveHandler p.HasChangesChanged, AddressOf HasChangesChanged
+        RemoveHandler p.Document.Changed, AddressOf DocumentChangedHandler
     End Sub
 
     Private Sub AddProfileEventHandlers(ByVal p As Profile)
         AddHandler p.FileNameChanged, AddressOf FileNameChangedHandler
         AddHandler p.DirectoryNameChanged, AddressOf DirectoryNameChanged
         AddHandler p.HasChangesChanged, AddressOf HasChangesChanged
+        AddHandler p.Document.Changed, AddressOf DocumentChangedHandler
     End Sub
 
     Private Sub FileNameChangedHandler(ByVal sender As Object, ByVal e As EventArgs)
@@ -957,6 +963,10 @@ Public Class ProfileEditor
 
     Private Sub HasChangesChanged(ByVal sender As Object, ByVal e As EventArgs)
         UpdateWindowTitle()
+    End Sub
+
+    Private Sub DocumentChangedHandler(ByVal sender As Object, ByVal e As XObjectChangeEventArgs)
+        _cachedDragDropData.Clear()
     End Sub
 
     ''' <summary>
@@ -1100,7 +1110,7 @@ Public Class ProfileEditor
 
 
     Public Shared ReadOnly CustomPropertyNamesProperty As DependencyProperty = _
-        DependencyProperty.Register("CustomProperties", _
+        DependencyProperty.Register("CustomPropertyNames", _
                                     GetType(String()), _
                                     GetType(ProfileEditor), _
                                     New FrameworkPropertyMetadata(New String() {}))

@@ -160,6 +160,20 @@ Public Class ProfileEditorClassicTests
     End Sub
 
     ''' <summary>
+    ''' The delete command with the profile's root selected (the tree's top node) leaves the root in place.
+    ''' </summary>
+    <Fact>
+    Public Sub DeletingWithTheRootSelectedLeavesTheRoot()
+        Dim editor = OpenEditor()
+        Dim root = editor.Profile.Document.Root
+
+        editor.SelectedItem = root
+        Execute(editor, EditorCommands.DeleteSelectedItem)
+        Assert.Same(root, editor.Profile.Document.Root)
+        Assert.Single(root.<cw:UserInterface>)
+    End Sub
+
+    ''' <summary>
     ''' The editor's catch path: a document that is no profile is refused with a message, and an empty new profile
     ''' takes its place.
     ''' </summary>
