@@ -98,7 +98,7 @@ Imports System.Runtime.InteropServices
         EventLog.WriteEntry("ObveVik", String.Format("Going to execute command ""{0} {1}""", regasmPath, commandLine))
 
         Dim startInfo As New ProcessStartInfo(regasmPath, commandLine)
-        Dim proc As Process = Process.Start(startInfo)
+        Using proc As Process = Process.Start(startInfo)
         Dim maxSeconds As Integer = 10
 
         ' Waits at most 10 seconds (10000 ms). On timeout the process is left running and only
@@ -108,6 +108,7 @@ Imports System.Runtime.InteropServices
         Else
             EventLog.WriteEntry("ObveVik", String.Format("Registering process took longer than {0} seconds", maxSeconds))
         End If
+        End Using
     End Sub
     Private Sub BackUpValue()
         Try

@@ -98,7 +98,7 @@ Public Class RegAsmCodeBaseInstaller
                 EventLog.WriteEntry("ObveVik", String.Format("Going to execute command ""{0} {1}""", runnerExe, arguments))
 
                 Dim startInfo As New ProcessStartInfo(runnerExe, arguments)
-                Dim regProcess As Process = Process.Start(startInfo)
+                Using regProcess As Process = Process.Start(startInfo)
 
                 ' Wait for the registration process to end so we don't continue
                 ' before all the keys have been written to the registry.
@@ -110,6 +110,7 @@ Public Class RegAsmCodeBaseInstaller
                 Else
                     EventLog.WriteEntry("ObveVik", String.Format("Registering process took longer than {0} seconds", seconds))
                 End If
+                End Using
             Else
                 EventLog.WriteEntry("ObveVik", String.Format("Failed to register assembly, file not found: ""{0}""", assemblyFile))
             End If

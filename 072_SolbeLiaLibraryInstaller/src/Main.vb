@@ -81,7 +81,7 @@ Public Class Main
                 ' Redirecting output and error streams requires UseShellExecute to be False.
                 startInfo.UseShellExecute = False
 
-                Dim proces As System.Diagnostics.Process = System.Diagnostics.Process.Start(startInfo)
+                Using proces As System.Diagnostics.Process = System.Diagnostics.Process.Start(startInfo)
 
                 Dim timeout = 10
 
@@ -107,6 +107,7 @@ Public Class Main
                 If proces.ExitCode <> 0 Then
                     Throw New InvalidExitCodeException(proces.StartInfo.FileName, proces.ExitCode)
                 End If
+                End Using
             Else
                 Throw New IO.FileNotFoundException(String.Format("File not found: {0}", assemblyToInstall), assemblyToInstall)
             End If

@@ -140,7 +140,7 @@ Public Class RegAsmCodeBaseInstaller
                     output.AppendLine($"Going to execute command ""{regasmPath} {registerArguments}""")
                     ' Redirecting standard output and standard error requires UseShellExecute
                     ' to be False. The captured text is copied into the event log below.
-                    Dim registerProcess As Process = Diagnostics.Process.Start(New ProcessStartInfo(regasmPath, registerArguments) With {.CreateNoWindow = True, .RedirectStandardOutput = True, .RedirectStandardError = True, .UseShellExecute = False})
+                    Using registerProcess As Process = Diagnostics.Process.Start(New ProcessStartInfo(regasmPath, registerArguments) With {.CreateNoWindow = True, .RedirectStandardOutput = True, .RedirectStandardError = True, .UseShellExecute = False})
                     Dim timeoutSeconds = 10
                     ' A timeout only adds a log line. It neither stops regasm nor fails the
                     ' install by itself.
@@ -167,6 +167,7 @@ Public Class RegAsmCodeBaseInstaller
                     If registerProcess.ExitCode <> 0 Then
                         Throw New InvalidExitCodeException(registerProcess.StartInfo.FileName, registerProcess.ExitCode)
                     End If
+                    End Using
 
                 Else
                     Throw New System.IO.FileNotFoundException($"File not found: {assemblyFilePath}", assemblyFilePath)
