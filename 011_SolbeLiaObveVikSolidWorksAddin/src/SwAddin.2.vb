@@ -401,9 +401,9 @@ Public Class SwAddin
                         While parts.Count > 0
                             specificChild = specificChild.FindChild(parts.Peek(), Nothing)
                             If specificChild Is Nothing Then
-                                ' Once the first child matches, a missing deeper level ends
-                                ' the search without trying other windows.
-                                Return SaveAsDialogResult.DialogNotFound
+                                ' Once the first child matches, a missing deeper level leaves
+                                ' the loop so the dialog structure is recorded below.
+                                Exit While
                             Else
                                 path.Append(".")
                                 path.Append(parts.Dequeue())

@@ -678,14 +678,14 @@ exitFunction:
                 If Not actualElement Is Nothing Then
                     pathBuilder.Append(pathQueue.Dequeue)
                     ' Each further class name must be a child of the element found so far; one
-                    ' miss ends the search with DialogNotFound.
+                    ' miss leaves the loop, so the dialog structure is recorded below.
                     While pathQueue.Count > 0
                         Trace.TraceInformation(String.Format("Finding child: {0}", pathQueue.Peek))
                         actualElement = actualElement.FindChild(pathQueue.Peek, Nothing)
 
                         If actualElement Is Nothing Then
                             Trace.TraceInformation("Dialog not found.")
-                            Return SaveAsDialogResult.DialogNotFound
+                            Exit While
                         Else
                             pathBuilder.Append(".")
                             pathBuilder.Append(pathQueue.Dequeue)
@@ -755,10 +755,11 @@ exitFunction:
 
                                     If actualElement Is Nothing Then
                                         Trace.WriteLine("Dialog not found.")
-                                        ' A miss after the first child returns at once. Remaining
-                                        ' dialogs and remaining paths are not tried in this call;
-                                        ' the caller's retry loop covers that.
-                                        Return SaveAsDialogResult.DialogNotFound
+                                        ' A miss after the first child leaves the loop, so the
+                                        ' dialog structure is recorded below. Remaining dialogs and
+                                        ' paths are not tried in this call; the caller's retry loop
+                                        ' covers that.
+                                        Exit While
                                     Else
                                         pathBuilder.Append(".")
                                         pathBuilder.Append(pathQueue.Dequeue)
