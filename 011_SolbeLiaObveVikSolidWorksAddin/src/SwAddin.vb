@@ -781,7 +781,7 @@ exitFunction:
                                         Return SaveAsDialogResult.WarningDialogFound
                                     Else
                                         Dim fnr As ObveVik.Activities.FileNameResult = getText.Invoke
-                                        Dim fileName As String = fnr.FileName
+                                        Dim fileName As String = If(fnr Is Nothing, Nothing, fnr.FileName)
                                         Trace.WriteLine(String.Format("GetText value = {0}", fileName))
                                         ' Recorded before the empty check, so an empty generated
                                         ' name is still recorded here as a success.
