@@ -106,6 +106,7 @@ Public Class TraceHelper
     Public Sub EndTrace()
         Try
             If _traceWriter IsNot Nothing Then
+                Trace.Listeners.Remove(_traceWriter)
                 _traceWriter.Dispose()
                 _traceWriter = Nothing
             End If
