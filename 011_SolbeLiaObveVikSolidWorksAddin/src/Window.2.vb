@@ -22,6 +22,7 @@ Public Class Window
   Private Declare Auto Function SendMessage Lib "user32.dll" (ByVal hWnd As IntPtr, ByVal Msg As Int32, ByVal wParam As Int32, ByVal lParam As IntPtr) As Int32
   Private Declare Auto Function SetFocus Lib "user32.dll" (ByVal hWnd As IntPtr) As Int32
   Private Declare Auto Function SetWindowText Lib "user32.dll" (ByVal hWnd As IntPtr, ByVal text As String) As Int32
+  Private Declare Auto Function GetAncestor Lib "user32.dll" (ByVal hWnd As IntPtr, ByVal gaFlags As Int32) As IntPtr
 
   Private Enum WindowsMessage
     'Windows Messages
@@ -168,6 +169,7 @@ Public Class Window
     SendMessage(_handle, WindowsMessage.WM_GETTEXT, len + 1, lpBuffer)
     'Go From BSTR To .NET String 
     _text = System.Runtime.InteropServices.Marshal.PtrToStringUni(lpBuffer, len)
+    System.Runtime.InteropServices.Marshal.FreeBSTR(lpBuffer)
 
     'Obtain the Class Name of this window
     len = defaultTextLength
@@ -218,6 +220,7 @@ Public Class Window
                       SendMessage(hWnd, WindowsMessage.WM_GETTEXT, Size + 1, lpBuffer)
                       'Go From BSTR To .NET String
                       ss = System.Runtime.InteropServices.Marshal.PtrToStringUni(lpBuffer, Size)
+                      System.Runtime.InteropServices.Marshal.FreeBSTR(lpBuffer)
                       If ss = textToFind Then
                         returnList.Add(New Window(hWnd))
                       End If
@@ -239,8 +242,11 @@ Public Class Window
   ''' </summary>
   Public Sub EnumChildren(ByVal callback As Action(Of String, String, Integer))
     Dim level As Integer
+    Dim parent As IntPtr = _handle
     Dim enumChildWindowsCallback As EnumWindowsProc
     enumChildWindowsCallback = Function(hWnd As IntPtr, lParam As Int32) As Boolean
+
+                                 If GetAncestor(hWnd, 1) <> parent Then Return True
 
                                  Dim buffer As String = New String(" "c, defaultTextLength)
                                  Dim s As String
@@ -263,6 +269,7 @@ Public Class Window
                                    SendMessage(hWnd, WindowsMessage.WM_GETTEXT, Size + 1, lpBuffer)
                                    'Go From BSTR To .NET String
                                    ss = System.Runtime.InteropServices.Marshal.PtrToStringUni(lpBuffer, Size)
+                                   System.Runtime.InteropServices.Marshal.FreeBSTR(lpBuffer)
                                    'Send everything from the child on down.
                                    callback(s, ss, level)
                                  Else
@@ -272,7 +279,10 @@ Public Class Window
                                  ' The level is raised only for the nested enumeration and
                                  ' restored afterwards, so sibling windows share one level.
                                  level += 1
+                                 Dim outerParent As IntPtr = parent
+                                 parent = hWnd
                                  EnumChildWindows(hWnd, enumChildWindowsCallback, 0)
+                                 parent = outerParent
                                  level -= 1
 
                                  Return True
@@ -312,6 +322,7 @@ Public Class Window
                                     SendMessage(hWnd, WindowsMessage.WM_GETTEXT, size + 1, lpBuffer)
                                     'Go From BSTR To .NET String
                                     ss = System.Runtime.InteropServices.Marshal.PtrToStringUni(lpBuffer, size)
+                                    System.Runtime.InteropServices.Marshal.FreeBSTR(lpBuffer)
                                     If ss = textToFind Then
                                       returnWindow = New Window(hWnd)
                                       Return False
