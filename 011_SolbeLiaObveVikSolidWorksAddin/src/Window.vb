@@ -136,6 +136,14 @@ Public Class Window
     Dim depth As Integer = 0
     Dim childProc As EnumWindowsProc
     childProc = Function(hWnd As IntPtr, ByVal lParam As Integer) As Boolean
+                  ' Depth counts the parents between the control and this window, so controls
+                  ' inside a child report one more than the child.
+                  depth = 0
+                  Dim parentHandle As IntPtr = GetAncestor(hWnd, 1)
+                  While parentHandle <> IntPtr.Zero AndAlso parentHandle <> _handle
+                    depth += 1
+                    parentHandle = GetAncestor(parentHandle, 1)
+                  End While
                   Dim textBuffer As String = StrDup(defaultTextLength, " ")
                   Dim length As Integer = defaultTextLength
                   Dim className As String = StrDup(length, " ")
@@ -156,11 +164,7 @@ Public Class Window
                   Else
                     callback(className, String.Empty, depth)
                   End If
-                  ' Depth is raised around the nested call, so controls inside a child report one
-                  ' more than the child.
-                  depth += 1
-                  EnumChildWindows(hWnd, childProc, 0)
-                  depth -= 1
+                  ' EnumChildWindows already visits nested controls, so no nested call is made.
                   Return True
                 End Function
     EnumChildWindows(_handle, childProc, 0)
@@ -260,6 +264,7 @@ Public Class Window
   Private Declare Auto Function SetFocus Lib "user32.dll" (hWnd As IntPtr) As Integer
   Private Declare Auto Function SetWindowText Lib "user32.dll" (hWnd As IntPtr, text As String) As Integer
   Private Declare Auto Function GetWindowThreadProcessId Lib "user32.dll" (hWnd As IntPtr, ByRef lpdwProcessId As Integer) As Integer
+  Private Declare Auto Function GetAncestor Lib "user32.dll" (hWnd As IntPtr, gaFlags As Integer) As IntPtr
 
   ''' <summary>
   ''' Returning True continues the enumeration and False stops it.
