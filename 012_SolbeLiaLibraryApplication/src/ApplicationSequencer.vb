@@ -178,6 +178,17 @@ Namespace SolbeLia.Library.Application
         ''' information about the source or destination.</param>
         Public Sub New(info As System.Runtime.Serialization.SerializationInfo, context As System.Runtime.Serialization.StreamingContext)
             MyBase.New(info, context)
+            _parameterName = info.GetString("ParameterName")
+        End Sub
+
+        ''' <summary>
+        ''' Sets the serialization info with the exception data, including the parameter name.
+        ''' </summary>
+        ''' <param name="info">The serialization info.</param>
+        ''' <param name="context">The streaming context.</param>
+        Public Overrides Sub GetObjectData(info As System.Runtime.Serialization.SerializationInfo, context As System.Runtime.Serialization.StreamingContext)
+            MyBase.GetObjectData(info, context)
+            info.AddValue("ParameterName", _parameterName)
         End Sub
 
         ''' <summary>
