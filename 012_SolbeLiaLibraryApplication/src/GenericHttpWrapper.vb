@@ -2,7 +2,7 @@ Imports System.Net.Http
 Imports System.Threading.Tasks
 
 Namespace SolbeLia.Library.Application
-    Public Class GenericHttpWrapper
+    Partial Public Class GenericHttpWrapper
         Inherits HttpClientWrapper
         ''' <summary>
         ''' This Patch hides the base Patch with the same signature and, unlike that one, writes no
