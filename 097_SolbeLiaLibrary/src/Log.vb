@@ -59,7 +59,7 @@ Namespace Global.SolbeLia.Library
 
         Public Shared Sub Flush()
 
-            _ts.Flush()
+            If _ts IsNot Nothing Then _ts.Flush()
 
             ' Flushing also resets depth, so entries after a flush start at the top level even
             ' while Indent calls are still open.
