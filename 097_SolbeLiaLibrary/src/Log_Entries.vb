@@ -177,7 +177,10 @@ Namespace Global.SolbeLia.Library
                 Dim property_val As Object
                 Dim property_obj As ObjectMember
 
-                pi = o.GetType.GetProperty(mi.Name)
+                pi = DirectCast(mi, PropertyInfo)
+
+                ' Indexers need index arguments to be read, so they are not listed.
+                If pi.GetIndexParameters().Length > 0 Then Continue For
 
                 ' Getters run here, so a getter that throws makes this constructor throw.
                 property_val = pi.GetValue(o)
