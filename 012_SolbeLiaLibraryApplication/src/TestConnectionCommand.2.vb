@@ -20,8 +20,8 @@ Namespace SolbeLia.Library.Application
             For Each s As String In _sArray
                 Dim _result As Int32
                 If Int32.TryParse(s, _result) Then
+                    Dim client As New TcpClient()
                     Try
-                        Dim client As New TcpClient()
                         Dim connection As Task = client.ConnectAsync(Me._presenter.Host, _result)
                         ' Each port gets 100 ms. A connection still pending after that counts as
                         ' failed, and the client is closed either way.
@@ -34,6 +34,7 @@ Namespace SolbeLia.Library.Application
                         End If
                     Catch ex As Exception
                         ' Any exception stops the test for all remaining ports.
+                        client.Close()
                         Me._presenter.PortConnectionTestResults.Add("Could not establish a connection to the specified port. Please try again.")
                         Exit For
                     End Try

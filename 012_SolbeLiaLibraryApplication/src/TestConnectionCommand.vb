@@ -53,8 +53,8 @@ Public Class TestConnectionCommand
             'if the number within the array is an integer, try to make the call. otherwise, continue iterating 
             If Int32.TryParse(thePort, tmpPort) Then
                 'tries to asynchronously call client with the host and port specified. 
+                Dim theClient As New TcpClient()
                 Try
-                    Dim theClient As New TcpClient()
                     Dim connectTask = theClient.ConnectAsync(_presenter.Host, tmpPort)
                     ' Each port gets 100 ms. A connect still pending then is closed and counted as
                     ' failed, so a reply after 150 ms reports failure while one after 50 ms
@@ -71,6 +71,7 @@ Public Class TestConnectionCommand
                     'if wrong ports are placed in the port box, a message is given to the user.
                 Catch ex As Exception
                     ' Any exception ends the run; the remaining ports are not tried.
+                    theClient.Close()
                     _presenter.PortConnectionTestResults.Add("Could not establish a connection to the specified port. Please try again.")
                     Exit For
                 End Try
