@@ -1,7 +1,7 @@
 Namespace SolbeLia.Library.Application
 ''' <summary>
-''' A reversible action that can hold child units. The base Do and Undo only run the children, in
-''' list order.
+''' A reversible action that can hold child units. The base Do only runs the children in list order,
+''' and the base Undo only runs them in reverse list order.
 ''' </summary>
 Public MustInherit Class UndoUnitBase
 	Implements IDisposable
@@ -63,9 +63,9 @@ Public MustInherit Class UndoUnitBase
   End Sub
 
   Public Overridable Sub Undo()
-    ' Children are undone in the same order they were done, not reversed.
-    For Each unit As UndoUnitBase In _children
-      unit.Undo()
+    ' Children are undone in the reverse of the order they were done.
+    For i As Integer = _children.Count - 1 To 0 Step -1
+      _children(i).Undo()
     Next
   End Sub
 
