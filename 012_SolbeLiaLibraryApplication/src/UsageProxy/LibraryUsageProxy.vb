@@ -362,10 +362,11 @@ Public Class UsageRecorder
         ' OsVersion out of the log.
         GetOSVersionAndCaption = New KeyValuePair(Of String, String)(Nothing, Nothing)
 
-        Dim searcher As New ManagementObjectSearcher("SELECT Caption, Version FROM Win32_OperatingSystem")
+        Using searcher As New ManagementObjectSearcher("SELECT Caption, Version FROM Win32_OperatingSystem")
 
         Try
-            For Each managementObject As ManagementBaseObject In searcher.Get()
+            Using results As ManagementObjectCollection = searcher.Get()
+            For Each managementObject As ManagementBaseObject In results
 
                 Dim version As String = managementObject("Version").ToString().Trim()
                 Dim caption As String = managementObject("Caption").ToString().Trim()
@@ -373,9 +374,11 @@ Public Class UsageRecorder
                 ' If several rows come back, the last one wins.
                 GetOSVersionAndCaption = New KeyValuePair(Of String, String)(caption, version)
             Next
+            End Using
         Catch
             ' We do not care about failures of this scenario.
         End Try
+        End Using
     End Function
 
     Public Class State
@@ -436,6 +439,7 @@ Public Class UsageRecorder
         ' log folder and CreateFromDirectory never finds an existing file.
         Dim archiveName As String = $"{tempPath}{Guid.NewGuid()}.zip"
         Try
+            Dim logFiles As FileInfo() = dir.GetFiles()
             System.IO.Compression.ZipFile.CreateFromDirectory(_logPath, archiveName)
 
             If File.Exists(archiveName) Then
@@ -446,7 +450,7 @@ Public Class UsageRecorder
                     Trace.TraceInformation("Deleting log files", Me.GetType().Name)
                     ' Logs are deleted only after a successful upload; on failure they stay and go
                     ' with the next send.
-                    For Each fileInfo In dir.GetFiles()
+                    For Each fileInfo In logFiles
                         fileInfo.Delete()
                     Next fileInfo
 
