@@ -26,15 +26,16 @@ Partial Public Class UsageRecorder
         Dim TempPath As String = Path.GetTempPath
         ' A GUID name keeps concurrent or leftover archives in the temp folder from colliding.
         Dim ZipFileName As String = String.Format("{0}{1}.zip", TempPath, Guid.NewGuid)
+        Dim LogFiles As FileInfo() = LogDirectory.GetFiles
 
         Try
             ZipFile.CreateFromDirectory(_logPath, ZipFileName)
             If File.Exists(ZipFileName) Then
                 If Await UploadFile(ZipFileName) Then
                     Trace.TraceInformation("Deleting log files", Me.GetType.Name)
-                    ' The folder is listed again here, so files are deleted only after the upload
-                    ' has succeeded.
-                    For Each LogFile In LogDirectory.GetFiles
+                    ' Only the files listed before the archive was created are deleted, and only
+                    ' after the upload has succeeded.
+                    For Each LogFile In LogFiles
                         LogFile.Delete()
                     Next
                     Return True
