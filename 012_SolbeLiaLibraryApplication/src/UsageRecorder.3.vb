@@ -39,6 +39,9 @@ Namespace SolbeLia.Library.Application
 
             Try
 
+                ' Files listed before zipping are the ones the archive holds.
+                Dim sentFiles As FileInfo() = recorderDirectory.GetFiles
+
                 ' The archive is written outside _logPath so the zip does not include itself.
                 ZipFile.CreateFromDirectory(_logPath, logPath)
 
@@ -49,7 +52,7 @@ Namespace SolbeLia.Library.Application
                         'delete client logs we just sent.
                         Trace.TraceInformation("Deleting log files", Me.GetType.Name)
                         ' Only top-level files are deleted, and subfolders stay.
-                        For Each logFile In recorderDirectory.GetFiles
+                        For Each logFile In sentFiles
                             logFile.Delete()
                         Next
 
