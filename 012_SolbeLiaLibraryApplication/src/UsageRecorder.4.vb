@@ -21,8 +21,10 @@ Namespace SolbeLia.Library.Application
         Public Async Function SendUsageData() As Task(Of Boolean)
             Logging.LogInformation("Starting to send usage data to server...", Me.GetType().Name)
             Dim logDirectory As New DirectoryInfo(Me._logPath)
+            ' Only the files listed here, before the archive is made, are deleted after the upload.
+            Dim logFiles As FileInfo() = logDirectory.GetFiles()
             ' An empty log directory returns False without creating or uploading anything.
-            If logDirectory.GetFiles().Length = 0 Then
+            If logFiles.Length = 0 Then
                 Logging.LogInformation("No log files to send.", Me.GetType().Name)
                 Return False
             End If
@@ -38,7 +40,7 @@ Namespace SolbeLia.Library.Application
                     ' them for the next attempt.
                     If Await Me.UploadFile(zipFileName) Then
                         Logging.LogVerbose("Deleting log files", Me.GetType().Name)
-                        For Each logFile As FileInfo In logDirectory.GetFiles()
+                        For Each logFile As FileInfo In logFiles
                             logFile.Delete()
                         Next
                         Return True
