@@ -33,15 +33,17 @@ namespace SolbeLia.Library.Application
 
 			try
 			{
+				// Files listed before zipping are the ones the archive holds.
+				FileInfo[] sentFiles = _logPathInfo.GetFiles();
 				ZipFile.CreateFromDirectory(this._logPath, archiveFileName);
 				if (File.Exists(archiveFileName))
 				{
 					if (await UploadFile(archiveFileName))
 					{
 						Trace.WriteLine("Deleting log files");
-						// Re-reads the folder after the upload, so files written meanwhile are
-						// deleted without having been sent.
-						foreach (FileInfo file in _logPathInfo.GetFiles())
+						// Only the archived files are deleted; files written meanwhile stay for
+						// the next send.
+						foreach (FileInfo file in sentFiles)
 						{
 							file.Delete();
 						}

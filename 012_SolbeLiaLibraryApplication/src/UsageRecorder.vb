@@ -35,6 +35,7 @@ Namespace SolbeLia.Library.Application
             Try
                 ' The archive also includes subdirectories, but only top-level files are deleted
                 ' later.
+                Dim archivedFiles As FileInfo() = logDirectory.GetFiles()
                 ZipFile.CreateFromDirectory(Me._logPath, _zip)
 
                 'Make sure the file is actually there before trying to send it.
@@ -45,9 +46,9 @@ Namespace SolbeLia.Library.Application
 
                         ' Delete the log files, since they're now saved on the server.
                         Trace.TraceInformation("Deleting log files", Me.GetType().Name)
-                        ' The file list is read again here, so files written after the archive was
-                        ' made are deleted as well.
-                        For Each file In logDirectory.GetFiles()
+                        ' Only the files listed before the archive was made are deleted, so files
+                        ' written after that are kept for the next send.
+                        For Each file In archivedFiles
                             file.Delete()
                         Next
                         Return True

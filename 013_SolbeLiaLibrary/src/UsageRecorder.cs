@@ -38,6 +38,8 @@ namespace SolbeLia.Library
             try
             {
                 // The archive goes outside the log directory so it is not packed into itself.
+                // Files listed before zipping are the ones the archive holds.
+                FileInfo[] array = directoryInfo.GetFiles();
                 ZipFile.CreateFromDirectory(text, text3);
                 if (!File.Exists(text3))
                 {
@@ -47,9 +49,8 @@ namespace SolbeLia.Library
                 if (await UploadFile(text3))
                 {
                     WriteLogEntry("Deleting log files");
-                    // Lists the files again rather than reusing the earlier listing, so files
-                    // written during the upload are deleted too.
-                    FileInfo[] array = directoryInfo.GetFiles();
+                    // Only the archived files are deleted; files written during the upload stay
+                    // for the next send.
                     for (int num = 0; num < array.Length; num++)
                     {
                         FileInfo fileInfo = array[num];

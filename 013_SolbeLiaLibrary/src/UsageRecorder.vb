@@ -434,15 +434,16 @@ Public Class UsageRecorder
         Dim tempFile As String = $"{IO.Path.GetTempPath()}{Guid.NewGuid()}.zip"
 
         Try
-
+            ' Files listed before zipping are the ones the archive holds.
+            Dim sentFiles = pathInfo.GetFiles()
             ZipFile.CreateFromDirectory(path, tempFile)
 
             If File.Exists(tempFile) Then
                 If (Await UploadFile(tempFile)) Then
                     WriteLogEntry("Deleting log files")
-                    ' Logs are deleted only after UploadFile returns True. If the upload throws,
-                    ' the logs stay and only the temporary zip is removed.
-                    For Each info In pathInfo.GetFiles()
+                    ' Only the archived logs are deleted, and only after UploadFile returns True.
+                    ' If the upload throws, the logs stay and only the temporary zip is removed.
+                    For Each info In sentFiles
                         info.Delete()
                     Next
                     Return True

@@ -19,6 +19,8 @@ Public Class UsageRecorderTests
         Public ReadOnly Property Address As String
         Public Property Path As String
         Public Property Received As Byte()
+        ''' <summary>Runs after the upload is read and before the reply is sent.</summary>
+        Public Property BeforeReply As Action
 
         Public Sub New()
             Dim probe As New TcpListener(IPAddress.Loopback, 0)
@@ -38,6 +40,7 @@ Public Class UsageRecorderTests
                                     context.Request.InputStream.CopyTo(ms)
                                     Received = ExtractFilePart(ms.ToArray(), context.Request.ContentType)
                                 End Using
+                                BeforeReply?.Invoke()
                                 Dim reply = Text.Encoding.ASCII.GetBytes("OK")
                                 context.Response.OutputStream.Write(reply, 0, reply.Length)
                                 context.Response.Close()
@@ -104,6 +107,48 @@ Public Class UsageRecorderTests
                     End Using
                 End Using
                 Assert.Empty(Directory.GetFiles(logFolder))
+            Finally
+                Registry.CurrentUser.DeleteSubKeyTree(keyName, False)
+                If Directory.Exists(logFolder) Then Directory.Delete(logFolder, True)
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A session that ends while the logs are being uploaded was not in the archive: its log stays
+    ''' for the next send, and only the sent log is deleted.
+    ''' </summary>
+    <Fact>
+    Public Sub LogWrittenDuringTheUploadIsKept()
+        Dim keyName = $"Software\SolbeLiaTests\UsageRecorder{Guid.NewGuid():N}"
+        Dim logFolder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
+        Using server As New UploadStandIn()
+            Try
+                Using key = Registry.CurrentUser.CreateSubKey(keyName)
+                    key.SetValue("UsageServerUri", server.Address)
+                    key.SetValue("LogPath", logFolder)
+                End Using
+
+                Dim info As New ApplicationServices.AssemblyInfo(GetType(UsageRecorderTests).Assembly)
+                Dim recorder As New UsageRecorder()
+                recorder.Initialize(keyName, info)
+                recorder.BeginSession("FirstApplication")
+                recorder.EndSession()
+                Dim sentLog = Assert.Single(Directory.GetFiles(logFolder))
+
+                server.BeforeReply = Sub()
+                                         Dim other As New UsageRecorder()
+                                         other.Initialize(keyName, info)
+                                         other.BeginSession("SecondApplication")
+                                         other.EndSession()
+                                     End Sub
+                Dim received = server.ReceiveOne()
+                Assert.True(recorder.SendUsageToServer().GetAwaiter().GetResult())
+                received.GetAwaiter().GetResult()
+
+                Dim keptLog = Assert.Single(Directory.GetFiles(logFolder))
+                Assert.NotEqual(sentLog, keptLog)
+                Assert.Contains("ApplicationId=""SecondApplication""", File.ReadAllText(keptLog))
             Finally
                 Registry.CurrentUser.DeleteSubKeyTree(keyName, False)
                 If Directory.Exists(logFolder) Then Directory.Delete(logFolder, True)
