@@ -341,7 +341,7 @@ Public Class UsageRecorder
                 _writer.WriteStartElement("u", "Exception", _ns)
                 _writer.WriteAttributeString("TimeStamp", timeStamp)
                 _writer.WriteAttributeString("ExceptionTypeName", ex.GetType().Name)
-                _writer.WriteAttributeString("Message", ex.GetType().Name)
+                _writer.WriteAttributeString("Message", ex.Message)
                 _writer.WriteString(ex.ToString())
                 _writer.WriteEndElement()
             End Sub)
@@ -474,18 +474,23 @@ Public Class UsageRecorder
 
     Private Shared Function GetOSVersionAndCaption() As KeyValuePair(Of String, String)
         Dim kv As New KeyValuePair(Of String, String)
-        Dim mos As New Management.ManagementObjectSearcher("SELECT Caption, Version FROM Win32_OperatingSystem")
+        Using mos As New Management.ManagementObjectSearcher("SELECT Caption, Version FROM Win32_OperatingSystem")
         Try
-            For Each managementBaseObject As Management.ManagementBaseObject In mos.Get()
+            Using results = mos.Get()
+            For Each managementBaseObject As Management.ManagementBaseObject In results
+                Using managementBaseObject
                 Dim version = managementBaseObject("Version").ToString().Trim()
                 Dim caption = managementBaseObject("Caption").ToString().Trim()
 
                 ' If several objects are returned, the last one wins. If the WMI query fails, both
                 ' parts stay Nothing.
                 kv = New KeyValuePair(Of String, String)(caption, version)
+                End Using
             Next
+            End Using
         Catch
         End Try
+        End Using
 
         Return kv
     End Function

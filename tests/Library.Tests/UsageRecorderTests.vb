@@ -156,6 +156,32 @@ Public Class UsageRecorderTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A recorded exception keeps its type name and its message in the session log.
+    ''' </summary>
+    <Fact>
+    Public Sub RecordedExceptionKeepsItsMessage()
+        Dim keyName = $"Software\SolbeLiaTests\UsageRecorder{Guid.NewGuid():N}"
+        Dim logFolder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
+        Try
+            Using key = Registry.CurrentUser.CreateSubKey(keyName)
+                key.SetValue("LogPath", logFolder)
+            End Using
+
+            Dim recorder As New UsageRecorder()
+            recorder.Initialize(keyName, New ApplicationServices.AssemblyInfo(GetType(UsageRecorderTests).Assembly))
+            recorder.BeginSession("TestApplication")
+            recorder.RecordException(New InvalidOperationException("The disk is full."))
+            recorder.EndSession()
+
+            Dim log = File.ReadAllText(Assert.Single(Directory.GetFiles(logFolder)))
+            Assert.Contains("ExceptionTypeName=""InvalidOperationException"" Message=""The disk is full.""", log)
+        Finally
+            Registry.CurrentUser.DeleteSubKeyTree(keyName, False)
+            If Directory.Exists(logFolder) Then Directory.Delete(logFolder, True)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub NothingIsSentWhenRecordingIsDisabled()
         Dim keyName = $"Software\SolbeLiaTests\UsageRecorder{Guid.NewGuid():N}"
