@@ -32,7 +32,6 @@ Public Class AddVariableInputMenuItem
     ' The variable goes into the root's default variable group, and its type and custom-property
     ' target children are added before the input is linked to it.
     Dim newVariable = SectionPresenter.Section.RootSection.Variables.DefaultGroup.AddChild(Of VariableSection)(Function() newInputSection)
-    newVariable.AddChild(Of TextVariableTypeSection)()
     newVariable.AddChild(Of TextVariableTypeSection)(Function() newInputSection)
 
 

@@ -26,6 +26,24 @@ Partial Public Class EditorJobsTests
         Assert.NotNull(mode.Presenter.Root.FindPresenter(added))
     End Sub
 
+    ''' <summary>
+    ''' A group box's add-text-input menu makes the input and its variable, which gets one type.
+    ''' </summary>
+    <Fact>
+    Public Sub AddTextInputGivesTheNewVariableOneType()
+        Dim mode = OpenInEditor(CopyOfProfile("CleanUp.cwpx"))
+        Dim screens = mode.Profile.Root.Features.Children.OfType(Of UserDefinedFeatureSection)().Single(Function(f) f.Name = "Screens")
+        mode.TargetFeatureRef = screens.Id
+        Dim userMode = mode.Profile.Root.AllSections.OfType(Of UserDefinedModeSection)().Single()
+        Dim groupBox = userMode.UserInterfaces.AddChild(Of UserInterfaceSection)(Function() screens).AddChild(Of GroupBoxSection)(Function() screens)
+        mode.Rebuild()
+
+        mode.Presenter.Root.FindPresenter(groupBox).InternalCreateContextMenu().Children.OfType(Of AddVariableInputMenuItem)().First().Execute(Nothing)
+
+        Dim input = Assert.Single(groupBox.Children.OfType(Of VariableInputSection)())
+        Assert.Single(input.Variable.Children.OfType(Of VariableTypeSection)())
+    End Sub
+
     <Fact>
     Public Sub VariableDropsOntoVariableGroupOnly()
         Dim mode = OpenInEditor(CopyOfProfile("Sample.cwpx"))
