@@ -36,7 +36,10 @@ Public Class BrowseForFeatureMenuItem
                                                  ' to it. The separator stays at the front: profile
                                                  ' folder "C:\P" and file "C:\P\f\a.cwfx" store
                                                  ' "\f\a.cwfx". Files elsewhere keep their full path.
-                                                 If Not String.IsNullOrEmpty(sProfilePath) AndAlso sFilename.StartsWith(sProfilePath) Then
+                                                 If Not String.IsNullOrEmpty(sProfilePath) AndAlso sFilename.Length > sProfilePath.Length AndAlso sFilename.StartsWith(sProfilePath) AndAlso
+                                                    (sProfilePath(sProfilePath.Length - 1) = IO.Path.DirectorySeparatorChar OrElse
+                                                     sFilename(sProfilePath.Length) = IO.Path.DirectorySeparatorChar OrElse
+                                                     sFilename(sProfilePath.Length) = IO.Path.AltDirectorySeparatorChar) Then
                                                      sFilename = sFilename.Substring(sProfilePath.Length)
                                                  End If
 
