@@ -15,7 +15,7 @@ Public Class ColorVariableType
 
     Friend Overrides ReadOnly Property VariableType As VariableType
         Get
-            Return VariableType.DateTime
+            Return VariableType.Color
         End Get
     End Property
 End Class
