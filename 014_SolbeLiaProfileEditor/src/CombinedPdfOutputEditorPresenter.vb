@@ -100,8 +100,8 @@ Public Class CombinedPdfOutputEditorPresenter
         Dim includedPdfOutputIds As New StringBuilder
         For Each pdfOutput In _includedPdfOutputs
             If pdfOutput.IsChecked Then
+                If includedPdfOutputIds.Length > 0 Then includedPdfOutputIds.Append(";")
                 includedPdfOutputIds.Append(pdfOutput.PdfOutput.Id)
-                If pdfOutput IsNot _includedPdfOutputs.Last Then includedPdfOutputIds.Append(";")
             End If
         Next
 
