@@ -30,9 +30,9 @@ Public Class CopyProfileEditorPresenter
            NameOf(BatchProcessModeSection.CopyVirtualComponents)
         Return False
       Case NameOf(BatchModeProfileSection.DefaultTargetDirectoryName)
-        ' This reads the stored section value. Later toggles only change visibility, through
-        ' OnProfileEditorPropertyChanged.
-        Return SectionPresenter.Section.ShowTargetDirectorySelector
+        ' The editor is always made. Its visibility follows the selector, through RevertChanges
+        ' and OnProfileEditorPropertyChanged.
+        Return MyBase.IncludeEditor(editor)
       Case Else
         Return MyBase.IncludeEditor(editor)
     End Select
@@ -134,7 +134,7 @@ Public Class CopyProfileEditorPresenter
 
     ' This runs after the base revert, so visibility follows the selector value as the base left
     ' it.
-    Me("DefaultTargetDirectory").IsVisible = Me.TypedEditor(Of Boolean)(NameOf(BatchModeProfileSection.ShowTargetDirectorySelector)). _
+    Me(NameOf(BatchModeProfileSection.DefaultTargetDirectoryName)).IsVisible = Me.TypedEditor(Of Boolean)(NameOf(BatchModeProfileSection.ShowTargetDirectorySelector)). _
                                                 TypedValue
     ' The checkbox list is rebuilt from scratch on every revert. Earlier presenter instances are
     ' dropped.
@@ -175,11 +175,11 @@ Public Class CopyProfileEditorPresenter
     Dim ids As New StringBuilder()
     For Each classificationPresenter In _libraryComponents
       If classificationPresenter.IsChecked Then
-        ids.Append(classificationPresenter.Classification.Id)
         'Delimter
-        If classificationPresenter IsNot _libraryComponents.Last Then
+        If ids.Length > 0 Then
           ids.Append(";")
         End If
+        ids.Append(classificationPresenter.Classification.Id)
       End If
     Next
     SectionPresenter.Section.LibraryComponentClassifications = ids.ToString()
@@ -192,7 +192,7 @@ Public Class CopyProfileEditorPresenter
   Friend Overrides Sub OnProfileEditorPropertyChanged(p As ProfileSectionProperty)
     Select Case p.PropertyInfo.Name
       Case NameOf(BatchModeProfileSection.ShowTargetDirectorySelector)
-        Me("DefaultTargetDirectory").IsVisible = Me.TypedEditor(Of Boolean)(NameOf(BatchModeProfileSection.ShowTargetDirectorySelector)).TypedValue
+        Me(NameOf(BatchModeProfileSection.DefaultTargetDirectoryName)).IsVisible = Me.TypedEditor(Of Boolean)(NameOf(BatchModeProfileSection.ShowTargetDirectorySelector)).TypedValue
       Case Else
     End Select
     MyBase.OnProfileEditorPropertyChanged(p)
