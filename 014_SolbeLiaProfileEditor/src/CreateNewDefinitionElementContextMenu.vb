@@ -180,6 +180,7 @@ Public Class DefinitionElementValueCommand
 
     Protected Overrides Sub Dispose(disposing As Boolean)
         MyBase.Dispose(disposing)
+        _elements = Nothing
         _element = Nothing
     End Sub
 
