@@ -32,6 +32,7 @@ Public Class AddFileNameToClassificationContextMenu
         MyBase.Update()
         Children.Clear()
         CreateChildren()
+        CanExecute = Children.Count > 0
     End Sub
 
 End Class

@@ -68,6 +68,7 @@ Public Class AddToUserInterfaceContextMenu
         MyBase.Update()
         Children.Clear()
         CreateChildren()
+        CanExecute = Children.Count > 0
     End Sub
 
 End Class

@@ -46,6 +46,7 @@ Public Class AddCustomActionContextMenu
         ' Clearing first keeps repeated updates from duplicating entries.
         Me.Children.Clear()
         CreateChildren()
+        Me.CanExecute = (Me.SectionPresenter.Section.RootSection.CustomActions.Children.Count > 0)
     End Sub
 End Class
 
