@@ -33,6 +33,8 @@ Public Class DatabaseConnectionEditorPresenter
             )
 
         Catch ex As System.Exception
+            System.Diagnostics.Trace.TraceError(ex.ToString())
+            Return
 
         End Try
         ' Reached only after the background task has completed.
