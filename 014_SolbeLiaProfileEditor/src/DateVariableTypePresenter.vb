@@ -67,7 +67,11 @@ Public Class DateSelectorVariableTypeEditorPresenter
         Get
             ' The time is read anew on every get, so the preview shows the time of that read.
             ' A null or empty format gives the general "G" pattern.
-            Return DateTime.Now.ToString(_format)
+            Try
+                Return DateTime.Now.ToString(_format)
+            Catch ex As FormatException
+                Return String.Empty
+            End Try
         End Get
     End Property
 
