@@ -55,7 +55,7 @@ Public Class VariableDefaultValueSectionEditorPresenter
         _helpCommand = New ShowHelpTopicCommand(ServiceContainer, helpFile, String.Empty)
 
         ' Loads the section's current type into the presenter and editor. With no presenter yet,
-        ' the type check in RevertChanges always differs, so both are built.
+        ' the type check in RevertChanges differs unless the section has no type, so both are built.
         RevertChanges()
     End Sub
 
@@ -120,15 +120,15 @@ Public Class VariableDefaultValueSectionEditorPresenter
     Protected Overrides Sub RevertChanges()
         MyBase.RevertChanges()
 
-        Dim typePresenterType As Type = SectionPresenter.Section.Type.GetType()
+        Dim typePresenterType As Type = If(SectionPresenter.Section.Type Is Nothing, Nothing, SectionPresenter.Section.Type.GetType())
         Dim defaultValueType As Type = Nothing
         If _defaultValuePresenter IsNot Nothing Then
             defaultValueType = _defaultValuePresenter.DefaultValueType.GetType()
         End If
 
-        ' Only runtime types are compared. When the section still holds the same kind of value,
-        ' the existing presenter and editor are kept and only the editor reloads its fields.
-        If typePresenterType IsNot defaultValueType Then
+        ' Runtime types and the wrapped object are compared. When the section still holds the same
+        ' value object, the existing presenter and editor are kept and only the editor reloads its fields.
+        If typePresenterType IsNot defaultValueType OrElse (_defaultValuePresenter IsNot Nothing AndAlso _defaultValuePresenter.DefaultValueType IsNot SectionPresenter.Section.Type) Then
             ' Fields are set directly, not through DefaultValuePresenter, so reverting never calls
             ' UserMadeChanges. The presenter wraps the section's own object, not the fresh one
             ' from DefaultValueTypes; Equals lets the combo box still match it.
@@ -287,12 +287,12 @@ Public Class ClassificationDefaultValueSectionEditorPresenter
     Protected Overrides Sub RevertChanges()
         MyBase.RevertChanges()
 
-        Dim typePresenterType As Type = SectionPresenter.Section.Type.GetType()
+        Dim typePresenterType As Type = If(SectionPresenter.Section.Type Is Nothing, Nothing, SectionPresenter.Section.Type.GetType())
         Dim defaultValueType As Type = Nothing
         If _defaultValuePresenter IsNot Nothing Then
             defaultValueType = _defaultValuePresenter.DefaultValueType.GetType()
         End If
-        If typePresenterType IsNot defaultValueType Then
+        If typePresenterType IsNot defaultValueType OrElse (_defaultValuePresenter IsNot Nothing AndAlso _defaultValuePresenter.DefaultValueType IsNot SectionPresenter.Section.Type) Then
             _defaultValuePresenter = DefaultValueTypePresenter.FromDefaultValueType(ServiceContainer, SectionPresenter.Section.Type)
             If _defaultValuePresenter Is Nothing Then
                 _defaultValueEditor = Nothing
