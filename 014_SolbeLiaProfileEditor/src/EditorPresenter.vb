@@ -319,6 +319,7 @@ Public Class EditorPresenter
         If String.IsNullOrEmpty(editorId) Then
             editorId = SectionPresenter.Section.GetType.Name
         End If
+        If _State IsNot Nothing Then _State.Dispose()
         _State = New UsageProxy.ProfileEditor.SectionEditor(editorId)
     End Sub
 
@@ -398,12 +399,10 @@ Public Class EditorPresenter
                                              Dim referenceUpdates = selected.ToList()
 
                                              ' Same sequence as a single reference's target
-                                             ' change. UserMadeChanges runs before the writes, and
-                                             ' RevertChanges runs after them, so HasChanges ends
-                                             ' False in both modes.
-                                             _Editor.UserMadeChanges()
+                                             ' change. The writes run first, and UserMadeChanges
+                                             ' then marks the editor dirty or commits them.
                                              referenceUpdates.ForEach(Sub(r) r.Reference.Value = _TargetSelector.SelectedSectionRef)
-                                             _Editor.RevertChanges()
+                                             _Editor.UserMadeChanges()
 
                                              ' The IsSelected setter notifies only on a real
                                              ' change. Presenters that are still selected raise
@@ -891,14 +890,12 @@ Public Class EditorPresenter
         ''' </summary>
         Private Sub CreateTargetProperty()
             Dim currentSection = Function() _Reference.Value
-            ' In both modes a target change leaves HasChanges False. In an editor not created for
-            ' a result, UserMadeChanges commits, raising Committed and updating References, before
-            ' the value is written. RevertChanges then clears HasChanges and reloads external
-            ' references.
+            ' The value is written first. In an editor not created for a result, UserMadeChanges
+            ' then commits, raising Committed and updating References. In result mode it marks
+            ' the editor dirty.
             Dim updateAction = Sub()
-                                   _Parent.Editor.UserMadeChanges()
                                    _Reference.Value = _Target.SelectedSectionRef
-                                   _Parent.Editor.RevertChanges()
+                                   _Parent.Editor.UserMadeChanges()
                                End Sub
 
             Dim enumerateSources = Function() _Reference.GetPotentialTargets()
