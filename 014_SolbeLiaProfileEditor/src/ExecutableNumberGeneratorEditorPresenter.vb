@@ -147,6 +147,7 @@ Public Class ExecutableNumberGeneratorEditorPresenter
     MyBase.Dispose(disposing)
 
     Me._testNumberGeneratorCommand.Dispose()
+    Me._profile = Nothing
   End Sub
 
 #End Region
