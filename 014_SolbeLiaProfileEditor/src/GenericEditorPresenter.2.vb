@@ -46,7 +46,7 @@ Public Class GenericEditorPresenter(Of T As ProfileSectionPresenter)
                 End If
 
                 If propertyInfo Is Nothing Then
-                    Dim msg = String.Format("Section {0} is missing ProFileSectionProperty object for property {1}", sect.ToString(), prop.Name)
+                    Dim msg = String.Format("Section {0} is missing ProFileSectionProperty object for property {1}", targetObject.ToString(), prop.Name)
                     Throw New InvalidOperationException(msg)
                 End If
 
