@@ -126,7 +126,7 @@ Partial Public Class GenericEditorPresenter(Of T As ProfileSectionPresenter) : I
             End If
 
             If sectionProperty Is Nothing Then
-                Throw New InvalidOperationException(String.Format("Section {0} is missing ProFileSectionProperty object for property {1}", section.ToString(), prop.Name))
+                Throw New InvalidOperationException(String.Format("Section {0} is missing ProFileSectionProperty object for property {1}", If(section IsNot Nothing, section.ToString(), value.ToString()), prop.Name))
             End If
 
             Dim propertyType As Type = prop.PropertyType
