@@ -66,7 +66,7 @@ Partial Public Class GenericEditorPresenter(Of T As ProfileSectionPresenter)
                 ' Each editable property must have a matching ProfileSectionProperty. An
                 ' object of any other type also ends up here.
                 If editableProperty Is Nothing Then
-                    Throw New InvalidOperationException($"Section {editableSection.ToString()} is missing ProFileSectionProperty object for property {prop.Name}")
+                    Throw New InvalidOperationException($"Section {editableSection?.ToString()} is missing ProFileSectionProperty object for property {prop.Name}")
                 End If
 
                 ' Based on the type of value in the property's type, we 
