@@ -59,7 +59,7 @@ Public Class GenericEditorPresenter(Of T As ProfileSectionPresenter)
             ' editor creation stops with an exception.
             If pp Is Nothing Then
 
-                Throw New InvalidOperationException(String.Format("Section {0} is missing ProFileSectionProperty object for property {1}", ps.ToString, p.Name))
+                Throw New InvalidOperationException(String.Format("Section {0} is missing ProFileSectionProperty object for property {1}", If(ps IsNot Nothing, ps.ToString, value.ToString), p.Name))
 
             End If
 
