@@ -43,7 +43,7 @@ Public Class GenericEditorPresenter(Of T As ProfileSectionPresenter)
         ' Every editable property needs a section property object with the same name. A missing
         ' one stops enumeration with an exception.
         If sectionProperty Is Nothing Then
-          Throw New InvalidOperationException(String.Format("Section {0} is missing ProFileSectionProperty object for property {1}", section.ToString(), propertyInfo.Name))
+          Throw New InvalidOperationException(String.Format("Section {0} is missing ProFileSectionProperty object for property {1}", If(section, value), propertyInfo.Name))
         End If
 
         Dim propertyType As Type = propertyInfo.PropertyType
