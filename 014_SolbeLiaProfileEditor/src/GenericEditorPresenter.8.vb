@@ -28,7 +28,7 @@ Public Class GenericEditorPresenter(Of T As ProfileSectionPresenter)
             ' Every editable property must have a matching ProfileSectionProperty; a missing
             ' one stops the whole enumeration.
             If (psp Is Nothing) Then
-                Throw New InvalidOperationException(String.Format("Section {0} is missing ProFileSectionProperty object for property {1}", psd.ToString(), pi.Name))
+                Throw New InvalidOperationException(String.Format("Section {0} is missing ProFileSectionProperty object for property {1}", If(CObj(psd), obj).ToString(), pi.Name))
             End If
 
             Dim propertyType = pi.PropertyType
