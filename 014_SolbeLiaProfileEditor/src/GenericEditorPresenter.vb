@@ -55,7 +55,7 @@ Partial Public Class GenericEditorPresenter(Of T As {ProfileSectionPresenter})
             ' enumeration stops with an exception.
             If sectionProperty Is Nothing Then
 
-                Throw New InvalidOperationException($"Section {modelSection.ToString()} is missing ProFileSectionProperty object for property {p.Name}")
+                Throw New InvalidOperationException($"Section {modelValue.ToString()} is missing ProFileSectionProperty object for property {p.Name}")
 
             End If
 
