@@ -94,11 +94,12 @@ Using source As CancellationTokenSource = New CancellationTokenSource()
 					 Dispatcher.Invoke(Sub()
 										 ErrorMessage = exception.Message
 									   End Sub)
+					 Throw
 				   End Try
 				 End Sub)
 End Using
-' Runs on the UI thread after synchronizing ends. Because the task catches its own
-' failures, this line and IsValid are still reached after a sync error.
+' Runs on the UI thread after synchronizing ends. The task rethrows its failures, so
+' this line and IsValid are skipped after a sync error.
 MyBase.ReadTable()
 IsValid = True
  Catch exception As Exception
