@@ -96,7 +96,7 @@ Public MustInherit Class ListEditorPresenter(Of T As ListSection)
 
   ''' <summary>
   ''' Order: the base class commits first, then the synchronizations, then the table. A table
-  ''' update failure is only traced and not rethrown. In that case MarkAsDirty is skipped because
+  ''' update failure is traced and rethrown. In that case MarkAsDirty is skipped because
   ''' it comes after UpdateTable in the same Try.
   ''' </summary>
   Protected Overrides Sub CommitChanges()
@@ -109,6 +109,7 @@ Public MustInherit Class ListEditorPresenter(Of T As ListSection)
       SectionPresenter.Section.RootSection.Profile.MarkAsDirty()
     Catch ex As Exception
       Trace.TraceError(ex.ToString(), GetType(Application).Name)
+      Throw
     End Try
   End Sub
 
