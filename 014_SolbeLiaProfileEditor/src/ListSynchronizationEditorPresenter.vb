@@ -32,7 +32,7 @@ Public Class ListSynchronizationEditorPresenter(Of T As ListSection)
     Set(value As Boolean)
       If _isSynchronizationEnabled <> value Then
         _isSynchronizationEnabled = value
-        OnPropertyChanged(New PropertyChangedEventArgs("IsEnabled"))
+        OnPropertyChanged(New PropertyChangedEventArgs(NameOf(IsSynchronizationEnabled)))
         ' Any toggle marks the parent list editor as changed.
         Parent.UserMadeChanges()
       End If
