@@ -109,7 +109,6 @@ Public Class MaterialListEditorPresenter
         MyBase.RevertChanges()
         ' Reverting drops the built database list and reloads the table from the section.
         _databases = New ObservableCollection(Of SolidWorksMaterialDatabasePresenter)
-        _currentPaths = New ObservableCollection(Of String)
         UpdatePaths()
         OnPropertyChanged(New PropertyChangedEventArgs(NameOf(Databases)))
     End Sub
@@ -143,7 +142,7 @@ Public Class MaterialListEditorPresenter
             Return
         End If
         UpdatePaths()
-        Dim fiMat As FileInfo() = Nothing
+        Dim fiMat As FileInfo() = New FileInfo() {}
         Try
             fiMat = SelectedDatabaseKey.GetMaterialDatabaseFiles
         Catch ex As Exception
