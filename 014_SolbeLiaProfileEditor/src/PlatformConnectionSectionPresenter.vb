@@ -103,15 +103,23 @@ Public Class PlatformConnectionEditorPresenter
         Dim app As New Platform.Connection.PlatformApi(platformSection.TenantId, platformSection.Region, platformSection.Server)
         Try
             Await app.Login(credentials)
-            ' Fetching a token checks that the session actually works; a missing result or token
-            ' counts as a failure.
-            Dim csrfResult = Await app.Application.GetCsrfToken()
-            If csrfResult Is Nothing OrElse csrfResult.Csrf Is Nothing Then
-                Throw New Exception("Failed to get CSRF token")
-            End If
+            Dim csrfError As Exception = Nothing
+            Try
+                ' Fetching a token checks that the session actually works; a missing result or token
+                ' counts as a failure.
+                Dim csrfResult = Await app.Application.GetCsrfToken()
+                If csrfResult Is Nothing OrElse csrfResult.Csrf Is Nothing Then
+                    Throw New Exception("Failed to get CSRF token")
+                End If
+            Catch ex As Exception
+                csrfError = ex
+            End Try
 
-            ' Logout is reached only when every earlier step succeeded.
+            ' Logout is reached whenever login succeeded.
             Await app.Logout(credentials)
+            If csrfError IsNot Nothing Then
+                System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(csrfError).Throw()
+            End If
         Catch ex As Exception
             ' The full exception goes to the trace log; rethrowing keeps the task faulted so
             ' TestConnection reports it.

@@ -111,4 +111,31 @@ Partial Public Class EditorJobsTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A collaborative space the user may not work in: the login succeeds and the CSRF token is
+    ''' refused, and the session is still logged out.
+    ''' </summary>
+    <Fact>
+    Public Sub TestPlatformConnectionDeniedSpaceStillLogsOut()
+        Using server As New PlatformStandIn()
+            server.Users("designer") = "s3cret"
+            server.SecurityContexts.Add("VPLMCreator.Company.Space")
+            Dim mode = OpenInEditor(CopyOfProfile("Sample.cwpx"))
+            Dim connection = mode.Profile.Root.Connections.AddChild(Of PlatformConnectionSection)()
+            connection.TenantId = "r1"
+            connection.Server = server.Address
+            connection.Username = "designer"
+            connection.Password = "s3cret"
+            connection.CompanyName = "Company"
+            connection.CollaborativeSpaceName = "Other Space"
+            connection.AccessRole = PlatformAccessRole.Author
+            Dim editor = CType(mode.Presenter.Root.FindPresenter(connection).CreateEditor(Nothing, False), PlatformConnectionEditorPresenter)
+            Dim testConnection = GetType(PlatformConnectionEditorPresenter).GetMethod("InternalTestConnection", BindingFlags.Instance Or BindingFlags.NonPublic)
+
+            Dim denied = Assert.Throws(Of AggregateException)(Sub() CType(testConnection.Invoke(editor, Nothing), Task).Wait(20000))
+            Assert.IsType(Of SolbeLia.Platform.Connection.UnauthorizedAccessException)(denied.InnerException)
+            Assert.Equal(0, server.SessionCount)
+        End Using
+    End Sub
+
 End Class
