@@ -93,9 +93,10 @@ Public Class PrintModeDocumentExportEditorPresenter
                 ElseIf String.IsNullOrEmpty(directory.Value) Then
                     directory.IsEnabled = False
                 End If
-            ' The inherited values are computed from the classification, so all four bindings
+            ' The inherited values are computed from the classification, so all five bindings
             ' must be refreshed when it changes.
             Case "Classification"
+                Me.OnPropertyChanged("ClassificationName")
                 Me.OnPropertyChanged("HasInheritedFileName")
                 Me.OnPropertyChanged("InheritedFileName")
                 Me.OnPropertyChanged("HasInheritedDirectoryName")
@@ -123,6 +124,7 @@ Public Class PrintModeDocumentExportEditorPresenter
                 targetEditor.IsEnabled = False
             End If
         Else
+            targetEditor.IsEnabled = True
             definitionEditor.IsEnabled = False
         End If
     End Sub
