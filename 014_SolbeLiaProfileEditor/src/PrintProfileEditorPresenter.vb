@@ -15,8 +15,9 @@ Public Class PrintProfileEditorPresenter
   Protected Overrides Function IncludeEditor(editor As ProfileSectionPropertyEditorPresenter) As Boolean
     Select Case editor.Property.PropertyInfo.Name
       Case NameOf(BatchModeProfileSection.DefaultTargetDirectoryName)
-        ' This reads the stored section. Later toggles only change visibility.
-        Return SectionPresenter.Section.ShowTargetDirectorySelector
+        ' The editor is always made. Its visibility follows the selector, through RevertChanges
+        ' and OnProfileEditorPropertyChanged.
+        Return MyBase.IncludeEditor(editor)
       Case NameOf(BatchModeProfileSection.CommandLineSleepReliefTime)
         ' The sleep time editor is included only when its current value is above zero. The
         ' DirectCast throws if the property is not an Integer property.
@@ -29,7 +30,7 @@ Public Class PrintProfileEditorPresenter
   Protected Overrides Sub RevertChanges()
     MyBase.RevertChanges()
     ' This runs after the base revert, so visibility follows the reverted selector value.
-    Me("DefaultTargetDirectory").IsVisible = Me.TypedEditor(Of Boolean)(NameOf(BatchModeProfileSection.ShowTargetDirectorySelector)). _
+    Me(NameOf(BatchModeProfileSection.DefaultTargetDirectoryName)).IsVisible = Me.TypedEditor(Of Boolean)(NameOf(BatchModeProfileSection.ShowTargetDirectorySelector)). _
                                                 TypedValue
   End Sub
 
@@ -41,7 +42,7 @@ Public Class PrintProfileEditorPresenter
     Select Case p.PropertyInfo.Name
       Case NameOf(BatchModeProfileSection.ShowTargetDirectorySelector)
         ' Keeps the target directory editor visible only while the selector is on.
-        Me("DefaultTargetDirectory").IsVisible = Me.TypedEditor(Of Boolean)(NameOf(BatchModeProfileSection.ShowTargetDirectorySelector)).TypedValue
+        Me(NameOf(BatchModeProfileSection.DefaultTargetDirectoryName)).IsVisible = Me.TypedEditor(Of Boolean)(NameOf(BatchModeProfileSection.ShowTargetDirectorySelector)).TypedValue
     End Select
     MyBase.OnProfileEditorPropertyChanged(p)
   End Sub
