@@ -109,9 +109,8 @@ Public Class PrintSettingsImport
 
                               If userVariable Is Nothing Then
                                   userVariable = userVariableGroup.AddChild(Of VariableSection)()
+                                  userVariable.AddChild(Of TextVariableTypeSection)()
                               End If
-
-                              userVariable.AddChild(Of TextVariableTypeSection)()
                               userVariable.Name = name
 
                               Dim cpt As CustomPropertyVariableTargetSection = (From t As CustomPropertyVariableTargetSection In userVariable.FindChildren(Of CustomPropertyVariableTargetSection)() Select t).FirstOrDefault
@@ -437,6 +436,7 @@ Public Class PrintSettingsImport
                     dxfSheetOutput.Classification = ds
                     If addDxfDwgFileNameSuffix Then
                         If dxfDwgExcludeDxfSheet And hasFilter Then
+                            dxfSheetOutput.ExcludeSheetsFilter = dxfSheetContains
                         End If
                     End If
                     dxfSheetOutput.FileNameDefinition = fn
