@@ -34,9 +34,10 @@ Public Class PrinterOutputEditorPresenter
 
   Protected Overrides Sub RevertChanges()
     MyBase.RevertChanges()
-    ' The field is set directly, so reverting raises no change notification and does not mark
-    ' the editor as changed.
+    ' The field is set directly, so reverting does not mark the editor as changed; change
+    ' notification is still raised so bound printer controls update.
     _printerName = SectionPresenter.Section.PrinterName
+    OnPropertyChanged(New PropertyChangedEventArgs(NameOf(PrinterName)))
   End Sub
 
   Private _printerName As String
