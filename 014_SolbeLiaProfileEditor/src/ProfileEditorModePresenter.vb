@@ -592,6 +592,7 @@ Public Class CopyDocumentDefinitionEditorPresenter
     MyBase.CommitChanges()
     Dim cultureInfo = Globalization.CultureInfo.InvariantCulture
 
+    SectionPresenter.Section.ActivityRef = _activity.SelectedSectionRef
     ' The header shown for this section follows the edited name.
     SectionPresenter.Header = _name
   End Sub
