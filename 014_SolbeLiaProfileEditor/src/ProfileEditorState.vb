@@ -67,9 +67,9 @@ Public Class ProfileEditorState
     ''' </summary>
     ''' <param name="mode">The mode used to find the file.</param>
     Public Sub Serialize(mode As ProfileEditorMode)
-        ' The state file path swaps every ".db" in the database file name for ".state", so
+        ' The state file path swaps the extension of the database file name for ".state", so
         ' "Tools.db" gives "Tools.state" in the same folder.
-        Dim fileRes = Replace(mode.Profile.DatabaseFileName, ".db", FileExtension)
+        Dim fileRes = Path.ChangeExtension(mode.Profile.DatabaseFileName, FileExtension)
 
         ' FileMode.Create overwrites any earlier state file rather than appending to it.
         Using fs As New FileStream(fileRes, FileMode.Create)
@@ -87,7 +87,7 @@ Public Class ProfileEditorState
     ''' <returns>The state found or a default (new instance) state if nothing was found.</returns>
     Public Shared Function Deserialize(mode As ProfileEditorMode) As ProfileEditorState
         ' This must derive the path exactly as Serialize does, or saved state is never found.
-        Dim fileRes = Replace(mode.Profile.DatabaseFileName, ".db", FileExtension)
+        Dim fileRes = Path.ChangeExtension(mode.Profile.DatabaseFileName, FileExtension)
 
         If File.Exists(fileRes) Then
             ' Only SerializationException is caught; IO errors reach the caller.
