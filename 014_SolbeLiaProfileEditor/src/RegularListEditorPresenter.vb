@@ -65,6 +65,9 @@ Public Class RegularListEditorPresenter
     If _columnPresenters Is Nothing Then
       _columnPresenters = New ObservableCollection(Of RegularListColumnPresenter)
     End If
+    For Each oldPresenter As RegularListColumnPresenter In _columnPresenters
+      oldPresenter.Dispose()
+    Next
     _columnPresenters.Clear()
     For Each dataColumnSectionBase As DataColumnSection In SectionPresenter.Section.Columns
       _columnPresenters.Add(New RegularListColumnPresenter(Me, dataColumnSectionBase))
@@ -254,6 +257,7 @@ Public Class RegularListEditorPresenter
     Private Sub _deleteColumnCommand_Executed(sender As Object, e As EventArgs) Handles _deleteColumnCommand.Executed
       Column.Remove()
       Parent._columnPresenters.Remove(Me)
+      Dispose()
     End Sub
 
     Public ReadOnly Property Column As DataColumnSection
