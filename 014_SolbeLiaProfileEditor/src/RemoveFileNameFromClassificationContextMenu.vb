@@ -48,7 +48,7 @@ Public Class RemoveFileNameFromClassificationContextMenu
         MyBase.Update()
         Children.Clear()
         CreateChildren()
-
+        CanExecute = Children.Count > 0
     End Sub
 
 End Class
