@@ -74,6 +74,7 @@ Public Class RemoveFromClassificationContextMenu
     ' Clearing first keeps repeated updates from duplicating items.
     Children.Clear()
     CreateChildren()
+    CanExecute = Children.Count > 0
 
   End Sub
 
