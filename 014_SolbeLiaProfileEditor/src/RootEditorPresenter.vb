@@ -96,8 +96,9 @@ Public Class RootEditorPresenter
             Return _description
         End Get
         Set(value As String)
-            ' No equality check here, so every set adds an undo unit, even for an unchanged
-            ' value.
+            ' Skips equal values so that no empty undo unit is added and the editor is not
+            ' marked as changed.
+            If _description = value Then Return
             If IsDisposed Then Return
 
             Dim oldValue = _description
