@@ -15,6 +15,7 @@ Public Class SelectorColumnValuePresenter : Implements System.ComponentModel.INo
         _parent = parent
         _section = columnValue
         _columnName = columnName
+        _value = columnValue.Value
     End Sub
 
     Public ReadOnly Property ColumnValue As SelectorColumnValue
