@@ -24,8 +24,8 @@ Public Class SolidWorksMaterialDatabasePresenter
         Dim modePresenter As ProfileEditorModePresenter
         'Add a MaterialDatabaseSection.
 
-        If _editor.SectionPresenter.Section.FindChildren(Of MaterialDatabaseSection)().Where(Function(item) item.Name.ToUpper().Equals(Me.Name.ToUpper())).Select(Function(item) item).FirstOrDefault() Is Nothing Then
-            ' A database section is added only when none with this name exists, ignoring case.
+        If _editor.SectionPresenter.Section.FindChildren(Of MaterialDatabaseSection)().Where(Function(item) item.Name.ToUpper().Equals(Path.GetFileNameWithoutExtension(Me.Name).ToUpper())).Select(Function(item) item).FirstOrDefault() Is Nothing Then
+            ' A database section is added only when none with this name (without extension) exists, ignoring case.
             Dim newMD = _editor.SectionPresenter.Section.AddChild(Of MaterialDatabaseSection)()
             newMD.Name = Path.GetFileNameWithoutExtension(Me.Name)
             newMD.FileName = Me.Name

@@ -76,4 +76,24 @@ Partial Public Class EditorJobsTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MaterialDatabaseAddedTwiceIsInTheListOnce()
+        RegisterMaterialDatabase()
+        Try
+            Dim mode = OpenInEditor(CopyOfProfile("Materials.cwpx"))
+            Dim list = mode.Profile.Root.AllSections.OfType(Of MaterialListSection)().Single()
+            Dim editor = ReadMaterialList(mode, list)
+            editor.SelectedDatabaseKey = editor.RegistryDatabases.First()
+            editor.UpdateDatabases()
+            Dim database = editor.Databases.Single()
+
+            database.AddToListCommand.Execute(Nothing)
+            database.AddToListCommand.Execute(Nothing)
+
+            Assert.Equal({"Steels"}, list.FindChildren(Of MaterialDatabaseSection)().Select(Function(d) d.Name))
+        Finally
+            Registry.CurrentUser.DeleteSubKeyTree(MaterialsVersionKey, False)
+        End Try
+    End Sub
+
 End Class
