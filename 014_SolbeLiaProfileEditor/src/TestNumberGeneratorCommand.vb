@@ -32,13 +32,21 @@ Public Class TestNumberGeneratorCommand
                                       NumberGeneratorEditor.CounterDocument.Save(NumberGeneratorEditor.FullPath)
                                   End Sub)
 
-            myTask.ContinueWith(Sub()
+            myTask.ContinueWith(Sub(t)
                                     ' Continuations run off the UI thread. CounterTestValue
                                     ' raises PropertyChanged, so the work is marshalled back
                                     ' through the Dispatcher.
                                     Dispatcher.Invoke(Sub()
-                                                          Dim generator = NumberGeneratorEditor.SectionPresenter.Section.CreateGenerator()
-                                                          NumberGeneratorEditor.CounterTestValue = generator.GetNextNumber()
+                                                          Try
+                                                              If t.IsFaulted Then
+                                                                  System.Windows.MessageBox.Show($"Failed to save counter document: {t.Exception.GetBaseException().Message}")
+                                                                  Return
+                                                              End If
+                                                              Dim generator = NumberGeneratorEditor.SectionPresenter.Section.CreateGenerator()
+                                                              NumberGeneratorEditor.CounterTestValue = generator.GetNextNumber()
+                                                          Catch ex As NumberGeneratorException
+                                                              System.Windows.MessageBox.Show($"Failed to get next number: {ex.Message}")
+                                                          End Try
                                                       End Sub)
                                 End Sub).ContinueWith(Sub() Dispatcher.Invoke(Sub() NumberGeneratorEditor.LoadCounterDocument()))
             myTask.Start()
