@@ -31,7 +31,8 @@ Public Class TextFileListEditorPresenter
             )
 
         Catch ex As System.Exception
-
+            System.Diagnostics.Trace.TraceError(ex.ToString())
+            Return
         End Try
         ' Runs only after the background task completes.
         MyBase.BeginLoadSection()
