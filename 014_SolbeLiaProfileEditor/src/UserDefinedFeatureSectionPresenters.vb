@@ -104,7 +104,7 @@ Public Class CleanUpMenuItem
         ' The move happens only when the creating feature's parent is a user-defined folder
         ' that is not inside an external feature; otherwise the entry stays where it is.
         Dim MoveSectionFeature = Sub(which As CreateSectionFeatureSection, where As UserDefinedProfileSection)
-                                     Dim newParent = TryCast(where.CreatedByFeature.Parent, UserDefinedFeatureSection)
+                                     Dim newParent = TryCast(where.CreatedByFeature?.Parent, UserDefinedFeatureSection)
                                      If (newParent IsNot Nothing AndAlso newParent.FindParent(Of ExternalFeatureSection)() Is Nothing) Then
 
                                          Dim whichPresenter = Me.SectionPresenter.RootSectionPresenter.FindPresenter(which)
