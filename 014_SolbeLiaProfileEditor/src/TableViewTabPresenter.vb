@@ -79,8 +79,8 @@ Public Class TableViewTabPresenter
     ''' The first tab cannot move left and the last cannot move right.
     ''' </summary>
     Private Sub _parent_CollectionChanged(sender As Object, e As NotifyCollectionChangedEventArgs) Handles _parentCollection.CollectionChanged
-        _moveLeftCommand.CanExecute = Me IsNot _parentCollection.First
-        _moveRightCommand.CanExecute = Me IsNot _parentCollection.Last
+        _moveLeftCommand.CanExecute = _parentCollection.Count > 0 AndAlso Me IsNot _parentCollection.First
+        _moveRightCommand.CanExecute = _parentCollection.Count > 0 AndAlso Me IsNot _parentCollection.Last
     End Sub
 
     Private Sub _moveRightCommand_Executed(sender As Object, e As EventArgs) Handles _moveRightCommand.Executed

@@ -31,8 +31,8 @@ Public Class VariableColumnPresenter
   ''' and only the last can't move down.
   ''' </summary>
   Private Sub _parent_CollectionChanged(sender As Object, e As NotifyCollectionChangedEventArgs) Handles _parent.CollectionChanged
-    _moveUp.CanExecute = (Me IsNot _parent.First())
-    _moveDown.CanExecute = (Me IsNot _parent.Last())
+    _moveUp.CanExecute = (_parent.Count > 0 AndAlso Me IsNot _parent.First())
+    _moveDown.CanExecute = (_parent.Count > 0 AndAlso Me IsNot _parent.Last())
   End Sub
 
   Private _userMadeChanges As [Action]
