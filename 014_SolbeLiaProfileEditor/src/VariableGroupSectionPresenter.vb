@@ -100,14 +100,15 @@ Public MustInherit Class VariableGroupSectionPresenter
   End Function
 
   ''' <summary>
-  ''' Dropping a section onto itself is refused. Types are compared exactly, so a subclass of an
-  ''' accepted type is not accepted. Holding Ctrl gives Copy and anything else gives Move.
+  ''' Dropping a section onto itself is refused. Any variable group section is accepted; variable
+  ''' sections are compared by exact type, so a subclass of VariableSectionPresenter is not
+  ''' accepted. Holding Ctrl gives Copy and anything else gives Move.
   ''' </summary>
   Public Overrides Function CanDrop(other As IDragDropItem, effects As System.Windows.DragDropEffects, keyStates As System.Windows.DragDropKeyStates) As System.Windows.DragDropEffects
 
     If (other Is Me) Then
       Return System.Windows.DragDropEffects.None
-    ElseIf other.GetType() Is GetType(VariableGroupSectionPresenter) Or other.GetType() Is GetType(VariableSectionPresenter) Then
+    ElseIf TypeOf other Is VariableGroupSectionPresenter Or other.GetType() Is GetType(VariableSectionPresenter) Then
 
       If (keyStates And System.Windows.DragDropKeyStates.ControlKey) = System.Windows.DragDropKeyStates.ControlKey Then
 
