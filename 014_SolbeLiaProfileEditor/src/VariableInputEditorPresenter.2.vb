@@ -145,7 +145,9 @@ Public Class TableCommandPresenter
     Private Sub _deleteCommand_Executed(sender As Object, e As EventArgs) Handles _deleteCommand.Executed
         ' Removing from the shared list raises CollectionChanged, which recomputes the move
         ' buttons of the remaining rows.
-        _commands.Remove(Me)
+        Dim commands As ObservableCollection(Of TableCommandPresenter) = _commands
+        _commands = Nothing
+        commands.Remove(Me)
         _parent.UserMadeChanges()
     End Sub
 End Class
