@@ -157,8 +157,8 @@ Public Class AddToClassificationContextMenu
     Friend Sub New(ByVal parent As ProfileSectionContextMenuItem)
         MyBase.New(parent, "Modes.ProfileEditorMode.ProfileSections.ByType.VariablesSection.AddToClassificationMenuItem")
         CreateChildren()
-        ' CanExecute is decided only here, from the first build of the children. Update
-        ' rebuilds the children but leaves CanExecute unchanged.
+        ' CanExecute follows the children. Update sets it again after rebuilding the
+        ' children.
         If Me.Children.Count > 0 Then
             Me.CanExecute = True
         Else
@@ -225,6 +225,7 @@ Public Class AddToClassificationContextMenu
         ' previous build.
         Children.Clear()
         CreateChildren()
+        Me.CanExecute = Me.Children.Count > 0
     End Sub
 End Class
 
