@@ -77,9 +77,9 @@ Public Class VariableValidationEditorBase (Of T As VariableValidationSection)
     ' to the section.
     If (_validationTypeEditor IsNot Nothing) Then
       _validationTypeEditor.CommitChanges()
+      DirectCast(SectionPresenter.Section, VariableValidationSection).Type = _validationTypeEditor.ValidationTypePresenter.VariableValidationType
     End If
 
-    DirectCast(SectionPresenter.Section, VariableValidationSection).Type = _validationTypeEditor.ValidationTypePresenter.VariableValidationType
     MyBase.CommitChanges()
   End Sub
 
