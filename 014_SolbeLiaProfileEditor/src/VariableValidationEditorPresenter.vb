@@ -109,8 +109,8 @@ Public Class VariableValidationEditorPresenter
 
     If _validationTypeEditor IsNot Nothing Then
       _validationTypeEditor.CommitChanges()
+      SectionPresenter.Section.Type = _validationTypeEditor.ValidationTypePresenter.VariableValidationType
     End If
-    SectionPresenter.Section.Type = _validationTypeEditor.ValidationTypePresenter.VariableValidationType
 
   End Sub
 
