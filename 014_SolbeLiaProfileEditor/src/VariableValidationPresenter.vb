@@ -19,6 +19,9 @@ Public Class VariableValidationPresenter
     ' The underlying model.
     Private _validationType As VariableValidationType
 
+    ' The model as last committed, restored on revert.
+    Private _committedValidationType As VariableValidationType
+
     ' The presenter values available to the system.
     Private _validationTypes As IEnumerable(Of VariableValidationTypePresenter)
 
@@ -50,6 +53,8 @@ Public Class VariableValidationPresenter
         Else
             _validationType = validationType
         End If
+
+        _committedValidationType = _validationType
 
         ' Save the ValidationTypes.
         _validationTypes = VariableValidationTypePresenter.GetValidationTypes(parent.SectionPresenter)
@@ -106,7 +111,7 @@ Public Class VariableValidationPresenter
                 _validationTypeEditor = Nothing
             Else
                 ' The model object is swapped for the selected presenter's object; the
-                ' previous one is no longer held here.
+                ' previous one is kept until commit so a revert can restore it.
                 _validationType = _validationTypePresenter.VariableValidationType
 
                 ' Creates a new Editor from the new Presenter.
@@ -140,6 +145,7 @@ Public Class VariableValidationPresenter
 
         ' Copy values from ViewModels to objects.
         If _validationTypeEditor IsNot Nothing Then _validationTypeEditor.CommitChanges()
+        _committedValidationType = _validationType
     End Sub
 
     ''' <summary>
@@ -149,9 +155,10 @@ Public Class VariableValidationPresenter
         MyBase.RevertChanges()
 
         ' Reset the presenter to the next ground state.
+        _validationType = _committedValidationType
         _validationTypePresenter = VariableValidationTypePresenter.FromVariableValidation(ValidationType)
-        ' Rebuilt from the current _validationType, which the setter replaces, so a revert
-        ' after a selection keeps the selected type. CreatePresenter must return a
+        ' Rebuilt from the last committed type, so a revert after a selection restores
+        ' the original type. CreatePresenter must return a
         ' VariableValidationTypeEditorPresenter, or the cast throws.
         _validationTypeEditor = DirectCast(_validationTypePresenter.CreatePresenter(Me),
                        VariableValidationTypeEditorPresenter)
