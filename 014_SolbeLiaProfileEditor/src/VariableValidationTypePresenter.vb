@@ -99,6 +99,7 @@ Public MustInherit Class VariableValidationTypePresenter
         New MaxIntegerValidationPresenter(container, section),
         New ExactStringValidationPresenter(container, section),
         New IsMatchValidationPresenter(container, section),
+        New IsRegexValidationPresenter(container, section),
         New StartsWithValidationPresenter(container, section),
         New EndsWithValidationPresenter(container, section),
         New IsValidFileNameValidationPresenter(container, section),
