@@ -391,6 +391,11 @@ Public Class XmlNumberGeneratorEditorPresenter
         MyBase.CommitChanges()
 
         If Me.CounterDocument IsNot Nothing Then
+            If TypeOf Me.CounterDocument Is NumberGenerator.LegacyCounterDocument Then
+                ' CounterRef is copied from the section after the base commit and before the save.
+                CType(Me.CounterDocument, NumberGenerator.LegacyCounterDocument).CounterRef = Me.SectionPresenter.Section.CounterRef
+            End If
+
             If Not String.IsNullOrEmpty(Me.FullPath) Then
                 ' If the document is new but a file now exists at that path, the file on disk
                 ' wins and the fields just copied in are replaced by a reload.
@@ -399,23 +404,14 @@ Public Class XmlNumberGeneratorEditorPresenter
                         'File has been created since the counter document is supposed to be new. Reload what is there.
                         Me.LoadCounterDocument()
                     Else
-                        ' The save runs on a worker task. CommitChanges returns before the
-                        ' file is written, and a failed save does not surface here.
-                        Task.Run(Sub()
-                                     Me._counterDocument.Save(Me.FullPath)
-                                 End Sub)
+                        ' The file is written before CommitChanges returns, and a failed
+                        ' save surfaces here.
+                        Me._counterDocument.Save(Me.FullPath)
                     End If
                 Else
-                    Task.Run(Sub()
-                                 Me._counterDocument.Save(Me.FullPath)
-                             End Sub)
+                    Me._counterDocument.Save(Me.FullPath)
                 End If
 
-            End If
-
-            If TypeOf Me.CounterDocument Is NumberGenerator.LegacyCounterDocument Then
-                ' CounterRef is copied from the section after the base commit.
-                CType(Me.CounterDocument, NumberGenerator.LegacyCounterDocument).CounterRef = Me.SectionPresenter.Section.CounterRef
             End If
         End If
     End Sub
@@ -431,13 +427,21 @@ Public Class XmlNumberGeneratorEditorPresenter
                                      Me._counterDocument = Me.SectionPresenter.Section.CreateCounterDocument
                                  End Sub)
         loadTask.ContinueWith(
-            Sub()
+            Sub(t As Task)
                 Dispatcher.Invoke(
                  Sub()
+                     If t.IsFaulted Then
+                         System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(t.Exception.GetBaseException()).Throw()
+                     End If
+
                      Me.OnPropertyChanged(New ComponentModel.PropertyChangedEventArgs("CounterDocumentExists"))
 
                      Me.OnPropertyChanged(New ComponentModel.PropertyChangedEventArgs("IsLegacyCounterDocument"))
                      Me.OnPropertyChanged(New ComponentModel.PropertyChangedEventArgs("LegacyCounterDocumentElements"))
+
+                     If Me._counterDocument Is Nothing Then
+                         Return
+                     End If
 
                      ' Fields are written directly rather than through the setters, so loading
                      ' does not mark the editor as changed; each property is announced
