@@ -90,13 +90,18 @@ Protected Overrides Sub Dispose(disposing As Boolean)
  _updateTableSubscription.Dispose()
 End Sub
 
+Private _testGeneration As Integer
 Friend Async Sub BeginTestConnection()
+ _testGeneration += 1
+ Dim generation As Integer = _testGeneration
  ' While the status is TestingConnection, TestConnectionCommand is disabled. It is enabled
  ' again only when the status changes.
  ConnectionTestStatus = ConnectionTestStatus.TestingConnection
  ConnectionIsValid = False
  ConnectionError = String.Empty
  Dim updater = Sub(status As Boolean, message As String)
+			  ' A newer test has started; its result replaces this one.
+			  If generation <> _testGeneration Then Return
 			  ConnectionIsValid = status
 			  ConnectionError = message
 			End Sub
@@ -125,6 +130,7 @@ Friend Async Sub BeginTestConnection()
  End Sub)
  ' Runs after the awaited task on the captured UI context. It is reached even when the test
  ' failed, because the task catches its own exceptions.
+ If generation <> _testGeneration Then Return
  ConnectionTestStatus = ConnectionTestStatus.TestCompleted
 End Sub
 

@@ -61,6 +61,7 @@ Public Class DatabaseConnectionEditorPresenter
     End Get
     Private Set(ByVal value As String)
       _connectionError = value
+      OnPropertyChanged(New PropertyChangedEventArgs(NameOf(ConnectionError)))
     End Set
   End Property
 
@@ -117,10 +118,15 @@ Public Class DatabaseConnectionEditorPresenter
   ''' which disables TestConnectionCommand until TestCompleted is set after the Await.
   ''' ConnectionError is cleared so an earlier test's message is never shown with a new one.
   ''' </summary>
+  Private _testGeneration As Integer
   Friend Async Sub BeginTestConnection()
+    _testGeneration += 1
+    Dim generation As Integer = _testGeneration
     ConnectionTestStatus = ConnectionTestStatus.TestingConnection
     ConnectionIsValid = False
     ConnectionError = String.Empty
+    Dim isValid As Boolean = False
+    Dim errorMessage As String = String.Empty
     Await System.Threading.Tasks.Task.Run(Sub()
                      Try
                        ' Opening and closing the connection only proves it can connect. On any
@@ -129,11 +135,15 @@ Public Class DatabaseConnectionEditorPresenter
                        Using connection As IDbConnection = SectionPresenter.Section.OpenConnection
                          connection.Close()
                        End Using
-                       ConnectionIsValid = True
+                       isValid = True
                      Catch ex As Exception
-                       ConnectionError = ex.Message
+                       errorMessage = ex.Message
                      End Try
                    End Sub)
+    ' A newer test has started; its result replaces this one.
+    If generation <> _testGeneration Then Return
+    ConnectionIsValid = isValid
+    ConnectionError = errorMessage
     ConnectionTestStatus = ConnectionTestStatus.TestCompleted
   End Sub
 End Class
