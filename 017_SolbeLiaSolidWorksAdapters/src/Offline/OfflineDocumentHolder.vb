@@ -255,8 +255,9 @@ Public Class OfflineDocumentHolder
 
             End If
         Catch ex As Exception
-            ' The failure is swallowed, so callers get whatever names were added before it.
+            ' The failure is traced and passed on to the caller.
             Trace.WriteLine("##################### Failed to read configuration for: " & DocumentWrapper.Document.FullName)
+            Throw
         Finally
             If Not isDocumentOpenAlready Then
                 DocumentWrapper.Dispose()
