@@ -53,6 +53,7 @@ Namespace SolbeLia.ObveVik
 			End Get
 			Set
 				TypedProperty(Of NumberGeneratorSectionBase)("NumberGenerator").TypedValue = Value
+				_valueProvider = Nothing
 			End Set
 		End Property
 
@@ -74,6 +75,7 @@ Namespace SolbeLia.ObveVik
 			If _valueProvider Is Nothing Then
 				CreateProvider()
 			End If
+			If _valueProvider Is Nothing Then Return Nothing
 			Return _valueProvider.GetNextNumber
 		End Function
 

@@ -56,6 +56,7 @@ Partial Public Class NumberSequenceVariableTypeSection
         End Get
         Set(value As NumberGeneratorSectionBase)
             TypedProperty(Of NumberGeneratorSectionBase)("NumberGenerator").TypedValue = value
+            _valueProvider = Nothing
         End Set
     End Property
 
@@ -76,6 +77,7 @@ Partial Public Class NumberSequenceVariableTypeSection
     ''' </summary>
     Public Function GetNextNumber() As String Implements INumberSequenceDefaultValueProvider.GetNextNumber
         If _valueProvider Is Nothing Then CreateProvider()
+        If _valueProvider Is Nothing Then Return Nothing
 
         Return _valueProvider.GetNextNumber()
     End Function

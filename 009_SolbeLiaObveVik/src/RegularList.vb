@@ -288,7 +288,7 @@ Public Class RegularListSection
 
                                     Dim read = gzip.Read(dataBuffer, 0, buffer)
                                     dest.Write(dataBuffer, 0, read)
-                                    If read < buffer Then
+                                    If read <= 0 Then
                                         Exit While
                                     End If
                                 End While
@@ -450,6 +450,9 @@ Public Class RegularListSection
                     Dim p = CType(enumerator.Current, IDataParameter)
                     p.Value = el.Value
                 Next
+                While enumerator.MoveNext
+                    CType(enumerator.Current, IDataParameter).Value = DBNull.Value
+                End While
 
                 cmd.ExecuteNonQuery()
             Next

@@ -333,7 +333,7 @@ Public Class RegularListSection
                                 Do
                                     count = sourceStream.Read(buffer, 0, chunksize)
                                     decompressedStream.Write(buffer, 0, count)
-                                Loop While count >= chunksize
+                                Loop While count > 0
                                 Return
                             End Using
                         End Using
@@ -473,6 +473,9 @@ Public Class RegularListSection
                     End If
                     CType(paramEnumerator.Current, IDataParameter).Value = dataElement2.Value
                 Next
+                While paramEnumerator.MoveNext
+                    CType(paramEnumerator.Current, IDataParameter).Value = DBNull.Value
+                End While
                 insertCommand.ExecuteNonQuery()
 
             Next

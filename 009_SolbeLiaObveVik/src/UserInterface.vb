@@ -86,7 +86,7 @@ Namespace SolbeLia.ObveVik
 
             Dim head = MyBase.Element.Attribute("Header")
 
-            If Not String.IsNullOrEmpty(head.Value) Then
+            If head IsNot Nothing AndAlso Not String.IsNullOrEmpty(head.Value) Then
                 'old way had the dynamicgroup as an expression group - this didnt work
                 Dim matchText = "ExpressionGroup"
                 ' A legacy header such as "ExpressionGroup3" becomes "DynamicGroup3".
@@ -252,7 +252,7 @@ Namespace SolbeLia.ObveVik
         End Sub
 
         Public Overrides Function ToString() As String
-            Return $"{FindParent(Of UserInterfaceSection).Name} / Tab {Header}"
+            Return $"{If(FindParent(Of UserInterfaceSection)()?.Name, "?")} / Tab {Header}"
         End Function
     End Class
 
@@ -299,7 +299,7 @@ Namespace SolbeLia.ObveVik
         End Function
 
         Public Overrides Function ToString() As String
-            Return $"{FindParent(Of UserInterfaceSection).Name} / Tabs {Name}"
+            Return $"{If(FindParent(Of UserInterfaceSection)()?.Name, "?")} / Tabs {Name}"
         End Function
     End Class
 
@@ -454,7 +454,7 @@ Namespace SolbeLia.ObveVik
         End Function
 
         Public Overrides Function ToString() As String
-            Return $"{FindParent(Of ModeSection).DisplayName} / User Interfaces"
+            Return $"{If(FindParent(Of ModeSection)()?.DisplayName, "?")} / User Interfaces"
         End Function
     End Class
 
@@ -549,7 +549,7 @@ Namespace SolbeLia.ObveVik
                                Dim clv = CType(s, ClassificationVariableSection)
                                ' This is a reference comparison against the same VariableSection
                                ' instance, not a comparison by name.
-                               If clv.Variable Is Variable Then
+                               If Variable IsNot Nothing AndAlso clv.Variable Is Variable Then
                                    Dim clf = clv.FindParent(Of ClassificationSectionBase)
                                    If clf IsNot Nothing Then
                                        ' A classification with several matching classification

@@ -205,13 +205,17 @@ Namespace SolbeLia.ObveVik
       Dim classifications = New List(Of ClassificationSectionBase)()
       Dim parentMode = Me.FindParent(Of ModeSection)()
 
+      If parentMode Is Nothing Then
+        Return classifications
+      End If
+
       Dim helper As Action(Of ClassificationSectionBase)
       helper = Sub(c As ClassificationSectionBase)
                  Dim variable As ClassificationVariable
                  For Each variable In c.Variables
                    ' The Contains check lists a classification once, even when several of its
                    ' variables reference the same variable.
-                   If variable.VariableRef = VariableRef AndAlso Not classifications.Contains(c) Then
+                   If Not String.IsNullOrEmpty(VariableRef) AndAlso variable.VariableRef = VariableRef AndAlso Not classifications.Contains(c) Then
                      classifications.Add(c)
                    End If
                  Next

@@ -157,6 +157,8 @@ Public Class VariableTargetSection
                 newVar = ReplceWith(Of SolidWorksMaterialDataVariableTargetSection)(innerVar)
             Case "ActivityVariable"
                 newVar = ReplceWith(Of ActivityVariableTargetSection)(innerVar)
+            Case "Setting"
+                newVar = ReplceWith(Of SettingVariableTargetSection)(innerVar)
         End Select
 
         If newVar IsNot Nothing Then
@@ -503,7 +505,7 @@ Public Class ActivityVariableTargetSection
 
     Private _path As String
     Protected Overrides Function CreateElement() As XElement
-        Dim target = <var:ActivityVariable xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
+        Dim target = <var:ActivityVariable Id=<%= Guid.NewGuid().ToString %> xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
         Return target
     End Function
 

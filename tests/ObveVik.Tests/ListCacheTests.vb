@@ -126,6 +126,16 @@ Public Class ListCacheTests
     End Sub
 
     <Fact>
+    Public Sub SynchronizeLists_SplitsAtATabThatTheSeparatorLineNames()
+        IO.File.WriteAllText(Path.Combine(_folder, "materials.txt"), "set separator " & vbTab & vbCrLf & "Code" & vbTab & "Material" & vbTab & "Density" & vbCrLf & "S235" & vbTab & "Steel S235" & vbTab & "7850" & vbCrLf)
+        Dim host = Synchronize(ProfileFile(), "Automatic")
+
+        Dim materials = host.Application.Profile.Root.Lists.FileLists.FindChildren(Of TextFileSection)().Single()
+        Assert.Equal({"Code", "Material", "Density"}, materials.Columns.Select(Function(c) c.Name))
+        Assert.Equal({"S235|Steel S235|7850"}, ReadCache(materials.Id, materials.Columns.Select(Function(c) c.Id).ToArray()))
+    End Sub
+
+    <Fact>
     Public Sub SynchronizeLists_SkipsAnUnchangedFileListUnlessManualIsAsked()
         Dim profileFile = Me.ProfileFile()
         Synchronize(profileFile, "Automatic")
@@ -146,6 +156,30 @@ Public Class ListCacheTests
         Dim failure = Assert.IsType(Of SolbeLia.Interfaces.Application.UserFriendlyException)(host.Errors.Single())
         Assert.StartsWith("Failed to synchronize lists:", failure.Message)
         Assert.Equal(2, ReadCache(SuppliersId, "id").Count)
+    End Sub
+
+    <Fact>
+    Public Sub SynchronizeLists_LeavesTheMissingValuesOfAnEmbeddedRowEmpty()
+        Const GradesId As String = "11000000-0000-0000-0000-000000001021"
+        Dim profileFile = Me.ProfileFile()
+        IO.File.WriteAllText(profileFile, IO.File.ReadAllText(profileFile).Replace("</cw:Feature>",
+            $"<cw:CreateSectionFeature Id=""11000000-0000-0000-0000-000000000021"" SectionTypeName=""RegularListSection"" ParentRef=""RegularLists@Lists@Root"" Index=""0"">
+               <cw:List Id=""{GradesId}"" Name=""Grades""><cw:LegacyDataRows>
+                 <cw:LegacyDataRow><cw:Data>S235</cw:Data><cw:Data>Structural</cw:Data></cw:LegacyDataRow>
+                 <cw:LegacyDataRow><cw:Data>X1</cw:Data></cw:LegacyDataRow>
+               </cw:LegacyDataRows></cw:List>
+             </cw:CreateSectionFeature>
+             <cw:CreateSectionFeature Id=""11000000-0000-0000-0000-000000000022"" SectionTypeName=""DataColumnSection"" ParentRef=""{GradesId}"" Index=""0"">
+               <cw:Column Id=""11000000-0000-0000-0000-000000001022"" Name=""Code"" />
+             </cw:CreateSectionFeature>
+             <cw:CreateSectionFeature Id=""11000000-0000-0000-0000-000000000023"" SectionTypeName=""DataColumnSection"" ParentRef=""{GradesId}"" Index=""1"">
+               <cw:Column Id=""11000000-0000-0000-0000-000000001023"" Name=""Use"" />
+             </cw:CreateSectionFeature>
+            </cw:Feature>"))
+        Dim host = Synchronize(profileFile, "Automatic")
+
+        Assert.Empty(host.Errors)
+        Assert.Equal({"S235|Structural", "X1|"}, ReadCache(GradesId, "11000000-0000-0000-0000-000000001022", "11000000-0000-0000-0000-000000001023"))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -60,4 +60,40 @@ Partial Public Class EditorJobsTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub MaterialListListsMaterialsOfADatabaseNamedWithItsFolder()
+        Dim databaseFile = RegisterMaterialDatabase()
+        Try
+            Dim mode = OpenInEditor(CopyOfProfile("Materials.cwpx"))
+            Dim list = mode.Profile.Root.AllSections.OfType(Of MaterialListSection)().Single()
+            list.AddChild(Of MaterialDatabaseSection)().FileName = databaseFile
+
+            Dim editor = ReadMaterialList(mode, list)
+            Assert.True(editor.IsValid, editor.ErrorMessage)
+            Assert.Equal({"Plain Carbon Steel", "Stainless Steel"}, editor.DataTable.Rows.Cast(Of Global.System.Data.DataRow)().Select(Function(r) CStr(r("Material Name"))))
+        Finally
+            Registry.CurrentUser.DeleteSubKeyTree(MaterialsVersionKey, False)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MaterialDatabaseAddedTwiceIsInTheListOnce()
+        RegisterMaterialDatabase()
+        Try
+            Dim mode = OpenInEditor(CopyOfProfile("Materials.cwpx"))
+            Dim list = mode.Profile.Root.AllSections.OfType(Of MaterialListSection)().Single()
+            Dim editor = ReadMaterialList(mode, list)
+            editor.SelectedDatabaseKey = editor.RegistryDatabases.First()
+            editor.UpdateDatabases()
+            Dim database = editor.Databases.Single()
+
+            database.AddToListCommand.Execute(Nothing)
+            database.AddToListCommand.Execute(Nothing)
+
+            Assert.Equal({"Steels"}, list.FindChildren(Of MaterialDatabaseSection)().Select(Function(d) d.Name))
+        Finally
+            Registry.CurrentUser.DeleteSubKeyTree(MaterialsVersionKey, False)
+        End Try
+    End Sub
+
 End Class
