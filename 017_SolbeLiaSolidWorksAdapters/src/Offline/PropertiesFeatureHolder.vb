@@ -169,9 +169,9 @@ Public Class PropertiesFeatureHolder
             Dim delegateDeleteCustomProperty As DeleteCustomPropertyDelegate
             Dim delegateAddCustomProperty As AddCustomPropertyDelegate
 
-            ' Here only a Nothing configuration selects document level. An empty name is passed to
-            ' GetConfigurationByName, unlike in GetParameterValue.
-            If configuration Is Nothing Then
+            ' A Nothing configuration or an empty configuration name both select document level,
+            ' as in GetParameterValue.
+            If configuration Is Nothing OrElse String.IsNullOrEmpty(configuration.Name) Then
                 customPropertyNames = DirectCast(doc, SwDocumentMgr.ISwDMDocument11).GetCustomPropertyNames()
                 delegateCustomProperty = AddressOf doc.SetCustomProperty
                 delegateDeleteCustomProperty = AddressOf doc.DeleteCustomProperty
