@@ -86,9 +86,10 @@ Namespace Online
                         If matchedFolders.Count > 0 Then
                             Dim parameterFolder As XElement = matchedFolders.First
                             If Not String.IsNullOrEmpty(parameterFolder.@ParameterPath) Then
-                                ' This writes only the last child's value, not the concatenation;
-                                ' with no children it writes ParameterValue.Empty.
-                                _targetSelection.ParameterValue(parameterFolder.@ParameterPath) = selectionValue
+                                ' This writes the concatenated values of all children.
+                                value.EvaluatedValue = evaluatedValue.ToString
+                                value.Expression = expression.ToString
+                                _targetSelection.ParameterValue(parameterFolder.@ParameterPath) = value
                             End If
                         End If
                     End If
