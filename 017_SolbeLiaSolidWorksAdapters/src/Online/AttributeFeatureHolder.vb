@@ -67,10 +67,10 @@ Namespace Online
                 If _attributeInstance IsNot Nothing Then
                     Dim parameter As SwApp.Parameter = CType(_attributeInstance.GetParameter("Data"), SwApp.Parameter)
                     Dim userSectionStringValue As String = parameter.GetStringValue
-                    ' Stored text is parsed only if it is non-empty and contains neither the bare
-                    ' nor the default-namespace CWData start tag. Any other text leaves the empty
+                    ' Stored text is parsed only if it is non-empty and does not contain the bare
+                    ' CWData start tag. Any other text leaves the empty
                     ' default root in place.
-                    If Not String.IsNullOrEmpty(userSectionStringValue) AndAlso Not userSectionStringValue.Contains("<CWData>") AndAlso Not userSectionStringValue.Contains("<CWData xmlns=" & Chr(34) & "http://www.solbelia.com/ObveVik/AttributeData.xsd" & Chr(34) & ">") Then
+                    If Not String.IsNullOrEmpty(userSectionStringValue) AndAlso Not userSectionStringValue.Contains("<CWData>") Then
                         Try
                             ' Only XmlException is caught. Malformed text is traced and the empty
                             ' root is kept instead of failing the read.
