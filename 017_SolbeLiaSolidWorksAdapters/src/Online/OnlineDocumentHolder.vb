@@ -263,6 +263,7 @@ Namespace Online
     ''' </summary>
     Protected Overrides Sub UpdateFeatures()
       MyBase.UpdateFeatures()
+      _components = Nothing
 
       Trace.WriteLine(String.Format("*** Updating features of {0} ***", Me.FileName))
 
@@ -461,8 +462,9 @@ Namespace Online
       Dim doc As ModelDoc2
       Dim rootComponent As Component2
       Debug.Print("*** Getting component of " & componentFeature.Info.Name & "@" & Me.FileName & " ***")
-      ' The child list is read once from the active configuration's root component and is only
-      ' filled while _components is Nothing, so later component changes are not seen.
+      ' The child list is read from the active configuration's root component and is only
+      ' filled while _components is Nothing. UpdateFeatures clears it, so the components of a
+      ' feature update are seen.
       If _components Is Nothing Then
         doc = Document
         configuration = doc.GetActiveConfiguration
