@@ -151,7 +151,6 @@ Namespace Online
           newFeatureName.Append(trackedFeatureInfo.ParentDocument.FileName)
           Exit While
         Else
-          newFeatureName.Append(trackedFeatureInfo.ParentFeature.Name)
           trackedFeatureInfo = trackedFeatureInfo.ParentFeature
         End If
 
