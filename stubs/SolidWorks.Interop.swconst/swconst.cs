@@ -787,6 +787,7 @@ namespace SolidWorks.Interop.swconst
 
     public enum swSetValueReturnStatus_e
     {
+        swSetValue_Successful = 0,
     }
 
     public enum swSheetMetalBendNotesBorderSize_e

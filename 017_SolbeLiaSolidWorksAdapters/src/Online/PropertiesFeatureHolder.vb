@@ -175,10 +175,10 @@ Namespace Online
               StructuredTraceSource.Instance.TraceInformation(String.Format("Failed to delete custom property {0}", _name))
             End If
           Else
-            ' The returned status is only traced. The result is True whatever Set reports.
+            ' The returned status is traced. The result is True only when Set reports success.
             Dim res As Global.SolidWorks.Interop.swconst.swSetValueReturnStatus_e = CType(manager.Set(_name, newValue.Expression), Global.SolidWorks.Interop.swconst.swSetValueReturnStatus_e)
             StructuredTraceSource.Instance.TraceInformation(String.Format("Modifying custom property {0} returned {1}", _name, res))
-            result = True
+            result = (res = Global.SolidWorks.Interop.swconst.swSetValueReturnStatus_e.swSetValue_Successful)
           End If
         Else
           ' property was not found, might need to be added 
@@ -225,8 +225,8 @@ Namespace Online
           ci = New ConfigurationInfo(Configuration)
         End If
         ParentDocument.Invalidate(featureInfo, pi, ci)
-        StructuredTraceSource.Instance.Leave()
       End If
+      StructuredTraceSource.Instance.Leave()
       Return returnValue
     End Function
 
@@ -244,8 +244,8 @@ Namespace Online
           ci = New ConfigurationInfo(Configuration)
         End If
         ParentDocument.Invalidate(featureInfo, pi, ci)
-        StructuredTraceSource.Instance.Leave()
       End If
+      StructuredTraceSource.Instance.Leave()
       Return returnValue
     End Function
 
@@ -263,8 +263,8 @@ Namespace Online
           ci = New ConfigurationInfo(Configuration)
         End If
         ParentDocument.Invalidate(featureInfo, pi, ci)
-        StructuredTraceSource.Instance.Leave()
       End If
+      StructuredTraceSource.Instance.Leave()
       Return returnValue
     End Function
 
