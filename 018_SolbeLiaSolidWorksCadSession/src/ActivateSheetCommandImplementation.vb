@@ -46,11 +46,12 @@ Public Class ActivateSheetCommandImplementation
         Dim toActivate = Command.SheetName.ToLower()
 
         ' Checking membership first separates a missing sheet from an activation the API refuses.
-        If (Not sheetNames.Select(Function(n) n.ToLower()).Contains(toActivate)) Then
+        Dim actualName = sheetNames.FirstOrDefault(Function(n) n.ToLower() = toActivate)
+        If (actualName Is Nothing) Then
             Throw New ActivatingSheetFailedException("Sheet not found: " + Command.EffectiveSelectionName, Command.EffectiveSelectionName)
         End If
 
-        If Not drawing.ActivateSheet(toActivate) Then
+        If Not drawing.ActivateSheet(actualName) Then
             Throw New ActivatingSheetFailedException("Activating sheet failed.", Command.EffectiveSelectionName)
         End If
 
