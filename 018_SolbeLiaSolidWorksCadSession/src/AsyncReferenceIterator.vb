@@ -573,7 +573,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                     Return Sub(e As AsyncJobEngine, token As CancellationToken)
                                logger.LogVerbose("Reading offline features of {0}", ref.Key)
                                Try
-                                   Dim path = ref.ReferencedDocumentPath
+                                   Dim path = If(resolveMissingPath(ref.ReferencedDocumentPath), ref.ReferencedDocumentPath)
                                    If Not IO.File.Exists(path) Then
                                        logger.LogError("File not found: " & path)
                                        Throw New DocumentReferenceReaderException($"File '{path}' not found")
@@ -603,7 +603,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                     Return Sub(e As AsyncJobEngine, token As CancellationToken)
                                logger.LogVerbose("Reading offline component order of {0}", ref.Key)
                                Try
-                                   Dim path = ref.ReferencedDocumentPath
+                                   Dim path = If(resolveMissingPath(ref.ReferencedDocumentPath), ref.ReferencedDocumentPath)
                                    If Not IO.File.Exists(path) Then
                                        logger.LogError("File not found: " & path)
                                        Throw New DocumentReferenceReaderException($"File '{path}' not found")
@@ -633,7 +633,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                                Dim settings As IDictionary(Of String, Object) = Nothing
                                logger.LogVerbose("Reading offline properties of {0}", ref.Key)
                                Try
-                                   Dim path = ref.ReferencedDocumentPath
+                                   Dim path = If(resolveMissingPath(ref.ReferencedDocumentPath), ref.ReferencedDocumentPath)
                                    If Not IO.File.Exists(path) Then
                                        logger.LogError("File not found: " & path)
                                        Throw New DocumentReferenceReaderException($"File '{path}' not found")
