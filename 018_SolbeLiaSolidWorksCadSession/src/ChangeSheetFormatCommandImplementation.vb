@@ -18,7 +18,7 @@ Public Class ChangeSheetFormatCommandImplementation
     End Sub
 
     Public Overrides Sub Execute(token As CancellationToken)
-        Dim drawing As DrawingDoc = CType(GetActiveModel(), DrawingDoc)
+        Dim drawing As DrawingDoc = TryCast(GetActiveModel(), DrawingDoc)
 
         If drawing Is Nothing Then
             Throw New NoActiveDocumentException()
@@ -34,7 +34,7 @@ Public Class ChangeSheetFormatCommandImplementation
         ' A path without a format extension gets .slddrt appended, e.g. A3 becomes A3.slddrt. The
         ' extension check is case-sensitive.
         If Not (newFormat.EndsWith(".slddrt") Or newFormat.EndsWith(".drt")) Then
-            newFormat = String.Format(newFormat + ".slddrt")
+            newFormat = newFormat + ".slddrt"
         End If
 
         ' Checked before SetupSheet3 so a bad path is reported as a FileNotFoundException naming
@@ -58,7 +58,7 @@ Public Class ChangeSheetFormatCommandImplementation
             If (Not success) Then
                 Throw New InvalidOperationException("Changing sheet format failed.")
             End If
-        Catch ex As ChangeSheetFormatFailedException
+        Catch ex As InvalidOperationException
             Throw New ChangeSheetFormatFailedException("Unable to modify current sheet to the requested format.")
         End Try
     End Sub
