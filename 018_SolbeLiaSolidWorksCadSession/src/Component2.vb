@@ -279,7 +279,7 @@ Namespace SolbeLia.SolidWorks.CadSession
             _name = _name & "-" & index
             ' Suppression is asked only for this item's configuration, and the first answer is
             ' used. An empty result gives False.
-            Dim q = CType(_feature.IsSuppressed2(1, New String() {_configurationName}), Array).Cast(Of Boolean)()
+            Dim q = CType(_feature.IsSuppressed2(swInConfigurationOpts_e.swSpecifyConfiguration, New String() {_configurationName}), Array).Cast(Of Boolean)()
             _isSuppressed = q.FirstOrDefault()
             _classificationBitmask = GetClassificationBitmask(_feature)
         End Sub
