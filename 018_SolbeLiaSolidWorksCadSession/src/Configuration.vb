@@ -85,8 +85,8 @@ Namespace SolbeLia.SolidWorks.CadSession
         End Property
         ''' <summary>
         ''' This follows parent configurations while the source is the parent's name. When no parent
-        ''' is left, it falls back to Name. Name is always this configuration's own name, so a
-        ''' parent set to use its configuration name still yields this configuration's name.
+        ''' is left, it falls back to Name. A configuration reached this way that is set to use
+        ''' its configuration name yields that configuration's own name.
         ''' </summary>
         Public Overrides ReadOnly Property PartNumber As String
             Get
@@ -97,7 +97,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                 While True
                     Select Case nativeConfiguration.BOMPartNoSource
                         Case swBOMPartNumberSource_e.swBOMPartNumber_ConfigurationName
-                            Return Name
+                            Return nativeConfiguration.Name
                         Case swBOMPartNumberSource_e.swBOMPartNumber_DocumentName
                             ' This returns the document's FileName, not a configuration name.
                             Return doc.FileName

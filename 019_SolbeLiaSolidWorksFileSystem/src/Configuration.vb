@@ -68,15 +68,14 @@ Public Class Configuration
 			End If
 
 			' Walks up the parent chain while the source is ParentName. The first ancestor with
-			' another source decides. ConfigurationName still returns this configuration's own
-			' Name, not the ancestor's. A parent lookup that yields Nothing ends the walk with
-			' Name.
+			' another source decides. ConfigurationName returns the name of the configuration
+			' reached. A parent lookup that yields Nothing ends the walk with Name.
 			Do
 				Select Case CType(nativeConfiguration.BOMPartNoSource, swDmBOMPartNumberSource)
 					Case swDmBOMPartNumberSource.swDmBOMPartNumber_UserSpecified
 						Return nativeConfiguration.AlternateName
 					Case swDmBOMPartNumberSource.swDmBOMPartNumber_ConfigurationName
-						Return Name
+						Return nativeConfiguration.Name
 					Case swDmBOMPartNumberSource.swDmBOMPartNumber_DocumentName
 						Return Me.Document.FileName
 					Case swDmBOMPartNumberSource.swDmBOMPartNumber_ParentName

@@ -833,8 +833,9 @@ Public Class Document
 
     ''' <summary>
     ''' Follows ParentName sources up through parent configurations until one gives a definite
-    ''' answer. The configuration-name and fallback cases return the name originally passed in,
-    ''' not a parent's name. A missing configuration also returns that name.
+    ''' answer. The configuration-name case returns the name of the configuration reached; the
+    ''' fallback case returns the name originally passed in. A missing configuration also returns
+    ''' that name.
     ''' </summary>
     Public Function GetPartNo(configurationName As String) As String
         If _document Is Nothing Then Return Nothing
@@ -845,7 +846,7 @@ Public Class Document
                 Case Global.SolidWorks.Interop.swdocumentmgr.swDmBOMPartNumberSource.swDmBOMPartNumber_UserSpecified 'document's partno
                     Return config.AlternateName
                 Case Global.SolidWorks.Interop.swdocumentmgr.swDmBOMPartNumberSource.swDmBOMPartNumber_ConfigurationName 'value in the documents cfg name field
-                    Return configurationName
+                    Return config.Name
                 Case Global.SolidWorks.Interop.swdocumentmgr.swDmBOMPartNumberSource.swDmBOMPartNumber_DocumentName 'filename of the document
                     Return Me.FileName
                 Case Global.SolidWorks.Interop.swdocumentmgr.swDmBOMPartNumberSource.swDmBOMPartNumber_ParentName
