@@ -106,8 +106,11 @@ Public Class ConfigurationCommandImplementation
                     End If
                 End If
             Finally
-                ' Runs on every exit, including the early returns and exceptions.
-                document.ClearSelection()
+                ' Runs on every exit, including the early returns and exceptions. Selection-only
+                ' mode keeps the selection it made.
+                If Not Command.DoSelectionOnly Then
+                    document.ClearSelection()
+                End If
             End Try
         End If
     End Sub
