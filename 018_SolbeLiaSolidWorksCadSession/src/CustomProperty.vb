@@ -55,8 +55,8 @@ Public Class CustomProperty
     End Sub
 
     ''' <summary>
-    ''' The document-level path looks the property up by the stripped name, while the parent-feature
-    ''' path uses Info.Name as given.
+    ''' Both the document-level path and the parent-feature path look the property up by the
+    ''' stripped name.
     ''' </summary>
     Protected Overrides Function ReadValue() As Interfaces.Cad.ParameterValue
         Dim propertyName As String = Info.Name
@@ -84,7 +84,7 @@ Public Class CustomProperty
             Dim wasResolved As Boolean
             Dim isLinked As Boolean
             If propMgr IsNot Nothing Then
-                propMgr.Get6(Info.Name, context.ReadCachedValues, linkValueOut, evaluatedValueOut, wasResolved, isLinked)
+                propMgr.Get6(_parameterName, context.ReadCachedValues, linkValueOut, evaluatedValueOut, wasResolved, isLinked)
             End If
         End If
 
