@@ -53,11 +53,13 @@ Namespace SolbeLia.SolidWorks.CadSession
 					doc.ClearSelection()
 				End If
 			ElseIf SelectById(doc, Command.EffectiveSelectionName, "SHEET") And swSelectionMgr.GetSelectedObjectType2(1) = swSelectType_e.swSelSHEETS Then
-				If Not OnExecute(doc) Then
-					Throw New DeleteComponentFailedException("Deletion of component failed.", selectionName)
-				End If
+				If Not Command.DoSelectionOnly Then
+					If Not OnExecute(doc) Then
+						Throw New DeleteComponentFailedException("Deletion of component failed.", selectionName)
+					End If
 
-				doc.ClearSelection()
+					doc.ClearSelection()
+				End If
 			ElseIf SelectById(doc, selectionName, "DRAWINGVIEW") And swSelectionMgr.GetSelectedObjectType3(1, 0) = swSelectType_e.swSelDRAWINGVIEWS Then
 				If Not Command.DoSelectionOnly Then
 					If Not OnExecute(doc) Then

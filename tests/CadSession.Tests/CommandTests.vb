@@ -94,6 +94,22 @@ Public Class CommandTests
         Assert.Throws(Of RunningMacroFailedException)(Sub() Run(session, New RunSolidWorksMacroCommand(macro, "Module1.Main")))
     End Sub
 
+    ' A delete command in selection-only mode on a drawing sheet selects the sheet and deletes nothing.
+    <Fact>
+    Public Sub DeletingASheetInSelectionOnlyModeOnlySelectsIt()
+        Dim drawing = Path.Combine(NewFolder(), "Plate.SLDDRW")
+        File.WriteAllText(drawing, <StandInDocument type="3"><Sheet name="Sheet1"/><Sheet name="Sheet2"/></StandInDocument>.ToString())
+        Dim sw As New SldWorks()
+        Dim session = NewSession(sw)
+        Run(session, New OpenDocumentCommand(drawing))
+
+        Run(session, New DeleteFeatureCommand("Sheet2") With {.DoSelectionOnly = True})
+
+        Dim document = sw.GetOpenDocument(drawing)
+        Assert.Equal({"Sheet1", "Sheet2"}, CType(DirectCast(document, DrawingDoc).GetSheetNames(), String()))
+        Assert.Equal(19, DirectCast(document.SelectionManager, SelectionMgr).GetSelectedObjectType2(1))
+    End Sub
+
     ' A command on a document that isn't there fails with the missing file's name.
     <Fact>
     Public Sub OpeningAMissingDocumentFails()
