@@ -63,7 +63,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                             ' independent. Reusing one would let later rows overwrite items the
                             ' caller already holds.
                             revisionInfo = New InterfaceCad.RevisionInfo
-                            For columnValue = 0 To columnCount
+                            For columnValue = 0 To columnCount - 1
                                 ' Get text in the table for the current column.
                                 Dim text As String = annotation.Text2(rowValue, columnValue, False)
 
