@@ -339,7 +339,7 @@ Partial Public Class Document
 					' Iterate through all views
 					Dim drawingView = CType(drawing.GetFirstView, Global.SolidWorks.Interop.sldworks.View)
 					While Not drawingView Is Nothing
-						Dim noteArray As Array = drawingView.GetNotes
+						Dim noteArray As Array = If(CType(drawingView.GetNotes, Array), New Object() {})
 						For Each viewNote As Global.SolidWorks.Interop.sldworks.Note In noteArray
 							If cancellationToken.IsCancellationRequested Then Return
 							linkText = viewNote.PropertyLinkedText
@@ -671,11 +671,12 @@ Partial Public Class Document
 			Dim sheetIsEmpty =
 				Function(name As String) As Boolean
 					' A sheet counts as not empty when, in some inner view array, the first view
-					' with a sheet lies on that sheet. With no views at all, every sheet is empty.
+					' after the sheet's own view that has a sheet lies on that sheet. With no
+					' views at all, every sheet is empty.
 					Dim va = CType(drawing.GetViews, Array)
 					If va Is Nothing OrElse va.Length = 0 Then Return True
 					For Each v As Array In va
-						For Each v2 As Global.SolidWorks.Interop.sldworks.View In v
+						For Each v2 As Global.SolidWorks.Interop.sldworks.View In v.Cast(Of Object).Skip(1)
 							Dim sh = v2.Sheet
 							If Not sh Is Nothing Then
 								If sh.GetName.ToLowerInvariant <> name Then
@@ -710,17 +711,18 @@ Partial Public Class Document
 			pdfData.SetSheets(swExportDataSheetsToExport_e.swExportData_ExportSpecifiedSheets, filteredSheets)
 		End If
 		saveOption = swSaveAsOptions_e.swSaveAsOptions_Silent Or swSaveAsOptions_e.swSaveAsOptions_Copy
+		Dim exported As Boolean
 		Try
 			' Do not raise any events when exporting the file
 			swContext.SolidWorks = Nothing
-			NativeDocument.Extension.SaveAs(fileName, 0, saveOption, pdfData, errors, warnings)
+			exported = NativeDocument.Extension.SaveAs(fileName, 0, saveOption, pdfData, errors, warnings)
 		Finally
 			' Restore application object and raising events
 			swContext.SolidWorks = swApplication
 			pdfData.ViewPdfAfterSaving = exportPdfViewSave
 		End Try
 		If handlersAttached Then Me.AddHandlers()
-		Return True
+		Return exported
 	End Function
 
 	''' <summary>
@@ -1204,6 +1206,7 @@ Partial Public Class Document
 			' Nothing instead of the old document.
 			Dim swApplication As SldWorks = CType(Context, DocumentContext).SolidWorks
 			_nativeDocument = swApplication.GetOpenDocument(Me.FullPath)
+			If Not _nativeDocument Is Nothing Then AddHandlers()
 		End If
 		Return 0
 	End Function
@@ -1284,17 +1287,24 @@ Partial Public Class Document
 	' 0 - Tell SolidWorks to continue with operation, the return value is ignored
 	' non-zero value - Tell SolidWorks to cancel the operation
 	Private Function ActiveConfigurationChangePostNotifyHandler() As Integer
-		' A new Configuration wrapper is always made for the native active configuration instead
-		' of being taken from Configurations. The previous active wrapper is disposed after the
-		' switch and before the feed.
+		' The wrapper for the native active configuration is taken from Configurations, or made
+		' and stored there. The previous active wrapper is disposed after the switch and before
+		' the feed only when Configurations does not hold it.
 		Dim previousConfiguration As IConfiguration = Me.ActiveConfiguration
 		Dim swActiveConfiguration As Global.SolidWorks.Interop.sldworks.Configuration = _nativeDocument.GetActiveConfiguration
 		If (swActiveConfiguration Is Nothing) Then
 			MyBase.SetActiveConfiguration(Nothing)
 		Else
-			MyBase.SetActiveConfiguration(New Configuration(Me, swActiveConfiguration.Name))
+			Dim newConfiguration As IConfiguration
+			If Configurations.ContainsKey(swActiveConfiguration.Name) Then
+				newConfiguration = Configurations(swActiveConfiguration.Name)
+			Else
+				newConfiguration = New Configuration(Me, swActiveConfiguration.Name)
+				Configurations.Add(swActiveConfiguration.Name, newConfiguration)
+			End If
+			MyBase.SetActiveConfiguration(newConfiguration)
 		End If
-		If Not previousConfiguration Is Nothing Then
+		If Not previousConfiguration Is Nothing AndAlso Not (Configurations.ContainsKey(previousConfiguration.Name) AndAlso Configurations(previousConfiguration.Name) Is previousConfiguration) Then
 			CType(previousConfiguration, IDisposable).Dispose()
 		End If
 		NotifyOnNext(New ActiveConfigurationChangedFeed(Me))
