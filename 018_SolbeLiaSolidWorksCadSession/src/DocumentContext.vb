@@ -381,6 +381,9 @@ Namespace SolbeLia.SolidWorks.CadSession
       ' "CLSID\{<clsId>}\InprocServer32".
       Dim key As String = String.Format("CLSID\{{{0}}}\InprocServer32", clsId)
       Using regKey As RegistryKey = Registry.ClassesRoot.OpenSubKey(key, False)
+        If regKey Is Nothing Then
+          Throw New ArgumentException("Add-in class is not registered: " & clsId, "clsId")
+        End If
         ' CodeBase holds a file URI. LocalPath turns it into a plain file-system path for
         ' LoadAddIn.
         Dim fileName As String = New Uri(regKey.GetValue("CodeBase")).LocalPath
@@ -492,6 +495,9 @@ Namespace SolbeLia.SolidWorks.CadSession
           document = doc
         End If
       End Try
+      If document Is Nothing Then
+        Throw New OpeningDocumentFailedException("Failed to open document: " & documentPath)
+      End If
       ' Both paths end with the document made active.
       document.Activate()
       Return document
