@@ -89,10 +89,10 @@ Namespace SolbeLia.SolidWorks.CadSession
 				AssemblyDoc
 			)
 
-			' The component is added by the title of the open document, at the origin, in its
+			' The component is added by the full path of the open document, at the origin, in its
 			' current configuration.
 			Dim component As Component2 = asmDoc.AddComponent5 (
-				componentDoc.GetTitle,
+				componentDoc.GetPathName,
 				CInt (swAddComponentConfigOptions_e.swAddComponentConfigOptions_CurrentSelectedConfig),
 				"",
 				False,
