@@ -132,6 +132,10 @@ Namespace SolbeLia.SolidWorks.CadSession
             Dim nativeDocument As ModelDoc2 = cadDocument.NativeDocument
 
             Dim massProperty As MassProperty2 = DirectCast(nativeDocument.Extension.CreateMassProperty2(), MassProperty2)
+            ' When no mass property object can be created, nothing is changed.
+            If (massProperty Is Nothing) = True Then
+                Return
+            End If
             Dim mpOverrideOptions As MassPropertyOverrideOptions = DirectCast(massProperty.GetOverrideOptions(), MassPropertyOverrideOptions)
 
             Dim massValue As Double
@@ -422,6 +426,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 
         Friend Sub New(ByVal paramInfo As IParameterInfo, ByVal paramConfiguration As IConfiguration, ByVal useDocUnit As Boolean)
             MyBase.New(paramInfo, paramConfiguration)
+            _useDocumentUnit = useDocUnit
         End Sub
 
 #End Region
