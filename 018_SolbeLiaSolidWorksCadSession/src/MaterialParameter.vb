@@ -28,7 +28,7 @@ Public Class Material
         If (Me.Info.Feature.ParentFeature IsNot Nothing) AndAlso Me.Info.Feature.ParentFeature.Type = FeatureType.CutListItem Then
             Dim thePartDoc As SolidWorksAlias.PartDoc = CType(Me.Info.Feature.Document, SolbeLia.SolidWorks.CadSession.Document).NativeDocument
             ' With no configuration, the body material is read from the active configuration.
-            If Me.Configuration Is Nothing Then configurationName = Me.Info.Feature.Document.ActiveConfigurationName
+            If Me.Configuration Is Nothing Then configurationName = Me.Info.Feature.Document.ActiveConfigurationName Else configurationName = Me.Configuration.Name
 
             'Get folder feature from name
             Dim nFeature As SolidWorksAlias.Feature = thePartDoc.FeatureByName(Me.Info.Feature.ParentFeature.Name)
@@ -87,11 +87,11 @@ Public Class Material
         Dim materialReference As String = String.Empty
         Dim materialValue As String = String.Empty
         Dim separator As Char = "|"c
-        ' Split on '|'. The first part becomes the material name and the second the reference.
+        ' Split on '|'. The first part becomes the reference and the second the material name.
         ' Further parts are ignored, and missing parts stay empty.
         Dim values As Queue(Of String) = New Queue(Of String)(expression.Split(separator))
-        If values.Count > 0 Then materialValue = values.Dequeue()
         If values.Count > 0 Then materialReference = values.Dequeue()
+        If values.Count > 0 Then materialValue = values.Dequeue()
         If values.Count > 0 Then values.Dequeue()
 
         'Assign material only to the specified configuration
