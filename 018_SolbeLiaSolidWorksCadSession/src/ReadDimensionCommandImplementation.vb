@@ -27,7 +27,7 @@ Namespace SolbeLia.SolidWorks.CadSession
             ' Dimension types other than the three listed leave DimensionValue unchanged.
             Select Case dimension.GetType
                 Case Global.SolidWorks.Interop.swconst.swDimensionParamType_e.swDimensionParamTypeDoubleLinear
-                    Command.DimensionValue = dimension.SystemValue / Math.PI * 180
+                    Command.DimensionValue = dimension.SystemValue * 1000
                 Case Global.SolidWorks.Interop.swconst.swDimensionParamType_e.swDimensionParamTypeUnknown
                     Command.DimensionValue = dimension.SystemValue * 1000
                 Case Global.SolidWorks.Interop.swconst.swDimensionParamType_e.swDimensionParamTypeDoubleAngular

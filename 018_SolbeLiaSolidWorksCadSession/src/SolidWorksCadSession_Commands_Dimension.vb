@@ -86,10 +86,7 @@ Public Class DimensionCommandImplementation
         End If
 
         Select Case dimension.GetType()
-            Case 1
-                ' Degrees to radians for SystemValue, e.g. 90 becomes about 1.5708.
-                dimension.SystemValue = Me.Command.DimensionValue * System.Math.PI / 180
-            Case 0
+            Case 0, 1
                 ' Divided by 1000 before it goes into SystemValue, e.g. 25 becomes 0.025.
                 dimension.SystemValue = CDbl(Me.Command.DimensionValue) / 1000
             Case 2

@@ -110,6 +110,23 @@ Public Class CommandTests
         Assert.Equal(19, DirectCast(document.SelectionManager, SelectionMgr).GetSelectedObjectType2(1))
     End Sub
 
+    ' A length dimension reads in millimetres, and a value set in millimetres reads back the same.
+    <Fact>
+    Public Sub ReadAndSetALengthDimension()
+        Dim plate = Path.Combine(NewFolder(), "Plate.SLDPRT")
+        File.WriteAllText(plate, <StandInDocument type="1"><Dimension name="D1@Sketch1@Plate.Part" value="0.025"/></StandInDocument>.ToString())
+        Dim session = NewSession(New SldWorks())
+        Run(session, New OpenDocumentCommand(plate))
+
+        Dim read As New ReadDimensionCommand("D1@Sketch1")
+        Run(session, read)
+        Assert.Equal(25.0, read.DimensionValue, 6)
+
+        Run(session, New DimensionCommand With {.DimensionName = "D1@Sketch1", .DimensionValue = 40})
+        Run(session, read)
+        Assert.Equal(40.0, read.DimensionValue, 6)
+    End Sub
+
     ' A command on a document that isn't there fails with the missing file's name.
     <Fact>
     Public Sub OpeningAMissingDocumentFails()
