@@ -19,7 +19,8 @@ Namespace SolbeLia.SolidWorks.CadSession
 			End If
 
 			' For an unsaved document this reflects an empty path.
-			Command.DirectoryName = Path.GetDirectoryName (doc.GetPathName)
+			Dim pathName = doc.GetPathName
+			Command.DirectoryName = If (String.IsNullOrEmpty (pathName), String.Empty, Path.GetDirectoryName (pathName))
 		End Sub
 	End Class
 End Namespace
