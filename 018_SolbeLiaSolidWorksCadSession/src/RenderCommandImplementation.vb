@@ -31,8 +31,11 @@ Public Class RenderCommandImplementation
         End If
         rendererOptions.RenderType = CInt(Command.RenderType)
         rendererOptions.ContourCartoonRenderingEnabled = Command.EnableContourCartoonRendering
-        swRayTraceRenderer.RenderToFile(Command.FileName, 0, 0)
+        Dim rendered As Boolean = swRayTraceRenderer.RenderToFile(Command.FileName, 0, 0)
         swRayTraceRenderer.CloseRayTraceRender()
+        If Not rendered Then
+            Throw New Global.System.InvalidOperationException("Rendering to file failed: " & Command.FileName)
+        End If
     End Sub
 End Class
 End Namespace
