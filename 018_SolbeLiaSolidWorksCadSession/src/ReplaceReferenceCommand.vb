@@ -14,7 +14,7 @@ Public Class ReplaceReferenceCommandImplementation
     ''' "Parts\A.SLDPRT" under "C:\Job" gives "C:\Job\Parts\A.SLDPRT".
     ''' </summary>
     Private Function ResolvePath(path As String) As String
-        If System.IO.Path.IsPathRooted(path) Then
+        If String.IsNullOrEmpty(path) OrElse System.IO.Path.IsPathRooted(path) Then
             Return path
         Else
             Return System.IO.Path.Combine(Command.SourceInfo.RootDirectoryName, path)
