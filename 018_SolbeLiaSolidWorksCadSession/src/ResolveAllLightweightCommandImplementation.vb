@@ -72,7 +72,9 @@ Namespace SolbeLia.SolidWorks.CadSession
 			' Guards against a Nothing document; otherwise resolves every lightweight component in
 			' the assembly.
 			If obj IsNot Nothing Then
-				obj.ResolveAllLightweight()
+				If Not obj.ResolveAllLightweight() Then
+					Throw New ResolveAllLightweightFailedException("Resolving for all lightweight components failed", Command.EffectiveSelectionName)
+				End If
 			End If
 		End Sub
 
