@@ -47,12 +47,15 @@ Namespace SolbeLia.SolidWorks.CadSession
 			' The old path is captured first because SaveAs4 repoints the document at the new
 			' file.
 			Dim oldModelPath = doc.GetPathName
-			doc.SaveAs4 (
+			Dim saved = doc.SaveAs4 (
 				EffectiveFileName,
 				CInt (swSaveAsVersion_e.swSaveAsCurrentVersion),
 				CInt (options),
 				errors,
 				warnings
+			)
+			If Not saved Then Throw New InvalidOperationException (
+				"Save as failed with error code " & errors & "."
 			)
 
 			' Only the drawing with the same base name as the original model is carried along.

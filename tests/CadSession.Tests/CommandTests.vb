@@ -127,6 +127,18 @@ Public Class CommandTests
         Assert.Equal(40.0, read.DimensionValue, 6)
     End Sub
 
+    ' A save-as that can't write its file fails instead of reporting success.
+    <Fact>
+    Public Sub SaveAsThatCannotWriteFails()
+        Dim folder = NewFolder()
+        Dim part = NewFile(folder, "Bracket.SLDPRT")
+        Dim target = Directory.CreateDirectory(Path.Combine(folder, "Bracket-2.SLDPRT")).FullName
+        Dim session = NewSession(New SldWorks())
+        Run(session, New OpenDocumentCommand(part))
+
+        Assert.Throws(Of InvalidOperationException)(Sub() Run(session, New SaveDocumentAsCommand(target)))
+    End Sub
+
     ' A command on a document that isn't there fails with the missing file's name.
     <Fact>
     Public Sub OpeningAMissingDocumentFails()
