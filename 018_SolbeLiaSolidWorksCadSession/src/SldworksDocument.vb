@@ -44,7 +44,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                         End If
                         For Each rowNumber In rowIndices
                             Dim revision As New RevisionInfo()
-                            For colNumber = 0 To columnCount
+                            For colNumber = 0 To columnCount - 1
                                 Dim columnText = tableAnnotation.Text2(rowNumber, colNumber, False)
                                 Dim columnTitle As String = Nothing
                                 ' The column is identified by its type, not its title or position,
@@ -89,7 +89,7 @@ Namespace SolbeLia.SolidWorks.CadSession
             _name = $"{_name}-{index}"
             ' Only the first flag is taken for the single configuration passed in, and an empty
             ' result reads as not suppressed.
-            _isSuppressed = CType(_feature.IsSuppressed2(1, New String() {_configurationName}), Array).Cast(Of Boolean)().FirstOrDefault()
+            _isSuppressed = CType(_feature.IsSuppressed2(CInt(swInConfigurationOpts_e.swSpecifyConfiguration), New String() {_configurationName}), Array).Cast(Of Boolean)().FirstOrDefault()
             _classificationBitmask = GetClassificationBitmask(_feature)
         End Sub
 
