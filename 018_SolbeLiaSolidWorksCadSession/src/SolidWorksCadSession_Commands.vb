@@ -144,6 +144,7 @@ Public Class ReadCustomPropertiesCommandImplementation
 
         Dim selectionTarget As String = Me.Command.EffectiveSelectionName
         Dim targetModel As Sw.ModelDoc2 = Nothing
+        Dim cutListMgr As Sw.CustomPropertyManager = Nothing
         Dim sman As Sw.SelectionMgr = document.SelectionManager
 
         ' With no target given, the currently selected component is used. With nothing selected,
@@ -188,6 +189,8 @@ Public Class ReadCustomPropertiesCommandImplementation
                     If feat Is Nothing Then
                         Throw New SelectionFailedException("Failed to select component or cut-list item: " & selectionTarget, selectionTarget)
                     End If
+
+                    cutListMgr = feat.CustomPropertyManager
                 ElseIf comp.IsSuppressed() Then
                     Throw New SelectionIsSuppressedException("Failed to write custom property: selected item is suppressed.", selectionTarget)
                 Else
@@ -208,7 +211,7 @@ Public Class ReadCustomPropertiesCommandImplementation
             configurationName = Me.Command.ConfigurationName
         End If
 
-        Dim propMgr As Sw.CustomPropertyManager = targetModel.Extension.CustomPropertyManager(configurationName)
+        Dim propMgr As Sw.CustomPropertyManager = If(cutListMgr IsNot Nothing, cutListMgr, targetModel.Extension.CustomPropertyManager(configurationName))
         Dim allProperties As New List(Of String())
 
         If propMgr IsNot Nothing Then

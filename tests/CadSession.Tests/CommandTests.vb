@@ -139,6 +139,26 @@ Public Class CommandTests
         Assert.Throws(Of InvalidOperationException)(Sub() Run(session, New SaveDocumentAsCommand(target)))
     End Sub
 
+    ' A cut-list item's properties are read from the item itself.
+    <Fact>
+    Public Sub ReadTheCustomPropertiesOfACutListItem()
+        Dim frame = Path.Combine(NewFolder(), "Frame.SLDPRT")
+        File.WriteAllText(frame, <StandInDocument type="1">
+                                     <Feature name="Solid Bodies" type="SolidBodyFolder">
+                                         <Feature name="Tube 40x40" type="CutListFolder">
+                                             <Property name="LENGTH" type="30" value="600"/>
+                                         </Feature>
+                                     </Feature>
+                                 </StandInDocument>.ToString())
+        Dim session = NewSession(New SldWorks())
+        Run(session, New OpenDocumentCommand(frame))
+
+        Dim read As New ReadCustomPropertiesCommand("Tube 40x40") With {.TargetRangeName = "Properties"}
+        Run(session, read)
+
+        Assert.Equal({"LENGTH", "600"}, read.CustomProperties.Single())
+    End Sub
+
     ' A command on a document that isn't there fails with the missing file's name.
     <Fact>
     Public Sub OpeningAMissingDocumentFails()
