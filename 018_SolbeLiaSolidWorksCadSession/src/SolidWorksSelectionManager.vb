@@ -97,14 +97,14 @@ Namespace SolbeLia.SolidWorks.CadSession
 				Return _selectionDelay
 			End Get
 			Set(ByVal value As Integer)
-				' Zero or negative is rejected. Assigning to the WithEvents fields moves the
-				' Elapsed handlers to the new timers.
+				' Zero or negative is rejected. The existing timers keep their Elapsed handlers
+				' and any pending tick when the interval changes.
 				If value <= 0 Then
 					Throw New ArgumentOutOfRangeException("Argument should be greater than zero.")
 				End If
 				_selectionDelay = value
-				_updateTimer = New Timer(CDbl(_selectionDelay))
-				_clearTimer = New Timer(CDbl(_selectionDelay))
+				_updateTimer.Interval = CDbl(_selectionDelay)
+				_clearTimer.Interval = CDbl(_selectionDelay)
 			End Set
 		End Property
 
@@ -545,6 +545,9 @@ Namespace SolbeLia.SolidWorks.CadSession
 					If selectedObjectsComponent Is Nothing Then
 						If selectedObjectsDrawingView IsNot Nothing Then
 							selectedObjectsDrawingComponent = selectedObjectsDrawingView.RootDrawingComponent
+							If selectedObjectsDrawingComponent IsNot Nothing Then
+								selectedObjectsComponent = selectedObjectsDrawingComponent.Component
+							End If
 						End If
 					End If
 				End If
@@ -643,6 +646,10 @@ Namespace SolbeLia.SolidWorks.CadSession
 		End Sub
 
 		Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+			If disposing Then
+				_updateTimer.Dispose()
+				_clearTimer.Dispose()
+			End If
 			MyBase.Dispose(disposing)
 			Terminate()
 		End Sub
