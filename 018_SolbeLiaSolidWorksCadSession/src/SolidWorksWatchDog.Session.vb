@@ -20,7 +20,11 @@ Namespace SolbeLia.SolidWorks.CadSession
             If instance Is Nothing Then Return False
 
             _solidWorks = instance
-            _currentSwProcess = Process.GetProcessById(_solidWorks.GetProcessID())
+            Dim found As Process = Process.GetProcessById(_solidWorks.GetProcessID())
+            SyncLock _processLock
+                If _currentSwProcess IsNot Nothing Then _currentSwProcess.Dispose()
+                _currentSwProcess = found
+            End SyncLock
             If maximizeWindow Then
                 Call ShowWindowAsync(New IntPtr(CType(_solidWorks.Frame(), Frame).GetHWnd()), SW_SHOWMAXIMIZED)
             End If
@@ -46,10 +50,14 @@ Namespace SolbeLia.SolidWorks.CadSession
                 _solidWorks = Nothing
                 OnSolidWorksChanged(EventArgs.Empty)
             End If
-            If _currentSwProcess IsNot Nothing Then
-                _currentSwProcess.WaitForExit()
-                _currentSwProcess.Dispose()
+            Dim tracked As Process
+            SyncLock _processLock
+                tracked = _currentSwProcess
                 _currentSwProcess = Nothing
+            End SyncLock
+            If tracked IsNot Nothing Then
+                tracked.WaitForExit()
+                tracked.Dispose()
             End If
             _shutdownCompleted.Set()
         End Sub

@@ -38,6 +38,7 @@ Namespace SolbeLia.SolidWorks.CadSession
         Private _shutdownCompleted As New AutoResetEvent(False)
         Private _startupCompleted As New AutoResetEvent(False)
         Private _currentSwProcess As Process
+        Private ReadOnly _processLock As New Object()
 
         Private Declare Function SetWindowPos Lib "user32.dll" (ByVal hWnd As IntPtr, ByVal hWndInsertAfter As IntPtr, ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, _
             ByVal cy As Integer, ByVal uFlags As UInteger) As Boolean
@@ -147,10 +148,14 @@ Namespace SolbeLia.SolidWorks.CadSession
         ''' </summary>
         Public ReadOnly Property IsCadSessionAvailable As Boolean Implements ICadWatchdog.IsCadSessionAvailable
             Get
-                If _currentSwProcess Is Nothing OrElse _currentSwProcess.HasExited Then Return False
+                SyncLock _processLock
+                    If _currentSwProcess Is Nothing OrElse _currentSwProcess.HasExited Then Return False
+                End SyncLock
+                Dim sw As SldWorks = _solidWorks
+                If sw Is Nothing Then Return False
 
                 Try
-                    _solidWorks.RevisionNumber()
+                    sw.RevisionNumber()
                     Return True
                 Catch ex As COMException
                     Return False
@@ -164,6 +169,7 @@ Namespace SolbeLia.SolidWorks.CadSession
         ''' </summary>
         Public Sub Start()
             _solidWorks = Nothing
+            If _timer IsNot Nothing Then _timer.Dispose()
             _timer = New System.Timers.Timer(_interval.Value)
             _timer.Enabled = True
         End Sub
@@ -208,10 +214,12 @@ Namespace SolbeLia.SolidWorks.CadSession
                                             Trace.WriteLine("Solidworks is not running.", Me.GetType.Name)
                                             _shutdownCompleted.Set()
                                         End Sub)
-                If _currentSwProcess IsNot Nothing Then
-                    _currentSwProcess.Dispose()
-                    _currentSwProcess = Nothing
-                End If
+                SyncLock _processLock
+                    If _currentSwProcess IsNot Nothing Then
+                        _currentSwProcess.Dispose()
+                        _currentSwProcess = Nothing
+                    End If
+                End SyncLock
                 Return
             End If
 
@@ -224,6 +232,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                 _dispatcher.BeginInvoke(Sub()
                                             Call TryConnectToSolidWorks(False)
                                         End Sub)
+                DisposeUntracked(processes)
                 Return
             End If
 
@@ -234,7 +243,13 @@ Namespace SolbeLia.SolidWorks.CadSession
                 'Try to ping SW
                 Dim id As Integer = _solidWorks.GetProcessID()
                 'get the running Process
-                _currentSwProcess = processes.Where(Function(p) p.Id = id).First
+                Dim found As Process = processes.Where(Function(p) p.Id = id).First
+                SyncLock _processLock
+                    If _currentSwProcess Is Nothing OrElse _currentSwProcess.Id <> id Then
+                        If _currentSwProcess IsNot Nothing Then _currentSwProcess.Dispose()
+                        _currentSwProcess = found
+                    End If
+                End SyncLock
             Catch ex As Exception
                 'SolidWorks went down
                 Trace.WriteLine("Failed to get SolidWorks process Id.", Me.GetType.Name)
@@ -242,6 +257,15 @@ Namespace SolbeLia.SolidWorks.CadSession
                 OnSolidWorksChanged(EventArgs.Empty)
                 _shutdownCompleted.Set()
             End Try
+            DisposeUntracked(processes)
+        End Sub
+
+        Private Sub DisposeUntracked(processes As IEnumerable(Of Process))
+            SyncLock _processLock
+                For Each p As Process In processes
+                    If p IsNot _currentSwProcess Then p.Dispose()
+                Next
+            End SyncLock
         End Sub
 
         ''' <summary>
@@ -347,6 +371,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                 ' Checked after each failed lookup so that a crashed start ends the loop instead
                 ' of polling forever.
                 If newProcessStarted.HasExited Then
+                    newProcessStarted.Dispose()
                     Exit While
                 End If
             End While
@@ -360,7 +385,10 @@ Namespace SolbeLia.SolidWorks.CadSession
         Public Function TryStartCadSession(maximizeWindow As Boolean) As Boolean Implements ICadWatchdog.TryStartCadSession
             Dim processStartInfo As New ProcessStartInfo(PathToSolidWorksExecutable)
             processStartInfo.UseShellExecute = False
-            _currentSwProcess = Process.Start(processStartInfo)
+            Dim started As Process = Process.Start(processStartInfo)
+            SyncLock _processLock
+                _currentSwProcess = started
+            End SyncLock
             Trace.WriteLine("Process started")
 
             While True
@@ -370,11 +398,13 @@ Namespace SolbeLia.SolidWorks.CadSession
                 Else
                     'Wait a while
                     System.Threading.Thread.Sleep(500)
-                    If _currentSwProcess.HasExited Then
-                        _currentSwProcess.Dispose()
-                        _currentSwProcess = Nothing
-                        Return False
-                    End If
+                    SyncLock _processLock
+                        If _currentSwProcess Is Nothing OrElse _currentSwProcess.HasExited Then
+                            If _currentSwProcess IsNot Nothing Then _currentSwProcess.Dispose()
+                            _currentSwProcess = Nothing
+                            Return False
+                        End If
+                    End SyncLock
                 End If
             End While
         End Function
