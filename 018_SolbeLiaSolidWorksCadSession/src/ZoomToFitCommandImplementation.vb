@@ -25,7 +25,7 @@ Public Class ZoomToFitCommandImplementation
             If Command.ZoomInTimes < 0 Then
                 Throw New ArgumentException("Please enter a positive integer value.")
             ElseIf Command.ZoomInTimes > 1 Then
-                For i = 0 To Command.ZoomInTimes
+                For i = 0 To Command.ZoomInTimes - 1
                     solidWorksModelDocument.ViewZoomin()
                 Next i
             Else
