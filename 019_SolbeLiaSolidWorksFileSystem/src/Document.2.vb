@@ -40,7 +40,7 @@ Partial Public Class Document
 
                     ' Fields are matched by column type, not position, so columns can be in
                     ' any order. Columns of other types are ignored.
-                    For c As Integer = 0 To columnCount
+                    For c As Integer = 0 To columnCount - 1
                         Dim val As String = String.Empty
                         revTable.GetCellText(row, c, val)
                         Select Case revTable.GetColumnType(c)
