@@ -65,7 +65,7 @@ Partial Public Class Document
                         ' defaults.
                         Dim r As New RevisionInfo
 
-                        For column = 0 To columnCount
+                        For column = 0 To columnCount - 1
                             Dim cellText = String.Empty
                             .GetCellText(row, column, cellText)
 
