@@ -124,7 +124,7 @@ Public Class Document
             Dim sheetArr As Array = CType(NativeDocument.GetSheets(), System.Array)
             If sheetArr IsNot Nothing Then
                 Dim viewArr As Array = CType(NativeDocument.GetViews(), System.Array)
-                Dim viewArrList As ArrayList = New ArrayList(viewArr)
+                Dim viewArrList As ArrayList = If(viewArr IsNot Nothing, New ArrayList(viewArr), New ArrayList())
                 Dim sheetArrList As ArrayList = New ArrayList(sheetArr)
                 For Each nativesheet As Global.SolidWorks.Interop.swdocumentmgr.ISwDMSheet3 In sheetArrList
                     If cancellationToken.IsCancellationRequested Then Return

@@ -90,6 +90,17 @@ Public Class FileSystemTests
         End Using
     End Sub
 
+    ' A drawing whose sheet holds no views still gets its sheet feature.
+    <Fact>
+    Public Sub ReadsTheSheetOfADrawingWithoutViews()
+        Using host As New FileSystemHost()
+            Dim doc = host.CreateContext().GetDocument(host.Write("blank.slddrw", <SwDMDocument><Sheet name="Sheet1"/></SwDMDocument>))
+            doc.Read(CancellationToken.None)
+
+            Assert.Equal({"Sheet1"}, doc.Features.Values.OfType(Of IDrawingSheet)().Select(Function(s) s.Name))
+        End Using
+    End Sub
+
     ' [L8] 3: a file that isn't there.
     <Fact>
     Public Sub MissingFileIsNotFound()
