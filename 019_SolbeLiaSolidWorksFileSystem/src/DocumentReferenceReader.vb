@@ -24,6 +24,7 @@ Public Class DocumentReferenceReader
         Dim returnList As IEnumerable(Of IDocumentReference)
         Dim resultList As New List(Of IDocumentReference)
         If String.IsNullOrEmpty(Me.Configuration.Name) Then
+            NotifyOnNext(New FinishReadingReferencesFeed(Me.Configuration))
             returnList = resultList
             Return returnList
         End If
