@@ -62,7 +62,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                     Return New Material(paramInfo, paramConfiguration)
 
                 Case ParameterType.MassProperty
-                    Select Case paramInfo.Name.ToLower()
+                    Select Case paramInfo.Name.ToLowerInvariant()
 
                         Case "mass"
                             ' Plain names read in metric units. The InDocumentUnit variants pass

@@ -38,7 +38,7 @@ Public Class MaterialData
         ' non-numerical parameter, yields Nothing.
         Select Case parameterInfo.ParameterType
             Case ParameterType.MassProperty
-                Dim parameterName As String = parameterInfo.Name.ToLower()
+                Dim parameterName As String = parameterInfo.Name.ToLowerInvariant()
                 Select Case parameterName
                     Case "mass"
                         ' The Boolean selects document units (True) or kilogram, metre and
@@ -98,6 +98,9 @@ Public Class Volume
         Dim nativeDocument As ISwDMDocument19 = fileDocument.NativeDocument
         Dim nativeConfigurationManager As SwDMConfigurationMgr = nativeDocument.ConfigurationManager
         Dim nativeConfiguration As ISwDMConfiguration17 = CType(nativeConfigurationManager.GetConfigurationByName(configurationName), ISwDMConfiguration17)
+        If nativeConfiguration Is Nothing Then
+            Return result
+        End If
         Dim massPropError As SwDmMassPropError
 
         ' A Nothing array means no mass properties are available, and the empty value is
@@ -179,6 +182,9 @@ Public Class SurfaceArea
         Dim nativeDocument As ISwDMDocument19 = fileDocument.NativeDocument
         Dim nativeConfigurationManager As SwDMConfigurationMgr = nativeDocument.ConfigurationManager
         Dim nativeConfiguration As ISwDMConfiguration17 = CType(nativeConfigurationManager.GetConfigurationByName(configurationName), ISwDMConfiguration17)
+        If nativeConfiguration Is Nothing Then
+            Return result
+        End If
         Dim massPropError As SwDmMassPropError
 
         Dim rawMassProperties As Array = nativeConfiguration.GetMassProperties(massPropError)
