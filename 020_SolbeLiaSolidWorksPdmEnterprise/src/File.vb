@@ -648,7 +648,7 @@ Public Class File
     Public Sub EnsureLocalCopy()
         ' A local version of -1 means no local copy exists. Only then is the latest version
         ' fetched.
-        If Me.Reference.GetLocalVersionNo(Me.LocalPath) = -1 Then
+        If Me.Reference.GetLocalVersionNo(Me.ParentFolder.Id) = -1 Then
             Dim spec As New FileGetSpecification()
             ' Only this file is fetched; its referenced files are not.
             spec.Refs = False
@@ -832,7 +832,7 @@ Public Class File
                             If Not bomViewDate.HasValue Then
                                 bomViewDate = v.moDate.ToUniversalTime()
                             Else
-                                If bomViewDate.Value < v.moDate Then
+                                If bomViewDate.Value < v.moDate.ToUniversalTime() Then
                                     bomViewDate = v.moDate.ToUniversalTime()
                                 End If
                             End If
