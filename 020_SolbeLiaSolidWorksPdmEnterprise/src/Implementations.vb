@@ -9,7 +9,7 @@ Public Class PdmCreateFolderCommandImplementation
     End Sub
     Public Overrides Sub Execute(ByVal token As CancellationToken)
         MyBase.Execute(token)
-        Vault.AddFolder(Command.PdmPath)
+        Vault.AddFolder(Me.EffectivePdmPath)
     End Sub
 End Class
 Public Class PdmSetFolderVariableCommandImplementation
@@ -98,6 +98,7 @@ Public Class PdmGetFileVariablesCommandImplementation
     Public Overrides Sub Execute(ByVal token As CancellationToken)
         MyBase.Execute(token)
         Dim file = Vault.GetFile(Me.EffectivePdmPath)
+        If file Is Nothing Then Return
         ' Values are read through the id of the file's own parent folder.
         Dim data As VersionVariables = file.GetVariableValues(file.ParentFolder.Id, 0)
 
@@ -203,7 +204,7 @@ Public Class PdmExecuteTemplateCommandImplementation
             ' This uses Command.PdmPath as given, whereas the variable commands resolve
             ' EffectivePdmPath.
             Dim folder = Vault.GetFolder(Command.PdmPath)
-            folder.ExecuteTemplate(Command.TemplateName)
+            If folder IsNot Nothing Then folder.ExecuteTemplate(Command.TemplateName)
         End If
     End Sub
 End Class
