@@ -128,7 +128,7 @@ Public Class PdmSearchCommandImplementation
 
         ' Before each row, the current parent is stored as the latest operator at its depth.
         ' An operator read on one row is therefore available to rows one cell deeper. For
-        ' example, {"OR"} followed by {"", "Name", "Contains", "x"} puts the condition under
+        ' example, {"OR"} followed by {"", "Name", "Contain", "x"} puts the condition under
         ' that OR.
         For Each d As String() In Me.Command.Variables
             'd = variable line definition
@@ -234,13 +234,17 @@ Public Class PdmSearchCommandImplementation
                             comparisonType = String.Concat(prefixText, comparisonType)
                         End If
 
-                        [Enum].TryParse(comparisonType, variableOperator)
+                        If Not [Enum].TryParse(comparisonType, True, variableOperator) Then
+                            Throw New ArgumentException(String.Format("Unknown comparison type '{0}'.", td))
+                        End If
                     End If
                 End If
             ElseIf (index = 2) Then
                 value = td
             End If
-            index += 1
+            If (index <> -1) Then
+                index += 1
+            End If
         Next
 
         ' An all-blank row yields no name, so the row is skipped.

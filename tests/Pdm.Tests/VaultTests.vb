@@ -184,6 +184,24 @@ Public Class VaultTests
     End Sub
 
     ''' <summary>
+    ''' The same tree given to the search command as rows, the conditions two blank cells deep under
+    ''' AND and OR: none of them is lost.
+    ''' </summary>
+    <Fact>
+    Public Sub SearchCommandReadsConditionsNestedTwoLevelsDeep()
+        Using vault As New TestVault(TestVault.FileElement(51, "a.sldprt", "Project=P-1", "Material=Stainless steel"),
+                                     TestVault.FileElement(52, "b.sldprt", "Project=P-1", "Material=Aluminium"),
+                                     TestVault.FileElement(54, "d.sldprt", "Project=P-1", "Material=Brass"))
+            Dim rows = {"AND", ",OR", ",,Material,Text contains,steel", ",,Material,Equal,Brass"}.Select(Function(r) r.Split(","c)).ToList()
+            Dim search As New PdmSearchCommand With {.Vault = TestVault.Name, .FindFiles = True, .Variables = rows}
+
+            TestVault.Execute(New PdmSearchCommandImplementation(search))
+
+            Assert.Equal({"a.sldprt", "d.sldprt"}, search.SearchResults.Select(Function(r) r(0)).OrderBy(Function(n) n))
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' The assembly's BOM computed from the vault and the BOM saved from the CAD system are compared row
     ''' by row; a row that differs gives the reasons of the rules it breaks.
     ''' </summary>
