@@ -5,12 +5,10 @@ Partial Public Class PathEnumerator
 
     ''' <summary>
     ''' Yields parent folders from the deepest up, so "C:\A\B\f.txt" gives "C:\A\B", "C:\A", "C:".
-    ''' The position lives in fields and resets only after a full run.
+    ''' The position lives in fields, and each run starts again from the path.
     ''' </summary>
     Public Iterator Function FromEnd() As IEnumerable(Of String)
-        If _currentValue Is Nothing Then
-            _currentValue = _path
-        End If
+        _currentValue = _path
 
         Do
             _index = _currentValue.LastIndexOf(IO.Path.DirectorySeparatorChar)
@@ -29,10 +27,8 @@ Partial Public Class PathEnumerator
     ''' the same path gives "C:\A", "C:\A\B".
     ''' </summary>
     Public Iterator Function FromBeginning() As IEnumerable(Of String)
-        If _currentValue Is Nothing Then
-            _currentValue = _path
-            _index = _currentValue.IndexOf(IO.Path.DirectorySeparatorChar)
-        End If
+        _currentValue = _path
+        _index = _currentValue.IndexOf(IO.Path.DirectorySeparatorChar)
 
         Do
             _index = _path.IndexOf(IO.Path.DirectorySeparatorChar, _index + 1)

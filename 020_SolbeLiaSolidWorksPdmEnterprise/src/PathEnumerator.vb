@@ -7,6 +7,7 @@ Partial Public Class PathEnumerator
 	''' </summary>
 	Public Iterator Function GetFilePathParts() As IEnumerable(Of String)
 		' Using path segments separator - \ or / depending on OS.
+		_currentValue = Nothing
 		Do While True
 			If _currentValue Is Nothing Then
 				_currentValue = _path
@@ -31,6 +32,7 @@ Partial Public Class PathEnumerator
 	''' walk.
 	''' </summary>
 	Public Iterator Function GetParentFolders() As IEnumerable(Of String)
+		_currentValue = Nothing
 		Do While True
 			If _currentValue Is Nothing Then
 				_currentValue = _path

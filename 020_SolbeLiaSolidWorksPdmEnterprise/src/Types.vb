@@ -9,7 +9,7 @@ End Interface
 
 ''' <summary>
 ''' Walks the folder prefixes of a path. Position is held in fields, not in the iterators, and is
-''' reset to Nothing only when an enumeration runs to its end.
+''' reset to Nothing when an enumeration starts and when it runs to its end.
 ''' </summary>
 Public Class PathEnumerator
     Private _path As String
@@ -27,6 +27,7 @@ Public Class PathEnumerator
     ''' then stops because "C:" holds no separator.
     ''' </summary>
     Public Iterator Function EnumerateBackwards() As IEnumerable(Of String)
+        _currentValue = Nothing
         Do
 
             If _currentValue Is Nothing Then
@@ -54,6 +55,7 @@ Public Class PathEnumerator
     ''' path. For "C:\A\B\c.txt" it yields "C:\A", then "C:\A\B".
     ''' </summary>
     Public Iterator Function EnumerateForward() As IEnumerable(Of String)
+        _currentValue = Nothing
         Do
             If _currentValue Is Nothing Then
                 _currentValue = _path
