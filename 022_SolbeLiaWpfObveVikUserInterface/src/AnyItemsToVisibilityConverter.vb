@@ -15,7 +15,7 @@ Public Class AnyItemsToVisibilityConverter
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.Convert
 
         'Validate
-        If CType(value, ICollection).Count = 0 Then Return Visibility.Collapsed
+        If Not TypeOf value Is ICollection OrElse CType(value, ICollection).Count = 0 Then Return Visibility.Collapsed
 
         'Default
         Return Visibility.Visible
