@@ -19,7 +19,8 @@ Public Class AnyItemsToVisibilityInvertedConverter
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.Convert
 
         'Validate
-        If CType(value, ICollection).Count = 0 Then Return Visibility.Visible
+        Dim items As ICollection = TryCast(value, ICollection)
+        If items Is Nothing OrElse items.Count = 0 Then Return Visibility.Visible
 
         'Default
         Return Visibility.Collapsed
