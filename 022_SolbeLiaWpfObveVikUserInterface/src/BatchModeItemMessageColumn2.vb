@@ -47,13 +47,7 @@ Public Class BatchModeItemMessageColumn2 : Inherits TreeGridTextColumn
             gridFactory.SetValue(StackPanel.OrientationProperty, Orientation.Horizontal)
 
             ' Create 2 columns in the grid (TypeIcon, Filename)
-            Dim columnDefinition As FrameworkElementFactory
-            columnDefinition = New FrameworkElementFactory(GetType(ColumnDefinition))
-            columnDefinition.SetValue(System.Windows.Controls.ColumnDefinition.WidthProperty, New GridLength(1, GridUnitType.Auto))
-            gridFactory.AppendChild(columnDefinition)
-            columnDefinition = New FrameworkElementFactory(GetType(ColumnDefinition))
-            columnDefinition.SetValue(System.Windows.Controls.ColumnDefinition.WidthProperty, New GridLength(1, GridUnitType.Star))
-            gridFactory.AppendChild(columnDefinition)
+            gridFactory.AddHandler(FrameworkElement.LoadedEvent, New RoutedEventHandler(AddressOf AddColumnDefinitions))
 
             gridFactory.AppendChild(CreateEditor())
 
@@ -67,6 +61,13 @@ Public Class BatchModeItemMessageColumn2 : Inherits TreeGridTextColumn
             Return datatemplate
 
         End Function
+
+        Private Shared Sub AddColumnDefinitions(sender As Object, e As RoutedEventArgs)
+            Dim rootGrid = TryCast(sender, Grid)
+            If rootGrid Is Nothing OrElse rootGrid.ColumnDefinitions.Count > 0 Then Return
+            rootGrid.ColumnDefinitions.Add(New ColumnDefinition With {.Width = New GridLength(1, GridUnitType.Auto)})
+            rootGrid.ColumnDefinitions.Add(New ColumnDefinition With {.Width = New GridLength(1, GridUnitType.Star)})
+        End Sub
 
         Protected Overridable Function CreateEditor() As FrameworkElementFactory
             Dim itemsControlFactory = New FrameworkElementFactory(GetType(ItemsControl))

@@ -237,17 +237,7 @@ Public Class VariableColumn2
             ' Three auto-width columns, one per level, so only the visible icons take up
             ' width.
             Dim errorGrid = New FrameworkElementFactory(GetType(Grid))
-            Dim starColumn = New FrameworkElementFactory(GetType(ColumnDefinition))
-            starColumn.SetValue(ColumnDefinition.WidthProperty, GridLength.Auto)
-            errorGrid.AppendChild(starColumn)
-
-            starColumn = New FrameworkElementFactory(GetType(ColumnDefinition))
-            starColumn.SetValue(ColumnDefinition.WidthProperty, GridLength.Auto)
-            errorGrid.AppendChild(starColumn)
-
-            starColumn = New FrameworkElementFactory(GetType(ColumnDefinition))
-            starColumn.SetValue(ColumnDefinition.WidthProperty, GridLength.Auto)
-            errorGrid.AppendChild(starColumn)
+            errorGrid.AddHandler(FrameworkElement.LoadedEvent, New RoutedEventHandler(AddressOf AddErrorColumnDefinitions))
 
             Dim errorIcon = New FrameworkElementFactory(GetType(TableErrorLight))
             errorGrid.AppendChild(errorIcon)
@@ -298,6 +288,13 @@ Public Class VariableColumn2
 
             Return errorGrid
         End Function
+        Private Shared Sub AddErrorColumnDefinitions(sender As Object, e As RoutedEventArgs)
+            Dim errorGrid = TryCast(sender, Grid)
+            If errorGrid Is Nothing OrElse errorGrid.ColumnDefinitions.Count > 0 Then Return
+            errorGrid.ColumnDefinitions.Add(New ColumnDefinition With {.Width = GridLength.Auto})
+            errorGrid.ColumnDefinitions.Add(New ColumnDefinition With {.Width = GridLength.Auto})
+            errorGrid.ColumnDefinitions.Add(New ColumnDefinition With {.Width = GridLength.Auto})
+        End Sub
         Protected Overridable Function CreateEditorContainer(
            item As Object
         ) As FrameworkElementFactory
@@ -313,17 +310,7 @@ Public Class VariableColumn2
             ' (auto).
             Dim containerGrid = New FrameworkElementFactory(GetType(Grid))
 
-            Dim starColumn = New FrameworkElementFactory(GetType(ColumnDefinition))
-            starColumn.SetValue(ColumnDefinition.WidthProperty, New GridLength(1, GridUnitType.Auto))
-            containerGrid.AppendChild(starColumn)
-
-            starColumn = New FrameworkElementFactory(GetType(ColumnDefinition))
-            starColumn.SetValue(ColumnDefinition.WidthProperty, New GridLength(1, GridUnitType.Star))
-            containerGrid.AppendChild(starColumn)
-
-            starColumn = New FrameworkElementFactory(GetType(ColumnDefinition))
-            starColumn.SetValue(ColumnDefinition.WidthProperty, New GridLength(1, GridUnitType.Auto))
-            containerGrid.AppendChild(starColumn)
+            containerGrid.AddHandler(FrameworkElement.LoadedEvent, New RoutedEventHandler(AddressOf AddContainerColumnDefinitions))
 
             Dim errorIcon = CreateErrorIcon()
 
@@ -365,6 +352,13 @@ Public Class VariableColumn2
 
             Return containerGrid
         End Function
+        Private Shared Sub AddContainerColumnDefinitions(sender As Object, e As RoutedEventArgs)
+            Dim containerGrid = TryCast(sender, Grid)
+            If containerGrid Is Nothing OrElse containerGrid.ColumnDefinitions.Count > 0 Then Return
+            containerGrid.ColumnDefinitions.Add(New ColumnDefinition With {.Width = New GridLength(1, GridUnitType.Auto)})
+            containerGrid.ColumnDefinitions.Add(New ColumnDefinition With {.Width = New GridLength(1, GridUnitType.Star)})
+            containerGrid.ColumnDefinitions.Add(New ColumnDefinition With {.Width = New GridLength(1, GridUnitType.Auto)})
+        End Sub
         Protected Overridable Function CreateEditor(
            item As Object
         ) As FrameworkElementFactory

@@ -45,16 +45,7 @@ Public Class FileNameColumn
             stackPanelFactory.SetValue(Grid.MarginProperty, New Thickness(3, 0, 3, 0))
             stackPanelFactory.SetValue(StackPanel.OrientationProperty, Orientation.Horizontal)
 
-            Dim columnDefinition As FrameworkElementFactory
-
-            columnDefinition = New FrameworkElementFactory(GetType(ColumnDefinition))
-            columnDefinition.SetValue(Global.System.Windows.Controls.ColumnDefinition.WidthProperty, New GridLength(1, GridUnitType.Auto))
-            stackPanelFactory.AppendChild(columnDefinition)
-
-
-            columnDefinition = New FrameworkElementFactory(GetType(ColumnDefinition))
-            columnDefinition.SetValue(Global.System.Windows.Controls.ColumnDefinition.WidthProperty, New GridLength(1, GridUnitType.Star))
-            stackPanelFactory.AppendChild(columnDefinition)
+            stackPanelFactory.AddHandler(FrameworkElement.LoadedEvent, New RoutedEventHandler(AddressOf AddColumnDefinitions))
 
             Dim iconFactory As FrameworkElementFactory
 
@@ -104,6 +95,13 @@ Public Class FileNameColumn
             Return dataTemplate
 
         End Function
+
+        Private Shared Sub AddColumnDefinitions(sender As Object, e As RoutedEventArgs)
+            Dim rootGrid = TryCast(sender, Grid)
+            If rootGrid Is Nothing OrElse rootGrid.ColumnDefinitions.Count > 0 Then Return
+            rootGrid.ColumnDefinitions.Add(New ColumnDefinition With {.Width = New GridLength(1, GridUnitType.Auto)})
+            rootGrid.ColumnDefinitions.Add(New ColumnDefinition With {.Width = New GridLength(1, GridUnitType.Star)})
+        End Sub
 
     End Class
 

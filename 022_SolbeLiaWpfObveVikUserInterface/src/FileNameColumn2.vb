@@ -32,15 +32,7 @@ Public Class FileNameColumn2 : Inherits TreeGridTemplateColumn
             Dim gridFactory = New FrameworkElementFactory(GetType(Grid))
             gridFactory.SetValue(Grid.MarginProperty, New Thickness(3, 0, 3, 0))
             ' Create 2 columns in the grid (icon, filename)
-            Dim columnDefinition As FrameworkElementFactory
-            columnDefinition = New FrameworkElementFactory(GetType(ColumnDefinition))
-            ' The Auto column sizes to the icon, and the Star column gives the file name all
-            ' remaining width.
-            columnDefinition.SetValue(System.Windows.Controls.ColumnDefinition.WidthProperty, New GridLength(1, GridUnitType.Auto))
-            gridFactory.AppendChild(columnDefinition)
-            columnDefinition = New FrameworkElementFactory(GetType(ColumnDefinition))
-            columnDefinition.SetValue(System.Windows.Controls.ColumnDefinition.WidthProperty, New GridLength(1, GridUnitType.Star))
-            gridFactory.AppendChild(columnDefinition)
+            gridFactory.AddHandler(FrameworkElement.LoadedEvent, New RoutedEventHandler(AddressOf AddColumnDefinitions))
 
             Dim iconFactory As FrameworkElementFactory
             ' Keys match as exact strings, and any unknown key falls back to the box icon.
@@ -85,6 +77,17 @@ Public Class FileNameColumn2 : Inherits TreeGridTemplateColumn
 
             Return New DataTemplate With {.VisualTree = gridFactory}
         End Function
+
+        ''' <summary>
+        ''' The Auto column sizes to the icon, and the Star column gives the file name all
+        ''' remaining width.
+        ''' </summary>
+        Private Shared Sub AddColumnDefinitions(sender As Object, e As RoutedEventArgs)
+            Dim rootGrid = TryCast(sender, Grid)
+            If rootGrid Is Nothing OrElse rootGrid.ColumnDefinitions.Count > 0 Then Return
+            rootGrid.ColumnDefinitions.Add(New ColumnDefinition With {.Width = New GridLength(1, GridUnitType.Auto)})
+            rootGrid.ColumnDefinitions.Add(New ColumnDefinition With {.Width = New GridLength(1, GridUnitType.Star)})
+        End Sub
     End Class
 
     Sub New()
