@@ -32,6 +32,10 @@ Public Class BatchModeItemMessageTemplateSelector
                 iconFactory = New FrameworkElementFactory(GetType(ApplyIcon16x16))
         End Select
 
+        If iconFactory Is Nothing Then
+            Return Nothing
+        End If
+
         iconFactory.SetValue(FrameworkElement.HeightProperty, 16.0)
         iconFactory.SetValue(FrameworkElement.MarginProperty, New Thickness(0, 1, 0, 0))
 
