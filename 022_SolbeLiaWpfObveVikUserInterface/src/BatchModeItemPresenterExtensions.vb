@@ -31,7 +31,7 @@ Public Class BatchModeItemMessageTemplateSelector2
         End Select
 
         ' Every icon gets a height of 16; callers may override it on the returned factory.
-        icon.SetValue(FrameworkElement.HeightProperty, 16.0R)
+        If icon IsNot Nothing Then icon.SetValue(FrameworkElement.HeightProperty, 16.0R)
 
         Return icon
     End Function
@@ -518,6 +518,7 @@ Public Class VariableColumn2
            item As Object
         ) As FrameworkElementFactory
             Dim rootElement = MyBase.CreateEditorContainer(item)
+            If rootElement Is Nothing Then Return Nothing
 
             Dim resetButton = New FrameworkElementFactory(GetType(Button))
             resetButton.SetValue(Control.VerticalContentAlignmentProperty, VerticalAlignment.Center)
