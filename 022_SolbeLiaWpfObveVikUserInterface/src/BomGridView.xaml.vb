@@ -95,14 +95,14 @@ Partial Public Class BomGridView
                         Dim otherBomDatacontext As TableViewItemPresenter = dataGridGridView.Items.Item(count)
                         otherBomDatacontext.Select()
                         Dim otherBomRow As DataGridRow = dataGridGridView.ItemContainerGenerator.ContainerFromItem(otherBomDatacontext)
-                        otherBomRow.IsSelected = True
+                        If otherBomRow IsNot Nothing Then otherBomRow.IsSelected = True
                     Next
                 Else
                     For count = ToIndex To FromIndex
                         Dim otherBomDatacontext As TableViewItemPresenter = dataGridGridView.Items.Item(count)
                         otherBomDatacontext.Select()
                         Dim otherBomRow As DataGridRow = dataGridGridView.ItemContainerGenerator.ContainerFromItem(otherBomDatacontext)
-                        otherBomRow.IsSelected = True
+                        If otherBomRow IsNot Nothing Then otherBomRow.IsSelected = True
                     Next
 
                 End If
@@ -116,7 +116,7 @@ Partial Public Class BomGridView
             For Each bomDataContext In DirectCast(viewModel, TableViewGridPresenter).Items.Except(New TableViewItemPresenter() {bomDataContext})
                 bomDataContext.Deselect()
                 Dim otherBomRow As DataGridRow = dataGridGridView.ItemContainerGenerator.ContainerFromItem(bomDataContext)
-                otherBomRow.IsSelected = False
+                If otherBomRow IsNot Nothing Then otherBomRow.IsSelected = False
             Next
         End If
 
@@ -160,14 +160,14 @@ Partial Public Class BomGridView
                         Dim otherBomDetailsDatacontext As TableViewItemPresenter = dataGridDetailsView.Items.Item(count)
                         otherBomDetailsDatacontext.Select()
                         Dim otherBomDetailsRow As DataGridRow = dataGridDetailsView.ItemContainerGenerator.ContainerFromItem(otherBomDetailsDatacontext)
-                        otherBomDetailsRow.IsSelected = True
+                        If otherBomDetailsRow IsNot Nothing Then otherBomDetailsRow.IsSelected = True
                     Next
                 Else
                     For count = ToIndex To FromIndex
                         Dim otherBomDetailsDatacontext As TableViewItemPresenter = dataGridDetailsView.Items.Item(count)
                         otherBomDetailsDatacontext.Select()
                         Dim otherBomDetailsRow As DataGridRow = dataGridDetailsView.ItemContainerGenerator.ContainerFromItem(otherBomDetailsDatacontext)
-                        otherBomDetailsRow.IsSelected = True
+                        If otherBomDetailsRow IsNot Nothing Then otherBomDetailsRow.IsSelected = True
                     Next
 
                 End If
@@ -178,7 +178,7 @@ Partial Public Class BomGridView
             For Each bomDetailsDataContext In viewModel.Items.Except(New TableViewItemPresenter() {bomDetailsDataContext})
                 bomDetailsDataContext.Deselect()
                 Dim otherBomDetailsRow As DataGridRow = dataGridDetailsView.ItemContainerGenerator.ContainerFromItem(bomDetailsDataContext)
-                otherBomDetailsRow.IsSelected = False
+                If otherBomDetailsRow IsNot Nothing Then otherBomDetailsRow.IsSelected = False
             Next
         End If
 
