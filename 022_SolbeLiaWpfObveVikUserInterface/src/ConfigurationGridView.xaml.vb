@@ -79,14 +79,14 @@ Partial Public Class ConfigurationGridView
                         Dim otherConfigurationDatacontext As TableViewItemPresenter = dataGridView.Items.Item(count)
                         otherConfigurationDatacontext.Select()
                         Dim otherConfigurationRow As DataGridRow = dataGridView.ItemContainerGenerator.ContainerFromItem(otherConfigurationDatacontext)
-                        otherConfigurationRow.IsSelected = True
+                        If otherConfigurationRow IsNot Nothing Then otherConfigurationRow.IsSelected = True
                     Next
                 Else
                     For count = ToIndex To FromIndex
                         Dim otherConfigurationDatacontext As TableViewItemPresenter = dataGridView.Items.Item(count)
                         otherConfigurationDatacontext.Select()
                         Dim otherConfigurationRow As DataGridRow = dataGridView.ItemContainerGenerator.ContainerFromItem(otherConfigurationDatacontext)
-                        otherConfigurationRow.IsSelected = True
+                        If otherConfigurationRow IsNot Nothing Then otherConfigurationRow.IsSelected = True
                     Next
 
                 End If
@@ -99,7 +99,7 @@ Partial Public Class ConfigurationGridView
             For Each configurationDataContext In DirectCast(viewModel, TableViewGridPresenter).Items.Except(New TableViewItemPresenter() {configurationDataContext})
                 configurationDataContext.Deselect()
                 Dim otherConfigurationRow As DataGridRow = dataGridView.ItemContainerGenerator.ContainerFromItem(configurationDataContext)
-                otherConfigurationRow.IsSelected = False
+                If otherConfigurationRow IsNot Nothing Then otherConfigurationRow.IsSelected = False
             Next
         End If
         ' Marked handled so ancestors do not act on the same click.
