@@ -106,9 +106,11 @@ Public Class ExportFileIconConverter
             ' If a file with that name already exists, it is used as it stands for the lookup.
             If Not IO.File.Exists(_newFilePath) Then
                 IO.File.Move(_tempFilePath, _newFilePath)
+            Else
                 IO.File.Delete(_tempFilePath)
             End If
             _icon = System.Drawing.Icon.ExtractAssociatedIcon(_newFilePath)
+            Me._icons.Item(_extension) = _icon
             ' The renamed file is removed once the icon has been read.
             IO.File.Delete(_newFilePath)
         End If
@@ -151,12 +153,15 @@ Public Class ExportIconConverter
         Dim _newFilePath = IO.Path.Combine(IO.Path.GetDirectoryName(_tempFilePath), _newFileName)
         If Not IO.File.Exists(_newFilePath) Then
             IO.File.Move(_tempFilePath, _newFilePath)
+        Else
             IO.File.Delete(_tempFilePath)
         End If
         Dim _icon As System.Drawing.Icon = System.Drawing.Icon.ExtractAssociatedIcon(_newFilePath)
         IO.File.Delete(_newFilePath)
 
-        Return System.Windows.Interop.Imaging.CreateBitmapSourceFromHIcon(_icon.Handle, System.Windows.Int32Rect.Empty, System.Windows.Media.Imaging.BitmapSizeOptions.FromEmptyOptions)
+        Dim _source = System.Windows.Interop.Imaging.CreateBitmapSourceFromHIcon(_icon.Handle, System.Windows.Int32Rect.Empty, System.Windows.Media.Imaging.BitmapSizeOptions.FromEmptyOptions)
+        _icon.Dispose()
+        Return _source
 
     End Function
 
