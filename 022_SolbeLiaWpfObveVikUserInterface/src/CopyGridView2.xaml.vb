@@ -18,6 +18,11 @@ Public Class CopyGridView2
     ''' </summary>
     Private _state As IDisposable
 
+    ''' <summary>
+    ''' The presenter whose ColumnsUpdated event currently refreshes the grid columns.
+    ''' </summary>
+    Private WithEvents _copyGridPresenter As CopyGridPresenter
+
     Sub New()
 
         ' This call is required by the designer.
@@ -71,11 +76,13 @@ Public Class CopyGridView2
     Private Sub CopyGridView_DataContextChanged(sender As Object,
                                                e As DependencyPropertyChangedEventArgs) Handles Me.DataContextChanged
         Dim copyGridPresenter = TryCast(Me.Presenter, CopyGridPresenter)
-        If copyGridPresenter IsNot Nothing Then
-            ' Only a CopyGridPresenter raises ColumnsUpdated, so other presenters never refresh
-            ' the grid columns.
-            AddHandler copyGridPresenter.ColumnsUpdated, Sub(sender2, e2) TableViewGridView.UpdateColumns()
-        End If
+        ' Only a CopyGridPresenter raises ColumnsUpdated, so other presenters never refresh
+        ' the grid columns.
+        _copyGridPresenter = copyGridPresenter
+    End Sub
+
+    Private Sub Presenter_ColumnsUpdated() Handles _copyGridPresenter.ColumnsUpdated
+        TableViewGridView.UpdateColumns()
     End Sub
 
 End Class
