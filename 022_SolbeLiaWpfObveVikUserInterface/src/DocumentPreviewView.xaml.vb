@@ -54,6 +54,8 @@ Partial Public Class DocumentPreviewView
                 WindowsFormsHost.Visibility = Visibility.Collapsed
                 Return
             End If
+            PreviewBitmap.Visibility = Visibility.Collapsed
+            WindowsFormsHost.Visibility = Visibility.Visible
             AddHandler eDrawingsHost.OnViewerCreated, Sub(seder, viewer)
                                                           ' BeginInvoke queues the load on the view's
                                                           ' dispatcher, after the creation event returns.
@@ -88,6 +90,13 @@ Partial Public Class DocumentPreviewView
     End Sub
 
 #End Region
+
+    Private Sub DocumentPreviewView2_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+        ' A viewer disposed on unload is rebuilt here; its creation event loads the document.
+        If Me.DataContext IsNot Nothing AndAlso WindowsFormsHost.Child Is Nothing Then
+            CreateEdrawingsViewer()
+        End If
+    End Sub
 
     Private Sub DocumentPreviewView2_Unloaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Unloaded
 
