@@ -49,8 +49,12 @@ Public Class HelpServiceHelper
                     Return True
                 End If
             End If
-            ' Moves to the visual parent. The loop ends at the root.
-            currentItem = VisualTreeHelper.GetParent(currentItem)
+            ' Moves to the visual parent, or the logical parent for content elements. The loop ends at the root.
+            If TypeOf currentItem Is Visual OrElse TypeOf currentItem Is Media3D.Visual3D Then
+                currentItem = VisualTreeHelper.GetParent(currentItem)
+            Else
+                currentItem = LogicalTreeHelper.GetParent(currentItem)
+            End If
         End While
         Return False
     End Function

@@ -52,8 +52,13 @@ Public Class HelpServiceHelper
         End If
       End If
 
-      ' The parent of the root is Nothing, which ends the loop.
-      dObject = VisualTreeHelper.GetParent(dObject)
+      ' The parent of the root is Nothing, which ends the loop. Content elements have no visual
+      ' parent, so their logical parent is taken.
+      If TypeOf dObject Is Visual OrElse TypeOf dObject Is Media3D.Visual3D Then
+        dObject = VisualTreeHelper.GetParent(dObject)
+      Else
+        dObject = LogicalTreeHelper.GetParent(dObject)
+      End If
     Loop
 
     Return False
