@@ -31,7 +31,7 @@ Public Class HorizontalAlignmentConverter
 
         Dim result As HorizontalAlignment = HorizontalAlignment.Center
         ' Text must match a HorizontalAlignment member name such as "Right".
-        [Enum].TryParse(alignmentText, result)
+        If Not [Enum].TryParse(alignmentText, result) Then result = HorizontalAlignment.Center
 
         Return result
     End Function
