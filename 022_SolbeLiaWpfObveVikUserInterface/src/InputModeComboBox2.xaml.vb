@@ -33,7 +33,7 @@ Public Class InputModeComboBox2
 
             _isUpdating = True
             Dim item = CType(VariableSourceComboBox.SelectedItem, SolbeLia.ObveVik.InputModeItem)
-            item.Execute()
+            If item IsNot Nothing Then item.Execute()
             _isUpdating = False
 
         End If
