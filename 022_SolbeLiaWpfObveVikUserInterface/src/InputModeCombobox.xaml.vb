@@ -13,9 +13,11 @@ Partial Public Class InputModeComboBox
     Private Sub ComboBox_SelectionChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs)
         If _isUpdating = False Then
             _isUpdating = True
-            ' Assumes an InputModeItem is selected; a cleared selection gives Nothing here.
+            ' A cleared selection gives Nothing here, and nothing is executed.
             Dim item As InputModeItem = CType(VariableSourceComboBox.SelectedItem, InputModeItem)
-            item.Execute()
+            If item IsNot Nothing Then
+                item.Execute()
+            End If
             _isUpdating = False
         End If
 
