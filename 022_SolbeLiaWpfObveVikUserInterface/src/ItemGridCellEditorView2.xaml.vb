@@ -10,7 +10,7 @@ Partial Public Class ItemGridCellEditorView2
     Public Shared ReadOnly EditorPresenterProperty As DependencyProperty = _
            DependencyProperty.Register(
            "EditorPresenter", GetType(SolbeLia.ObveVik.InputPresenterBase),
-           GetType(ItemGridCellEditorView),
+           GetType(ItemGridCellEditorView2),
            New PropertyMetadata(Nothing))
 
 #Region "Public Properties"
