@@ -14,6 +14,9 @@ Public Class LoadingTextConverter
     ''' </summary>
     Public Function Convert(values() As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IMultiValueConverter.Convert
         ' The state arrives as an integer and is read as UpdateState.
+        If values(0) Is System.Windows.DependencyProperty.UnsetValue OrElse Not TypeOf values(1) Is ItemGridPresenter Then
+            Return String.Empty
+        End If
         Dim currentStatus As UpdateState = CInt(values(0))
         Dim presenter As ItemGridPresenter = CType(values(1), ItemGridPresenter)
 
