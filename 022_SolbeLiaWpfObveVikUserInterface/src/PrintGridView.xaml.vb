@@ -47,12 +47,18 @@ Public Partial Class PrintGridView
   Private Sub PrintGridView_DataContextChanged(sender As Object, e As DependencyPropertyChangedEventArgs) Handles Me.DataContextChanged
     ' TryCast gives Nothing for any other presenter type or an empty DataContext, and nothing
     ' subscribes. Otherwise each ColumnsUpdated rebuilds the grid's columns.
+    Dim oldPresenter = TryCast(e.OldValue, PrintGridPresenter)
+    If oldPresenter IsNot Nothing Then
+      RemoveHandler oldPresenter.ColumnsUpdated, AddressOf GridPresenter_ColumnsUpdated
+    End If
     Dim gridPresenter = TryCast(Me.Presenter, PrintGridPresenter)
     If gridPresenter IsNot Nothing Then
-      AddHandler gridPresenter.ColumnsUpdated, Sub(sender2, e2)
-                                                 Me.TableViewGridView.UpdateColumns()
-                                               End Sub
+      AddHandler gridPresenter.ColumnsUpdated, AddressOf GridPresenter_ColumnsUpdated
     End If
+  End Sub
+
+  Private Sub GridPresenter_ColumnsUpdated(sender As Object, e As EventArgs)
+    Me.TableViewGridView.UpdateColumns()
   End Sub
 
 End Class
