@@ -43,15 +43,21 @@ Public Class PrintGridView2
         End If
     End Sub
 
+    Private WithEvents _columnsSource As TableViewGridPresenter
+
+    Private Sub ColumnsSource_ColumnsUpdated() Handles _columnsSource.ColumnsUpdated
+        Me.TableViewGridView.UpdateColumns()
+    End Sub
+
     Private Sub PrintGridView_DataContextChanged(sender As Object, e As DependencyPropertyChangedEventArgs) Handles Me.DataContextChanged
-        ' Nothing for other presenter types or a cleared DataContext, so no handler is added.
+        ' Nothing for other presenter types or a cleared DataContext, so the previous handler is removed and none is added.
         Dim presenter = TryCast(Me.Presenter, PrintGridPresenter)
         If presenter IsNot Nothing Then
             ' DirectCast throws unless the presenter is also a TableViewGridPresenter; column
             ' changes rebuild the grid.
-            AddHandler DirectCast(presenter, TableViewGridPresenter).ColumnsUpdated, Sub(sender2, e2)
-                                                                                         Me.TableViewGridView.UpdateColumns()
-                                                                                     End Sub
+            _columnsSource = DirectCast(presenter, TableViewGridPresenter)
+        Else
+            _columnsSource = Nothing
         End If
     End Sub
 
