@@ -49,13 +49,7 @@ Public Class PrintModeOutputColumn2 : Inherits TreeGridTextColumn
             gridFactory.SetValue(StackPanel.OrientationProperty, Orientation.Horizontal)
 
             ' Create 2 columns in the grid (icon, filename)
-            Dim columnDefinition As FrameworkElementFactory
-            columnDefinition = New FrameworkElementFactory(GetType(ColumnDefinition))
-            columnDefinition.SetValue(System.Windows.Controls.ColumnDefinition.WidthProperty, New GridLength(1, GridUnitType.Auto))
-            gridFactory.AppendChild(columnDefinition)
-            columnDefinition = New FrameworkElementFactory(GetType(ColumnDefinition))
-            columnDefinition.SetValue(System.Windows.Controls.ColumnDefinition.WidthProperty, New GridLength(1, GridUnitType.Star))
-            gridFactory.AppendChild(columnDefinition)
+            gridFactory.AddHandler(FrameworkElement.LoadedEvent, New RoutedEventHandler(AddressOf OnGridLoaded))
 
             ' The output list goes in the Star column, while the Auto column stays empty and
             ' takes no width.
@@ -68,6 +62,13 @@ Public Class PrintModeOutputColumn2 : Inherits TreeGridTextColumn
             Return dataTemplate
 
         End Function
+
+        Private Shared Sub OnGridLoaded(sender As Object, e As RoutedEventArgs)
+            Dim grid = TryCast(sender, Grid)
+            If grid Is Nothing OrElse grid.ColumnDefinitions.Count > 0 Then Return
+            grid.ColumnDefinitions.Add(New ColumnDefinition() With {.Width = New GridLength(1, GridUnitType.Auto)})
+            grid.ColumnDefinitions.Add(New ColumnDefinition() With {.Width = New GridLength(1, GridUnitType.Star)})
+        End Sub
 
         Protected Overridable Function CreateEditor() As FrameworkElementFactory
             'Row Selector
