@@ -38,13 +38,7 @@ Public Class ProposedFileNameColumn2 : Inherits TreeGridTextColumn
             gridFactory.SetValue(StackPanel.OrientationProperty, Orientation.Horizontal)
 
             ' Create 2 columns in the grid (icon, filename)
-            Dim columnDefinition As FrameworkElementFactory
-            columnDefinition = New FrameworkElementFactory(GetType(ColumnDefinition))
-            columnDefinition.SetValue(System.Windows.Controls.ColumnDefinition.WidthProperty, New GridLength(1, GridUnitType.Auto))
-            gridFactory.AppendChild(columnDefinition)
-            columnDefinition = New FrameworkElementFactory(GetType(ColumnDefinition))
-            columnDefinition.SetValue(System.Windows.Controls.ColumnDefinition.WidthProperty, New GridLength(1, GridUnitType.Star))
-            gridFactory.AppendChild(columnDefinition)
+            gridFactory.AddHandler(FrameworkElement.LoadedEvent, New RoutedEventHandler(AddressOf AddGridColumns))
 
             ' Nothing is placed in the Auto column, so it takes no width and the parts start
             ' at the left margin.
@@ -53,6 +47,13 @@ Public Class ProposedFileNameColumn2 : Inherits TreeGridTextColumn
             template.VisualTree = gridFactory
             Return template
         End Function
+
+        Private Shared Sub AddGridColumns(sender As Object, e As RoutedEventArgs)
+            Dim root = TryCast(sender, Grid)
+            If root Is Nothing OrElse root.ColumnDefinitions.Count > 0 Then Return
+            root.ColumnDefinitions.Add(New ColumnDefinition With {.Width = New GridLength(1, GridUnitType.Auto)})
+            root.ColumnDefinitions.Add(New ColumnDefinition With {.Width = New GridLength(1, GridUnitType.Star)})
+        End Sub
 
         ''' <summary>
         ''' The returned element is put in the Star column through Grid.Column 1.
