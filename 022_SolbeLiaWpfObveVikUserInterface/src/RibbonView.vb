@@ -112,6 +112,7 @@ Public Class RibbonView
     If CommandTabsPresenter Is Nothing Then
       Tabs.Clear()
     Else
+      Tabs.Clear()
       For Each TabPresenter In CommandTabsPresenter.Children
         Dim TabItem As New Tab
         TabItem.Label = TabPresenter.Header
