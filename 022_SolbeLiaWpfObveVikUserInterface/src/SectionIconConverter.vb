@@ -51,6 +51,7 @@ Public Class SectionIconConverter
     Public Function Convert(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object Implements IValueConverter.Convert
         ' Bindings must pass a ModeSection. TryCast yields Nothing for any other value.
         Dim section As Global.SolbeLia.ObveVik.ModeSection = TryCast(value, Global.SolbeLia.ObveVik.ModeSection)
+        If section Is Nothing Then Return Nothing
         Dim filePath As String
         Dim assemblyName As String = Me.GetType().Assembly.GetName.Name
         If (section.Icon = 0) Then
