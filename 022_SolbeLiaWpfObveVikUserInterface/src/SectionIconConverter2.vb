@@ -49,6 +49,9 @@ Public Class SectionIconConverter2
 	Public Function Convert(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object Implements IValueConverter.Convert
 		' Bindings must pass a ModeSection. TryCast yields Nothing for any other value.
 		Dim section As Global.SolbeLia.ObveVik.ModeSection = TryCast(value, Global.SolbeLia.ObveVik.ModeSection)
+		If section Is Nothing Then
+			Return DependencyProperty.UnsetValue
+		End If
 		Dim filePath As String
 		Dim assemblyName As String = Me.GetType().Assembly.GetName.Name
 		' An Icon of zero means no icon was chosen, so the image is named after ModeName.
