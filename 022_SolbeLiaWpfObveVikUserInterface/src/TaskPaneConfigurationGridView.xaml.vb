@@ -101,7 +101,7 @@ Partial Public Class TaskPaneConfigurationGridView
                         Dim selectionItem As TableViewItemPresenter = CType(grid.Items(n), TableViewItemPresenter)
                         selectionItem.Select()
                         Dim selectionRow As DataGridRow = CType(grid.ItemContainerGenerator.ContainerFromItem(selectionItem), DataGridRow)
-                        selectionRow.IsSelected = True
+                        If selectionRow IsNot Nothing Then selectionRow.IsSelected = True
                     Next
                 Else
                     Dim m As Integer = startIndex
@@ -109,7 +109,7 @@ Partial Public Class TaskPaneConfigurationGridView
                         Dim selectionItem As TableViewItemPresenter = CType(grid.Items(n), TableViewItemPresenter)
                         selectionItem.Select()
                         Dim selectionRow As DataGridRow = CType(grid.ItemContainerGenerator.ContainerFromItem(selectionItem), DataGridRow)
-                        selectionRow.IsSelected = True
+                        If selectionRow IsNot Nothing Then selectionRow.IsSelected = True
                     Next
                 End If
             End If
@@ -121,7 +121,7 @@ Partial Public Class TaskPaneConfigurationGridView
             For Each deselectItem As TableViewItemPresenter In CType(group, TableViewGridPresenter).Items.Except({item})
                 deselectItem.Deselect()
                 Dim deselectRow As DataGridRow = CType(grid.ItemContainerGenerator.ContainerFromItem(deselectItem), DataGridRow)
-                deselectRow.IsSelected = False
+                If deselectRow IsNot Nothing Then deselectRow.IsSelected = False
             Next
         End If
         ' Marks the click handled so it stops bubbling past the row.
