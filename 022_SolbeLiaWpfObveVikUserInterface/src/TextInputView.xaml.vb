@@ -17,7 +17,7 @@ Public Partial Class TextInputView
 
 	Public Property Presenter As Interfaces.Application.IPresenter Implements Interfaces.Application.IView.Presenter
 		Get
-			Return DirectCast(Me.DataContext, Interfaces.Application.IPresenter)
+			Return TryCast(Me.DataContext, Interfaces.Application.IPresenter)
 		End Get
 		Set(value As Interfaces.Application.IPresenter)
 			Me.DataContext = value
