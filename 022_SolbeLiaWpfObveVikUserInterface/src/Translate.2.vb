@@ -84,7 +84,7 @@ Public Class Translate
     ''' </summary>
     Private ReadOnly Property ShortKey As String
         Get
-            If _key.Contains(".") = False Then
+            If _key Is Nothing OrElse _key.Contains(".") = False Then
                 Return _key
             End If
 
@@ -173,9 +173,9 @@ Public Class Translate
             ' A DependencyObject may only be read on its owning thread, so calls from other
             ' threads are marshalled through the Dispatcher.
             If Me.CheckAccess() Then
-                Return DesignerProperties.GetIsInDesignMode(Me._targetObject)
+                Return DesignerProperties.GetIsInDesignMode(If(Me._targetObject, CType(Me, DependencyObject)))
             Else
-                Return CBool(Me.Dispatcher.Invoke(New Func(Of DependencyObject, Boolean)(AddressOf DesignerProperties.GetIsInDesignMode), New Object() {Me.TargetObject}))
+                Return CBool(Me.Dispatcher.Invoke(New Func(Of DependencyObject, Boolean)(AddressOf DesignerProperties.GetIsInDesignMode), New Object() {If(Me.TargetObject, CType(Me, DependencyObject))}))
             End If
         End Get
     End Property
