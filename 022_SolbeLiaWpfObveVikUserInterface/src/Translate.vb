@@ -102,7 +102,7 @@ Public Class Translate
     ''' </summary>
     Private ReadOnly Property ShortKey As String
         Get
-            If Not _Key.Contains(".") Then
+            If _Key Is Nothing OrElse Not _Key.Contains(".") Then
                 Return _Key
             End If
             Dim keys() As String = Key.Split(".")
@@ -195,9 +195,9 @@ Public Class Translate
             ' From another thread the design-mode check runs through the dispatcher, since this
             ' object belongs to its creating thread.
             If Me.CheckAccess Then
-                Return DesignerProperties.GetIsInDesignMode(_targetObject)
+                Return DesignerProperties.GetIsInDesignMode(If(_targetObject, CType(Me, DependencyObject)))
             Else
-                Return Me.Dispatcher.Invoke(New System.Func(Of DependencyObject, Boolean)(AddressOf DesignerProperties.GetIsInDesignMode), TargetObject)
+                Return Me.Dispatcher.Invoke(New System.Func(Of DependencyObject, Boolean)(AddressOf DesignerProperties.GetIsInDesignMode), If(TargetObject, CType(Me, DependencyObject)))
             End If
         End Get
     End Property
