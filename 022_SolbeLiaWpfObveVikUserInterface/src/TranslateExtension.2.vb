@@ -179,7 +179,7 @@ Public Class TranslateExtension
         If targetProvider Is Nothing Then
             Return Nothing
         End If
-        Return CType(targetProvider.TargetObject, FrameworkElement)
+        Return TryCast(targetProvider.TargetObject, FrameworkElement)
     End Function
 
     ''' <summary>
@@ -207,10 +207,10 @@ Public Class TranslateExtension
             If targetProvider.TargetProperty.[GetType]().Equals(GetType(DependencyProperty)) Then
                 targetPropertyName = (DirectCast(targetProvider.TargetProperty, DependencyProperty)).Name
             Else
-                If targetProvider.TargetProperty.[GetType]().Equals(GetType(PropertyInfo)) Then
+                If TypeOf targetProvider.TargetProperty Is PropertyInfo Then
                     targetPropertyName = (DirectCast(targetProvider.TargetProperty, PropertyInfo)).Name
                 Else
-                    If targetProvider.TargetProperty.[GetType]().Equals(GetType(PropertyDescriptor)) Then
+                    If TypeOf targetProvider.TargetProperty Is PropertyDescriptor Then
                         targetPropertyName = (DirectCast(targetProvider.TargetProperty, PropertyDescriptor)).Name
                     End If
                 End If
@@ -235,7 +235,7 @@ Public Class TranslateExtension
                 keyBuilder.Insert(0, ".")
             End If
 
-            If Not String.IsNullOrEmpty(element.Name) Then
+            If element IsNot Nothing AndAlso Not String.IsNullOrEmpty(element.Name) Then
                 ' The type name is added only when the element name does not already contain it.
                 If Not element.Name.Contains(element.[GetType]().Name) Then
                     keyBuilder.Insert(0, element.[GetType]().Name)
