@@ -215,8 +215,8 @@ Public Class TranslateExtension
             Return Nothing
         End If
 
-        ' CType throws InvalidCastException when the target is not a FrameworkElement.
-        Return CType(service.TargetObject, FrameworkElement)
+        ' TryCast returns Nothing when the target is not a FrameworkElement.
+        Return TryCast(service.TargetObject, FrameworkElement)
 
     End Function
 
@@ -249,9 +249,9 @@ Public Class TranslateExtension
         If service.TargetProperty IsNot Nothing Then
             If service.TargetProperty.GetType().Equals(GetType(DependencyProperty)) Then
                 targetPropertyName = DirectCast(service.TargetProperty, DependencyProperty).Name
-            ElseIf service.TargetProperty.GetType().Equals(GetType(System.Reflection.PropertyInfo)) Then
+            ElseIf TypeOf service.TargetProperty Is System.Reflection.PropertyInfo Then
                 targetPropertyName = DirectCast(service.TargetProperty, System.Reflection.PropertyInfo).Name
-            ElseIf service.TargetProperty.GetType().Equals(GetType(System.ComponentModel.PropertyDescriptor)) Then
+            ElseIf TypeOf service.TargetProperty Is System.ComponentModel.PropertyDescriptor Then
                 targetPropertyName = DirectCast(service.TargetProperty, System.ComponentModel.PropertyDescriptor).Name
             End If
         End If
@@ -272,7 +272,7 @@ Public Class TranslateExtension
                 keyBuilder.Insert(0, ".")
             End If
 
-            If Not String.IsNullOrEmpty(walker.Name) Then
+            If walker IsNot Nothing AndAlso Not String.IsNullOrEmpty(walker.Name) Then
 
                 If Not walker.Name.Contains(walker.GetType.Name) Then
                     keyBuilder.Insert(0, walker.GetType.Name)
