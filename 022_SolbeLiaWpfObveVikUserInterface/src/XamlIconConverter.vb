@@ -54,7 +54,9 @@ Public Class XamlIconConverter
 		' Icons are looked up in the assembly that defines this converter.
 		Dim assemblyName As String = MyBase.GetType().Assembly.GetName().Name
 		Dim defaultFileName = "TableMode"
-		If section.Icon = 0 Then
+		If section Is Nothing Then
+			modeIconResource = Me.GetModeIcon(assemblyName, defaultFileName)
+		ElseIf section.Icon = 0 Then
 			modeIconImageName = section.ModeName
 			modeIconResource = Me.GetModeIcon(assemblyName, modeIconImageName)
 		Else
