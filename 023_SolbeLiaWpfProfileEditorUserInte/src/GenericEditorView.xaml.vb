@@ -36,9 +36,9 @@ Partial Public Class GenericEditorView
             Dim objUnderCursor As Object = fe.DataContext
             Dim TypedPresenter As IPresenter = TryCast(objUnderCursor, IPresenter)
             If TypedPresenter IsNot Nothing Then
-                ' The presenter under the cursor must be an EditorPresenter, because CType
-                ' throws for any other presenter type. It supplies the commands for itself.
-                Dim Commands As IEnumerable(Of ICommandPresenter) = CType(TypedPresenter, EditorPresenter).GetContextMenuFor(TypedPresenter)
+                ' The view's own EditorPresenter supplies the commands for the presenter
+                ' under the cursor, whatever its type.
+                Dim Commands As IEnumerable(Of ICommandPresenter) = CType(Me.Presenter, EditorPresenter).GetContextMenuFor(TypedPresenter)
                 ' When there are no commands, the event is left unhandled, so the normal
                 ' right-click handling still runs.
                 If Commands IsNot Nothing Then
