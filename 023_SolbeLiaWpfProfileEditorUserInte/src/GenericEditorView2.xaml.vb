@@ -47,9 +47,9 @@ Public Class GenericEditorView2
       Dim contextPresenter As IPresenter = TryCast(fe.DataContext, IPresenter)
       If contextPresenter IsNot Nothing Then
         Dim popupMenuPresenters As IEnumerable(Of ICommandPresenter)
-        ' The presenter under the mouse is cast to EditorPresenter and then asked for its own
-        ' menu.
-        popupMenuPresenters = DirectCast(contextPresenter, EditorPresenter).GetContextMenuFor(contextPresenter)
+        ' This view's EditorPresenter is asked for the menu of the presenter under the
+        ' mouse.
+        popupMenuPresenters = DirectCast(Presenter, EditorPresenter).GetContextMenuFor(contextPresenter)
         ' Nothing means no menu for this element, and the click keeps routing.
         If popupMenuPresenters IsNot Nothing Then
           Dim documentOutlineContextMenu As ContextMenu = _
