@@ -74,7 +74,7 @@ Public Class MultiSelectionItemConverter
 
     Private Function Translate(ByVal value As Object) As MultiSelectionValueItem
         'translate using the translation provider
-        If TranslationProvider Is Nothing Then
+        If TranslationProvider Is Nothing AndAlso value IsNot Nothing Then
             Return New MultiSelectionValueItem With {.DisplayName = value.ToString, .ToolTip = value.ToString, .Value = value}
         End If
 
