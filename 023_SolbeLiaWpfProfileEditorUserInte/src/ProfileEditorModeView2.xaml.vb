@@ -384,6 +384,8 @@ Public Class ProfileEditorModeView2
 				e.Effects = DragDropEffects.None
 			End If
 
+		Else
+			e.Effects = DragDropEffects.None
 		End If
 		e.Handled = True
 	End Sub
@@ -511,7 +513,7 @@ Public Class ProfileEditorModeView2
 				Dim sectionPresenter As ProfileSectionPresenter = modePresenter.SelectedProfileSection
 
 				' No delete actions on standard sections
-				If sectionPresenter.Section.IsBuiltinSection Then Exit Select
+				If sectionPresenter Is Nothing OrElse sectionPresenter.Section.IsBuiltinSection Then Exit Select
 				modePresenter.DeleteSection(sectionPresenter, True)
 				e.Handled = True
 		End Select
