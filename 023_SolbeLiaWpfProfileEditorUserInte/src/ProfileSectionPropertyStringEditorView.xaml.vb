@@ -18,6 +18,8 @@ Public Class ProfileSectionPropertyStringEditorView
 
     Private WithEvents _prop As ProfileSectionPropertyEditorPresenter
 
+    Private _previewMouseHandlerAdded As Boolean
+
     ''' <summary>
     ''' Other InlineDataContext subtypes get Nothing, so the presenter receives no chip for them.
     ''' </summary>
@@ -44,8 +46,8 @@ Public Class ProfileSectionPropertyStringEditorView
         End If
         tb.Inlines.Add(bold)
         tb.VerticalAlignment = VerticalAlignment.Bottom
-        Select Case Format(sdc.Format)
-            Case "{0:not}" : br.Background = Brushes.Red
+        Select Case sdc.Format
+            Case "not" : br.Background = Brushes.Red
             Case Else
         End Select
         Dim iiu As InlineUIContainer
@@ -105,11 +107,14 @@ Public Class ProfileSectionPropertyStringEditorView
         End If
         ' The menu is built on the first right-click and then reused, so its variable and setting
         ' lists reflect the presenter at that moment.
-        AddHandler RichTextBox.PreviewMouseDown, Sub(o As Object, e2 As MouseButtonEventArgs)
-                                                     If e2.ChangedButton = MouseButton.Right AndAlso RichTextBox.ContextMenu Is Nothing Then
-                                                         RichTextBox.ContextMenu = CreateContextMenu()
-                                                     End If
-                                                 End Sub
+        If Not _previewMouseHandlerAdded Then
+            _previewMouseHandlerAdded = True
+            AddHandler RichTextBox.PreviewMouseDown, Sub(o As Object, e2 As MouseButtonEventArgs)
+                                                         If e2.ChangedButton = MouseButton.Right AndAlso RichTextBox.ContextMenu Is Nothing Then
+                                                             RichTextBox.ContextMenu = CreateContextMenu()
+                                                         End If
+                                                     End Sub
+        End If
         ReadFromProperty()
     End Sub
 

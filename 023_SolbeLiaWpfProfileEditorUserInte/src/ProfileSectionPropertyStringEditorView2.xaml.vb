@@ -62,11 +62,11 @@ Partial Public Class ProfileSectionPropertyStringEditorView2
         block.Inlines.Add(bold)
         block.VerticalAlignment = VerticalAlignment.Bottom
 
-        ' Only the format "{0:not}" turns the token red. Every other format keeps the light blue
+        ' Only the format "not" turns the token red. Every other format keeps the light blue
         ' background.
         Dim f = Format(sdc.Format)
         Select Case f
-            Case "{0:not}"
+            Case "not"
                 border.Background = Brushes.Red
         End Select
 
