@@ -107,6 +107,7 @@ Public Class ProfileSectionPropertyStringEditorView
         End If
         ' The menu is built on the first right-click and then reused, so its variable and setting
         ' lists reflect the presenter at that moment.
+        RichTextBox.ContextMenu = Nothing
         If Not _previewMouseHandlerAdded Then
             _previewMouseHandlerAdded = True
             AddHandler RichTextBox.PreviewMouseDown, Sub(o As Object, e2 As MouseButtonEventArgs)
@@ -230,6 +231,9 @@ Public Class ProfileSectionPropertyStringEditorView
     Private _changingText As Boolean
 
     Private Sub ReadFromProperty()
+        If _changingText Then
+            Exit Sub
+        End If
         Try
             _changingText = True
             ' Taking a snapshot lets blocks be removed while iterating. Only the first block

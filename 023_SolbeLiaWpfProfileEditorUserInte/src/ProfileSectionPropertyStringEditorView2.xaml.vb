@@ -22,6 +22,7 @@ Partial Public Class ProfileSectionPropertyStringEditorView2
     ''' a partial expression back to the property.
     ''' </summary>
     Private _changingText As Boolean       ' When true, we are currently loading or saving from or to the property
+    Private _menuHandlerAdded As Boolean
 
     ''' <summary>
     ''' Picks the overload by the runtime type. Any other InlineDataContext kind gives Nothing. This
@@ -141,6 +142,9 @@ Partial Public Class ProfileSectionPropertyStringEditorView2
 
             ' The menu is built on the first right click and then reused. Variables or settings
             ' added later do not appear in it.
+            RichTextBox.ContextMenu = Nothing
+            If Not _menuHandlerAdded Then
+            _menuHandlerAdded = True
             AddHandler RichTextBox.PreviewMouseDown, Sub(o As Object, e2 As MouseButtonEventArgs)
                                                          If e2.ChangedButton = MouseButton.Right Then
                                                              If RichTextBox.ContextMenu Is Nothing Then
@@ -148,6 +152,7 @@ Partial Public Class ProfileSectionPropertyStringEditorView2
                                                              End If
                                                          End If
                                                      End Sub
+            End If
 
             ReadFromProperty()
 
@@ -280,6 +285,9 @@ Partial Public Class ProfileSectionPropertyStringEditorView2
     Private Sub ReadFromProperty()
         ' The document must hold at least one block, and the first must be a Paragraph, or First
         ' or DirectCast throws.
+        If _changingText Then
+            Exit Sub
+        End If
         Dim paragraph = DirectCast(RichTextBox.Document.Blocks.First, Paragraph)
         Try
             _changingText = True
