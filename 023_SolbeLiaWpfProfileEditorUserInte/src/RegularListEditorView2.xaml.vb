@@ -68,6 +68,8 @@ Public Class RegularListEditorView2
         If oldPresenter IsNot Nothing Then
             RemoveHandler oldPresenter.ColumnPresenters.CollectionChanged, AddressOf OnColumnsChanged
             RemoveHandler oldPresenter.ColumnChanged, AddressOf OnColumnChanged
+            _currentColumns.Clear()
+            DataGrid1.Columns.Clear()
         End If
 
     End Sub
@@ -271,8 +273,11 @@ Public Class RegularListEditorView2
 
                                               End Sub)
 
+                         timer.Enabled = True
+
                      End Sub
 
+                timer.AutoReset = False
                 timer.Enabled = True
                 ' Handled stops the grid's own Enter processing, so only the queued steps move the
                 ' cursor.
