@@ -42,7 +42,7 @@ Public Class ApplyTargetDirectoryProcessor
 
     Public Sub New()
 
-        MyBase.New(GetType(ValidateFilePathsProcessor))
+        MyBase.New(GetType(ApplyTargetDirectoryProcessor))
         Me.Description = ProcessorDescription
 
     End Sub
