@@ -114,7 +114,7 @@ Public Class CopyModelStructureProcessor
 
                 Dim invalidChars() As Char = System.IO.Path.GetInvalidFileNameChars()
 
-                If String.IsNullOrEmpty(value) OrElse value.IndexOfAny(invalidChars) > 0 Then
+                If String.IsNullOrEmpty(value) OrElse value.IndexOfAny(invalidChars) >= 0 Then
                     Return baseValue
                 End If
                 Dim ext As String = System.IO.Path.GetExtension(cd.Component.ReferencedDocument.FileName)
@@ -558,6 +558,7 @@ InvalidValue:
             ' before it.
             Dim sourceDocument As DocumentInfo = _
                 (From d As DocumentInfo In _copyInfo.Documents Where d.SourcePath = sourceComponent.ReferencedDocument.FullPath).FirstOrDefault()
+            If sourceDocument Is Nothing Then Return Nothing
             document.Type = DocumentInfoType.CutListItem
             document.ModelKey = modelKey
             document.DestinationPath = sourceDocument.DestinationPath
@@ -660,9 +661,9 @@ InvalidValue:
                 ' also selected.
                 If Not IsDrawing(component) Then
                     Dim document As DocumentInfo = CreateDocumentElement(component)
-                    document.Level = component.Level
-                    document.Component = component
                     If document IsNot Nothing Then
+                        document.Level = component.Level
+                        document.Component = component
                         _copyInfo.Documents.Add(document)
                         For Each drawingComponent As Component In GetRelatedDrawings(component)
                             Dim proposedNewDirectoryName As String = GetProposedNewDirectoryName(drawingComponent.Data)
