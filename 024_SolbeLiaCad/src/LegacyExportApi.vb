@@ -14,6 +14,7 @@ Public Class LegacyExportApi
 
         Dim dialog As New System.Windows.Forms.OpenFileDialog
         dialog.InitialDirectory = initialDirectory
+        dialog.FileName = fileName
         dialog.Filter = filter
         dialog.DefaultExt = defaultExtension
         If dialog.ShowDialog = System.Windows.Forms.DialogResult.OK Then
