@@ -13,8 +13,9 @@ Public Class PathOmitRule
     End Property
 
     ''' <summary>
-    ''' This is a plain prefix test after ToLower, so a BasePath of "C:\Lib" also omits
-    ''' "C:\Library\a.prt". Lower-casing and StartsWith both use the current culture.
+    ''' This is a prefix test after ToLower against BasePath ending in a separator, so a BasePath
+    ''' of "C:\Lib" does not omit "C:\Library\a.prt", and an empty BasePath omits nothing.
+    ''' Lower-casing and StartsWith both use the current culture.
     ''' </summary>
     Public Overrides Function Omit(ByVal component As Component) As Boolean
         Dim fileName As String = component.ReferencedDocument.FullPath
@@ -22,6 +23,12 @@ Public Class PathOmitRule
 
         fileName = fileName.ToLower()
         path = _basePath.ToLower()
+        If path.Length = 0 Then
+            Return False
+        End If
+        If Not path.EndsWith("\") AndAlso Not path.EndsWith("/") Then
+            path &= System.IO.Path.DirectorySeparatorChar
+        End If
 
         If fileName.StartsWith(path) Then
             Return True
