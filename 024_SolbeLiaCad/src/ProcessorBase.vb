@@ -18,8 +18,7 @@ Public Class ProcessorBase
             ' The id is assigned on first read, not at construction, so ids follow the order in
             ' which they are first requested.
             If (Not _id.HasValue) Then
-                _id = _nextId
-                _nextId += 1
+                _id = Interlocked.Increment(_nextId) - 1
             End If
             Return _id.Value
         End Get
@@ -99,8 +98,8 @@ Public Class ProcessorBase
     End Property
 
     ''' <summary>
-    ''' Both start at 1, so before AddSteps the progress is 1 of 1, which is 100. Neither is reset,
-    ''' so a second run continues from the earlier counts.
+    ''' Both start at 1, so before AddSteps the progress is 1 of 1, which is 100. Start resets both,
+    ''' so each run begins from these counts.
     ''' </summary>
     Private _stepsToGo As Integer = 1
     Private _currentStep As Integer = 1
@@ -131,9 +130,12 @@ Public Class ProcessorBase
     End Function
 
     Public Overridable Sub Start()
-        ' IsRunning becomes True only once a progress report has been handled. CanRun checks the
-        ' worker instead.
-        If (Me.IsRunning = True) Then Return
+        ' IsRunning becomes True only once a progress report has been handled, so the worker is
+        ' checked instead, as CanRun does.
+        If (_backgroundWorker IsNot Nothing) Then Return
+
+        _stepsToGo = 1
+        _currentStep = 1
 
         ' A new worker is needed for each run because RunWorkerCompleted clears the field.
         _backgroundWorker = New System.ComponentModel.BackgroundWorker
@@ -152,7 +154,11 @@ Public Class ProcessorBase
     Public Sub Execute()
         ' This runs on the caller's thread with no worker, so RunWorkerCompleted and Terminated
         ' are not raised and CancellationPending has no worker to read.
-        StartProcess()
+        Try
+            StartProcess()
+        Finally
+            Me.IsRunning = False
+        End Try
     End Sub
 
 #End Region
@@ -236,9 +242,8 @@ Public Class ProcessorBase
     ''' </summary>
     Protected Sub IncrementStep(Optional amount As Integer = 1)
         If (_currentStep >= _stepsToGo) Then Return
-        ' The check runs before the add, so an amount above one can pass the total. Adding 2 at 3
-        ' of 4 gives 5 of 4, reported as 125.
-        _currentStep += amount
+        ' The add is capped at the total. Adding 2 at 3 of 4 gives 4 of 4, reported as 100.
+        _currentStep = Math.Min(_currentStep + amount, _stepsToGo)
     End Sub
 
     ''' <summary>
@@ -277,7 +282,7 @@ Public Class ProcessorBase
 
     Public Overridable Function Abort() As Boolean
         ' Cancellation takes effect only if StartProcess polls CancellationPending and stops.
-        If (IsRunning = False) Then Return False
+        If (_backgroundWorker Is Nothing) Then Return False
 
         _backgroundWorker.CancelAsync()
         Return True
