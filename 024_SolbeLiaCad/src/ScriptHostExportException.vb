@@ -42,6 +42,12 @@ Public Class ScriptValidationFailedException
 
     Public Sub New(info As System.Runtime.Serialization.SerializationInfo, context As System.Runtime.Serialization.StreamingContext)
         MyBase.New(info, context)
+        _missingMethods = DirectCast(info.GetValue("MissingMethods", GetType(String())), String())
+    End Sub
+
+    Public Overrides Sub GetObjectData(info As System.Runtime.Serialization.SerializationInfo, context As System.Runtime.Serialization.StreamingContext)
+        MyBase.GetObjectData(info, context)
+        info.AddValue("MissingMethods", _missingMethods, GetType(String()))
     End Sub
 
     ''' <summary>
