@@ -9,7 +9,7 @@ Public Class CheckOfflinePathsProcessor
 	Private _flattened As ComponentCollection
 
 	Public Sub New()
-		MyBase.New(GetType(CopyModelStructureProcessor))
+		MyBase.New(GetType(CheckOfflinePathsProcessor))
 		Me.Description = "CheckOfflineProcessor"
 
 	End Sub

@@ -56,7 +56,7 @@ Public Class ScriptResultForAllCheckedComponentsProcessor
 	End Property
 
 	Public Sub New()
-		MyBase.New(GetType(CopyModelStructureProcessor))
+		MyBase.New(GetType(ScriptResultForAllCheckedComponentsProcessor))
 		Me.Description = "New number for all checked components processor"
 	End Sub
 
