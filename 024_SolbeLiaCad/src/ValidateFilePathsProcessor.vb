@@ -72,12 +72,13 @@ Public Class ValidateFilePathsProcessor
         Dim invalidFileNameChars As Char() = {"/"c, "*"c, "?"c, "<"c, ">"c, "|"c}
 
         ' Check if the new folder path contains any invalid characters
-        If newFolderName.IndexOfAny(invalidPathChars) > 0 Then
+        If newFolderName.IndexOfAny(invalidPathChars) >= 0 Then
             Return False
         End If
 
-        ' Check if the new folder path contains any invalid characters
-        If newFolderName.IndexOfAny(invalidFileNameChars) > 0 Then
+        ' Check if the new folder path contains any invalid characters; the platform's own
+        ' separator, "/" under Mono on Linux, only divides the folders
+        If newFolderName.IndexOfAny(invalidFileNameChars.Except({Path.DirectorySeparatorChar}).ToArray()) >= 0 Then
             Return False
         End If
 
@@ -94,7 +95,7 @@ Public Class ValidateFilePathsProcessor
         End If
 
         ' Check if name contains any invalid characters
-        If newFileName.IndexOfAny(Path.GetInvalidFileNameChars) > 0 Then
+        If newFileName.IndexOfAny(Path.GetInvalidFileNameChars) >= 0 Then
             Return False
         End If
 
