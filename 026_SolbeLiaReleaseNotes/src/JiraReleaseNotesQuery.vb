@@ -101,6 +101,7 @@ Public Class JiraReleaseNotesQuery
         If _service Is Nothing Or String.IsNullOrEmpty(_token) Then Return Nothing
         ' get our project
         _project = _service.getProjectByKey(_token, ProjectKey)
+        _allTypes = Nothing
         Dim version As RemoteVersion = Nothing
         Dim doc As XDocument = New XDocument()
         Dim rootElement As XElement = CreateRootElement()
@@ -190,8 +191,8 @@ Public Class JiraReleaseNotesQuery
     Private Function GetIssueTypeName(i As RemoteIssue) As String
         ' get all our types if we need to
         If _allTypes Is Nothing Then
-            ' The types are fetched once, on first use, for the project read in Execute. They
-            ' are never reset, so a later Execute on another project reuses this list.
+            ' The types are fetched once, on first use, for the project read in Execute. Each
+            ' Execute clears them, so every run fetches the list for its own project.
             _allTypes = _service.getIssueTypesForProject(_token, _project.id).ToList()
         End If
         ' find the type
