@@ -67,10 +67,9 @@ Public MustInherit Class ReleaseNotesQueryBase
         Dim e As XElement = <rel:Version Id=<%= versionId %> Description=<%= description %> IsArchived=<%= archived.ToString(System.Globalization.CultureInfo.GetCultureInfo("en-us")) %> xmlns:rel="http://www.solbelia.com/Schemas/ReleaseNotes.1.1.0.xsd"/>
 
         If dateReleased.HasValue Then
-            ' Unlike IsArchived, this text follows the current thread culture, so the same date
-            ' can be written differently on different machines. With no value, the DateReleased
-            ' attribute is not added.
-            e.@DateReleased = dateReleased.Value.ToString()
+            ' Like IsArchived, this text does not follow the current thread culture; the date is
+            ' written as en-us writes it. With no value, the DateReleased attribute is not added.
+            e.@DateReleased = dateReleased.Value.ToString(System.Globalization.CultureInfo.GetCultureInfo("en-us"))
         End If
 
         Return e
