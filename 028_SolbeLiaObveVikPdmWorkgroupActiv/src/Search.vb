@@ -95,9 +95,11 @@ Public Class Search
 
         Dim searchCriterias As IEnumerable(Of PDMWSearchCriteriaData) = Me.SearchCriteria.Get(context)
         ' Criteria are appended in the order the input sequence yields them.
-        For Each criteria As PDMWSearchCriteriaData In searchCriterias
-            searchOptions.SearchCriterias.Add(criteria)
-        Next
+        If searchCriterias IsNot Nothing Then
+            For Each criteria As PDMWSearchCriteriaData In searchCriterias
+                searchOptions.SearchCriterias.Add(criteria)
+            Next
+        End If
 
         Dim results As IEnumerable(Of PDMWSearchResult) = Me.GetVaultConnection(context).Search(searchOptions)
         ' The results are handed on as returned by the vault connection.
