@@ -113,10 +113,13 @@ Public Class Classification
 	Public Shared Function Parse(ByVal classificationManager As ClassificationManager, ByVal element As System.Xml.Linq.XElement) As Classification
 		Dim result As New Classification()
 
-		' Every child element becomes a rule, whatever its namespace, because Rule.Parse
-		' matches on the local name alone.
+		' Every recognised child element becomes a rule, whatever its namespace, because
+		' Rule.Parse matches on the local name alone.
 		For Each ruleElement As System.Xml.Linq.XElement In element.Elements()
-			result.Rules.Add(Rule.Parse(classificationManager, ruleElement))
+			Dim parsedRule As Rule = Rule.Parse(classificationManager, ruleElement)
+			If parsedRule IsNot Nothing Then
+				result.Rules.Add(parsedRule)
+			End If
 		Next
 
 		Return result
@@ -174,7 +177,7 @@ Public MustInherit Class Rule
 				Return New DirectoryNameRule(classificationManager)
 			Case "VariableRule"
 				Return New VariableRule(classificationManager)
-			Case "ClassifiactionRule"
+			Case "ClassificationRule", "ClassifiactionRule"
 				Return New ClassificationRule(classificationManager)
 			Case Else
 		End Select
