@@ -26,7 +26,7 @@ Public Class ComponentToTreeViewItemsSourceConverter
                 Else
                     ' Referencing documents come first, before the collection's own items, except
                     ' for a part sitting directly under a root-level assembly.
-                    If (cmp.ParentComponent Is Nothing And cmp.ReferencedFeature Is Nothing) OrElse (Not (cmp.ParentComponent.ReferencedDocument.Type = DocumentType.Assembly And cmp.ParentComponent.ParentComponent Is Nothing)) Then
+                    If (cmp.ParentComponent Is Nothing And cmp.ReferencedFeature Is Nothing) OrElse (cmp.ParentComponent IsNot Nothing AndAlso Not (cmp.ParentComponent.ReferencedDocument.Type = DocumentType.Assembly And cmp.ParentComponent.ParentComponent Is Nothing)) Then
                         For Each doc In cmp.ReferencedDocument.ReferencingDocuments
                             ' Each referencing document becomes a new child Component whose parent
                             ' is cmp.
