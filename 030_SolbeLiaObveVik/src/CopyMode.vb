@@ -219,9 +219,9 @@ Public Class CopyMode
       ' load last used profile
       Dim profilePath = resource.Sections("Copy").Settings("ActiveCopyProfile").Value
 
-      ' A profile is loaded only when a path was saved. LoadProfile throws if that file no
-      ' longer exists.
-      If Not String.IsNullOrEmpty(profilePath) Then
+      ' A profile is loaded only when a path was saved and that file still exists, because
+      ' LoadProfile throws if the file no longer exists.
+      If Not String.IsNullOrEmpty(profilePath) AndAlso File.Exists(profilePath) Then
         LoadProfile(profilePath)
       End If
     End If
@@ -250,6 +250,7 @@ Public Class CopyMode
     Me._libraryComponentWorker.Dispose()
     Me._numberWorker.Dispose()
     Me._fileNameWorker.Dispose()
+    Me._validateWorker.Dispose()
     Me._copyDocumentWorker.Dispose()
     Me._parameterWorker.Dispose()
     Me._updateReferencesWorker.Dispose()
@@ -317,6 +318,7 @@ Public Class CopyMode
     DirectCast(Me.Presenter, CopyModePresenter).CreateParameters()
 
     ' Set up number generators
+    Me._numberWorker.Tasks.Clear()
     Me._numberWorker.Tasks.Add(New GenerateSingleValueNumbersTask(Profile.Root.NumberGenerators))
 
     ' Set up validators
@@ -336,7 +338,9 @@ Public Class CopyMode
     If Me._currentWorker IsNot Nothing Then
       Me._currentWorker.Cancel()
       Me._currentWorker.LastOrDefault()
-      Me._currentWorkerSubscription.Dispose()
+      If Me._currentWorkerSubscription IsNot Nothing Then
+        Me._currentWorkerSubscription.Dispose()
+      End If
     End If
 
     Me._currentWorker = Me._numberWorker
@@ -361,7 +365,9 @@ Public Class CopyMode
     If Me._currentWorker IsNot Nothing Then
       Me._currentWorker.Cancel()
       Me._currentWorker.LastOrDefault()
-      Me._currentWorkerSubscription.Dispose()
+      If Me._currentWorkerSubscription IsNot Nothing Then
+        Me._currentWorkerSubscription.Dispose()
+      End If
     End If
 
     Me._currentWorker = Me._fileNameWorker
@@ -477,6 +483,8 @@ Public Class CopyMode
     DirectCast(Me.Presenter, CopyModePresenter).IsProgressIndeterminate = False
 
 
+    Dim workerCompleted As Action = AddressOf CopyModelWorkerCompleted
+
     Select Case Me._operationToPerform
 
       ' Copy variants start at the copy worker and run through reference updating. Progress
@@ -496,12 +504,13 @@ Public Class CopyMode
 
         Me._currentWorker = Me._parameterWorker
         Me._stopAtWorker = Me._validateWorker
+        workerCompleted = AddressOf ParameterWorkerCompleted
 
     End Select
 
     Me._currentWorkerSubscription = Me._currentWorker.ObserveOn(Me.Dispatcher).Subscribe(AddressOf HandleCopyDocumentFeed,
                                                                                          AddressOf NotifyOnError,
-                                                                                         AddressOf CopyModelWorkerCompleted)
+                                                                                         workerCompleted)
     Me._currentWorker.Start(True)
 
     DirectCast(Me.Presenter, CopyModePresenter).IsWorking = True
@@ -560,9 +569,8 @@ Public Class CopyMode
 
     ' Only the flag is set and the worker is cancelled here. The actual cleanup happens when the
     ' worker completes and NotifyOnCompleted runs.
-    Me._isCancelled = True
-
     If Me._currentWorker IsNot Nothing AndAlso Me._currentWorker.IsWorking Then
+      Me._isCancelled = True
       Me._currentWorker.Cancel()
     End If
 

@@ -86,11 +86,11 @@ Partial Public Class ExportMode
         MyBase.Activate(parameters)
 
         ' A profile is loaded only when the settings are a SettingResource and the path is not
-        ' empty. Otherwise the default empty Profile stays in place.
+        ' empty and names an existing file. Otherwise the default empty Profile stays in place.
         Dim settingResource = TryCast(Me.Application.Settings, SettingResource)
         If settingResource IsNot Nothing Then
             Dim path As String = settingResource.Sections("Copy").Settings("ActiveExportProfile").Value
-            If Not String.IsNullOrEmpty(path) Then
+            If Not String.IsNullOrEmpty(path) AndAlso File.Exists(path) Then
                 LoadProfile(path)
             End If
 

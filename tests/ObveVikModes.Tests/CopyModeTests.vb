@@ -81,4 +81,18 @@ Public Class CopyModeTests
         End Using
     End Sub
 
+    ' Cancel pressed while nothing runs does not carry over: the next copy is kept, not deleted again.
+    <Fact>
+    Public Sub CopyMode_CancelWhileIdleLeavesTheNextCopyInPlace()
+        Using files As New ModelFiles()
+            Dim target = Path.Combine(files.Folder, "copies")
+            Dim presenter = Read(files, target)
+            CType(presenter.CancelCommand, Windows.Input.ICommand).Execute(Nothing)
+
+            Assert.Null(Copy(presenter))
+
+            Assert.Equal({"frame.sldprt", "main.sldasm"}, Directory.GetFiles(target).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n))
+        End Using
+    End Sub
+
 End Class
