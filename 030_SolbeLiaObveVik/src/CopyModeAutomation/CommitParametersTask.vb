@@ -34,7 +34,7 @@ Public Class CommitParametersTask
     Public Overrides Sub Execute()
         ' Unchecked presenters are skipped entirely, with no commit and no feed message.
         If DocumentPresenter.IsChecked Then
-            If Not Object.ReferenceEquals(DocumentPresenter.Document, _rootDocument) Then
+            If Not Object.ReferenceEquals(DocumentPresenter, _rootDocument) Then
                 NotifyOnNext(New FeedBase(String.Format("Committing changed parameters to {0}", DocumentPresenter.NewFileName), Me.GetType.Name, TraceLevel.Info))
             End If
 
