@@ -71,7 +71,7 @@ Public Class DocumentReferencePresenter
 #Region " Public Functions "
 
     Public Overrides Function ToString() As String
-        Return String.Format("({0}) {1}", _referenceType, _referencedDocument.ToString)
+        Return String.Format("({0}) {1}", _referenceType, If(_referencedDocument IsNot Nothing, _referencedDocument.ToString, _referencedDocumentPath))
     End Function
 
 #End Region
