@@ -149,6 +149,15 @@ Public Class CopyMode
     End Set
   End Property
 
+  Public Property RecurseReferencedDocuments As Boolean
+    Get
+      Return Me._documentReader.RecurseReferencedDocuments
+    End Get
+    Set(value As Boolean)
+      Me._documentReader.RecurseReferencedDocuments = value
+    End Set
+  End Property
+
   Public Property IncludeSuppressedComponents As Boolean
     Get
       Return Me._documentReader.IncludeSuppressedComponents

@@ -160,6 +160,9 @@ Public Class CopyModeSequencer
         If _includeReferencedDocuments.HasValue Then
             _copyMode.IncludeReferencedDocuments = _includeReferencedDocuments.Value
         End If
+        If _recurseReferencedDocuments.HasValue Then
+            _copyMode.RecurseReferencedDocuments = _recurseReferencedDocuments.Value
+        End If
         If _includeSuppressedComponents.HasValue Then
             _copyMode.IncludeSuppressedComponents = _includeSuppressedComponents.Value
         End If

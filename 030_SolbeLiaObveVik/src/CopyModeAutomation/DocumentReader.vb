@@ -18,6 +18,7 @@ Public Class DocumentReader
   Private _rootDocumentPath As String
   Private _includeSuppressedComponents As Boolean
   Private _includeReferencedDocuments As Boolean
+  Private _recurseReferencedDocuments As Boolean = True
   Private _findDrawingsInDocumentFolder As Boolean
   Private _findDrawingsInSubFolders As Boolean
   Private _filters() As String
@@ -57,6 +58,15 @@ Public Class DocumentReader
     End Get
     Set(value As Boolean)
       _includeReferencedDocuments = value
+    End Set
+  End Property
+
+  Public Property RecurseReferencedDocuments As Boolean
+    Get
+      Return _recurseReferencedDocuments
+    End Get
+    Set(value As Boolean)
+      _recurseReferencedDocuments = value
     End Set
   End Property
 
@@ -124,7 +134,7 @@ Public Class DocumentReader
     End If
 
     If _includeReferencedDocuments Then
-      ReadReferencedDocuments(rootDocument, True)
+      ReadReferencedDocuments(rootDocument, _recurseReferencedDocuments)
     End If
 
   End Sub
