@@ -5,11 +5,16 @@ Partial Public Class CopyModeSettings
 
 #Region " TargetFolder dependency property"
     ''' <summary>
-    ''' No change callback is registered. Only the CLR setter below updates the text box, so a value
-    ''' set through binding does not reach it.
+    ''' A change callback updates the text box, so a value set through binding or style also
+    ''' reaches it.
     ''' </summary>
     Public Shared ReadOnly TargetFolderProperty As DependencyProperty = _
-DependencyProperty.Register("TargetFolder", GetType(String), GetType(CopyModeSettings), New FrameworkPropertyMetadata(Nothing))
+DependencyProperty.Register("TargetFolder", GetType(String), GetType(CopyModeSettings), New FrameworkPropertyMetadata(Nothing, New PropertyChangedCallback(AddressOf OnTargetFolderChanged)))
+
+    Private Shared Sub OnTargetFolderChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
+        Dim control As CopyModeSettings = CType(d, CopyModeSettings)
+        control.TextBoxTargetFolder.Text = CType(e.NewValue, String)
+    End Sub
 
     Public Property TargetFolder() As String
         Get
