@@ -11,9 +11,8 @@ Public Class DataGridColumnCollection
 
     Public Property Content() As System.Collections.IList
         Get
-            ' ToList builds a new list, so adding to the returned list leaves this collection
-            ' unchanged.
-            Return Items.ToList()
+            ' Returns this collection itself, so adding to the returned list adds columns here.
+            Return Me
         End Get
         Set(ByVal value As System.Collections.IList)
             Dim column As System.Windows.Controls.DataGridColumn
