@@ -104,7 +104,7 @@ Partial Public Class DocumentManagerController
 
     Protected Overrides Sub Disactivate()
         MyBase.Disactivate()
-        _selectionProvider.IsEnabled = True
+        _selectionProvider.IsEnabled = False
     End Sub
 
 #Region "Properties/events which affect part tree update"
