@@ -375,7 +375,7 @@ Public Class DocumentPresenter
             If Not Object.ReferenceEquals(_parentPresenter, value) Then
                 _parentPresenter = value
 
-                OnPropertyChanged(New PropertyChangedEventArgs("ParentDocument"))
+                OnPropertyChanged(New PropertyChangedEventArgs("ParentPresenter"))
             End If
         End Set
     End Property
