@@ -309,7 +309,9 @@ Partial Public Class DocumentTree
             For Each e As XElement In sourceElement.Elements
 
                 Dim column As DataGridColumn = CreateColumn(e)
-                DataGrid.Columns.Add(column)
+                If column IsNot Nothing Then
+                    DataGrid.Columns.Add(column)
+                End If
 
             Next
 
@@ -605,9 +607,10 @@ Partial Public Class DocumentTree
         Dim current As DependencyObject = control
         Dim dataTemplate As DataTemplate = Nothing
 
-        While Not (current Is Nothing Or current.GetType Is GetType(System.Windows.Controls.GridViewRowPresenter))
+        While Not (current Is Nothing OrElse current.GetType Is GetType(System.Windows.Controls.GridViewRowPresenter))
 
             current = VisualTreeHelper.GetParent(current)
+            If current Is Nothing Then Exit While
 
             If current.GetType Is GetType(System.Windows.Controls.ContentPresenter) Then
                 dataTemplate = CType(current, System.Windows.Controls.ContentPresenter).ContentTemplate
@@ -875,7 +878,9 @@ Partial Public Class DocumentTree
 
                     Dim width As String = temp.@Width
                     Dim width2 As Double = dc.ActualWidth
-                    Double.TryParse(width, width2)
+                    If Double.TryParse(width, width2) Then
+                        dc.Width = New DataGridLength(width2)
+                    End If
 
                     If Not String.IsNullOrEmpty(temp.@Visibility) Then
 
