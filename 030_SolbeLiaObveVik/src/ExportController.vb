@@ -46,6 +46,7 @@ Public Class ExportController
             ExecuteExportComponent(processor.FullName)
 
         End If
+        openDialog.Dispose()
 
     End Sub
 
