@@ -17,6 +17,7 @@ Public Class TaskWorkerPresenter
 
     Friend Sub New(worker As ITaskListWorker)
         _worker = worker
+        _executeCommand = New StartTaskListWorkerCommand(worker)
 
         For Each workerTask In _worker.Tasks
             _tasks.Add(New TaskPresenter(workerTask))
