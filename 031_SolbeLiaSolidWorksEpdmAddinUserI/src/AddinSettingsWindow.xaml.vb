@@ -39,7 +39,12 @@ Public Class AddinSettingsWindow
     ''' </summary>
     Private Sub ShowPath(targetPath As String)
         Dim folder As String
-        folder = System.IO.Path.GetDirectoryName(targetPath)
+        Try
+            folder = System.IO.Path.GetDirectoryName(targetPath)
+        Catch ex As Exception When TypeOf ex Is ArgumentException OrElse TypeOf ex Is IO.PathTooLongException
+            System.Windows.MessageBox.Show($"Path {targetPath} is not valid.", "Add-in settings")
+            Exit Sub
+        End Try
         If IO.Directory.Exists(folder) Then
             Process.Start(folder)
             Exit Sub
