@@ -35,7 +35,7 @@ Public Class ProgressWindow
     End Sub
 
     ''' <summary>
-    ''' With no cancellation pending, closing only calls DoCancel and does not block the close. Once
+    ''' With no cancellation pending, closing calls DoCancel and blocks the close unless Complete is set. Once
     ''' cancellation is pending, the close is refused until the work loop has set Complete.
     ''' </summary>
     Protected Overrides Sub OnClosing(e As CancelEventArgs)
@@ -43,6 +43,9 @@ Public Class ProgressWindow
 
         If Not _tokenSource.IsCancellationRequested Then
             DoCancel()
+            If Not Complete Then
+                e.Cancel = True
+            End If
             Exit Sub
         End If
 
@@ -132,8 +135,8 @@ Public Class ProgressWindow
                                                                  Next
 
                                                                  Me.Dispatcher.Invoke(Sub()
-                                                                                          DialogResult = True
                                                                                           Complete = True
+                                                                                          DialogResult = True
                                                                                           Close()
                                                                                       End Sub)
 
