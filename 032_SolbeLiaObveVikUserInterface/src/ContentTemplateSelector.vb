@@ -20,7 +20,7 @@ Public Class ContentTemplateSelector
     ''' </summary>
     Public Overrides Function SelectTemplate(ByVal item As Object, ByVal container As System.Windows.DependencyObject) As System.Windows.DataTemplate
         Dim conFrame As FrameworkElement = TryCast(container, FrameworkElement)
-        If conFrame IsNot Nothing Then
+        If conFrame IsNot Nothing AndAlso item IsNot Nothing Then
             If item.GetType Is GetType(Cad.Document) Then
                 Return DirectCast(conFrame.FindResource("FeatureTemplate"), DataTemplate)
             End If
