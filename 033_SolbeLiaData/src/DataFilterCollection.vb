@@ -41,6 +41,13 @@ Public Class DataFilterCollection
         OnChanged(EventArgs.Empty)
     End Sub
 
+    Protected Overrides Sub ClearItems()
+        For Each dataFilter In Me
+            RemoveHandler dataFilter.ValueChanged, AddressOf ValueChangedHandler
+        Next
+        MyBase.ClearItems()
+    End Sub
+
     Private Sub ValueChangedHandler(sender As Object, e As EventArgs)
         OnChanged(EventArgs.Empty)
     End Sub
