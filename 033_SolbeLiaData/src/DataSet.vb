@@ -185,9 +185,9 @@ Public Class DataSet
                 thisDataTable = Me.Tables(tableNameOrId)
             Else
                 ' Signal whether or not the DataTable was found
-                For Each dt As DataTable In Me.Tables
+                For Each dt As System.Data.DataTable In Me.Tables
                     ' String.Equals is an ordinal, case-sensitive comparison.
-                    If String.Equals(dt.Id, tableNameOrId) Then
+                    If TypeOf dt Is DataTable AndAlso String.Equals(CType(dt, DataTable).Id, tableNameOrId) Then
                         ' DataTable was found ..
                         thisDataTable = dt
                         Exit For
