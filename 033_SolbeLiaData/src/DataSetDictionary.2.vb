@@ -16,7 +16,7 @@ Public Class DataSetDictionary
     Default Public Overloads ReadOnly Property Item(ByVal dataSetNameOrId As String) As DataSet
         Get
             Dim value As DataSet = Nothing
-            ' Keys are ids for sets loaded by Parse and names for sets created here, so this
+            ' Keys are usually ids for sets loaded by Parse and names for sets created here, so this
             ' lookup matches either. A null argument throws ArgumentNullException here.
             If ContainsKey(dataSetNameOrId) Then
                 value = MyBase.Item(dataSetNameOrId)
@@ -51,8 +51,11 @@ Public Class DataSetDictionary
         ' ignored.
         For Each dataSetElement In source.Elements(dataSetName)
             dataSet = DataSet.Parse(dataSetElement)
-            ' Add throws if two elements carry the same id.
-            value.Add(dataSet.Id, dataSet)
+            ' A missing or repeated id falls back to the name, then to a generated key.
+            Dim key As String = dataSet.Id
+            If key Is Nothing OrElse value.ContainsKey(key) Then key = dataSet.DataSetName
+            If key Is Nothing OrElse value.ContainsKey(key) Then key = Guid.NewGuid().ToString()
+            value.Add(key, dataSet)
         Next
         Return value
     End Function
@@ -80,13 +83,14 @@ Public Class DataSetDictionary
             For Each dataSet As DataSet In Values
                 dataSet.Update()
             Next
+            SolbeLia.Library.Diagnostics.StructuredTraceSource.Instance.TraceInformation("DataSets updated successfully")
         Catch ex As Exception
             SolbeLia.Library.Diagnostics.StructuredTraceSource.Instance.TraceData(TraceEventType.Error, 0, String.Format("Error: {0}", ex.Message))
             ' The first failing set stops the loop, and sets already updated keep their
             ' changes.
             Throw New DataException("Error occured when updating datasets", ex)
+        Finally
+            SolbeLia.Library.Diagnostics.StructuredTraceSource.Instance.Leave()
         End Try
-        SolbeLia.Library.Diagnostics.StructuredTraceSource.Instance.TraceInformation("DataSets updated successfully")
-        SolbeLia.Library.Diagnostics.StructuredTraceSource.Instance.Leave()
     End Sub
 End Class

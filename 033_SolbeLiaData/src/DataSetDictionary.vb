@@ -57,8 +57,8 @@ Public Class DataSetDictionary
 #Region "  Methods  "
 
     ''' <summary>
-    ''' Replaces all contents and reads only DataSet elements in the schema namespace. A repeated Id
-    ''' throws from Add and leaves only the entries read before it.
+    ''' Replaces all contents and reads only DataSet elements in the schema namespace. A missing or
+    ''' repeated Id falls back to the name, then to a generated key.
     ''' </summary>
     Private Sub IDataSetDictionary_Parse(source As XElement) Implements IDataSetDictionary.Parse
 
@@ -69,7 +69,10 @@ Public Class DataSetDictionary
 
         For Each sourceDataSet In source.Elements(dataSetElementName)
             Dim parsedDataSet = DataSet.Parse(sourceDataSet)
-            MyBase.Add(parsedDataSet.Id, parsedDataSet)
+            Dim key As String = parsedDataSet.Id
+            If key Is Nothing OrElse ContainsKey(key) Then key = parsedDataSet.DataSetName
+            If key Is Nothing OrElse ContainsKey(key) Then key = Guid.NewGuid().ToString()
+            MyBase.Add(key, parsedDataSet)
         Next
 
     End Sub
@@ -89,15 +92,15 @@ Public Class DataSetDictionary
             For Each ds In Me.Values
                 ds.Update()
             Next
+            StructuredTraceSource.Instance.TraceInformation("DataSets updated successfully")
 
         Catch ex As Exception
             StructuredTraceSource.Instance.TraceData(TraceEventType.Error, 0, String.Format("Error: {0}", ex.Message))
             Throw New DataException("Error occured when updating datasets", ex)
+        Finally
+            StructuredTraceSource.Instance.Leave()
         End Try
 
-
-        StructuredTraceSource.Instance.TraceInformation("DataSets updated successfully")
-        StructuredTraceSource.Instance.Leave()
 
     End Sub
 

@@ -9,7 +9,7 @@ Partial Public Class DataSetDictionary
 
     ''' <summary>
     ''' Builds a new dictionary from DataSet elements in the schema namespace. Other elements are
-    ''' ignored, and a repeated Id throws.
+    ''' ignored, and a missing or repeated Id falls back to the name, then to a generated key.
     ''' </summary>
     Public Shared Shadows Function Parse(ByVal source As XElement) As DataSetDictionary
         Dim dictionary As New DataSetDictionary()
@@ -20,7 +20,10 @@ Partial Public Class DataSetDictionary
 
         For Each sourceDataSet In source.Elements(dataSetElementName)
             Dim parsedDataSet = SolbeLia.Data.DataSet.Parse(sourceDataSet)
-            dictionary.Add(parsedDataSet.Id, parsedDataSet)
+            Dim key As String = parsedDataSet.Id
+            If key Is Nothing OrElse dictionary.ContainsKey(key) Then key = parsedDataSet.DataSetName
+            If key Is Nothing OrElse dictionary.ContainsKey(key) Then key = Guid.NewGuid().ToString()
+            dictionary.Add(key, parsedDataSet)
         Next
 
         Return dictionary
