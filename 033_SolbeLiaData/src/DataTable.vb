@@ -213,8 +213,10 @@ Public Class DataTable
         'Create rows based on the default view
         Dim rows = <data:Rows/>
 
-        ' Rows follow the DefaultView, so the XML reflects its current Sort, and rows excluded
-        ' by its RowFilter are not written.
+        ' Rows follow the DefaultView, so the XML reflects its current Sort. Its RowFilter is
+        ' lifted while writing, so rows it excludes are written too.
+        Dim rowFilter As String = Me.DefaultView.RowFilter
+        Me.DefaultView.RowFilter = String.Empty
         For Each dataRow As System.Data.DataRowView In Me.DefaultView 'used to believed that rowview not necessary for non sorted table - is rwong.
             Dim row = <data:Row/>
             For Each dataColumn As DataColumn In Me.Columns
@@ -232,6 +234,7 @@ Public Class DataTable
             Next
             rows.Add(row)
         Next
+        Me.DefaultView.RowFilter = rowFilter
         result.Add(rows)
         'Remove namespace declarations.
         XmlProcessor.RemoveNamespaceDeclarations(result)
@@ -247,6 +250,8 @@ Public Class DataTable
     Public Sub ApplySortFromDefaultView()
         ' Clone copies the schema only, with no rows.
         Dim nextTable As System.Data.DataTable = Me.Clone
+        Dim rowFilter As String = Me.DefaultView.RowFilter
+        Me.DefaultView.RowFilter = String.Empty
         ' The rows are copied into the clone in view order first, because Rows.Clear below
         ' empties the view as well.
         For i = 0 To Me.DefaultView.Count - 1
@@ -257,8 +262,9 @@ Public Class DataTable
             Next
             nextTable.Rows.Add(newRow)
         Next
-        ' Only rows visible through DefaultView survive. Rows excluded by its RowFilter are
-        ' dropped, and every re-added row has the Added state.
+        Me.DefaultView.RowFilter = rowFilter
+        ' The RowFilter is lifted while copying, so rows it excludes are kept, and every
+        ' re-added row has the Added state.
         Me.Rows.Clear()
         For i = 0 To nextTable.Rows.Count - 1
             Dim exportrow = Me.NewRow

@@ -48,6 +48,17 @@ Public Class DataViewTests
     End Sub
 
     <Fact>
+    Public Sub SortingAndSavingUnderARowFilterKeepsHiddenRows()
+        Dim table = DirectCast(Parts()("CatalogSet").Tables("Parts"), SolbeLia.Data.DataTable)
+        table.DefaultView.Sort = "Name DESC"
+        table.DefaultView.RowFilter = "Material='Steel'"
+        table.ApplySortFromDefaultView()
+        Assert.Equal({"Hinge", "Cover", "Bracket"}, table.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Name"))).ToArray())
+        Assert.Equal(3, table.ToXml().Descendants(GetXmlNamespace(data) + "Row").Count())
+        Assert.Equal(2, table.DefaultView.Count)
+    End Sub
+
+    <Fact>
     Public Sub ViewFindsTableByNameAndFollowsRefs()
         Dim sets = Parts()
         Dim view As New DataView With {.DataSets = sets, .DataSetRef = "CatalogSet", .DataTableRef = "Parts"}
