@@ -68,7 +68,7 @@ Public Class HierarchicalDataConverter
                 Dim item As HierarchicalDataItem = Nothing
                 ' resolve root rows
                 Dim rootRows = From DataRowView As DataRowView In view
-                                 Where String.IsNullOrEmpty(CStr(DataRowView(ParentColumnRef)))
+                                 Where String.IsNullOrEmpty(System.Convert.ToString(DataRowView(ParentColumnRef)))
 
                 If rootRows.Count > 0 Then
 
