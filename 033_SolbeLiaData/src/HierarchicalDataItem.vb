@@ -163,7 +163,7 @@ Public Class HierarchicalDataItem
 
             ' Parent and id values are compared as strings, so a parent of 5 matches an id of "5".
             Dim childItems = From DataRowView As DataRowView In Me._row.DataView
-                                Where String.Equals(CStr(DataRowView(_parentColumnRef)), CStr(_row(_idColumnRef)))
+                                Where Not IsDBNull(DataRowView(_parentColumnRef)) AndAlso String.Equals(CStr(DataRowView(_parentColumnRef)), CStr(_row(_idColumnRef)))
                                 Select New HierarchicalDataItem(Me, DataRowView)
 
             For Each child In childItems
