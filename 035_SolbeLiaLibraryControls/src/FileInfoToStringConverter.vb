@@ -27,7 +27,7 @@ Public Class FileInfoToStringConverter
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) _
       As Object Implements System.Windows.Data.IValueConverter.ConvertBack
 
-        If value Is Nothing Then
+        If value Is Nothing OrElse value.ToString().Length = 0 Then
             Return Nothing
         End If
         ' Built from whatever text is entered; the file does not have to exist.
