@@ -37,7 +37,7 @@ Public Class ExpressionTextBox : Inherits RichTextBox : Implements INotifyProper
     End Sub
 
     Private Shared Sub OnCanPaste(sender As Object, e As CanExecuteRoutedEventArgs)
-        If Clipboard.ContainsData(DataFormats.Text) Then
+        If Clipboard.ContainsData(DataFormats.Text) AndAlso DirectCast(sender, ExpressionTextBox).Service IsNot Nothing Then
             e.CanExecute = True
         End If
     End Sub
@@ -48,11 +48,11 @@ Public Class ExpressionTextBox : Inherits RichTextBox : Implements INotifyProper
     ''' </summary>
     Private Shared Sub OnPaste(sender As Object, e As ExecutedRoutedEventArgs)
         Dim tb As ExpressionTextBox = DirectCast(sender, ExpressionTextBox)
-        Dim selectionBefore = tb.GetSelectedExpression(tb, tb.Document.ContentStart, tb.CaretPosition)
-        Dim selectionAfter = tb.GetSelectedExpression(tb, tb.CaretPosition, tb.Document.ContentEnd)
+        Dim selectionBefore = tb.GetSelectedExpression(tb, tb.Document.ContentStart, tb.Selection.Start)
+        Dim selectionAfter = tb.GetSelectedExpression(tb, tb.Selection.End, tb.Document.ContentEnd)
         ' Caret offset in document symbols. It is advanced past the pasted content so the caret
         ' can be restored after the rebuild.
-        Dim selectionAfterOffset = tb.Document.ContentStart.GetOffsetToPosition(tb.CaretPosition)
+        Dim selectionAfterOffset = tb.Document.ContentStart.GetOffsetToPosition(tb.Selection.Start)
 
         Dim txt = Clipboard.GetText
         Dim newExpression = selectionBefore & txt & selectionAfter
