@@ -63,7 +63,7 @@ Public Class ComponentProcessorFactory
                                 Dim c As System.Reflection.ConstructorInfo = t.GetConstructor(System.Type.EmptyTypes)
                                 ' Marked types that are not a ComponentProcessor are dropped
                                 ' without logging.
-                                Dim processor As ComponentProcessor = TryCast(c.Invoke(New Object() {}), ComponentProcessor)
+                                Dim processor As ComponentProcessor = If(c Is Nothing, Nothing, TryCast(c.Invoke(New Object() {}), ComponentProcessor))
                                 If processor IsNot Nothing Then
                                     availableProcessors.Add(processor)
                                 End If
@@ -146,9 +146,13 @@ Public Class ComponentProcessorFactory
                     Logging.LogVerbose(String.Format("Trying to create an instance of {0}", source.AttributeValue(attrClassName)))
                     '' Create instance
                     Dim c = processorType.GetConstructor(New Type() {GetType(XElement)}) ' this is the constructor we need for a component processor
-                    Dim processor As ComponentProcessor = TryCast(c.Invoke(New Object() {source}), ComponentProcessor)
-                    If processor IsNot Nothing Then
-                        p = processor
+                    If c Is Nothing Then
+                        Logging.LogVerbose(String.Format("Processor type {0} has no constructor taking an XElement", source.AttributeValue(attrClassName)))
+                    Else
+                        Dim processor As ComponentProcessor = TryCast(c.Invoke(New Object() {source}), ComponentProcessor)
+                        If processor IsNot Nothing Then
+                            p = processor
+                        End If
                     End If
                 Else
                     Logging.LogVerbose(String.Format("Processor type {0} was not marked with ComponentProcessorAttribute", source.AttributeValue(attrClassName)))
