@@ -188,6 +188,8 @@ Public Class DialogUserInterface : Inherits Window : Implements IUserInterface
         Topmost = False
     End Sub
 
+    Private _shownModal As Boolean
+
     Private Function IUserInterface_Show(ByVal modal As Boolean) As Nullable(Of Boolean) Implements IUserInterface.Show
         ' Activated is raised here, before the window appears, rather than from WPF
         ' activation, so it fires once for each Show call.
@@ -195,6 +197,7 @@ Public Class DialogUserInterface : Inherits Window : Implements IUserInterface
         If modal = True Then
             ' ShowDialog blocks until the window closes and returns its DialogResult; the
             ' non-modal path returns Nothing at once.
+            _shownModal = True
             Return Me.ShowDialog
         Else
             MyBase.Show()
@@ -231,7 +234,7 @@ Public Class DialogUserInterface : Inherits Window : Implements IUserInterface
 
     Private Sub IUserInterface_Close(ByVal dialogResult As Boolean) Implements IUserInterface.Close
         ' This value is what a modal Show returns.
-        MyBase.DialogResult = dialogResult
+        If _shownModal Then MyBase.DialogResult = dialogResult
         Close()
     End Sub
 

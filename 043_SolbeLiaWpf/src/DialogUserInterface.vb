@@ -39,13 +39,15 @@ Public Class DialogUserInterface
 	End Sub
 
 	''' <summary>
-	''' In WPF, DialogResult can only be set on a window shown with ShowDialog, so this overload
-	''' needs a modal dialog.
+	''' In WPF, DialogResult can only be set on a window shown with ShowDialog, so a modeless
+	''' dialog is closed without it.
 	''' </summary>
 	Private Sub IUserInterface_Close(result As Boolean) Implements IUserInterface.Close
-		DialogResult = result
+		If _shownModal Then DialogResult = result
 		Close()
 	End Sub
+
+	Private _shownModal As Boolean
 
 	Protected Overrides Sub OnPropertyChanged(e As DependencyPropertyChangedEventArgs)
 		MyBase.OnPropertyChanged(e)
@@ -235,6 +237,7 @@ Public Class DialogUserInterface
 		' and returns its result, while Show returns Nothing at once.
 		RaiseEvent IUserInterface_Activated(Me, System.EventArgs.Empty)
 		If modal Then
+			_shownModal = True
 			Return MyBase.ShowDialog()
 		Else
 			MyBase.Show()

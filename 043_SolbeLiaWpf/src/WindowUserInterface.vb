@@ -439,10 +439,12 @@ Public Class WindowUserInterface
 
     Private Sub IUserInterface_Close(result As Boolean) Implements IUserInterface.Close
         ' WPF accepts DialogResult only on a window shown with ShowDialog and throws
-        ' InvalidOperationException otherwise, so this overload needs a modal window.
-        Me.DialogResult = result
+        ' InvalidOperationException otherwise, so a modeless window is closed without it.
+        If Me._shownModal Then Me.DialogResult = result
         Me.Close()
     End Sub
+
+    Private _shownModal As Boolean
 
     Private Function IUserInterface_Show() As Boolean? Implements IUserInterface.Show
         Return IUserInterface_Show(False)
@@ -453,6 +455,7 @@ Public Class WindowUserInterface
     ''' </summary>
     Private Function IUserInterface_Show(modal As Boolean) As Boolean? Implements IUserInterface.Show
         If modal Then
+            Me._shownModal = True
             Return Me.ShowDialog()
         End If
         Me.Show()
