@@ -56,8 +56,8 @@ Inherits Ribbon
 
   ''' <summary>
   ''' Each presenter property has its own rebuild. The recent-files list attaches to the current
-  ''' application menu, so RecentFiles must be set after ApplicationMenuPresenter; setting it
-  ''' earlier has no effect.
+  ''' application menu, so it is attached once that menu exists and again whenever the menu is
+  ''' rebuilt.
   ''' </summary>
   Protected Overrides Sub OnPropertyChanged(e As DependencyPropertyChangedEventArgs)
     MyBase.OnPropertyChanged(e)
@@ -97,8 +97,8 @@ Inherits Ribbon
     Dim imageResource As IImageResource = presenter.Application.GetService(Of IImageResource)()
 
     Dim appMenu As New ApplicationMenu()
-    ' A new menu replaces any earlier AdditionalContent, so the recent-documents list is gone
-    ' until UpdateRecentFiles runs again.
+    ' A new menu replaces any earlier AdditionalContent, so the recent-documents list is
+    ' attached again by UpdateRecentFiles below.
     MyBase.ApplicationMenu = appMenu
 
     For Each item As IMenuItemPresenter In ApplicationMenuPresenter.Children
@@ -114,6 +114,10 @@ Inherits Ribbon
 
       appMenu.Items.Add(menuButton)
     Next
+
+    If RecentFiles IsNot Nothing Then
+      UpdateRecentFiles()
+    End If
   End Sub
 
 
