@@ -160,9 +160,9 @@ Public Class WindowUserInterface
 
         ' Caption buttons
         Dim captionButtons As UIElement = CreateCaptionButtonsPanel()
-        ' The button panel shares the star column with the title and is right-aligned, so it sits
-        ' at the right end of that column.
-        Grid.SetColumn(captionButtons, 1)
+        ' The button panel has its own auto-sized column at the right, so the title cannot run
+        ' under the buttons.
+        Grid.SetColumn(captionButtons, 2)
         titleBar.Children.Add(captionButtons)
 
         ' Let WindowChrome handle the title bar so the window can be dragged by it
