@@ -147,9 +147,11 @@ Namespace SolbeLia.ObveVik
 						Using ClsidLocalServerKey = classesRootKey.OpenSubKey(String.Format("CLSID\{0}\LocalServer32", clsid), False)
 							serverPath = CStr(ClsidLocalServerKey.GetValue(Nothing))
 						End Using
+						classesRootKey.Dispose()
 
 						psi = New ProcessStartInfo(serverPath)
 						p = Process.Start(psi)
+						If p IsNot Nothing Then p.Dispose()
 
 						' Waits with no time limit, checking every second and blocking the calling
 						' thread. Any other COM error goes to the outer handler, which returns
@@ -169,7 +171,7 @@ Namespace SolbeLia.ObveVik
 							End Try
 						End While
 					Catch exInner As Exception
-						Logging.LogVerbose(ex.ToString, Me.GetType().Name)
+						Logging.LogVerbose(exInner.ToString, Me.GetType().Name)
 						Return False
 					End Try
 				End If
@@ -203,6 +205,7 @@ Namespace SolbeLia.ObveVik
 			If Not Me.disposedValue Then
 				If disposing Then
 					_timer.Enabled = False
+					_timer.Dispose()
 					_solidWorks = Nothing
 				End If
 			End If
