@@ -82,7 +82,7 @@ Public Class TranslateExtension
             Return Nothing
         End If
 
-        Return DirectCast(service.TargetObject, FrameworkElement)
+        Return TryCast(service.TargetObject, FrameworkElement)
 
     End Function
 
@@ -101,7 +101,7 @@ Public Class TranslateExtension
         If service.TargetProperty IsNot Nothing Then
             If service.TargetProperty.[GetType]().Equals(GetType(DependencyProperty)) Then
                 propertyString = ((DirectCast(service.TargetProperty, DependencyProperty)).Name)
-            ElseIf service.TargetProperty.[GetType]().Equals(GetType(Reflection.PropertyInfo)) Then
+            ElseIf TypeOf service.TargetProperty Is Reflection.PropertyInfo Then
                 propertyString = (DirectCast(service.TargetProperty, Reflection.PropertyInfo)).Name
             ElseIf service.TargetProperty.[GetType]().Equals(GetType(ComponentModel.PropertyDescriptor)) Then
                 propertyString = (DirectCast(service.TargetProperty, System.ComponentModel.PropertyDescriptor)).Name
@@ -121,7 +121,7 @@ Public Class TranslateExtension
                 sb.Insert(0, ".")
             End If
 
-            If Not String.IsNullOrEmpty(resolvedObject.Name) Then
+            If resolvedObject IsNot Nothing AndAlso Not String.IsNullOrEmpty(resolvedObject.Name) Then
                 ' The type name is added only if the name does not already contain it. "ok" and
                 ' "okButton" both yield "okButton".
                 If Not resolvedObject.Name.Contains(resolvedObject.[GetType]().Name) Then

@@ -172,6 +172,9 @@ Public Class Translate
     Private ReadOnly Property IsInDesignMode() As Boolean
         Get
             ' Design mode is decided by the target element passed in, not by this object.
+            If _targetObject Is Nothing Then
+                Return System.ComponentModel.DesignerProperties.GetIsInDesignMode(New DependencyObject())
+            End If
             Return System.ComponentModel.DesignerProperties.GetIsInDesignMode(_targetObject)
         End Get
     End Property

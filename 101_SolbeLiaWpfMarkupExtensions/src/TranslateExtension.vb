@@ -160,7 +160,7 @@ Public Class TranslateExtension
             Return Nothing
         End If
 
-        Return CType(provideValueTarget.TargetObject, FrameworkElement)
+        Return TryCast(provideValueTarget.TargetObject, FrameworkElement)
     End Function
 
 
@@ -180,11 +180,12 @@ Public Class TranslateExtension
         Dim targetObject As FrameworkElement = TryCast(provideValueTarget.TargetObject, FrameworkElement)
         Dim targetPropertyName As String = Nothing
         If provideValueTarget.TargetProperty IsNot Nothing Then
-            ' The runtime type is compared exactly. A TargetProperty of any other type leaves
-            ' the name Nothing, and the key gets no property segment.
+            ' The runtime type is compared exactly, except that any PropertyInfo matches. A
+            ' TargetProperty of any other type leaves the name Nothing, and the key gets no
+            ' property segment.
             If provideValueTarget.TargetProperty.[GetType]().Equals(GetType(DependencyProperty)) Then
                 targetPropertyName = (CType(provideValueTarget.TargetProperty, DependencyProperty)).Name
-            ElseIf provideValueTarget.TargetProperty.[GetType]().Equals(GetType(PropertyInfo)) Then
+            ElseIf TypeOf provideValueTarget.TargetProperty Is PropertyInfo Then
                 targetPropertyName = (CType(provideValueTarget.TargetProperty, PropertyInfo)).Name
             ElseIf provideValueTarget.TargetProperty.[GetType]().Equals(GetType(PropertyDescriptor)) Then
                 targetPropertyName = (CType(provideValueTarget.TargetProperty, PropertyDescriptor)).Name
@@ -208,7 +209,7 @@ Public Class TranslateExtension
         End If
 
         'element name
-        If Not String.IsNullOrEmpty(element.Name) Then
+        If element IsNot Nothing AndAlso Not String.IsNullOrEmpty(element.Name) Then
             ' The type name goes after the element name unless the name already contains it.
             ' "title" on a TextBlock gives "titleTextBlock", while "okButton" on a Button
             ' stays "okButton".
