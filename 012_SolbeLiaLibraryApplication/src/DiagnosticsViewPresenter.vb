@@ -307,6 +307,10 @@ Partial Public Class DiagnosticsViewPresenter
         'Reload items
         _filteredEntries.Clear()
 
+        If _logListener Is Nothing Then
+            Return
+        End If
+
 
         ' Every filter change is a full rebuild. Clear raises one Reset, then each matching
         ' entry raises its own Add.
@@ -413,6 +417,10 @@ Partial Public Class DiagnosticsViewPresenter
 
             ' The categories come straight from the listener and are not narrowed by the
             ' filters.
+            If _logListener Is Nothing Then
+                Return Enumerable.Empty(Of String)()
+            End If
+
             Return _logListener.Categories
 
         End Get
