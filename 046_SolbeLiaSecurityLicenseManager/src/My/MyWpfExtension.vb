@@ -201,7 +201,11 @@ Namespace My
                     ' T is recorded before New T() runs, so the check above sees it during
                     ' construction.
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     Return instance
                 End If
