@@ -392,6 +392,7 @@ Public Class NumberGeneratorController
             SetValue(NumberGeneratorProperty, Nothing)
         Else
             ' CType throws if the factory returns a generator of another type.
+            If NumberGenerator IsNot Nothing Then CloseConnection()
             Dim tmp = CType(NumberGeneratorFactory.CreateGenerator(SourceElement, String.Empty), SqlNumberGenerator)
             SetValue(NumberGeneratorProperty, tmp)
         End If
