@@ -360,7 +360,7 @@ Public Class XmlNumberGeneratorController
 #Region " BrowseGeneratorFile "
 
     Private Function CanBrowseGeneratorFile(ByVal parameter As Object) As Boolean
-        Return True
+        Return Me.SourceElement IsNot Nothing
     End Function
 
     Private Sub BrowseGeneratorFile(ByVal parameter As Object)
