@@ -34,7 +34,7 @@ Public Class DirectoryInfoToStringConverter
                                 parameter As Object,
                                 culture As CultureInfo) As Object _
     Implements IValueConverter.ConvertBack
-        If value Is Nothing Then
+        If value Is Nothing OrElse String.IsNullOrEmpty(value.ToString) Then
             ConvertBack = Nothing
         Else
             ' The text is only wrapped; the directory is not checked for existence.

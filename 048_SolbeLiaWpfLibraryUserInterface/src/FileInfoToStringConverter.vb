@@ -33,7 +33,7 @@ Public Class FileInfoToStringConverter
                                 parameter As Object,
                                 culture As CultureInfo) As Object _
     Implements IValueConverter.ConvertBack
-        If value Is Nothing Then
+        If value Is Nothing OrElse String.IsNullOrEmpty(value.ToString) Then
             ConvertBack = Nothing
         Else
             ' The text is only wrapped; the file is not checked for existence.
