@@ -56,9 +56,10 @@ Public Class SettingFactory
         ' Only settings listed in GetEnumTypes have a known value enum. Any other setting goes to
         ' the numeric fallback below.
         If _enumTypes.ContainsKey(setting) Then
-            ' GetName returns Nothing when value is not defined in the mapped enum. The StartsWith
-            ' call on the next line therefore needs a defined value.
+            ' GetName returns Nothing when value is not defined in the mapped enum. Such a value
+            ' goes to the numeric fallback.
             Dim valueString As String = System.Enum.GetName(_enumTypes(setting), value)
+            If valueString Is Nothing Then Return value.ToString()
             ' Worked example: "swAbc_Def" becomes "Abc_Def" here, and then "Def" after the next
             ' step.
             If valueString.StartsWith("sw") Then valueString = valueString.Substring(2)
