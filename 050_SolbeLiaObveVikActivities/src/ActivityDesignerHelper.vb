@@ -248,7 +248,9 @@ Public MustInherit Class ActivityDesignerHelper
                                result.AddRange(profile.Root.SharedActivities.SubRoutine.Children.Select(Of ActivitySection)(Function(s) CType(s, ActivitySection)))
                                Return result
                            End Function,
-                           Function(what) ModeSection.Activities.SubRoutine.AddChild(Of ActivitySection)(Nothing, Nothing, Nothing),
+                           If(ModeSection IsNot Nothing,
+                               Function(what) ModeSection.Activities.SubRoutine.AddChild(Of ActivitySection)(Nothing, Nothing, Nothing),
+                               CType(Nothing, Func(Of CreateNewSection, ActivitySection))),
                            Function(section) New Internal.SelectedSection(Of ActivitySection)(_serviceContainer, section, Function() section.Name),
                            propertyName, selectionChanged)
        End Function
