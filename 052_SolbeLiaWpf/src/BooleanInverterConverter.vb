@@ -400,7 +400,7 @@ Public Class CommandSink
         End If
     End Sub
 
-    Public Sub ExecuteCommand(command As Input.ICommand, parameter As Object, handled As Boolean) Implements ICommandSink.ExecuteCommand
+    Public Sub ExecuteCommand(command As Input.ICommand, parameter As Object, ByRef handled As Boolean) Implements ICommandSink.ExecuteCommand
         ' Commands that are not registered are skipped here. A registered command's callbacks
         ' are invoked with no null check, so both must be supplied at registration.
         If Me._commandCallbacksToCommandMap.ContainsKey(command) Then
@@ -410,7 +410,7 @@ Public Class CommandSink
         End If
     End Sub
 
-    Public Function CanExecuteCommand(command As Input.ICommand, parameter As Object, handled As Boolean) As Boolean Implements ICommandSink.CanExecuteCommand
+    Public Function CanExecuteCommand(command As Input.ICommand, parameter As Object, ByRef handled As Boolean) As Boolean Implements ICommandSink.CanExecuteCommand
         ' An unregistered command reports False.
         Dim canExec As Boolean = False
 

@@ -10,8 +10,8 @@ Public Interface ICommandSink
     Sub RegisterCommand(ByVal command As ICommand, ByVal execute As Action(Of Object), ByVal canExecute As Predicate(Of Object))
     Sub UnregisterCommand(ByVal command As ICommand)
     ''' <summary>
-    ''' handled is passed by value, so a change made inside never reaches the caller.
+    ''' handled is passed by reference, so a change made inside reaches the caller.
     ''' </summary>
-    Sub ExecuteCommand(ByVal command As ICommand, ByVal parameter As Object, ByVal handled As Boolean)
-    Function CanExecuteCommand(ByVal command As ICommand, ByVal parameter As Object, ByVal handled As Boolean) As Boolean
+    Sub ExecuteCommand(ByVal command As ICommand, ByVal parameter As Object, ByRef handled As Boolean)
+    Function CanExecuteCommand(ByVal command As ICommand, ByVal parameter As Object, ByRef handled As Boolean) As Boolean
 End Interface

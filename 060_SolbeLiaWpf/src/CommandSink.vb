@@ -33,7 +33,7 @@ Public Class CommandSink
         End If
     End Sub
 
-    Public Sub ExecuteCommand(command As ICommand, parameter As Object, handled As Boolean) Implements ICommandSink.ExecuteCommand
+    Public Sub ExecuteCommand(command As ICommand, parameter As Object, ByRef handled As Boolean) Implements ICommandSink.ExecuteCommand
         If (Me._commandCallbacksToCommandMap.ContainsKey(command)) Then
             handled = True
             ' A command that was never registered is ignored without error.
@@ -41,7 +41,7 @@ Public Class CommandSink
         End If
     End Sub
 
-    Public Function CanExecuteCommand(command As ICommand, parameter As Object, handled As Boolean) As Boolean Implements ICommandSink.CanExecuteCommand
+    Public Function CanExecuteCommand(command As ICommand, parameter As Object, ByRef handled As Boolean) As Boolean Implements ICommandSink.CanExecuteCommand
         If (Me._commandCallbacksToCommandMap.ContainsKey(command)) Then
             handled = True
             Return Me._commandCallbacksToCommandMap(command).CanExecute.Invoke(parameter)

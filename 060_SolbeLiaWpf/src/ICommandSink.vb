@@ -25,13 +25,13 @@ Public Interface ICommandSink
 	''' </summary>
 	''' <param name="command">The <see cref="ICommand"/> to execut</param>
 	''' <param name="parameter">The parameter which is passed to the <see cref="Action"/> to execute </param>
-	Sub ExecuteCommand(command As ICommand, parameter As Object, handled as Boolean)
+	Sub ExecuteCommand(command As ICommand, parameter As Object, ByRef handled as Boolean)
 	''' <summary>
 	''' Evaluates if a command can currently execute
 	''' </summary>
 	''' <param name="command">The <see cref="ICommand"/> to evaluate</param>
 	''' <param name="parameter">The parameter which is passed to the <see cref="Predicate"/> to evaluate </param>
 	''' <returns>True if command can be executed, false otherwise</returns>
-	Function CanExecuteCommand(command As ICommand, parameter As Object, handled as Boolean) As Boolean
+	Function CanExecuteCommand(command As ICommand, parameter As Object, ByRef handled as Boolean) As Boolean
 
 End Interface
