@@ -9,11 +9,11 @@ Public Class MultiBindingArrayConverter
     Implements IMultiValueConverter
 
     ''' <summary>
-    ''' Hands back the array the binding supplied, so element i is the value of the i-th child
+    ''' Hands back a copy of the array the binding supplied, so element i is the value of the i-th child
     ''' binding.
     ''' </summary>
     Public Function Convert(ByVal values() As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object Implements IMultiValueConverter.Convert
-        Return values
+        Return If(values Is Nothing, Nothing, values.Clone())
     End Function
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetTypes() As Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object() Implements IMultiValueConverter.ConvertBack

@@ -20,9 +20,9 @@ Public Class MultiBindingArrayConverter
     ' IMultiValueConverter - Join
     Function Convert(ByVal values() As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IMultiValueConverter.Convert
 
-        ' Returns the array WPF passes in, so the target receives the source values in binding
-        ' order, unset values included.
-        Return values
+        ' Returns a copy of the array WPF passes in, so the target receives the source values in
+        ' binding order, unset values included, and a later update does not change them.
+        Return If(values Is Nothing, Nothing, values.Clone())
 
     End Function
 
