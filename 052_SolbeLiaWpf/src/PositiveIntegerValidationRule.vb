@@ -31,9 +31,12 @@ Public Class PositiveIntegerValidationRule
         Dim intValue As Integer
 
         Try
-            ' CInt parses strings with the current culture and rounds fractions to even: "2.5"
-            ' gives 2 and "0.4" gives 0. Nothing gives 0. Non-numeric or out-of-range input
+            ' CInt parses strings with the current culture; input with a fractional part such as
+            ' "2.5" is rejected before conversion. Nothing gives 0. Non-numeric or out-of-range input
             ' throws and is reported as not an integer.
+            If CDbl(value) <> Math.Truncate(CDbl(value)) Then
+                Return New ValidationResult(False, "Please enter an integer.")
+            End If
             intValue = CInt(value)
             ' Zero passes only with IncludeZero; negative numbers never pass.
             If ((_includeZero AndAlso intValue >= 0) OrElse (intValue > 0)) Then

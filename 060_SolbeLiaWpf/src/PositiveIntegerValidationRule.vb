@@ -54,8 +54,11 @@ Public Class PositiveIntegerValidationRule
         Try
 
             ' CInt uses VB conversion: strings parse with the current culture, not
-            ' cultureInfo, and fractions round to even, so "2.5" gives 2 and "3.5" gives 4.
-            ' Nothing gives 0.
+            ' cultureInfo. Input with a fractional part such as "2.5" is rejected before
+            ' conversion. Nothing gives 0.
+            If CDbl(value) <> Math.Truncate(CDbl(value)) Then
+                Return New ValidationResult(False, "Please enter an integer.")
+            End If
             Dim val As Integer = CInt(value)
 
             If (Me.IncludeZero AndAlso val >= 0) OrElse (Not Me.IncludeZero AndAlso val > 0) Then

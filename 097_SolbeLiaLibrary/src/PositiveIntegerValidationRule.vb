@@ -28,8 +28,11 @@ Public Class PositiveIntegerValidationRule
 
     Public Overrides Function Validate(ByVal value As Object, ByVal cultureInfo As CultureInfo) As ValidationResult
         Try
-            ' CInt rounds fractions, so "2.5" becomes 2 and passes. Nothing becomes 0. Values that
-            ' cannot be converted or are out of range throw and land in the Catch.
+            ' Input with a fractional part such as "2.5" is rejected before CInt. Nothing becomes
+            ' 0. Values that cannot be converted or are out of range throw and land in the Catch.
+            If CDbl(value) <> Math.Truncate(CDbl(value)) Then
+                Return New ValidationResult(False, "Please enter an integer.")
+            End If
             Dim v = CInt(value)
             If (Not Me.IncludeZero AndAlso v > 0) OrElse (Me.IncludeZero AndAlso v >= 0) Then
                 Return ValidationResult.ValidResult
