@@ -14,7 +14,7 @@ Public Class ThreadSafeDependencyObject
         If Me.CheckAccess() Then
             Return MyBase.GetValue(dp)
         Else
-            Return Me.Dispatcher.Invoke(DispatcherPriority.Normal, New Func(Of DependencyProperty, Object)(AddressOf GetValue), dp)
+            Return Me.Dispatcher.Invoke(_priority, New Func(Of DependencyProperty, Object)(AddressOf GetValue), dp)
 
         End If
     End Function
@@ -23,7 +23,7 @@ Public Class ThreadSafeDependencyObject
         If Me.CheckAccess() Then
             MyBase.SetValue(dp, value)
         Else
-            Me.Dispatcher.Invoke(DispatcherPriority.Normal, New Action(Of DependencyProperty, Object)(AddressOf SetValue), dp, value)
+            Me.Dispatcher.Invoke(_priority, New Action(Of DependencyProperty, Object)(AddressOf SetValue), dp, value)
         End If
 
     End Sub
