@@ -181,17 +181,28 @@ Partial Public Class RefreshService
    ''' as not running.
    ''' </summary>
    Friend Function FindServiceByName(serviceName As String) As ServiceProcess.ServiceController
+      Dim parentServices() As ServiceProcess.ServiceController = Nothing
+      Dim found As ServiceProcess.ServiceController = Nothing
       Try
-         Dim parentServices() As ServiceProcess.ServiceController = ServiceProcess.ServiceController.GetServices()
+         parentServices = ServiceProcess.ServiceController.GetServices()
          Dim query = From s In parentServices Where s.DisplayName = serviceName Select s
          If query.Count > 0 Then
-            Return query.First()
+            found = query.First()
+            Return found
          Else
             Return Nothing
          End If
       Catch ex As Exception
          Trace.WriteLine(ex)
          Return Nothing
+      Finally
+         If parentServices IsNot Nothing Then
+            For Each Controller As ServiceProcess.ServiceController In parentServices
+               If Controller IsNot found Then
+                  Controller.Dispose()
+               End If
+            Next
+         End If
       End Try
    End Function
 
@@ -202,7 +213,11 @@ Partial Public Class RefreshService
       End If
       ' Only Running counts. Stopped, paused and pending states all cause the refresh to be
       ' skipped.
-      Return Service.Status = ServiceProcess.ServiceControllerStatus.Running
+      Try
+         Return Service.Status = ServiceProcess.ServiceControllerStatus.Running
+      Finally
+         Service.Dispose()
+      End Try
    End Function
 
    Private Sub DoRefresh()
