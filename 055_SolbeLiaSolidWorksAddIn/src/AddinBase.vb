@@ -250,11 +250,13 @@ Partial Public MustInherit Class AddinBase : Implements IApplicationHost, IAddIn
         key.SetValue(Nothing, 0)
         key.SetValue("Description", swAttr.Description)
         key.SetValue("Title", swAttr.Title)
+        key.Close()
 
         skey = "Software\SolidWorks\AddInsStartup\{" + t.GUID.ToString() + "}"
         key = nk.CreateSubKey(skey)
         ' The LoadAtStartup Boolean is stored as a DWORD, 1 or 0.
         key.SetValue(Nothing, swAttr.LoadAtStartup, RegistryValueKind.DWord)
+        key.Close()
     End Sub
 
     <ComUnregisterFunction>
