@@ -38,8 +38,10 @@ Public Class BitmapHandler : Implements IDisposable
         ' namespace.
         Dim rbms As Stream = Me._parent.GetType.Assembly.GetManifestResourceStream(Me._parent.GetType, resourceName)
         If rbms Is Nothing Then Return String.Empty
-        Dim rbp As New Bitmap(rbms)
-        Dim tmp As String = CreateTemporaryFileFromBitmap(rbp, System.IO.Path.GetExtension(resourceName))
+        Dim tmp As String
+        Using rbp As New Bitmap(rbms)
+            tmp = CreateTemporaryFileFromBitmap(rbp, System.IO.Path.GetExtension(resourceName))
+        End Using
         ' The stream is closed only after saving, because a Bitmap needs its source stream
         ' open while in use.
         rbms.Close()
