@@ -54,7 +54,7 @@ Friend Class CodeDomCallbackCodeGenerator
             invokeMethod.Name = invokeMethodName
             invokeMethod.Attributes = MemberAttributes.[Public]
             ' Add the call to the base method.
-            Dim method As CodeMethodReferenceExpression = New CodeMethodReferenceExpression(New CodeSnippetExpression("Me"), "InvokeCommand")
+            Dim method As CodeMethodReferenceExpression = New CodeMethodReferenceExpression(New CodeThisReferenceExpression(), "InvokeCommand")
             Dim methodCall As CodeMethodInvokeExpression = New CodeMethodInvokeExpression(method)
             ' Wraps the name in quotes without escaping, e.g. OnExport becomes
             ' Me.InvokeCommand("OnExport").
