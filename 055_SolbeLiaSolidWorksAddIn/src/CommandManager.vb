@@ -211,8 +211,8 @@ Public Class CommandManager
   ''' <summary>
   ''' Each child becomes a menu item named "Header@MenuHeader", for example "Export@File". Its
   ''' callbacks are registered even if adding it fails. Once result turns False, it stays False,
-  ''' so no later item is recorded for removal. Two children with the same header throw on the
-  ''' dictionary Add.
+  ''' but each item that was added is still recorded for removal. Two children with the same
+  ''' header throw on the dictionary Add.
   ''' </summary>
   Public Function AddGlobalMenu(menu As IMenuItemPresenter) As Boolean
     Trace.TraceInformation(String.Format("Adding global menu ""{0}""", menu.Header), Me.GetType.Name)
@@ -229,9 +229,10 @@ Public Class CommandManager
       _requiredImageFileNames.Add(bitmapResourceName)
 
       Dim pos As Integer = If(menuItem.Position, -1)
-      result = result And Me.CreateGlobalMenu(menuItemName, callbacks.CallbackMethodName, callbacks.EnableMethodName, menu.ToolTip, pos, bitmapResourceName)
+      Dim created As Boolean = Me.CreateGlobalMenu(menuItemName, callbacks.CallbackMethodName, callbacks.EnableMethodName, menuItem.ToolTip, pos, bitmapResourceName)
+      result = result And created
 
-      If result Then
+      If created Then
         _globalMenus.Add(menuItemName, callbacks.CallbackMethodName)
       End If
     Next
