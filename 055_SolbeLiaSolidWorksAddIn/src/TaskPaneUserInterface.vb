@@ -374,25 +374,35 @@ Public Class TaskPaneUserInterface
     ''' Deactivated nor Activated.
     ''' </summary>
     Private WithEvents _deactivateTimer As Timers.Timer = Nothing
+    Private ReadOnly _deactivateLock As New Object()
 
-    Private Function _taskPaneView_TaskPaneActivateNotify() As Integer
-        If _deactivateTimer IsNot Nothing Then
-            _deactivateTimer.Stop()
-            _deactivateTimer = Nothing
-        Else
+    Private Function _taskPaneView_TaskPaneActivateNotify() As Integer Handles _taskPaneView.TaskPaneActivateNotify
+        Dim pending As Boolean
+        SyncLock _deactivateLock
+            pending = _deactivateTimer IsNot Nothing
+            If pending Then
+                _deactivateTimer.Stop()
+                _deactivateTimer.Dispose()
+                _deactivateTimer = Nothing
+            End If
+        End SyncLock
+        If Not pending Then
             ' Activated is raised only when no deactivate is pending.
             RaiseEvent Activated(Me, EventArgs.Empty)
         End If
         Return 0
     End Function
 
-    Private Function _taskPaneView_TaskPaneDeactivateNotify() As Integer
+    Private Function _taskPaneView_TaskPaneDeactivateNotify() As Integer Handles _taskPaneView.TaskPaneDeactivateNotify
         ' Repeated deactivates while the timer runs keep the first timer.
-        If _deactivateTimer IsNot Nothing Then
-            Return 0
-        End If
-        _deactivateTimer = New Timers.Timer(100)
-        _deactivateTimer.Start()
+        SyncLock _deactivateLock
+            If _deactivateTimer IsNot Nothing Then
+                Return 0
+            End If
+            _deactivateTimer = New Timers.Timer(100)
+            _deactivateTimer.AutoReset = False
+            _deactivateTimer.Start()
+        End SyncLock
         Return 0
     End Function
 
@@ -403,7 +413,13 @@ Public Class TaskPaneUserInterface
     Private Sub _deactivatedTimer_Elapsed(sender As Object, e As Timers.ElapsedEventArgs) Handles _deactivateTimer.Elapsed
         ' Clearing the WithEvents field detaches this handler, so one timer raises Deactivated
         ' at most once.
-        _deactivateTimer = Nothing
+        SyncLock _deactivateLock
+            If sender IsNot _deactivateTimer Then
+                Return
+            End If
+            _deactivateTimer = Nothing
+        End SyncLock
+        DirectCast(sender, Timers.Timer).Dispose()
         RaiseEvent Deactivated(Me, EventArgs.Empty)
     End Sub
 
