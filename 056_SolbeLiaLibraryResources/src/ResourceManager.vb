@@ -26,13 +26,13 @@ Public Class ResourceManager
 
 #Region " Public Methods "
     ''' <summary>
-    ''' Captures the thread's CurrentCulture once, which can differ from CurrentUICulture; later
+    ''' Captures the thread's CurrentUICulture once; later
     ''' changes to the thread culture are not followed unless CurrentCulture is set.
     ''' </summary>
     Public Sub New()
 
         ''                                                                      New App Domain, new culture settings.
-        _currentCulture = CultureInfo.CurrentCulture
+        _currentCulture = CultureInfo.CurrentUICulture
 
     End Sub
 
@@ -68,6 +68,7 @@ Public Class ResourceManager
         Set(ByVal value As System.Globalization.CultureInfo)
             ''                                                                  Set the current culture
             _currentCulture = value
+            OnPropertyChanged(New PropertyChangedEventArgs("CurrentCulture"))
         End Set
     End Property
 
