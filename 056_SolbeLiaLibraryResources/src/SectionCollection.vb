@@ -1,3 +1,4 @@
+Imports System.Collections.Generic
 Imports System.Collections.ObjectModel
 Imports System.Collections.Specialized
 Imports System.Xml.Linq
@@ -8,6 +9,12 @@ Partial Public Class SectionCollection
 
     Private ReadOnly _parentElement As XElement
     Private ReadOnly _stringResource As StringResource
+    Private _clearedItems As List(Of Section)
+
+    Protected Overrides Sub ClearItems()
+        _clearedItems = New List(Of Section)(Me)
+        MyBase.ClearItems()
+    End Sub
 
     ''' <summary>
     ''' Keeps the parent XML element in step with the collection. CollectionChanged handlers run
@@ -33,9 +40,14 @@ Partial Public Class SectionCollection
                 Next
 
             Case NotifyCollectionChangedAction.Reset
-                ' Reset clears every child element of the parent, strings included, because
-                ' sections and strings share that element.
-                _parentElement.Elements().Remove()
+                ' Reset removes only the elements of the cleared sections, so the strings that
+                ' share the parent element stay in place.
+                If _clearedItems IsNot Nothing Then
+                    For Each node In _clearedItems
+                        node.Element.Remove()
+                    Next
+                    _clearedItems = Nothing
+                End If
                 Exit Select
         End Select
     End Sub

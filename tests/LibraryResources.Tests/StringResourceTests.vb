@@ -41,4 +41,13 @@ Public Class StringResourceTests
         End Try
     End Sub
 
+    Private Const MenuSection As String = "<Section xmlns='http://www.solbelia.com/Schemas/Library/StringResource.1.2.0.xsd' Name='Menu'><Section Name='File'/><String Name='Open' Id='s-open'/></Section>"
+
+    <Fact>
+    Public Sub ClearingSectionsKeepsTheStrings()
+        Dim menu As New Section(XElement.Parse(MenuSection), New StringResource)
+        menu.Sections.Clear()
+        Assert.Equal({"String"}, menu.Element.Elements().Select(Function(x) x.Name.LocalName))
+    End Sub
+
 End Class
