@@ -60,8 +60,8 @@ Public Class Section
 
 
     ''' <summary>
-    ''' Shares _sectionElement with Sections, so a Reset on this collection also removes child
-    ''' sections from the XML.
+    ''' Shares _sectionElement with Sections; clearing it removes only the string elements, so
+    ''' child sections stay in the XML.
     ''' </summary>
     Public ReadOnly Property Strings As StringCollection
         Get

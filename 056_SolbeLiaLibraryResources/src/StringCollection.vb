@@ -31,11 +31,31 @@ Partial Public Class StringCollection
                     CType(nodeObject, [String]).Element.Remove()
                 Next
 
+            Case NotifyCollectionChangedAction.Replace
+                For i = 0 To e.OldItems.Count - 1
+                    CType(e.OldItems(i), [String]).Element.ReplaceWith(CType(e.NewItems(i), [String]).Element)
+                Next
+
+            Case NotifyCollectionChangedAction.Move
+                Dim moved = CType(e.NewItems(0), [String]).Element
+                moved.Remove()
+                If e.NewStartingIndex + 1 < Count Then
+                    Items(e.NewStartingIndex + 1).Element.AddBeforeSelf(moved)
+                Else
+                    _sectionElement.Add(moved)
+                End If
+
             Case NotifyCollectionChangedAction.Reset
-                ' Reset clears every child element of the section, nested sections included.
-                _sectionElement.Elements().Remove()
+                ' String elements are detached in ClearItems; nested sections stay in place.
                 Exit Select
         End Select
+    End Sub
+
+    Protected Overrides Sub ClearItems()
+        For Each s In Me
+            If s IsNot Nothing Then s.Element.Remove()
+        Next
+        MyBase.ClearItems()
     End Sub
 
     ''' <summary>

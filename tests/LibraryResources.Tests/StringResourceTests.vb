@@ -50,4 +50,11 @@ Public Class StringResourceTests
         Assert.Equal({"String"}, menu.Element.Elements().Select(Function(x) x.Name.LocalName))
     End Sub
 
+    <Fact>
+    Public Sub ClearingStringsKeepsTheSections()
+        Dim menu As New Section(XElement.Parse(MenuSection), New StringResource)
+        menu.Strings.Clear()
+        Assert.Equal({"Section"}, menu.Element.Elements().Select(Function(x) x.Name.LocalName))
+    End Sub
+
 End Class
