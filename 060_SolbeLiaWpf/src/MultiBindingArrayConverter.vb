@@ -29,9 +29,9 @@ Public Class MultiBindingArrayConverter
     ' IMultiValueConverter - Split
     Function ConvertBack(ByVal value As Object, ByVal targetTypes() As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object() Implements System.Windows.Data.IMultiValueConverter.ConvertBack
 
-        Dim results(targetTypes.Length) As Object
+        Dim results(targetTypes.Length - 1) As Object
 
-        For i As Integer = 0 To targetTypes.Length
+        For i As Integer = 0 To targetTypes.Length - 1
             ' Binding.DoNothing leaves each source unchanged, so the binding works in one
             ' direction only.
             results(i) = Binding.DoNothing
