@@ -42,7 +42,7 @@ Public Class ThreadSafeDependencyObject
             Return MyBase.GetValue(dp)
         Else
             ' blocking method
-            Return Me.Dispatcher.Invoke(DispatcherPriority.Normal, New Func(Of DependencyProperty, Object)(AddressOf Me.GetValue), dp)
+            Return Me.Dispatcher.Invoke(Me._priority, New Func(Of DependencyProperty, Object)(AddressOf Me.GetValue), dp)
         End If
     End Function
 
@@ -60,7 +60,7 @@ Public Class ThreadSafeDependencyObject
             MyBase.SetValue(dp, value)
         Else
             ' blocking method
-            Me.Dispatcher.Invoke(DispatcherPriority.Normal, New Action(Of DependencyProperty, Object)(AddressOf Me.SetValue), dp, value)
+            Me.Dispatcher.Invoke(Me._priority, New Action(Of DependencyProperty, Object)(AddressOf Me.SetValue), dp, value)
         End If
     End Sub
 
