@@ -28,4 +28,12 @@ Public Class EventListenerTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub BrokerLoop_EndsWhenNoBrokerIsConfigured()
+        Dim settings = New ConnectionSettings With {.BrokerUris = New String() {}}
+        Dim pass = Task.Run(Function() settings.LoopBrokerUrisForever().Count())
+        Assert.True(pass.Wait(5000))
+        Assert.Equal(0, pass.Result)
+    End Sub
+
 End Class
