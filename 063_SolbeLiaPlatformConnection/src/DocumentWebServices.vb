@@ -164,13 +164,14 @@ Public Class DocumentWebServices
 
 		' Validate the file checksum
 		Dim checkSum = docFile.DataElements.FileChecksum.Substring(5)
-		Dim md5 = System.Security.Cryptography.MD5.Create
+		Using md5 = System.Security.Cryptography.MD5.Create
 		Using stream = File.OpenRead(filePath)
 			Dim hash = md5.ComputeHash(stream)
 			' BitConverter gives "9E-10-..."; removing the dashes and lowercasing turns the
 			' 16-byte digest into 32 hex characters. The comparison below is case-sensitive.
 			Dim hashString = BitConverter.ToString(hash).Replace("-", "").ToLowerInvariant()
 			If hashString <> checkSum Then Throw New InvalidDataException($"Checksum mismatch: {hashString} <> {checkSum}")
+		End Using
 		End Using
 
 		' Return the file info
