@@ -31,6 +31,11 @@ Partial Public Class LanguageCollection
                     CType(nodeObject, Language).Element.Remove()
                 Next
 
+            Case NotifyCollectionChangedAction.Replace
+                For i = 0 To e.OldItems.Count - 1
+                    CType(e.OldItems(i), Language).Element.ReplaceWith(CType(e.NewItems(i), Language).Element)
+                Next
+
             Case NotifyCollectionChangedAction.Reset
                 ' Reset removes every child element of the root, not only language elements.
                 _rootElement.Elements().Remove()
