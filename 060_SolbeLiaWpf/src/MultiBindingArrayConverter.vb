@@ -20,18 +20,18 @@ Public Class MultiBindingArrayConverter
     ' IMultiValueConverter - Join
     Function Convert(ByVal values() As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IMultiValueConverter.Convert
 
-        ' Returns the array WPF passes in, so the target receives the source values in binding
-        ' order, unset values included.
-        Return values
+        ' Returns a copy of the array WPF passes in, so the target receives the source values in
+        ' binding order, unset values included, and a later update does not change them.
+        Return If(values Is Nothing, Nothing, values.Clone())
 
     End Function
 
     ' IMultiValueConverter - Split
     Function ConvertBack(ByVal value As Object, ByVal targetTypes() As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object() Implements System.Windows.Data.IMultiValueConverter.ConvertBack
 
-        Dim results(targetTypes.Length) As Object
+        Dim results(targetTypes.Length - 1) As Object
 
-        For i As Integer = 0 To targetTypes.Length
+        For i As Integer = 0 To targetTypes.Length - 1
             ' Binding.DoNothing leaves each source unchanged, so the binding works in one
             ' direction only.
             results(i) = Binding.DoNothing

@@ -94,6 +94,71 @@ Public Class CommandTests
         Assert.Throws(Of RunningMacroFailedException)(Sub() Run(session, New RunSolidWorksMacroCommand(macro, "Module1.Main")))
     End Sub
 
+    ' A delete command in selection-only mode on a drawing sheet selects the sheet and deletes nothing.
+    <Fact>
+    Public Sub DeletingASheetInSelectionOnlyModeOnlySelectsIt()
+        Dim drawing = Path.Combine(NewFolder(), "Plate.SLDDRW")
+        File.WriteAllText(drawing, <StandInDocument type="3"><Sheet name="Sheet1"/><Sheet name="Sheet2"/></StandInDocument>.ToString())
+        Dim sw As New SldWorks()
+        Dim session = NewSession(sw)
+        Run(session, New OpenDocumentCommand(drawing))
+
+        Run(session, New DeleteFeatureCommand("Sheet2") With {.DoSelectionOnly = True})
+
+        Dim document = sw.GetOpenDocument(drawing)
+        Assert.Equal({"Sheet1", "Sheet2"}, CType(DirectCast(document, DrawingDoc).GetSheetNames(), String()))
+        Assert.Equal(19, DirectCast(document.SelectionManager, SelectionMgr).GetSelectedObjectType2(1))
+    End Sub
+
+    ' A length dimension reads in millimetres, and a value set in millimetres reads back the same.
+    <Fact>
+    Public Sub ReadAndSetALengthDimension()
+        Dim plate = Path.Combine(NewFolder(), "Plate.SLDPRT")
+        File.WriteAllText(plate, <StandInDocument type="1"><Dimension name="D1@Sketch1@Plate.Part" value="0.025"/></StandInDocument>.ToString())
+        Dim session = NewSession(New SldWorks())
+        Run(session, New OpenDocumentCommand(plate))
+
+        Dim read As New ReadDimensionCommand("D1@Sketch1")
+        Run(session, read)
+        Assert.Equal(25.0, read.DimensionValue, 6)
+
+        Run(session, New DimensionCommand With {.DimensionName = "D1@Sketch1", .DimensionValue = 40})
+        Run(session, read)
+        Assert.Equal(40.0, read.DimensionValue, 6)
+    End Sub
+
+    ' A save-as that can't write its file fails instead of reporting success.
+    <Fact>
+    Public Sub SaveAsThatCannotWriteFails()
+        Dim folder = NewFolder()
+        Dim part = NewFile(folder, "Bracket.SLDPRT")
+        Dim target = Directory.CreateDirectory(Path.Combine(folder, "Bracket-2.SLDPRT")).FullName
+        Dim session = NewSession(New SldWorks())
+        Run(session, New OpenDocumentCommand(part))
+
+        Assert.Throws(Of InvalidOperationException)(Sub() Run(session, New SaveDocumentAsCommand(target)))
+    End Sub
+
+    ' A cut-list item's properties are read from the item itself.
+    <Fact>
+    Public Sub ReadTheCustomPropertiesOfACutListItem()
+        Dim frame = Path.Combine(NewFolder(), "Frame.SLDPRT")
+        File.WriteAllText(frame, <StandInDocument type="1">
+                                     <Feature name="Solid Bodies" type="SolidBodyFolder">
+                                         <Feature name="Tube 40x40" type="CutListFolder">
+                                             <Property name="LENGTH" type="30" value="600"/>
+                                         </Feature>
+                                     </Feature>
+                                 </StandInDocument>.ToString())
+        Dim session = NewSession(New SldWorks())
+        Run(session, New OpenDocumentCommand(frame))
+
+        Dim read As New ReadCustomPropertiesCommand("Tube 40x40") With {.TargetRangeName = "Properties"}
+        Run(session, read)
+
+        Assert.Equal({"LENGTH", "600"}, read.CustomProperties.Single())
+    End Sub
+
     ' A command on a document that isn't there fails with the missing file's name.
     <Fact>
     Public Sub OpeningAMissingDocumentFails()
