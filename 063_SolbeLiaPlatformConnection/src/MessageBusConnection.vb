@@ -137,7 +137,6 @@ Public Class MessageBusConnection
             Dim waitHandle = _waitHandle
             _waitHandle = Nothing
             waitHandle.Set()
-            waitHandle.Dispose()
         End If
 
     End Sub

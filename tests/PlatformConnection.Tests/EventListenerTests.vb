@@ -29,6 +29,17 @@ Public Class EventListenerTests
     End Sub
 
     <Fact>
+    Public Sub Connection_ClosedBeforeItsHandleIsWaitedOn_ReleasesTheWait()
+        Using broker As New BrokerStandIn()
+            broker.Agents("agent1") = "agent-pw"
+            Dim connection = New MessageBusConnection(broker.Uri, "agent1", "agent-pw", "R1132100", Nothing, Nothing)
+            Dim closed = connection.Connect()
+            connection.CloseConnection()
+            Assert.True(closed.WaitOne(5000))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub BrokerLoop_EndsWhenNoBrokerIsConfigured()
         Dim settings = New ConnectionSettings With {.BrokerUris = New String() {}}
         Dim pass = Task.Run(Function() settings.LoopBrokerUrisForever().Count())
