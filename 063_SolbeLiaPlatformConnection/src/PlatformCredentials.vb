@@ -12,8 +12,9 @@ Public MustInherit Class PlatformCredentials
     End Property
 
     Public Overridable Function DoLogin(ByVal api As PlatformApi) As Task
-        ' Add appends, so a second login on the same client sends the header twice. The base
+        ' Add appends, so any earlier value is removed first. The base
         ' DoLogout leaves the header in place.
+        api.HttpClient.DefaultRequestHeaders.Remove("SecurityContext")
         api.HttpClient.DefaultRequestHeaders.Add("SecurityContext", _securityContext)
         Return Task.CompletedTask
     End Function
