@@ -130,7 +130,7 @@ Public Class PlatformUriBuilder
         If Not String.IsNullOrEmpty(Path) Then url.Append($"/{Path}")
 
         If _query.Count > 0 Then
-            url.Append(_query.ToString())
+            url.Append("?"c).Append(_query.ToString())
         End If
         Return url.ToString()
     End Function
