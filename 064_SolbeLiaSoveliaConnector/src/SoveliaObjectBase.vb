@@ -48,7 +48,7 @@ Public Class SoveliaObjectBase
       Dim basket = New SoveliaFieldBasket() With {
          .Fields = Baskets.SelectMany(Function(b) b.Fields).ToArray()
       }
-      Return New SoveliaObjectBase() With {.Baskets = {basket}}
+      Return New SoveliaObject() With {.Baskets = {basket}}
    End Function
 
    ''' <summary>
