@@ -284,7 +284,7 @@ Public Class FileBoundDataTableEditor
       If Not l_directory.EndsWith(IO.Path.DirectorySeparatorChar) Then
         l_directory &= IO.Path.DirectorySeparatorChar
       End If
-      _fullPathToDataFile = l_directory & l_datafile
+      _fullPathToDataFile = l_directory & IO.Path.GetFileName(l_datafile)
     End With
   End Sub
 
