@@ -164,6 +164,8 @@ Public Class SoveliaDateFieldPresenter
         Return Date.ParseExact(Me.Value, "yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture)
       Catch e As FormatException
         Return Nothing
+      Catch e As ArgumentNullException
+        Return Nothing
       End Try
     End Get
     Set(value As Date?)
@@ -279,8 +281,12 @@ Public Class SoveliaQueryListFieldPresenter
     End Get
     Set(value As QueryListRow)
       Me._selectedItem = value
-      ' The row's Key is what gets stored, not its display Value.
-      Me.Value = value.Key
+      ' The row's Key is what gets stored, not its display Value. Clearing stores an empty string.
+      If value Is Nothing Then
+        Me.Value = ""
+      Else
+        Me.Value = value.Key
+      End If
       Me.UpdateBasket()
     End Set
   End Property
@@ -298,7 +304,7 @@ Public Class SoveliaDecimalFieldPresenter
     Get
       Dim ret As Decimal
       ret = 0
-      If Decimal.TryParse(Me.Value, ret) Then
+      If Decimal.TryParse(Me.Value, System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.InvariantCulture, ret) Then
         Return ret
       Else
         Return Nothing
@@ -320,7 +326,7 @@ Public Class SoveliaDecimalFieldPresenter
   Public Property DoubleValue As Double?
     Get
       Dim ret As Double = 0
-      If Double.TryParse(Me.Value, ret) Then
+      If Double.TryParse(Me.Value, System.Globalization.NumberStyles.Float Or System.Globalization.NumberStyles.AllowThousands, System.Globalization.CultureInfo.InvariantCulture, ret) Then
         Return ret
       Else
         Return Nothing
