@@ -21,6 +21,7 @@ Public Class SoveliaConnectorExtension
     End Sub
 
     Public Overrides Sub Terminate()
+        RemoveHandler Me.Application.ModeActivated, AddressOf ApplicationModeChanged
         MyBase.Terminate()
     End Sub
 
