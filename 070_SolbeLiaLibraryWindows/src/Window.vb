@@ -29,6 +29,10 @@ Public Class Window
     Private Shared Function SetFocus(ByVal hWnd As IntPtr) As IntPtr
     End Function
 
+    <DllImport("user32.dll", SetLastError:=True, CharSet:=CharSet.Auto)>
+    Private Shared Function IsWindow(ByVal hWnd As IntPtr) As Boolean
+    End Function
+
     Private ReadOnly _handle As IntPtr = IntPtr.Zero
     Private _className As String = String.Empty
     Private _text As String = String.Empty
@@ -168,17 +172,20 @@ Public Class Window
 
     Public Sub SetTextUsingClipboard(ByVal value As String)
         Dim length As Integer = _text.Length
+        Dim oldText As String = _text
         _text = value
+        Dim obj As IDataObject = Nothing
         Try
-            ' This returns before the clipboard is touched, so a failed focus leaves the
+            ' This returns before the clipboard is touched, so an invalid handle leaves the
             ' user's clipboard unchanged.
-            If SetFocus(_handle) = IntPtr.Zero Then
+            If Not IsWindow(_handle) Then
                 Trace.TraceInformation("Window handle was invalid. Unable to paste text.", Me.GetType().Name)
                 Return
             End If
+            SetFocus(_handle)
 
             ' The current clipboard contents are saved here and put back after the paste.
-            Dim obj As IDataObject = Clipboard.GetDataObject()
+            obj = Clipboard.GetDataObject()
             Clipboard.Clear()
             Clipboard.SetText(_text)
             ' The old length was captured before _text was overwritten, so the selection
@@ -192,6 +199,14 @@ Public Class Window
         Catch e As Exception
             Trace.TraceError(e.Message, Me.GetType().Name)
             Trace.TraceError(e.StackTrace, Me.GetType().Name)
+            _text = oldText
+            If obj IsNot Nothing Then
+                Try
+                    Clipboard.SetDataObject(obj)
+                Catch restoreError As Exception
+                    Trace.TraceError(restoreError.Message, Me.GetType().Name)
+                End Try
+            End If
         End Try
     End Sub
 
