@@ -16,7 +16,12 @@ Friend Module AddinRestarter
 		'
 		' Get host
 		'
-		Dim app As SldWorks = CType(Runtime.InteropServices.Marshal.GetActiveObject("SldWorks.Application"), SldWorks)
+		Dim app As SldWorks = Nothing
+		Try
+			app = CType(Runtime.InteropServices.Marshal.GetActiveObject("SldWorks.Application"), SldWorks)
+		Catch ex As Runtime.InteropServices.COMException
+			app = Nothing
+		End Try
 		If (app Is Nothing) Then
 			Return
 		End If
