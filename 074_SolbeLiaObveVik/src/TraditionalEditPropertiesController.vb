@@ -257,7 +257,11 @@ Public Class TraditionalEditPropertiesController
 			Try
 				MyBase.DoExecute(parameter)
 			Catch ex As InvalidOperationException
+				Me._isCanceling = False
 				Return
+			Catch
+				Me._isCanceling = False
+				Throw
 			End Try
 			Dim mainSB As SelectionBox = CType(Me.Controller, TraditionalEditPropertiesController).GetMainSelectionBox
 			If mainSB IsNot Nothing Then
