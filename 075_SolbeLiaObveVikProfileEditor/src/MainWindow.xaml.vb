@@ -107,10 +107,10 @@ Partial Public Class MainWindow
             Dim resourceKey As String = String.Empty
             ' An element named "ComponentProcessor" maps to the key
             ' "ComponentProcessorProperties". DocumentManagerMode uses its Id attribute
-            ' instead, which must be present.
+            ' plus "Properties" instead, and the Id must be present.
             Select Case element.Name.LocalName
                 Case "DocumentManagerMode"
-                    resourceKey = element.Attribute("Id").Value
+                    resourceKey = String.Format("{0}Properties", element.Attribute("Id").Value)
                 Case Else
                     resourceKey = String.Format("{0}Properties", element.Name.LocalName)
             End Select
