@@ -49,7 +49,7 @@ Public Class ViewConverter
 
         Dim viewFactoryType As Type = GetType(IViewFactory)
         Dim view As IView = Nothing
-        ' Any exception from resolving the factory or creating the view is swallowed and
+        ' Any exception from resolving the factory or creating the view is written to the trace and
         ' Nothing is returned.
         Try
             Dim viewFactory As IViewFactory = UnityContainerExtensions.Resolve(Of IViewFactory)(EnterpriseLibrary.Unity.CurrentContainer)
@@ -59,7 +59,7 @@ Public Class ViewConverter
             ' When no filter was set, Nothing is passed to the factory.
             view = viewFactory.CreateView(presenter, _filter)
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         End Try
         Return view
     End Function
