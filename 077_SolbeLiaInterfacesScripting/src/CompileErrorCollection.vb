@@ -3,6 +3,7 @@ Imports System.Collections.ObjectModel
 ''' <summary>
 ''' Observable, so bound views update as errors are added or cleared.
 ''' </summary>
+<Serializable()>
 Public Class CompileErrorCollection
     Inherits ObservableCollection(Of CompileError)
 
