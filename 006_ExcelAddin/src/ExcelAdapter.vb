@@ -121,6 +121,7 @@ Partial Public Class ExcelAdapter
                     End Select
                     Marshal.ReleaseComObject(excelApp)
                 End If
+                _connectionState = ConnectionState.Disconnected
             End Using
         End If
     End Sub

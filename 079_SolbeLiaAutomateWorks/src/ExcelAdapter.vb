@@ -282,6 +282,7 @@ Partial Public Class ExcelAdapter
                     End Select
                     Marshal.ReleaseComObject(excel)
                 End If
+                _connectionState = ConnectionState.Disconnected
             End Using
         End If
     End Sub
@@ -902,7 +903,7 @@ Partial Public Class ExcelAdapter
         For Each excelWorkbook In Excel.Workbooks
             Dim active As Boolean
 
-            active = excelWorkbook.FullName = activeWorkbook.FullName
+            active = activeWorkbook IsNot Nothing AndAlso excelWorkbook.FullName = activeWorkbook.FullName
 
             callback(excelWorkbook.FullName, active)
             ' Each wrapper is released right after the callback, which receives only the name and

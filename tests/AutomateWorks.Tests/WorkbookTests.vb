@@ -72,6 +72,20 @@ Public Class WorkbookTests
     End Sub
 
     ''' <summary>
+    ''' Once shut down, the adapter no longer reports a connection.
+    ''' </summary>
+    <Fact>
+    Public Sub AdapterIsDisconnectedAfterShutDown()
+        TestSetup.Initialize()
+        Using adapter As New ExcelAdapter()
+            adapter.StartUp(False)
+            adapter.ShutDown()
+
+            Assert.Equal(ConnectionState.Disconnected, adapter.ConnectionState)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' An author's form reaches the workbook through a workbook presenter: the named cell it is bound
     ''' to reads the cell, and a change made to the cell elsewhere is reported to it.
     ''' </summary>
