@@ -57,7 +57,11 @@ Friend MustInherit Class RangePresenter
             If _nativeRange Is Nothing Then
                 Return False
             End If
-            Return _nativeRange.HasFormula
+            Dim formulaState As Object = _nativeRange.HasFormula
+            If TypeOf formulaState Is System.DBNull Then
+                Return True
+            End If
+            Return CBool(formulaState)
         End Get
     End Property
 
@@ -100,10 +104,11 @@ Friend MustInherit Class RangePresenter
                 nativeRowRange = CType(rows(rowIndex), Range)
                 ' Cells is relative to the row range, so row 5 and column 3 give cell C5.
                 cellRange = CType(nativeRowRange.Cells(1, columnIndex), Range)
-                ' The row, rows and sheets wrappers are released here. The cell range is kept and
+                ' The row, rows, worksheet and sheets wrappers are released here. The cell range is kept and
                 ' is released by the new presenter on Dispose.
                 Runtime.InteropServices.Marshal.ReleaseComObject(nativeRowRange)
                 Runtime.InteropServices.Marshal.ReleaseComObject(rows)
+                Runtime.InteropServices.Marshal.ReleaseComObject(worksheet)
                 Runtime.InteropServices.Marshal.ReleaseComObject(sheets)
                 Return New SingleCellRange(parent, cellRange.Address(), cellRange)
             Catch ex As System.Runtime.InteropServices.COMException
@@ -134,8 +139,13 @@ Friend MustInherit Class RangePresenter
                 Dim sheets As Sheets = workbook.Worksheets
                 Dim worksheet As Microsoft.Office.Interop.Excel.Worksheet = sheets(sheetName)
                 Try
-                    range_ = worksheet.Range(worksheet.Cells(startRowIndex, startColumnIndex),
-                                             worksheet.Cells(startRowIndex + rowCount - 1, startColumnIndex + columnCount - 1))
+                    Dim cells As Range = worksheet.Cells
+                    Dim firstCell As Range = CType(cells(startRowIndex, startColumnIndex), Range)
+                    Dim lastCell As Range = CType(cells(startRowIndex + rowCount - 1, startColumnIndex + columnCount - 1), Range)
+                    range_ = worksheet.Range(firstCell, lastCell)
+                    Runtime.InteropServices.Marshal.ReleaseComObject(firstCell)
+                    Runtime.InteropServices.Marshal.ReleaseComObject(lastCell)
+                    Runtime.InteropServices.Marshal.ReleaseComObject(cells)
                     ' The empty address is fine because the constructor rebuilds the address from
                     ' the range.
                     rangePresenter = New MultiCellRange(parent, String.Empty, range_)
@@ -149,6 +159,8 @@ Friend MustInherit Class RangePresenter
                             Throw
                     End Select
                 End Try
+                Runtime.InteropServices.Marshal.ReleaseComObject(worksheet)
+                Runtime.InteropServices.Marshal.ReleaseComObject(sheets)
             Catch ex As System.Runtime.InteropServices.COMException
                 Select Case (ex.ErrorCode)
                     Case -2147023174

@@ -73,7 +73,12 @@ Friend MustInherit Class RangePresenter
                 Return False
             End If
 
-            Return _nativeRange.HasFormula
+            ' A range with and without formulas gives DBNull: some cell holds one.
+            Dim l_formulaState As Object = _nativeRange.HasFormula
+            If TypeOf l_formulaState Is DBNull Then
+                Return True
+            End If
+            Return CBool(l_formulaState)
         End Get
     End Property
 
@@ -164,7 +169,13 @@ Friend MustInherit Class RangePresenter
                     Dim sheets As Sheets = .Worksheets
                     Dim l_worksheet As Worksheet = sheets(sheetName)
                     Try
-                        outerRange = l_worksheet.Range(l_worksheet.Cells(startRowIndex, startColumnIndex), l_worksheet.Cells(startRowIndex + rowCount - 1, startColumnIndex + columnCount - 1))
+                        Dim l_cells As Range = l_worksheet.Cells
+                        Dim l_first As Range = l_cells(startRowIndex, startColumnIndex)
+                        Dim l_last As Range = l_cells(startRowIndex + rowCount - 1, startColumnIndex + columnCount - 1)
+                        outerRange = l_worksheet.Range(l_first, l_last)
+                        Marshal.ReleaseComObject(l_first)
+                        Marshal.ReleaseComObject(l_last)
+                        Marshal.ReleaseComObject(l_cells)
                         ' An empty address is enough, because the constructor rebuilds it from
                         ' the range.
                         multiRange = New MultiCellRange(parent, String.Empty, outerRange)
@@ -180,6 +191,8 @@ Friend MustInherit Class RangePresenter
                                 Throw
                         End Select
                     End Try
+                    Marshal.ReleaseComObject(l_worksheet)
+                    Marshal.ReleaseComObject(sheets)
 
                 Catch e As COMException
                     Select Case e.ErrorCode

@@ -47,7 +47,10 @@ Friend MustInherit Class RangePresenter
     Public ReadOnly Property HasFormula As Boolean Implements IRange.HasFormula
         Get
             If _nativeRange Is Nothing Then Return False
-            Return _nativeRange.HasFormula
+            ' A range with and without formulas gives DBNull: some cell holds one.
+            Dim formulaState As Object = _nativeRange.HasFormula
+            If TypeOf formulaState Is System.DBNull Then Return True
+            Return CBool(formulaState)
         End Get
     End Property
 
@@ -117,13 +120,20 @@ Friend MustInherit Class RangePresenter
 
         Using New ExcelHelper
             Try
-                Dim nativeWorksheet As Microsoft.Office.Interop.Excel.Worksheet = nativeWorkbook.Worksheets.Item(sheetName)
+                Dim wss As Microsoft.Office.Interop.Excel.Sheets = nativeWorkbook.Worksheets
+                Dim nativeWorksheet As Microsoft.Office.Interop.Excel.Worksheet = wss.Item(sheetName)
 
                 ' The inner handler maps a failed Range call to RangeNotFoundException. That
                 ' exception is not a COMException, so the outer handler lets it through
                 ' unchanged.
                 Try
-                    nativeRange = nativeWorksheet.Range(nativeWorksheet.Cells(startRowIndex, startColumnIndex), nativeWorksheet.Cells(startRowIndex + rowCount - 1, startColumnIndex + columnCount - 1))
+                    Dim cells As Microsoft.Office.Interop.Excel.Range = nativeWorksheet.Cells
+                    Dim firstCell As Microsoft.Office.Interop.Excel.Range = cells(startRowIndex, startColumnIndex)
+                    Dim lastCell As Microsoft.Office.Interop.Excel.Range = cells(startRowIndex + rowCount - 1, startColumnIndex + columnCount - 1)
+                    nativeRange = nativeWorksheet.Range(firstCell, lastCell)
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(firstCell)
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(lastCell)
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(cells)
                     result = New MultiCellRange(parent, String.Empty, nativeRange)
                 Catch com As System.Runtime.InteropServices.COMException
                     Select Case com.ErrorCode
@@ -133,6 +143,8 @@ Friend MustInherit Class RangePresenter
                             Throw
                     End Select
                 End Try
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(nativeWorksheet)
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(wss)
             Catch com As System.Runtime.InteropServices.COMException
                 Select Case com.ErrorCode
                     Case &H8002000B 'Worksheet was not found
