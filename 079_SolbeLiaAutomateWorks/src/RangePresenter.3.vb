@@ -128,6 +128,7 @@ Friend MustInherit Class RangePresenter
                     ' it in Dispose.
                     Marshal.ReleaseComObject(rangeByRow)
                     Marshal.ReleaseComObject(rows)
+                    Marshal.ReleaseComObject(l_worksheet)
                     Marshal.ReleaseComObject(sheets)
                     Return New SingleCellRange(parent, innerRange.Address, innerRange)
                 Catch e As COMException
