@@ -103,9 +103,11 @@ Friend MustInherit Class RangePresenter
                 Dim rows As Microsoft.Office.Interop.Excel.Range = worksheet.Rows
                 nativeRowRange = CType(rows(rowIndex), Range)
                 ' Cells is relative to the row range, so row 5 and column 3 give cell C5.
-                cellRange = CType(nativeRowRange.Cells(1, columnIndex), Range)
-                ' The row, rows, worksheet and sheets wrappers are released here. The cell range is kept and
+                Dim rowCells As Range = nativeRowRange.Cells
+                cellRange = CType(rowCells(1, columnIndex), Range)
+                ' The row cells, row, rows, worksheet and sheets wrappers are released here. The cell range is kept and
                 ' is released by the new presenter on Dispose.
+                Runtime.InteropServices.Marshal.ReleaseComObject(rowCells)
                 Runtime.InteropServices.Marshal.ReleaseComObject(nativeRowRange)
                 Runtime.InteropServices.Marshal.ReleaseComObject(rows)
                 Runtime.InteropServices.Marshal.ReleaseComObject(worksheet)
@@ -284,11 +286,11 @@ Friend MustInherit Class RangePresenter
         Select Case direction
             Case Direction.Up
                 ' Offset keeps the range size, so a block of several cells moves as a whole block.
-                nextNativeRange = _nativeRange.Offset(-1)
+                If _nativeRange.Row > 1 Then nextNativeRange = _nativeRange.Offset(-1)
             Case Direction.Down
                 nextNativeRange = _nativeRange.Offset(1)
             Case Direction.Left
-                nextNativeRange = _nativeRange.Offset(0, -1)
+                If _nativeRange.Column > 1 Then nextNativeRange = _nativeRange.Offset(0, -1)
             Case Direction.Right
                 nextNativeRange = _nativeRange.Offset(0, 1)
         End Select
@@ -313,7 +315,7 @@ Friend MustInherit Class RangePresenter
                 ' A3 and returns A4.
                 nextNativeRange = _nativeRange.End(XlDirection.xlUp)
                 If Not nextNativeRange.Value() Is Nothing Then
-                    nextNativeRange = nextNativeRange.Offset(-1)
+                    nextNativeRange = If(nextNativeRange.Row > 1, nextNativeRange.Offset(-1), Nothing)
                 End If
             Case Direction.Down
                 nextNativeRange = _nativeRange.End(XlDirection.xlDown)
@@ -323,7 +325,7 @@ Friend MustInherit Class RangePresenter
             Case Direction.Left
                 nextNativeRange = _nativeRange.End(XlDirection.xlToLeft)
                 If Not nextNativeRange.Value() Is Nothing Then
-                    nextNativeRange = nextNativeRange.Offset(0, -1)
+                    nextNativeRange = If(nextNativeRange.Column > 1, nextNativeRange.Offset(0, -1), Nothing)
                 End If
             Case Direction.Right
                 nextNativeRange = _nativeRange.End(XlDirection.xlToRight)

@@ -123,9 +123,11 @@ Friend MustInherit Class RangePresenter
                     Dim rangeByRow As Range = rows.Item(rowIndex)
                     ' Takes the whole row, then column n within it. For example, row 5 and
                     ' column 3 give C5.
-                    innerRange = rangeByRow.Cells.Item(1, columnIndex)
+                    Dim l_rowCells As Range = rangeByRow.Cells
+                    innerRange = l_rowCells.Item(1, columnIndex)
                     ' innerRange is not released here: the new presenter owns it and releases
                     ' it in Dispose.
+                    Marshal.ReleaseComObject(l_rowCells)
                     Marshal.ReleaseComObject(rangeByRow)
                     Marshal.ReleaseComObject(rows)
                     Marshal.ReleaseComObject(l_worksheet)
@@ -349,16 +351,16 @@ Friend MustInherit Class RangePresenter
         Dim targetRange As Range = Nothing
         Select Case direction
             Case Direction.Up
-                targetRange = _nativeRange.Offset(-1)
+                If _nativeRange.Row > 1 Then targetRange = _nativeRange.Offset(-1)
             Case Direction.Down
                 targetRange = _nativeRange.Offset(1)
             Case Direction.Left
-                targetRange = _nativeRange.Offset(0, -1)
+                If _nativeRange.Column > 1 Then targetRange = _nativeRange.Offset(0, -1)
             Case Direction.Right
                 targetRange = _nativeRange.Offset(0, 1)
         End Select
 
-        ' Reached only when direction matched no case.
+        ' Reached when direction matched no case, or at the sheet's top or left edge.
         If targetRange Is Nothing Then
             Return Nothing
         End If
@@ -382,7 +384,7 @@ Friend MustInherit Class RangePresenter
             Case Direction.Up
                 targetRange = _nativeRange.End(XlDirection.xlUp)
                 If targetRange.Value IsNot Nothing Then
-                    targetRange = targetRange.Offset(-1)
+                    targetRange = If(targetRange.Row > 1, targetRange.Offset(-1), Nothing)
                 End If
             Case Direction.Down
                 targetRange = _nativeRange.End(XlDirection.xlDown)
@@ -392,7 +394,7 @@ Friend MustInherit Class RangePresenter
             Case Direction.Left
                 targetRange = _nativeRange.End(XlDirection.xlToLeft)
                 If targetRange.Value IsNot Nothing Then
-                    targetRange = targetRange.Offset(0, -1)
+                    targetRange = If(targetRange.Column > 1, targetRange.Offset(0, -1), Nothing)
                 End If
             Case Direction.Right
                 targetRange = _nativeRange.End(XlDirection.xlToRight)

@@ -80,15 +80,19 @@ Friend MustInherit Class RangePresenter
             Using New ExcelHelper
                 Try
                     Dim wss As Microsoft.Office.Interop.Excel.Sheets = .Worksheets
-                    Dim r1 As Microsoft.Office.Interop.Excel.Range = DirectCast(wss.Item(worksheetName), Microsoft.Office.Interop.Excel.Worksheet).Rows
+                    Dim ws As Microsoft.Office.Interop.Excel.Worksheet = DirectCast(wss.Item(worksheetName), Microsoft.Office.Interop.Excel.Worksheet)
+                    Dim r1 As Microsoft.Office.Interop.Excel.Range = ws.Rows
                     Dim r2 As Microsoft.Office.Interop.Excel.Range = r1.Item(rowIndex)
                     ' The column is counted within the selected row, so row 3 and column 2
                     ' give cell B3.
-                    Dim cell As Microsoft.Office.Interop.Excel.Range = r2.Cells.Item(1, columnIndex)
+                    Dim r2Cells As Microsoft.Office.Interop.Excel.Range = r2.Cells
+                    Dim cell As Microsoft.Office.Interop.Excel.Range = r2Cells.Item(1, columnIndex)
                     ' Intermediate objects are released here. The cell itself is kept, because
                     ' the returned range owns it and releases it on Dispose.
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(r2Cells)
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(r2)
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(r1)
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(ws)
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(wss)
                     result = New SingleCellRange(parent, cell.Address, cell)
                 Catch com As System.Runtime.InteropServices.COMException
@@ -280,11 +284,11 @@ Friend MustInherit Class RangePresenter
 
         Select Case direction
             Case Interfaces.AutomateWorks.Direction.Up
-                nextRange = Me._nativeRange.Offset(-1)
+                If Me._nativeRange.Row > 1 Then nextRange = Me._nativeRange.Offset(-1)
             Case Interfaces.AutomateWorks.Direction.Down
                 nextRange = Me._nativeRange.Offset(1)
             Case Interfaces.AutomateWorks.Direction.Left
-                nextRange = Me._nativeRange.Offset(0, -1)
+                If Me._nativeRange.Column > 1 Then nextRange = Me._nativeRange.Offset(0, -1)
             Case Interfaces.AutomateWorks.Direction.Right
                 nextRange = Me._nativeRange.Offset(0, 1)
         End Select
@@ -311,13 +315,13 @@ Friend MustInherit Class RangePresenter
         Select Case direction
             Case Interfaces.AutomateWorks.Direction.Up
                 nextRange = Me._nativeRange.End(Microsoft.Office.Interop.Excel.XlDirection.xlUp)
-                If nextRange.Value IsNot Nothing Then nextRange = nextRange.Offset(-1)
+                If nextRange.Value IsNot Nothing Then nextRange = If(nextRange.Row > 1, nextRange.Offset(-1), Nothing)
             Case Interfaces.AutomateWorks.Direction.Down
                 nextRange = Me._nativeRange.End(Microsoft.Office.Interop.Excel.XlDirection.xlDown)
                 If nextRange.Value IsNot Nothing Then nextRange = nextRange.Offset(1)
             Case Interfaces.AutomateWorks.Direction.Left
                 nextRange = Me._nativeRange.End(Microsoft.Office.Interop.Excel.XlDirection.xlToLeft)
-                If nextRange.Value IsNot Nothing Then nextRange = nextRange.Offset(0, -1)
+                If nextRange.Value IsNot Nothing Then nextRange = If(nextRange.Column > 1, nextRange.Offset(0, -1), Nothing)
             Case Interfaces.AutomateWorks.Direction.Right
                 nextRange = Me._nativeRange.End(Microsoft.Office.Interop.Excel.XlDirection.xlToRight)
                 If nextRange.Value IsNot Nothing Then nextRange = nextRange.Offset(0, 1)
