@@ -34,8 +34,8 @@ Public Class ContentRowPanel
 
     Protected Overrides Function ArrangeOverride(finalSize As Size) As Size
 
-        Dim childCount As Integer = Me.InternalChildren.Count
-        ' With no children there is nothing to arrange.
+        Dim childCount As Integer = Me.InternalChildren.Cast(Of UIElement)().Count(Function(element) element.Visibility <> System.Windows.Visibility.Collapsed)
+        ' With no visible children there is nothing to arrange; collapsed children take no width.
         If childCount = 0 Then Return finalSize 'No need to rearrange the controls
 
         Dim numberOfUniformWith As Integer = 0
@@ -45,6 +45,7 @@ Public Class ContentRowPanel
         Dim controlPresenter As IControlPresenter
         Dim controlWidth As Double
         For Each element As UIElement In Me.InternalChildren
+            If element.Visibility = System.Windows.Visibility.Collapsed Then Continue For
             ' A presenter's Width takes priority over the element's own Width.
             controlPresenter = GetControlPresenter(element)
             controlWidth = Double.NaN
@@ -96,13 +97,13 @@ Public Class ContentRowPanel
             If Double.IsNaN(collectionControlWidth) = False Then
                 columnWidth = child.DesiredSize.Width
             Else
-                columnWidth = uniformWidth
+                columnWidth = If(child.Visibility = System.Windows.Visibility.Collapsed, 0, uniformWidth)
             End If
 
             'Check if not overstepping the total width of the previous column
             Dim applyFillerColumn = False
             ' A cell that would cross the right edge is cut to the space left. Cells after it
-            ' get no Arrange call in this pass.
+            ' are arranged with no width at the right edge.
             If position + columnWidth > finalSize.Width Then
                 columnWidth = finalSize.Width - position
                 applyFillerColumn = True
@@ -112,7 +113,7 @@ Public Class ContentRowPanel
             child.Arrange(New Rect(position, 0, columnWidth, child.DesiredSize.Height))
             position += columnWidth
 
-            If applyFillerColumn = True Then Exit For
+            If applyFillerColumn = True Then position = finalSize.Width
 
         Next
 

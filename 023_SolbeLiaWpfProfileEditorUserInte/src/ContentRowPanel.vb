@@ -36,14 +36,15 @@ Public Class ContentRowPanel
     End Function
 
     Protected Overrides Function ArrangeOverride(finalSize As Size) As Size
-        'no children, return the default size
-        Dim cnt = Me.InternalChildren.Count
+        'no visible children, return the default size
+        Dim cnt = Me.InternalChildren.Cast(Of UIElement)().Count(Function(child) child.Visibility <> System.Windows.Visibility.Collapsed)
         If cnt = 0 Then Return finalSize
 
         Dim accountedFor As Integer = 0 ' number of items with applied fixed width
         Dim totalKnownWidth As Double = 0 ' the total fixed width of the items 
         ' find fixed width items and sum of the widths
         For Each child As UIElement In InternalChildren
+            If child.Visibility = System.Windows.Visibility.Collapsed Then Continue For
             ' A child counts as fixed when its Width is set (not NaN). For a ContentPresenter
             ' showing an IControlPresenter, the presenter's Width decides instead. A fixed
             ' child is allotted its DesiredSize width, not its Width value.
@@ -98,23 +99,23 @@ Public Class ContentRowPanel
             If Not Double.IsNaN(itemWidth) Then
                 allocatedItemWidth = child.DesiredSize.Width
             Else
-                allocatedItemWidth = proportionalItemWidth
+                allocatedItemWidth = If(child.Visibility = System.Windows.Visibility.Collapsed, 0, proportionalItemWidth)
             End If
 
             'clips the arrangement zone if we've run out of space - don't let the controls go more than full size
             Dim validWidth As Boolean = False
             ' Once the running total would pass the width, this child gets only what remains
-            ' (possibly zero). Later children are not arranged in this pass.
+            ' (possibly zero). Later children are arranged with no width at the right edge.
             If allocatedWidth + allocatedItemWidth > (finalSize.Width) Then
                 allocatedItemWidth = finalSize.Width - allocatedWidth
-                validWidth = True 'cannot let the item get any wider, we've maxed out - arrange anyway and then stop
+                validWidth = True 'cannot let the item get any wider, we've maxed out - arrange anyway; later items get no width
             End If
 
             ' Children are top-aligned at their own desired height, not stretched to the row
             ' height.
             child.Arrange(New Rect(allocatedWidth, 0, allocatedItemWidth, child.DesiredSize.Height))
             allocatedWidth += allocatedItemWidth
-            If validWidth Then Exit For
+            If validWidth Then allocatedWidth = finalSize.Width
         Next
         Return finalSize
 

@@ -41,8 +41,11 @@ Public Class ContentRowPanel
   End Function
 
   Protected Overrides Function ArrangeOverride(finalSize As Size) As Size
-    ' All children are counted regardless of their visibility.
-    Dim visibleChildrenCount As Integer = Me.InternalChildren.Count
+    ' Only children that are not collapsed are counted.
+    Dim visibleChildrenCount As Integer = 0
+    For Each child As UIElement In Me.InternalChildren
+      If child.Visibility <> System.Windows.Visibility.Collapsed Then visibleChildrenCount += 1
+    Next
 
     If visibleChildrenCount = 0 Then Return finalSize
 
@@ -53,6 +56,7 @@ Public Class ContentRowPanel
     ' Here numAutoSized and autoSizedWidth count children that have a fixed Width. Those children
     ' keep their measured width, and the rest share what is left.
     For Each element As UIElement In Me.InternalChildren
+      If element.Visibility = System.Windows.Visibility.Collapsed Then Continue For
       ' A ContentPresenter holding an IControlPresenter takes its width from that content.
       ' Otherwise the element's own Width is used. NaN means no fixed width.
       Dim el = Me.GetControlPresenter(element)
@@ -105,15 +109,15 @@ Public Class ContentRowPanel
         currentChildWidth = element.DesiredSize.Width
       Else
         ' The size of the control is determined automatically.
-        currentChildWidth = tempItemWidth
+        currentChildWidth = If(element.Visibility = System.Windows.Visibility.Collapsed, 0.0, tempItemWidth)
       End If
 
       ' If the control is too wide to fit into the remaining space, then cut it to the remaining width
-      ' and stop arranging further controls.
+      ' and give further controls no width.
 
       Dim forceLineBreak As Boolean = False
-      ' A child that would pass the right edge is cut to the remaining width. Later children get
-      ' no Arrange call in this pass.
+      ' A child that would pass the right edge is cut to the remaining width. Later children are
+      ' arranged with no width at the right edge.
       If x1 + currentChildWidth > finalSize.Width Then
         currentChildWidth = finalSize.Width - x1
         forceLineBreak = True
@@ -128,7 +132,7 @@ Public Class ContentRowPanel
       x1 = x1 + currentChildWidth
 
       If forceLineBreak = True Then
-        Exit For
+        x1 = finalSize.Width
       End If
 
 
