@@ -38,7 +38,7 @@ Public Class DocumentTooltipConverter
                 If value Is Nothing Then
                     stringBuilder.AppendLine("(Nothing)")
                 Else
-                    stringBuilder.Append(value.ToString())
+                    stringBuilder.AppendLine(value.ToString())
                 End If
             Next
         End If
