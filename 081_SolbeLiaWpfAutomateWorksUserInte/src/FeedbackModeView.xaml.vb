@@ -3,6 +3,7 @@ Option Strict On
 
 Imports System.Windows
 Imports System.Windows.Controls
+Imports System.Windows.Navigation
 
 Imports SolbeLia.AutomateWorks
 Imports SolbeLia.Interfaces.Application
@@ -30,10 +31,13 @@ Partial Public Class FeedbackModeView
       Dim oPresenter = CType(Me.Presenter, FeedbackModePresenter)
       Me.WebBrowser.Navigate(oPresenter.Source)
 
-      AddHandler Me.WebBrowser.Navigated, Sub(s, e2)
-                                            System.Diagnostics.Trace.WriteLine("höö")
-                                          End Sub
+      RemoveHandler Me.WebBrowser.Navigated, AddressOf WebBrowser_NavigatedTrace
+      AddHandler Me.WebBrowser.Navigated, AddressOf WebBrowser_NavigatedTrace
     End If
+  End Sub
+
+  Private Sub WebBrowser_NavigatedTrace(s As Object, e2 As NavigationEventArgs)
+    System.Diagnostics.Trace.WriteLine("höö")
   End Sub
 
 End Class
