@@ -33,9 +33,12 @@ Public Class FeedbackModeView2
         With CType(Presenter, FeedbackModePresenter)
             WebBrowser.Navigate(.Source)
         End With
-        AddHandler WebBrowser.Navigated, Sub(s As Object, e2 As EventArgs)
-                                              Trace.WriteLine("höö")
-                                          End Sub
+        RemoveHandler WebBrowser.Navigated, AddressOf WebBrowser_Navigated
+        AddHandler WebBrowser.Navigated, AddressOf WebBrowser_Navigated
+    End Sub
+
+    Private Sub WebBrowser_Navigated(s As Object, e2 As System.Windows.Navigation.NavigationEventArgs)
+        Trace.WriteLine("höö")
     End Sub
 
 End Class
