@@ -16,11 +16,12 @@ Public Class ProgressManager
     Private _tokensource As Threading.CancellationTokenSource = Nothing
     Private _token As Threading.CancellationToken = Nothing
     ''' <summary>
-    ''' Runs when the window raises CancelRequested. The button label changes first, then
-    ''' CancelAction runs if one is set; with no CancelAction only the label changes.
+    ''' Runs when the window raises CancelRequested. The button label changes first, the token is
+    ''' cancelled, then CancelAction runs if one is set.
     ''' </summary>
     Private Sub CancelRequested(sender As Object, e As System.EventArgs)
         _logWindow.CancelText = "Cancelling..."
+        _tokensource.Cancel()
         If Not CancelAction Is Nothing Then
             CancelAction.Invoke()
         End If
@@ -50,12 +51,13 @@ Public Class ProgressManager
     End Sub
     ''' <summary>
     ''' Throws if a window is already open. ShowDialog blocks its own thread until the window
-    ''' closes, so this method returns at once; _logWindow is assigned on that thread, not here.
+    ''' closes; this method waits only until that thread has assigned _logWindow.
     ''' </summary>
     Public Sub ShowWindow()
         If Not _logWindow Is Nothing Then
             Throw New InvalidOperationException("Log window is already visible.")
         End If
+        Dim ready As New Threading.ManualResetEventSlim(False)
         Dim newThread As New System.Threading.Thread(
             Sub()
                 _logWindow = New ProgressLogWindow
@@ -67,11 +69,14 @@ Public Class ProgressManager
                 _token = _tokensource.Token
                 AddHandler _logWindow.Loaded, AddressOf LogWindowLoaded
                 AddHandler _logWindow.CancelRequested, AddressOf CancelRequested
+                ready.Set()
                 _logWindow.ShowDialog()
             End Sub)
         ' WPF windows need an STA thread.
         newThread.SetApartmentState(Threading.ApartmentState.STA)
         newThread.Start()
+        ready.Wait()
+        ready.Dispose()
     End Sub
 #End Region
 
