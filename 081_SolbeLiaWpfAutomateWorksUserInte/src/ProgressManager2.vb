@@ -95,7 +95,8 @@ Public Class ProgressManager2
             Throw New InvalidOperationException("Log window is already visible.")
         Else
             ' WPF windows need an STA thread with their own dispatcher. ShowDialog blocks this
-            ' thread until the window closes, while ShowWindow returns at once.
+            ' thread until the window closes, while ShowWindow returns once the window is made.
+            Dim windowReady As New ManualResetEventSlim(False)
             Dim windowThread As New System.Threading.Thread(
                 Sub()
                     _logWindow = New ProgressWindow2
@@ -107,11 +108,13 @@ Public Class ProgressManager2
                     _token = _tokensource.Token
                     AddHandler _logWindow.Loaded, AddressOf LogWindowLoaded
                     AddHandler _logWindow.CancelRequested, AddressOf CancelRequested
+                    windowReady.Set()
                     _logWindow.ShowDialog()
                 End Sub
             )
             windowThread.SetApartmentState(ApartmentState.STA)
             windowThread.Start()
+            windowReady.Wait()
         End If
     End Sub
 
