@@ -116,6 +116,7 @@ Public Class RibbonView
             ' A Nothing presenter empties the ribbon of all tabs.
             Tabs.Clear()
         Else
+            Tabs.Clear()
             ' Both services are resolved once per rebuild, not once per tab or button.
             Dim translator As ITranslationProvider = SolbeLia.EnterpriseLibrary.Unity.CurrentContainer.Resolve(Of ITranslationProvider)()
             Dim imageResource As IImageResource = SolbeLia.EnterpriseLibrary.Unity.CurrentContainer.Resolve(Of IImageResource)()
