@@ -31,6 +31,13 @@ Partial Public Class RunModeView
 
 #End Region
 
+#Region " Fields "
+
+    Private attachedPresenter As RunModePresenter
+    Private modeChangedHandler As System.ComponentModel.PropertyChangedEventHandler
+
+#End Region
+
 #Region " Methods "
 
     Private Sub DataGrid_SelectionChanged(sender As Object, e As System.Windows.Controls.SelectionChangedEventArgs)
@@ -48,12 +55,16 @@ Partial Public Class RunModeView
     End Sub
 
     Private Sub RunModeView_DataContextChanged(sender As Object, e As System.Windows.DependencyPropertyChangedEventArgs) Handles Me.DataContextChanged
+        If attachedPresenter IsNot Nothing Then
+            RemoveHandler attachedPresenter.Mode.PropertyChanged, modeChangedHandler
+            attachedPresenter = Nothing
+        End If
         Dim runPresenter As RunModePresenter = TryCast(Me.Presenter, RunModePresenter)
         If runPresenter IsNot Nothing Then
             ' Every time the mode's Engine property changes, a CommandExecuting handler is
             ' attached to the new engine. This lets auto-scroll follow whichever engine is
             ' current.
-            AddHandler runPresenter.Mode.PropertyChanged,
+            modeChangedHandler =
                 Sub(s As Object, args As System.ComponentModel.PropertyChangedEventArgs)
                     If args.PropertyName = "Engine" Then
                         Dim engine As CommandEngine = runPresenter.Mode.Engine
@@ -72,6 +83,8 @@ Partial Public Class RunModeView
                             End Sub
                     End If
                 End Sub
+            AddHandler runPresenter.Mode.PropertyChanged, modeChangedHandler
+            attachedPresenter = runPresenter
         End If
     End Sub
 
