@@ -49,31 +49,47 @@ Partial Public Class RunModeView2
 
     End Sub
 
+    Private subscribedPresenter As RunModePresenter
+
     Private Sub RunModeView_DataContextChanged(sender As Object, e As DependencyPropertyChangedEventArgs) Handles Me.DataContextChanged
+        If subscribedPresenter IsNot Nothing Then
+            RemoveHandler subscribedPresenter.Mode.PropertyChanged, AddressOf Mode_PropertyChanged
+            If subscribedPresenter.Mode.Engine IsNot Nothing Then
+                RemoveHandler subscribedPresenter.Mode.Engine.CommandExecuting, AddressOf Engine_CommandExecuting
+            End If
+            subscribedPresenter = Nothing
+        End If
         Dim runModePresenter = TryCast(Presenter, RunModePresenter)
         If runModePresenter IsNot Nothing Then
-            AddHandler runModePresenter.Mode.PropertyChanged,
-                Sub(s As Object, args As PropertyChangedEventArgs)
-                    ' Subscribing only after Engine is set means each new engine gets its own
-                    ' CommandExecuting hook.
-                    If args.PropertyName = "Engine" Then
-                        AddHandler runModePresenter.Mode.Engine.CommandExecuting,
-                            Sub(s2 As Object, command As CommandEventArgs)
-                                Dim setupModePresenter As ConfiguratorModePresenter = CType(Presenter, ConfiguratorModePresenter)
+            subscribedPresenter = runModePresenter
+            AddHandler runModePresenter.Mode.PropertyChanged, AddressOf Mode_PropertyChanged
+            ' A run already going on when the view comes back is followed again.
+            If runModePresenter.Mode.Engine IsNot Nothing Then
+                AddHandler runModePresenter.Mode.Engine.CommandExecuting, AddressOf Engine_CommandExecuting
+            End If
+        End If
+    End Sub
 
-                                Dim commandPresenter As ExecutedCommandPresenter = setupModePresenter.GetCommandPresenter(command.Info)
-                                ' A command with no row in the grid is not scrolled to.
-                                If commandPresenter IsNot Nothing Then
-                                    ' ScrollIntoView must run on the UI thread, so it is queued on
-                                    ' this control's dispatcher.
-                                    ThisControl.Dispatcher.BeginInvoke(
-                                    Sub()
-                                        CommandGrid.ScrollIntoView(commandPresenter)
-                                    End Sub, DispatcherPriority.Normal)
-                                End If
-                            End Sub
-                    End If
-                End Sub
+    Private Sub Mode_PropertyChanged(s As Object, args As PropertyChangedEventArgs)
+        ' Subscribing only after Engine is set means each new engine gets its own
+        ' CommandExecuting hook.
+        If args.PropertyName = "Engine" AndAlso subscribedPresenter IsNot Nothing Then
+            AddHandler subscribedPresenter.Mode.Engine.CommandExecuting, AddressOf Engine_CommandExecuting
+        End If
+    End Sub
+
+    Private Sub Engine_CommandExecuting(s2 As Object, command As CommandEventArgs)
+        Dim setupModePresenter As ConfiguratorModePresenter = CType(Presenter, ConfiguratorModePresenter)
+
+        Dim commandPresenter As ExecutedCommandPresenter = setupModePresenter.GetCommandPresenter(command.Info)
+        ' A command with no row in the grid is not scrolled to.
+        If commandPresenter IsNot Nothing Then
+            ' ScrollIntoView must run on the UI thread, so it is queued on
+            ' this control's dispatcher.
+            ThisControl.Dispatcher.BeginInvoke(
+            Sub()
+                CommandGrid.ScrollIntoView(commandPresenter)
+            End Sub, DispatcherPriority.Normal)
         End If
     End Sub
 
