@@ -63,7 +63,7 @@ Public Class Translate
     ''' </summary>
     Private ReadOnly Property ShortKey As String
         Get
-            If Not _key.Contains(".") Then Return _key
+            If _key Is Nothing OrElse Not _key.Contains(".") Then Return _key
 
             Dim keyItems As String() = Key.Split("."c)
             Dim lastIndex As Integer = keyItems.Count() - 1
@@ -131,9 +131,9 @@ Public Class Translate
             ' GetIsInDesignMode must run on the object's own thread; from other threads the
             ' call goes through the dispatcher and blocks until it returns.
             If CheckAccess() Then
-                Return DesignerProperties.GetIsInDesignMode(_targetObject)
+                Return DesignerProperties.GetIsInDesignMode(If(CType(_targetObject, DependencyObject), Me))
             End If
-            Return Dispatcher.Invoke(New Func(Of DependencyObject, Boolean)(AddressOf DesignerProperties.GetIsInDesignMode), TargetObject)
+            Return Dispatcher.Invoke(New Func(Of DependencyObject, Boolean)(AddressOf DesignerProperties.GetIsInDesignMode), If(CType(TargetObject, DependencyObject), Me))
         End Get
     End Property
 End Class
