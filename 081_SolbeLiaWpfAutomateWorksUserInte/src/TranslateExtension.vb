@@ -106,7 +106,7 @@ Public Class TranslateExtension
   End Function
 
   ''' <summary>
-  ''' A target that is not a FrameworkElement makes DirectCast throw.
+  ''' A target that is not a FrameworkElement gives Nothing.
   ''' </summary>
   Private Function ResolveTargetObject(serviceProvider As IServiceProvider) As FrameworkElement
     Dim provideTarget =
@@ -114,7 +114,7 @@ Public Class TranslateExtension
     If provideTarget Is Nothing Then
       Return Nothing
     End If
-    Return DirectCast(provideTarget.TargetObject, FrameworkElement)
+    Return TryCast(provideTarget.TargetObject, FrameworkElement)
   End Function
 
   Private Function ResolveKey(serviceProvider As IServiceProvider) As String
@@ -133,7 +133,7 @@ Public Class TranslateExtension
       If provideTarget.TargetProperty.[GetType]().Equals(GetType(DependencyProperty)) Then
         targetProperty = (DirectCast(provideTarget.TargetProperty, DependencyProperty)).Name
       Else
-        If provideTarget.TargetProperty.[GetType]().Equals(GetType(PropertyInfo)) Then
+        If TypeOf provideTarget.TargetProperty Is PropertyInfo Then
           targetProperty = (DirectCast(provideTarget.TargetProperty, PropertyInfo)).Name
         Else
           If provideTarget.TargetProperty.[GetType]().Equals(GetType(PropertyDescriptor)) Then
@@ -155,7 +155,7 @@ Public Class TranslateExtension
       If currentObject IsNot Nothing AndAlso Not String.IsNullOrEmpty(currentObject.Name) Then
         builder.Insert(0, ".")
       End If
-      If Not String.IsNullOrEmpty(currentObject.Name) Then
+      If currentObject IsNot Nothing AndAlso Not String.IsNullOrEmpty(currentObject.Name) Then
         ' The type name is added only when the element name does not already contain it, so
         ' "TitleTextBlock" stays as it is.
         If Not currentObject.Name.Contains(currentObject.[GetType]().Name) Then
