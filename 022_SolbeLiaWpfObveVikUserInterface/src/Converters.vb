@@ -416,8 +416,8 @@ Public Class UriConverter
 #End Region
 
     Public Function Convert(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
-        ' The value must be a non-null Uri.
-        Return CType(value, Uri).ToString
+        ' The value must be a Uri; Nothing gives Nothing.
+        Return If(value Is Nothing, Nothing, CType(value, Uri).ToString)
     End Function
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.ConvertBack

@@ -35,7 +35,7 @@ Public Class UriConverter : Implements IValueConverter
 
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
         ' value must be a Uri, or CType throws InvalidCastException.
-        Return CType(value, Uri).ToString()
+        Return If(value Is Nothing, Nothing, CType(value, Uri).ToString())
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
