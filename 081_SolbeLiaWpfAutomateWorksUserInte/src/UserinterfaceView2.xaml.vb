@@ -33,7 +33,7 @@ Public Class UserinterfaceView2
 
     Private Sub _presenter_PropertyChanged(sender As Object, e As PropertyChangedEventArgs) Handles _presenter.PropertyChanged
         ' Only a change of Content is mirrored. Other presenter properties do not touch this view.
-        If e.PropertyName = NameOf(IUserInterfacePresenter.Content) Then Me.Content = CType(Presenter, IUserInterfacePresenter).Content
+        If e.PropertyName = NameOf(IUserInterfacePresenter.Content) Then Me.Content = _presenter.Content
     End Sub
 
     Private Sub UserinterfaceView_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
