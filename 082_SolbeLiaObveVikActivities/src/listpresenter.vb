@@ -1,14 +1,18 @@
 Imports System.Linq
 
 ''' <summary>
-''' Built by ListPresenter.Columns, which passes each column's Id and Name; the constructor
-''' takes nothing else.
+''' Built by ListPresenter.Columns, which passes each column's Id, Name and section.
 ''' </summary>
 Public Class DataColumnPresenter
 
     Friend Sub New(id As String, name As String)
         _id = id
         _name = name
+    End Sub
+
+    Friend Sub New(id As String, name As String, columnSection As DataColumnSection)
+        Me.New(id, name)
+        _columnSection = columnSection
     End Sub
 
     Public ReadOnly Property Id As String
@@ -69,7 +73,7 @@ Public Class ListPresenter
             Dim result As New List(Of DataColumnPresenter)
 
             For Each column In _listSection.Columns
-                result.Add(New DataColumnPresenter(column.Id, column.Name))
+                result.Add(New DataColumnPresenter(column.Id, column.Name, column))
             Next
             Return result.ToArray
         End Get
