@@ -54,11 +54,11 @@ Public Class ExecutableNumberGenerator
         proc.UseShellExecute = False
 
         Using froghopproc As Process = Process.Start(proc)
-            froghopproc.WaitForExit()
-
             ' Only the first line of output is used. If the program prints nothing, Nothing is
             ' returned.
             Dim NewSerialNumber As String = froghopproc.StandardOutput.ReadLine
+            froghopproc.StandardOutput.ReadToEnd()
+            froghopproc.WaitForExit()
 
             If Not NumberFormat Is Nothing Then
                 Dim intvalue As Integer = 0
@@ -92,13 +92,14 @@ Public Class ExecutableNumberGenerator
         Dim i = count
 
         Using froghopproc As Process = Process.Start(proc)
-            froghopproc.WaitForExit()
-            ' Exactly count lines are read. If the output has fewer lines, the missing ones
+            ' Exactly count lines are kept. If the output has fewer lines, the missing ones
             ' are added as Nothing.
             Do While i > 0
                 numbers.Add(froghopproc.StandardOutput.ReadLine)
                 i -= 1
             Loop
+            froghopproc.StandardOutput.ReadToEnd()
+            froghopproc.WaitForExit()
         End Using
 
         If Not NumberFormat Is Nothing Then

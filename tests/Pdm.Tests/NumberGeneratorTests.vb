@@ -66,6 +66,24 @@ Public Class NumberGeneratorTests
     End Sub
 
     ''' <summary>
+    ''' A program that prints more than the pipe holds still gives its first numbers and ends.
+    ''' </summary>
+    <Fact>
+    Public Sub ExecutableWithLongOutputDoesNotHang()
+        Dim script = Path.GetTempFileName()
+        Try
+            IO.File.WriteAllText(script, "seq 1 100000" & vbLf)
+            Dim generator As New ExecutableNumberGenerator("/bin/sh", script & " {0}", Path.GetTempPath())
+
+            Dim numbers = Threading.Tasks.Task.Run(Function() generator.GetNumbers(2))
+            Assert.True(numbers.Wait(20000))
+            Assert.Equal({"1", "2"}, numbers.Result)
+        Finally
+            IO.File.Delete(script)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' The vault's serial number generator, through a vault connection made from the profile's XML.
     ''' </summary>
     <Fact>
