@@ -163,9 +163,10 @@ Public Class LegacyNumberGenerator
     Public Sub ReleaseNumber(number As Object)
         Dim connection As OleDbConnection = Nothing
         ' Release writes Reserver back into Used, so a reserved number returns to its
-        ' reserver's pool. With no reserver, an empty string is written.
+        ' reserver's pool. With no reserver, the Used cell is set to NULL.
         If Reserver Is Nothing Then Reserver = String.Empty
 
+        Try
         connection = GetConnection()
         Dim selectCmdTx0 = "select * from [SWData$] WHERE Number = ? ORDER BY Number"
         Dim DBCommand As OleDbCommand = New OleDbCommand(selectCmdTx0, connection)
@@ -181,7 +182,7 @@ Public Class LegacyNumberGenerator
             ' Update Excel spreadsheet to show it's no longer used
             selectCmdTx0 = "Update [SWData$] set Used = ? WHERE Number= ?"
             DBCommand.Parameters.Clear()
-            DBCommand.Parameters.Add(Reserver, OleDbType.VarChar).Value = Reserver
+            DBCommand.Parameters.Add(Reserver, OleDbType.VarChar).Value = If(String.IsNullOrEmpty(Reserver), CObj(DBNull.Value), Reserver)
             DBCommand.Parameters.Add(CType(number, String), OleDbType.VarChar).Value = number
             DBCommand.CommandText = selectCmdTx0
             Dim RowsUpdated As Integer = DBCommand.ExecuteNonQuery
@@ -191,7 +192,9 @@ Public Class LegacyNumberGenerator
                 Trace.WriteLine("Could not find number to release. Number: " & CType(number, String))
             End If
         End If
-        connection.Close()
+        Finally
+            If connection IsNot Nothing Then connection.Dispose()
+        End Try
     End Sub
 
     Private Function GetConnection() As OleDbConnection
