@@ -110,7 +110,7 @@ Public Class SqlNumberGenerator
         If Me.DataContext.DatabaseExists() Then
             Me.DataContext.DeleteDatabase()
             ' Cleared after the drop so the next call builds a new context.
-            Me.DataContext = Nothing
+            CloseConnection()
         End If
     End Sub
 
@@ -182,6 +182,7 @@ Public Class SqlNumberGenerator
 
                 Catch cce As System.Data.Linq.ChangeConflictException
                     System.Diagnostics.Trace.WriteLine("Change conflict occured when incrementing counter value: " & cce.Message)
+                    DataContext.Refresh(RefreshMode.OverwriteCurrentValues, targetCounter)
                     retry = True
                 Catch ex As Exception
                     ' Any other failure, including UpperBoundException, leaves the loop before
@@ -253,6 +254,7 @@ Public Class SqlNumberGenerator
 
                 Catch cce As System.Data.Linq.ChangeConflictException
                     System.Diagnostics.Trace.WriteLine("Change conflict occured when incrementing counter value: " & cce.Message)
+                    DataContext.Refresh(RefreshMode.OverwriteCurrentValues, targetCounter)
                     retry = True
                 Catch ex As Exception
                     Throw
