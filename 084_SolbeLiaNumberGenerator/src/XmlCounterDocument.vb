@@ -48,7 +48,7 @@ Public MustInherit Class CounterDocument
     End Property
 
     Public Sub Save(ByVal fileName As String)
-        _document.Save(fileName)
+        Document.Save(fileName)
         _isNewAndNotSaved = False
     End Sub
 
