@@ -56,15 +56,17 @@ Public Class XmlNumberGenerator : Inherits NumberGeneratorBase
 
     Public ReadOnly Property ActualFileName() As String
         Get
+            Dim givenFileName As String = Me._fileInfo.ToString()
             Dim resolvedFileName As String = Me.FileName
 
             ' A relative name is joined to DefaultDirectory, adding a separator only when
-            ' missing. For example "C:\Counters" and "a.xml" give "C:\Counters\a.xml".
-            If (Not String.IsNullOrEmpty(Me.FileName)) AndAlso Not IO.Path.IsPathRooted(Me.FileName) Then
+            ' missing. For example "C:\Counters" and "a.xml" give "C:\Counters\a.xml". Without a
+            ' DefaultDirectory the name stays rooted against the working directory.
+            If (Not String.IsNullOrEmpty(givenFileName)) AndAlso Not IO.Path.IsPathRooted(givenFileName) AndAlso Not String.IsNullOrEmpty(Me._defaultDirectory) Then
                 '     It is a relative path
                 resolvedFileName = Me._defaultDirectory
                 If (Not Me._defaultDirectory.EndsWith(IO.Path.DirectorySeparatorChar)) Then resolvedFileName &= IO.Path.DirectorySeparatorChar
-                resolvedFileName &= Me.FileName
+                resolvedFileName &= givenFileName
             End If
 
             Return resolvedFileName
