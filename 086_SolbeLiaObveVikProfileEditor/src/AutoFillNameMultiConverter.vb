@@ -26,6 +26,7 @@ Public Class AutoFillNameMultiConverter
 
     ' Only the first binding value is read. Any further values are ignored.
     autoFill = TryCast(queue.Dequeue(), XElement)
+    If autoFill Is Nothing Then Return Binding.DoNothing
 
     ' Start with the name
     autofillName = New StringBuilder()

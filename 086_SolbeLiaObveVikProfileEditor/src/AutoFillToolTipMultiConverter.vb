@@ -24,6 +24,7 @@ Public Class AutoFillToolTipMultiConverter
 
     queue = New Queue(Of Object)(values)
     autoFill = TryCast(queue.Dequeue(), XElement)
+    If autoFill Is Nothing Then Return String.Empty
     selectedProfile = TryCast(queue.Dequeue(), String)
     selectedLibrary = TryCast(queue.Dequeue(), String)
     selectedView = TryCast(queue.Dequeue(), String)
