@@ -67,6 +67,7 @@ Partial Public Class CommandExpanderControl
                     Finally
                         ' Reset even when the drop throws, otherwise no later drag could start.
                         _isDragging = False
+                        _commandBeingDragged = Nothing
                     End Try
                 End If
             End If
