@@ -123,10 +123,11 @@ Partial Public Class ComponentProcessorPropertiesControl
                 compProc = _
                     Cad.ComponentProcessorFactory.CreateProcessor( _
                                                   DirectCast(DataContext, XElement))
-                ' When the factory returns Nothing, SettingsEditor keeps whatever editor was set
-                ' before.
+                ' When the factory returns Nothing, SettingsEditor is cleared.
                 If compProc IsNot Nothing Then
                     SettingsEditor = compProc.CreateUserInterface()
+                Else
+                    SettingsEditor = Nothing
                 End If
                 ' ................................................................
             End If
