@@ -35,7 +35,7 @@ Partial Public Class ControlDataSourcePropertiesControl
             changed = True
         End If
 
-        If e.Property Is ValueColumnRefProperty Then
+        If e.Property Is ValueColumnRefProperty OrElse e.Property Is DisplayMemberColumnRefProperty Then
             UpdateDataColumns()
             changed = True
         End If
