@@ -82,19 +82,19 @@ Partial Public Class ContextMenuParameterControl
     ''' A null item also collapses the panel.
     ''' </summary>
     Private Sub UpdateContextMenuVisibility()
-        'if the currently selected element does NOT have a ContextMenu definition,
+        'if the currently selected element has a ContextMenu definition,
         'then the user is allowed to assign a context menu parameter in this control.
-        If Me.SelectedItem IsNot Nothing AndAlso Me.SelectedItem.<prf:ContextMenu>.Count = 0 Then
+        If Me.SelectedItem IsNot Nothing AndAlso Me.SelectedItem.<prf:ContextMenu>.Count > 0 Then
             Me.ContextMenuPropertiesVisibility = Visibility.Visible
         Else
-            'If the currently selected element has a ContextMenu definition, then
+            'If the currently selected element has no ContextMenu definition, then
             'collapse the panel that manages ContextMenu parameter ref attribute.
             Me.ContextMenuPropertiesVisibility = Visibility.Collapsed
         End If
     End Sub
 
     ''' <summary>
-    ''' Collapsed until a selected item without a ContextMenu arrives.
+    ''' Collapsed until a selected item with a ContextMenu arrives.
     ''' </summary>
     Public Shared ReadOnly ContextMenuPropertiesVisibilityProperty As DependencyProperty = _
     DependencyProperty.Register("ContextMenuPropertiesVisibility", GetType(Visibility), _
