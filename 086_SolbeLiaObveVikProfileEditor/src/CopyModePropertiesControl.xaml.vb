@@ -196,6 +196,7 @@ Partial Public Class CopyModePropertiesControl
                          Editor.SelectedItem.Elements(settingResourceName)(0)))
         Else
             SetValue(ParametersProperty, Nothing)
+            SetValue(ScriptActionsProperty, Nothing)
             SetValue(SettingsProperty, Nothing)
         End If
 
