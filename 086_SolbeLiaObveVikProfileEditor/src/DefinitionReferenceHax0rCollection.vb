@@ -90,7 +90,7 @@ Public Class DefinitionReferenceHax0r
 
                 If refsWithTargetRef.Count >= 1 Then
 
-                    For Each parameterRef In refsWithTargetRef
+                    For Each parameterRef In refsWithTargetRef.ToList()
                         parameterRef.Remove()
                     Next
 
