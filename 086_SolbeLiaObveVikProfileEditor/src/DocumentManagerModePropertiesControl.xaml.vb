@@ -240,6 +240,8 @@ Partial Public Class DocumentManagerModePropertiesControl
                          Editor.SelectedItem.Elements(settingResourceName)(0)))
         Else
             SetValue(ParametersProperty, Nothing)
+            SetValue(ComponentProcessorsProperty, Nothing)
+            SetValue(ScriptActionsProperty, Nothing)
             SetValue(SettingsProperty, Nothing)
         End If
 
