@@ -11,7 +11,7 @@ Public Class ParameterNameConverter
             ' anywhere in the document count.
             Dim parameterDefinitions = From n In referenceElement.Document.Root.Descendants Where n.Name.LocalName = "ParameterDefinition" Select n
             If Not parameterDefinitions Is Nothing AndAlso parameterDefinitions.Count > 0 Then
-                Dim parameterDefinition = From n In parameterDefinitions Where n.@Id.Equals(referenceElement.@ParameterRef) Select n
+                Dim parameterDefinition = From n In parameterDefinitions Where n.@Id IsNot Nothing AndAlso n.@Id.Equals(referenceElement.@ParameterRef) Select n
                 ' Exactly one match is required; a missing or duplicated Id shows no name.
                 If Not parameterDefinition Is Nothing AndAlso parameterDefinition.Count = 1 Then
                     Return parameterDefinition.First.@Name
