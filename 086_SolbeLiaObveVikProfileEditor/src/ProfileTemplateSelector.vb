@@ -15,10 +15,11 @@ Public Class ProfileTemplateSelector
     ''' </summary>
     Public Overrides Function SelectTemplate(ByVal item As Object, ByVal container As System.Windows.DependencyObject) As System.Windows.DataTemplate
 
-        ' item must be an XElement. Anything else leaves elt Nothing, and reading its Name
-        ' throws.
+        ' item is expected to be an XElement. Anything else leaves elt Nothing and goes to the
+        ' base class lookup.
         Dim template As DataTemplate = Nothing
         Dim elt = TryCast(item, XElement)
+        If elt Is Nothing Then Return MyBase.SelectTemplate(item, container)
 
         ' Listed local names get fixed templates, bypassing the "<Name>Template" keys and the
         ' default fallback.
