@@ -131,7 +131,11 @@ Partial Public Class ProfileTreeControl
                 End Try
             ElseIf e.Data.GetDataPresent(DataFormats.Text) Then
                 'Must be string data
-                sourceElement = XElement.Parse(CStr(e.Data.GetData(DataFormats.Text)))
+                Try
+                    sourceElement = XElement.Parse(CStr(e.Data.GetData(DataFormats.Text)))
+                Catch ex As Exception
+                    sourceElement = Nothing
+                End Try
             ElseIf e.Data.GetDataPresent(GetType(CreateXmlElementCommand)) Then
                 sourceElement = DirectCast(e.Data.GetData(GetType(CreateXmlElementCommand)), CreateXmlElementCommand)
             ElseIf e.Data.GetDataPresent(GetType(ComponentProcessorCommand)) Then
@@ -671,7 +675,7 @@ Public Class WidthConverter
             End Try
 
             If (Not xe Is Nothing) Then
-                If Not (parentWidth = Double.NaN) Then
+                If Not Double.IsNaN(parentWidth) Then
                     'Lets work out the width for our xcontrol
                     'If the control has a width defined then use it, otherwise
                     ' calculate it from the number of auto-width controls
