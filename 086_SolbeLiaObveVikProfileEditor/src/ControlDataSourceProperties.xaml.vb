@@ -89,7 +89,7 @@ Partial Public Class ControlDataSourcePropertiesControl
             Dim rootElement As XElement = editor.Profile.Document.Root
             ' Only tables that are direct children of the element with the selected data set Id
             ' are listed.
-            Dim dataSetElements = From e In rootElement...<data:DataTable> Where e.Parent.@Id.Equals(Me.DataSetRef)
+            Dim dataSetElements = From e In rootElement...<data:DataTable> Where e.Parent.@Id IsNot Nothing AndAlso e.Parent.@Id.Equals(Me.DataSetRef)
             Dim selectedRef As String = DataTableRef
             Dim values = dataSetElements.Select(Function(e) New With {.Name = e.@Name, .Id = e.@Id, .HasWarning = False}).ToList()
             values.Insert(0, New With {.Name = String.Empty, .Id = String.Empty, .HasWarning = False})

@@ -36,7 +36,7 @@ Partial Public Class MaterialSourcePropertiesPanel
             If Not String.IsNullOrEmpty(dataSetName) Then
                 Dim sets = _
                     parameter.Document.Root...<rxd:DataTable> _
-                         .Where(Function(e) e.Parent.@Id.Equals(dataSetName)) _
+                         .Where(Function(e) String.Equals(e.Parent.@Id, dataSetName)) _
                          .Select(Function(dt) New With {.Id = dt.@Id, .Name = dt.@Name}) _
                          .ToList
                 ' A blank first entry lets the user clear the selection, which sets TableName

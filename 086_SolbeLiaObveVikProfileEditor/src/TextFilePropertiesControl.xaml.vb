@@ -97,7 +97,7 @@ DependencyProperty.Register("Tables", GetType(System.Collections.IEnumerable), G
                 ' Get the tables of the data set.
                 tables =
                     (From e1 In parentElement.Document.Root...<d:DataTable>
-                        Where e1.Parent.@Id.Equals(dataSetDefinitionId)
+                        Where String.Equals(e1.Parent.@Id, dataSetDefinitionId)
                         Select e1).ToArray()
 
             End If

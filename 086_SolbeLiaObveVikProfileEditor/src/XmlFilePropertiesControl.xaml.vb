@@ -91,7 +91,7 @@ DependencyProperty.Register("TableNames", GetType(String()), GetType(XmlFileData
                 ' Update xml table name hints box.
                 tables =
                     (From e1 In parentElement.Document.Root...<d:DataTable>
-                        Where e1.Parent.@Id.Equals(dataSetDefinitionId)
+                        Where String.Equals(e1.Parent.@Id, dataSetDefinitionId)
                         Select e1.@Id).ToArray()
 
             End If
