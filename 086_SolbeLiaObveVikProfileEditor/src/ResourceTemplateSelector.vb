@@ -60,7 +60,7 @@ Public Class ResourceTemplateSelector
         Dim key = CreateKey(item)
 
         'check available templates and get template
-        If Me.Resources.Contains(key) Then
+        If key IsNot Nothing AndAlso Me.Resources.Contains(key) Then
             ' The cast throws if the resource under this key is not a DataTemplate.
             template = CType(Me.Resources(key), DataTemplate)
             Return template
