@@ -71,9 +71,11 @@ Partial Public Class XmlNumberGeneratorPropertiesControl : Inherits UserControl
         BindingOperations.SetBinding(Controller, XmlNumberGeneratorController.SourceElementProperty, binding)
 
         Dim editor As ProfileEditor = TryCast(DataContext, ProfileEditor)
-        ' The data context must be a ProfileEditor whose Profile is a VersionedXmlDocument.
+        ' When the data context is a ProfileEditor, its Profile must be a VersionedXmlDocument.
         ' Counter files default to that profile's directory.
-        Controller.DefaultDirectoryName = CType(editor.Profile, SolbeLia.Library.Xml.VersionedXmlDocument).DirectoryName
+        If editor IsNot Nothing Then
+            Controller.DefaultDirectoryName = CType(editor.Profile, SolbeLia.Library.Xml.VersionedXmlDocument).DirectoryName
+        End If
 
     End Sub
 
