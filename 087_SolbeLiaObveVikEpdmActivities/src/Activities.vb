@@ -262,6 +262,7 @@ Public Class Search
                 .Recursive = Me.Recursive.Get(context),
                 .SearchPattern = Me.SearchPattern.Get(context),
                 .StateId = Me.StateId.Get(context),
+                .VersionComment = Me.VersionComment.Get(context),
                 .StartFolderId = Me.StartFolderId.Get(context),
                 .Variables = Me.SearchVariables.Get(context)
             }).Execute
