@@ -40,7 +40,7 @@ Namespace Activities
             MyBase.Execute(context)
 
             ' A disabled activity completes without reading the vault, leaving Value unset.
-            If obveVik.IsCancellationRequested = True Or Me.IsEnabled.Get(context) = False Then
+            If (obveVik IsNot Nothing AndAlso obveVik.IsCancellationRequested = True) Or Me.IsEnabled.Get(context) = False Then
                 OnCompleted(context)
                 Return
             End If
