@@ -11,6 +11,7 @@ Namespace Global.SolbeLia.ObveVik.ActivityService.Interfaces
     Public Enum CommandVariableType
         <EnumMember> FileId = 0
         <EnumMember> FolderId = 1
+        <EnumMember> FolderPath = 4
         <EnumMember> ParentFolderId = 8
         <EnumMember> UserId = 10
         <EnumMember> SelectionFileNames = 32

@@ -30,7 +30,7 @@ End Class
 Public Class SelectionFolderPath
     Inherits EpdmDataObjectField(Of String)
     Public Sub New()
-        MyBase.New(CommandVariableType.SelectionFolderName)
+        MyBase.New(CommandVariableType.FolderPath)
     End Sub
 End Class
 
