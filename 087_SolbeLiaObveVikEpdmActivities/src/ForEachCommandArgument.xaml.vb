@@ -72,7 +72,7 @@ Public Class ForEachCommandArgument
 
         ' Cancellation is checked before every element; once set, the remaining elements are
         ' skipped and the activity completes.
-        If obveVik.IsCancellationRequested = False AndAlso enumerator.MoveNext() Then
+        If (obveVik Is Nothing OrElse obveVik.IsCancellationRequested = False) AndAlso enumerator.MoveNext() Then
             Dim current = enumerator.Current()
 
             If Me.UseArgument IsNot Nothing AndAlso Me.UseArgument.Handler IsNot Nothing Then
