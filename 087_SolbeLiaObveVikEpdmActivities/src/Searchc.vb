@@ -91,6 +91,7 @@ Public Class Searchc
         search.Recursive = Recursive.Get(context)
         search.SearchPattern = SearchPattern.Get(context)
         search.StateId = StateId.Get(context)
+        search.VersionComment = VersionComment.Get(context)
         search.StartFolderId = StartFolderId.Get(context)
         search.Variables = SearchVariables.Get(context)
 
