@@ -71,7 +71,7 @@ Public Class SelectionFolder
     Inherits SolbeLia.ObveVik.Epdm.Activities.EpdmSelectionObject(Of IEpdmFolder, Integer)
 
     Public Sub New()
-        MyBase.New(CommandVariableType.FileId)
+        MyBase.New(CommandVariableType.FolderId)
 
     End Sub
 
