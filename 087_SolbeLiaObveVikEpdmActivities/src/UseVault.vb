@@ -41,12 +41,12 @@ Public Class UseVault
 
         Dim conn = New SolbeLia.SolidWorks.PdmEnterprise.VaultConnection(section.VaultName, section.AutoLogin, section.User, section.Password)
 
-        ' A failed open only shows a notification. The activity then completes below instead of
-        ' faulting.
+        ' A failed open shows a notification and then rethrows, so the activity faults.
         Try
             conn.Open()
         Catch ex As Exception
             cw.ShowNotification("Failed to open EPDM vault connection.")
+            Throw
         End Try
 
         If Not conn.IsOpen Then
