@@ -58,12 +58,13 @@ Public Class UsingEpdmVault
 
         Dim conn = New VaultConnection(vaultSection.VaultName, vaultSection.AutoLogin, vaultSection.User, vaultSection.Password)
 
-        ' A failed open only shows a notification and does not rethrow. The IsOpen check below
+        ' A failed open shows a notification and is rethrown so the activity faults. The IsOpen check below
         ' then decides whether the body runs.
         Try
             conn.Open()
         Catch ex As Exception
             implementation.ShowNotification("Failed to open EPDM vault connection.")
+            Throw
         End Try
 
         If conn.IsOpen Then
