@@ -70,12 +70,13 @@ Public Class UsingNewEpdmVault
 
         Dim conn = New VaultConnection(viewName, autoLogin, userName, userPassword)
 
-        ' A failed open only shows a notification and does not rethrow. The IsOpen check below
+        ' A failed open shows a notification and rethrows, so the activity faults. The IsOpen check below
         ' decides whether the body runs.
         Try
             conn.Open()
         Catch ex As Exception
             implementation.ShowNotification("Failed to open EPDM vault connection.")
+            Throw
         End Try
 
         If conn.IsOpen Then
