@@ -25,11 +25,11 @@ Public Class AttributeBehaviorSource
     Public Overrides Property ConfigurationSpecificity As ConfigurationSpecificity
         Get
             If _behavior Is Nothing Then
-                ' Used when no Configuration option exists. The stored text "This
-                ' Configuration" maps to ActiveConfiguration. Any other value must be a member
-                ' name matched case-sensitively, or Parse throws.
+                ' Used when no Configuration option exists, also when the options XML is empty
+                ' or removed. The stored text "This Configuration" maps to ActiveConfiguration.
+                ' Any other value must be a member name matched case-sensitively, or Parse throws.
                 Dim behavior = ConfigurationSpecificity.Generic
-                Dim options = (From e In ReadOptionsXmlFromParameter().Root.<cwad:Option>
+                Dim options = (From e In ReadOptionsXmlFromParameter().Elements().<cwad:Option>
                                Where (e.@Name = "Configuration")
                                Select e)
                 If options.Count > 0 Then
@@ -100,7 +100,7 @@ Public Class AttributeBehaviorSource
             'Both saved a version with the wrong namespace.
             If parameterText.Contains("<Options>") Then
                 ' Gives an Options root with no namespace a default namespace before parsing.
-                parameterText = parameterText.Replace("<Options>", "<Options xmlns=""http://www.solbelia.com/ObveVik/AttributeData.xsd"">")
+                parameterText = parameterText.Replace("<Options>", "<Options xmlns=""http://www.solbelia.com/Schemas/ObveVik/AttributeData.xsd"">")
             End If
             doc = XDocument.Parse(parameterText)
         End If
@@ -112,5 +112,6 @@ Public Class AttributeBehaviorSource
     Public Overrides Sub RemoveConfigurationSpecificity()
         ' Blanks the whole options XML, so IsBehaviorAvailable reports False afterwards.
         Document.Parameter(ParameterPath).Value = String.Empty
+        _behavior = Nothing
     End Sub
 End Class

@@ -58,6 +58,15 @@ Public Class ParameterEditTests
 
         Assert.Equal(ConfigurationSpecificity.Specific, doc.ConfigurationSpecificity)
     End Sub
+
+    <Fact>
+    Public Sub AttributeOptionsSavedWithoutNamespaceGiveTheStoredBehavior()
+        Dim context As New FakeContext(DocumentContextType.FileSystem)
+        Dim doc = context.Add(Path.Combine("parts", "v41.sldprt"))
+        doc.Values("Options@Attributes") = "<Options><Option Name=""Configuration"" Value=""Specific""/></Options>"
+
+        Assert.Equal(ConfigurationSpecificity.Specific, doc.ConfigurationSpecificity)
+    End Sub
 End Class
 
 Public Class DocumentContextServiceTests
