@@ -668,6 +668,9 @@ Partial Public Class Component
         ' This is a snapshot of the current children. Every child that is matched again is removed
         ' from it, and whatever is left is treated as deleted.
         Dim oldChildComponents As IList(Of Component) = _childComponents.ToList()
+        For Each oldChildComponent As Component In oldChildComponents
+            oldChildComponent.Count = 0
+        Next
 		Dim newChildComponents As New List(Of Component)
 
 		Dim configuration As Configuration = Me.ReferencedConfiguration
@@ -700,6 +703,7 @@ Partial Public Class Component
                         oldChildComponents.Remove(c)
                         Dim existingComponent As Component = existingComponents(existingComponents.IndexOf(c))
                         existingComponent.Count += 1
+                        c.Dispose()
                     Else
 						newChildComponents.Add(c)
 					End If
@@ -763,7 +767,7 @@ Partial Public Class Component
                                 existingComponent.Count += 1
 								' With IncludeAllAssemblyComponents, a duplicate also gets its own
 								' entry in addition to raising the existing entry's Count.
-								If IncludeAllAssemblyComponents Then newChildComponents.Add(c)
+								If IncludeAllAssemblyComponents Then newChildComponents.Add(c) Else c.Dispose()
 							Else
 								'Create a component object for the existing sub assembly components and add it to the new children list here.
 								newChildComponents.Add(c)
@@ -786,6 +790,7 @@ Partial Public Class Component
 					Else
 						oldChildComponents.Remove(c)
 						existingComponent.Count += 1
+						c.Dispose()
 					End If
 				Next
 
@@ -828,6 +833,7 @@ Partial Public Class Component
 								Dim referencedConfiguration As Configuration = referencedDocument.GetConfiguration(valueReferencedConfigurationName)
 								Dim c As Component = New Component(referencedDocument, Nothing, referencedConfiguration)
 								c.IsSuppressed = fchild.IsSuppressed
+								c.OriginalReferencedDocumentPath = originalDocumentPath
 
 								'Is this component already in the list?
 								Dim existingComponents As List(Of Component) = ( From ec In New List(Of Component)( _childComponents.Union( newChildComponents ) )
@@ -840,6 +846,7 @@ Partial Public Class Component
                                     'increase the component count. 
                                     Dim existingComponent As Component = existingComponents(existingComponents.IndexOf(c))
                                     existingComponent.Count += 1
+                                    c.Dispose()
                                 Else
 									newChildComponents.Add(c)
 								End If
@@ -858,6 +865,7 @@ Partial Public Class Component
             ' Removals run before additions. The collection handler detaches events and clears the
             ' parent of removed items, then attaches events and sets the parent for added ones.
             _childComponents.Remove(expiredChildComponent)
+            expiredChildComponent.Dispose()
         Next
 
 		' Add new components to the collection

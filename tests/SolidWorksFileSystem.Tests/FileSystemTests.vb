@@ -71,6 +71,33 @@ Public Class FileSystemTests
         End Using
     End Sub
 
+    ' A part used twice in an assembly keeps its quantity when the assembly's components are read again.
+    <Fact>
+    Public Sub ComponentQuantityStaysWhenTheAssemblyIsInvalidated()
+        Using host As New FileSystemHost()
+            Dim partPath = host.Write("plate.sldprt", Part())
+            Dim assembly = host.Write("frame.sldasm",
+                <SwDMDocument activeConfiguration="Default">
+                    <Configuration name="Default">
+                        <Component name="plate-1" path=<%= partPath %> configuration="Default"/>
+                        <Component name="plate-2" path=<%= partPath %> configuration="Default"/>
+                    </Configuration>
+                </SwDMDocument>)
+            Dim service As New SolbeLia.Cad.DocumentContextService()
+            service.AddContext(New FileSystem.DocumentContext(service, "placeholder-licence-key"))
+            Dim services As New SolbeLia.Interfaces.ServiceContainer()
+            services.AddService(GetType(IDocumentContextService), service)
+            Dim documents As New SolbeLia.Cad.DocumentCollection With {.Services = services}
+            Dim document = documents(assembly)
+            Dim root As New SolbeLia.Cad.RootComponent(document, CType(document.ActiveConfiguration, SolbeLia.Cad.Configuration))
+            Assert.Equal(2, root.ChildComponents.Single().Count)
+
+            document.Invalidate()
+
+            Assert.Equal(2, root.ChildComponents.Single().Count)
+        End Using
+    End Sub
+
     ' [L8] 3: a revision table whose header is at the bottom is read from the bottom up.
     <Fact>
     Public Sub ReadsRevisionsBottomUpUnderBottomHeader()
