@@ -81,7 +81,7 @@ Public Class ConfigurationCollection
                     End If
                     ' When no name matches the adapter's active configuration,
                     ' ActiveConfiguration keeps its previous value.
-                    If config.Name.Equals(configActive) Then
+                    If String.Equals(config.Name, configActive) Then
                         Document.ActiveConfiguration = config
                     End If
                 Next
