@@ -105,5 +105,6 @@ Public Class CustomPropertyBehaviorSource
         Me.Document.Parameter(ParameterPath).Value = String.Empty
         Me.Document.Parameter(LegacyParameterPath).Value = String.Empty
         Me.Document.Parameter(LegacyParameterPath, Document.ActiveConfigurationName).Value = String.Empty
+        _behavior = Nothing
     End Sub
 End Class
