@@ -286,7 +286,7 @@ Partial Public MustInherit Class Document
     ''' </summary>
     Public Overrides Function GetHashCode() As Integer
         If Not _hash.HasValue Then
-            _hash = Me.FullPath.GetHashCode
+            _hash = StringComparer.CurrentCultureIgnoreCase.GetHashCode(Me.FullPath)
         End If
         Return _hash.Value
     End Function
