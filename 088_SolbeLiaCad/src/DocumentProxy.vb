@@ -105,7 +105,7 @@ Public Class DocumentProxy
         _actualDocument = Nothing
         'Tell the proxied document to begin disposal
         doc.Dispose()
-        If Not IsDisposed Or _context Is Nothing Then
+        If _context IsNot Nothing Then
             Dim context = _context.ContextService.GetContext(DocumentContextType.FileSystem)
 
             If context IsNot Nothing Then
@@ -371,6 +371,7 @@ Public Class DocumentProxy
     ''' </summary>
     Private Sub _actualDocument_NameChanged(sender As Object, e As EventArgs) Handles _actualDocument.NameChanged
         _fullPath = _actualDocument.FullPath
+        _hash = Nothing
 
         RaiseEvent NameChanged(Me, e)
     End Sub
@@ -553,11 +554,11 @@ Public Class DocumentProxy
     End Sub
 
     ''' <summary>
-    ''' The hash is computed once from FullPath on the first call and reused after that.
+    ''' The hash is computed from FullPath, ignoring case, on the first call and reused until the name changes.
     ''' </summary>
     Public Overrides Function GetHashCode() As Integer
         If _hash Is Nothing Then
-            _hash = FullPath.GetHashCode
+            _hash = StringComparer.CurrentCultureIgnoreCase.GetHashCode(FullPath)
         End If
 
         Return _hash.Value

@@ -91,6 +91,23 @@ Public Class DocumentContextServiceTests
         Assert.Null(service.GetDocument(Path.Combine("parts", "missing.sldprt")))
         Assert.Same(cad, service.GetContext(DocumentContextType.CadSession))
     End Sub
+
+    <Fact>
+    Public Sub AProxyGoesOnWithTheFileWhenItsCadDocumentCloses()
+        Dim service As New DocumentContextService()
+        Dim files As New FakeContext(DocumentContextType.FileSystem)
+        Dim cad As New FakeContext(DocumentContextType.CadSession)
+        Dim onDisk = files.Add(Path.Combine("parts", "model.sldprt"))
+        Dim open = cad.Add(onDisk.FullPath)
+        service.AddContext(files)
+        service.AddContext(cad)
+        Dim proxy = DirectCast(service.GetDocument(open.FullPath), DocumentProxy)
+        Assert.Same(open, proxy.WrappedDocument)
+
+        open.Close()
+
+        Assert.Same(onDisk, proxy.WrappedDocument)
+    End Sub
 End Class
 
 Public Class MassPropertiesTests

@@ -84,6 +84,11 @@ Friend Class FakeDocument
         Return Me
     End Function
 
+    ''' <summary>Closing the document, as the CAD application does, raises Closing.</summary>
+    Public Overrides Sub Close()
+        OnClosing(EventArgs.Empty)
+    End Sub
+
     ''' <summary>The values stand in the dictionary at once; a save is only counted.</summary>
     Public Property Saves As Integer
 
