@@ -110,6 +110,7 @@ Public Class DocumentSelectionConverter
 
             If newSelectionsInfos Is Nothing Then
 
+                ClearSelections()
                 currentSelections.Clear()
 
             Else
@@ -121,7 +122,9 @@ Public Class DocumentSelectionConverter
 
                     ' Anything still in currentSelections after this loop is no longer wanted and
                     ' is removed below.
-                    If _selections.Contains(c) Then
+                    If c Is Nothing Then
+                        ' Infos that do not resolve to a selection are skipped.
+                    ElseIf _selections.Contains(c) Then
                         currentSelections.Remove(c)
                     Else
                         newSelections.Add(c)
@@ -222,7 +225,7 @@ Public Class DocumentSelectionConverter
 
                 ' Remove all selections
                 For Each selection In Selections.ToArray
-                    Selections.Remove(selection)
+                    RemoveSelection(selection.Info)
                 Next
 
         End Select
@@ -243,7 +246,10 @@ Public Class DocumentSelectionConverter
         If Not Me.disposedValue Then
             If disposing Then
                 Me._documents = Nothing
-                RemoveHandler Me.SelectionInfos.CollectionChanged, AddressOf _selectionInfos_CollectionChanged
+                Dim sc As SelectionInfoCollection = Me.SelectionInfos
+                If sc IsNot Nothing Then
+                    RemoveHandler sc.CollectionChanged, AddressOf _selectionInfos_CollectionChanged
+                End If
             End If
 
         End If
