@@ -165,7 +165,7 @@ Public MustInherit Class Feature
     Public Overrides Function GetHashCode() As Integer
         ' Computed once and cached in _hash.
         If Not _hash.HasValue Then
-            Me._hash = New With {.Type = Type, .Name = Name, .Patent = ParentFeature}.GetHashCode
+            Me._hash = New With {Key .Type = Type, Key .Name = Name, Key .Patent = ParentFeature}.GetHashCode
         End If
         Return _hash.Value
     End Function
