@@ -178,9 +178,10 @@ Partial Public Class Parameter
         Catch ex As Exception
             Me._Exception = ex
             Me.SetState(ParameterValueState.Invalid)
+            Return False
         End Try
-        ' Always returns True. Failure, including disposal, shows only as state Invalid and in
-        ' the Exception property.
+        ' Returns False on failure, including disposal. The state becomes Invalid and the
+        ' error is kept in the Exception property.
         Return True
     End Function
 
@@ -236,6 +237,7 @@ Partial Public Class Parameter
                 ' Modified. A later Commit or Rollback does nothing until Update succeeds or
                 ' the value is set again.
                 Me.SetState(ParameterValueState.Invalid)
+                Return False
             End Try
         End If
         Return True
