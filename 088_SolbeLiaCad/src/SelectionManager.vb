@@ -83,8 +83,8 @@ Public Class SelectionManager
             Return _selections
         End Get
         Set(ByVal value As Interfaces.Cad.SelectionInfoCollection)
-            ' Does nothing while the current collection is Nothing.
-            If _selections IsNot Nothing Then
+            ' Does nothing when the same collection is assigned again.
+            If _selections IsNot value Then
                 OnPropertyChanging(New System.ComponentModel.PropertyChangingEventArgs(NameOf(Selections)))
                 OnPropertyChanging(New System.ComponentModel.PropertyChangingEventArgs(NameOf(SelectionCount)))
                 ' Assigning a WithEvents field detaches the CollectionChanged handler from the
