@@ -149,7 +149,7 @@ Public Class DataBaseDataSource
             End If
 
             For Each tableQuery As Query In Me.DataTableSources
-                If tableQuery.TableRef.Equals(table.Id) Then
+                If tableQuery.TableRef IsNot Nothing AndAlso tableQuery.TableRef.Equals(table.Id) Then
                     Return tableQuery.FillTable(table, fillData)
                 End If
             Next

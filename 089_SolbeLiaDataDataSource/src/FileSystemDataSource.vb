@@ -142,7 +142,7 @@ Public Class FileSystemDataSource : Inherits DataSource
 			End If
 
 			' Locate DataTableSource by for association to DataTable
-			Dim df = From tsx As DataTableSource In Me.DataTableSources Where tsx.TableRef.Equals(table.Id) Select tsx
+			Dim df = From tsx As DataTableSource In Me.DataTableSources Where tsx.TableRef IsNot Nothing AndAlso tsx.TableRef.Equals(table.Id) Select tsx
 			If df.Count > 0 Then
 				success = df.First().FillTable(table, fillData)
 			Else

@@ -107,6 +107,20 @@ Public Class DataSourceTests
         Assert.Equal(2, sources("Folder").DataTableSources.Count)
     End Sub
 
+    <Fact>
+    Public Sub TextFileWithoutTableRefFillsTheTableNamedAfterIt()
+        File.WriteAllText(Path.Combine(_dir, "bolts.txt"), "M6=10" & vbLf & "M8=12" & vbLf)
+        Dim sources As DataSourceDictionary = Nothing
+        Dim sets = Load(
+            <data:DataSets><data:DataSet Id="Lists" Name="Lists"><data:DataTable Id="BoltsTable" Name="bolts"/></data:DataSet></data:DataSets>,
+            <data:DataSources><data:FileSystemDataSource Id="Files" DataSetRef="Lists"><data:TextFile Id="BoltsFile" FileName="bolts.txt"/></data:FileSystemDataSource></data:DataSources>, sources)
+
+        Dim bolts = DirectCast(sets("Lists")("bolts"), SolbeLia.Data.DataTable)
+        bolts.Update()
+
+        Assert.Equal({"M6=10", "M8=12"}, bolts.Rows.Cast(Of DataRow).Select(Function(r) String.Join("=", r.ItemArray)).ToArray())
+    End Sub
+
     <OdbcFact>
     Public Sub QueryFillsTableThroughOdbcWithParameter()
         Dim sources As DataSourceDictionary = Nothing
