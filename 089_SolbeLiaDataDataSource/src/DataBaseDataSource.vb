@@ -60,6 +60,7 @@ Public Class DataBaseDataSource
 
         Catch e As Exception
             StructuredTraceSource.Instance.TraceData(TraceEventType.Error, 0, $"Error: {e.Message}")
+            StructuredTraceSource.Instance.Leave()
             ' Any failure while creating, configuring or opening the connection surfaces as
             ' ConnectionException, with the original exception kept as the inner exception.
             Throw New ConnectionException($"Opening database connection failed: {e.Message}", e)
@@ -123,6 +124,7 @@ Public Class DataBaseDataSource
 
         Catch e As Exception
             StructuredTraceSource.Instance.TraceData(TraceEventType.Error, 0, $"Error: {e.Message}")
+            StructuredTraceSource.Instance.Leave()
             Throw
         Finally
             CloseConnection()
@@ -156,6 +158,7 @@ Public Class DataBaseDataSource
 
         Catch e As Exception
             StructuredTraceSource.Instance.TraceData(TraceEventType.Error, 0, $"Error: {e.Message}")
+            StructuredTraceSource.Instance.Leave()
             Throw
         End Try
 

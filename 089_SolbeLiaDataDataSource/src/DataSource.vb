@@ -90,6 +90,7 @@ Public MustInherit Class DataSource
             FillDataset(e.FillData)
         Catch ex As Exception
             StructuredTraceSource.Instance.TraceData(TraceEventType.Error, 0, $"Error: {ex.Message}")
+            StructuredTraceSource.Instance.Leave()
             Throw
 
         End Try
@@ -105,6 +106,7 @@ Public MustInherit Class DataSource
             FillTable(e.Table, e.FillData)
         Catch ex As Exception
             StructuredTraceSource.Instance.TraceData(TraceEventType.Error, 0, ex)
+            StructuredTraceSource.Instance.Leave()
             Throw
         End Try
         StructuredTraceSource.Instance.TraceInformation("DataTable updated successfully")
@@ -121,6 +123,22 @@ Public MustInherit Class DataSource
             Case NotifyCollectionChangedAction.Remove
                 For Each dt As DataTableSource In e.OldItems
                     dt.DataSource = Nothing
+                Next
+            Case NotifyCollectionChangedAction.Replace
+                For Each dt As DataTableSource In e.OldItems
+                    dt.DataSource = Nothing
+                Next
+                For Each dt As DataTableSource In e.NewItems
+                    dt.DataSource = Me
+                Next
+            Case NotifyCollectionChangedAction.Reset
+                If e.OldItems IsNot Nothing Then
+                    For Each dt As DataTableSource In e.OldItems
+                        dt.DataSource = Nothing
+                    Next
+                End If
+                For Each dt As DataTableSource In _dataTableSources
+                    dt.DataSource = Me
                 Next
         End Select
     End Sub

@@ -111,6 +111,7 @@ Public Class FileSystemDataSource : Inherits DataSource
 		Catch ex As Exception
 			' Trace error data and throw exception
 			StructuredTraceSource.Instance.TraceData(TraceEventType.[Error], 0, String.Format("Error: {0}", ex.Message))
+			StructuredTraceSource.Instance.Leave()
 			Throw
 		End Try
 
@@ -162,6 +163,7 @@ Public Class FileSystemDataSource : Inherits DataSource
 		Catch ex As Exception
 			' Trace error data and throw exception
 			StructuredTraceSource.Instance.TraceData(TraceEventType.[Error], 0, String.Format("Error: {0}", ex.Message))
+			StructuredTraceSource.Instance.Leave()
 			Throw
 		End Try
 
