@@ -28,6 +28,7 @@ Public Class DataSourceDictionary
     StructuredTraceSource.Instance.TraceInformation("Creating DataSources...")
 
     Try
+      StructuredTraceSource.Instance.Enter()
       ' ===============================================================================================
       ' Parse FileSystemDataSources
       ' -----------------------------------------------------------------------------------------------
@@ -225,6 +226,7 @@ Public Class DataSourceDictionary
         If sourceDatabaseDataSource.Elements.Count > 0 Then
           ' Create Query
           StructuredTraceSource.Instance.TraceInformation("Creating Queries...")
+          StructuredTraceSource.Instance.Enter()
           For Each sourceQuery As XElement In sourceDatabaseDataSource.Elements(xNameQuery)
             Dim newQuery As Query = New Query
 
@@ -540,8 +542,12 @@ Public Class DataSourceDictionary
   End Sub
 
   Private Function GetDataTableSource(ByVal table As System.Data.DataTable) As Interfaces.Data.IDataTableSource Implements Interfaces.Data.IDataSourceDictionary.GetDataTableSource
-    ' TryCast passes on Nothing when the table is not of the derived DataTable type.
-    Return GetDataTableSource(TryCast(table, DataTable))
+    ' Returns Nothing when the table is not of the derived DataTable type.
+    Dim derivedTable As DataTable = TryCast(table, DataTable)
+    If derivedTable Is Nothing Then
+      Return Nothing
+    End If
+    Return GetDataTableSource(derivedTable)
   End Function
 
   Private ReadOnly Property IDataSourceDictionary_Item(ByVal key As String) As Interfaces.Data.IDataSource Implements Interfaces.Data.IDataSourceDictionary.Item
