@@ -86,9 +86,9 @@ Public Class DataSourceDictionary
           fileSource.DirectoryName = defaultDirectoryName
         End If
 
-        ' DataSetRef has to be present on the element, even if empty, because its Length is read
-        ' here. An id that names no known data set leaves DataSet unset and is not an error.
-        If My.InternalXmlHelper.AttributeValue(fileSystemElement, xNameDataSetRef).Length > 0 Then
+        ' A missing or empty DataSetRef, or an id that names no known data set, leaves DataSet
+        ' unset and is not an error.
+        If Not String.IsNullOrEmpty(My.InternalXmlHelper.AttributeValue(fileSystemElement, xNameDataSetRef)) Then
           ' dataSets must be the concrete DataSetDictionary, otherwise this cast throws and the
           ' whole parse fails.
           If CType(dataSets, DataSetDictionary).ContainsKey(My.InternalXmlHelper.AttributeValue(fileSystemElement, xNameDataSetRef)) Then
@@ -217,7 +217,7 @@ Public Class DataSourceDictionary
 
         dbSource.ConnectionString = My.InternalXmlHelper.AttributeValue(sourceDatabaseDataSource, xNameConnectionString)
 
-        If My.InternalXmlHelper.AttributeValue(sourceDatabaseDataSource, xNameDataSetRef).Length > 0 Then
+        If Not String.IsNullOrEmpty(My.InternalXmlHelper.AttributeValue(sourceDatabaseDataSource, xNameDataSetRef)) Then
           If CType(dataSets, DataSetDictionary).ContainsKey(My.InternalXmlHelper.AttributeValue(sourceDatabaseDataSource, xNameDataSetRef)) Then
             dbSource.DataSet = CType(dataSets, DataSetDictionary)(My.InternalXmlHelper.AttributeValue(sourceDatabaseDataSource, xNameDataSetRef))
           End If

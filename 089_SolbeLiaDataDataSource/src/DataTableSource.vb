@@ -44,7 +44,7 @@ Friend Class DataSourceFactory
                 End If
                 ' The DataSet is linked only when the referenced key exists in dataSets;
                 ' otherwise it stays unset and no error is raised.
-                If (node.@DataSetRef.Length > 0 AndAlso dataSets.ContainsKey(node.@DataSetRef)) Then
+                If (Not String.IsNullOrEmpty(node.@DataSetRef) AndAlso dataSets.ContainsKey(node.@DataSetRef)) Then
                     fileSystemSource.DataSet = dataSets(node.@DataSetRef)
                 End If
 
@@ -122,7 +122,7 @@ Friend Class DataSourceFactory
                 databaseSource.ConnectionType = _
                     CType([Enum].Parse(GetType(ConnectionType), node.@ConnectionType), ConnectionType)
                 databaseSource.ConnectionString = node.@ConnectionString
-                If (node.@DataSetRef.Length > 0 AndAlso dataSets.ContainsKey(node.@DataSetRef)) Then
+                If (Not String.IsNullOrEmpty(node.@DataSetRef) AndAlso dataSets.ContainsKey(node.@DataSetRef)) Then
                     databaseSource.DataSet = dataSets(node.@DataSetRef)
                 End If
 
@@ -130,6 +130,7 @@ Friend Class DataSourceFactory
                 If node.Elements.Count > 0 Then
 
                     'create query(ies)
+                    StructuredTraceSource.Instance.Enter()
                     StructuredTraceSource.Instance.TraceInformation("Creating Queries...")
                     For Each nodeQuery As XElement In node.<ds:Query>
                         Dim newQuery As New Query()
@@ -212,7 +213,6 @@ Friend Class DataSourceFactory
 
             Next
 
-            StructuredTraceSource.Instance.Leave()
         Catch ex As Exception
             ' The original exception is traced here, before it is wrapped, so the full error
             ' stays in the trace log.
