@@ -171,7 +171,7 @@ Public Class FileSystemDataSource : Inherits DataSource
 		StructuredTraceSource.Instance.TraceInformation("DataTable filled successfully")
 		StructuredTraceSource.Instance.Leave()
 
-		Return True
+		Return success
 	End Function
 
 	''' <summary>
