@@ -22,7 +22,7 @@ Public Class HierarchicalDataConverter : Implements IValueConverter
         Dim ditem As HierarchicalDataItem = Nothing
 
         ' A root is a row whose parent column is empty.
-        Dim rows = From r As DataRow In dt.Rows Where String.IsNullOrEmpty(CStr(r(Me.ParentColumnRef))) Select r
+        Dim rows = From r As DataRow In dt.Rows Where r.IsNull(Me.ParentColumnRef) OrElse String.IsNullOrEmpty(CStr(r(Me.ParentColumnRef))) Select r
 
         ' Only the first root row is used, so any other roots are not shown.
         If rows.Count > 0 Then
@@ -77,7 +77,7 @@ Public Class HierarchicalDataItem : Implements IHierarchicalDataItem
         _children = New HierarchicalDataItemCollection()
         ' Children are rows whose parent value equals this row's id, compared as ordinal strings.
         ' For example, a row with id "7" gets every row whose parent is "7".
-        Dim rows = From r As DataRow In _parentTable.Rows Where String.Equals(CStr(r(_parentColumnRef)), CStr(_row(_idColumnRef)))
+        Dim rows = From r As DataRow In _parentTable.Rows Where Not r.IsNull(_parentColumnRef) AndAlso String.Equals(CStr(r(_parentColumnRef)), CStr(_row(_idColumnRef)))
         For Each r In rows
             _children.Add(New HierarchicalDataItem(_parentTable, r, _idColumnRef, _parentColumnRef))
         Next
