@@ -116,7 +116,7 @@ Public Class ParameterCollection : Inherits ObservableCollection(Of Parameter)
     ''' </summary>
     Default Public Overloads ReadOnly Property Item(index As String) As Parameter
         Get
-            Dim ps = From p As Parameter In Me.Items Where p.Id.Equals(index) Select p
+            Dim ps = From p As Parameter In Me.Items Where p.Id IsNot Nothing AndAlso p.Id.Equals(index) Select p
             If ps.Count > 0 Then
                 Return ps(0)
             End If
