@@ -136,6 +136,7 @@ Public Class Query
             StructuredTraceSource.Instance.TraceData(TraceEventType.Error, 0, String.Format("Error: {0}", ex.Message))
             ' Every failure surfaces as a QueryException that carries the original exception
             ' as its inner exception.
+            StructuredTraceSource.Instance.Leave()
             Throw New QueryException(String.Format("Error: {0}", ex.Message), ex)
         Finally
             If Not disconnectOnExit Then
@@ -175,8 +176,8 @@ Public Class Query
     ''' <remarks></remarks>
     Private Sub _parameters_CollectionChanged(ByVal sender As Object, ByVal e As System.Collections.Specialized.NotifyCollectionChangedEventArgs) Handles _parameters.CollectionChanged
         Dim param As Parameter
-        ' Keeps Parameter.Query pointing at the owning query. Only the Add and Remove actions
-        ' update it.
+        ' Keeps Parameter.Query pointing at the owning query. Only the Add, Remove and Replace
+        ' actions update it.
         Select Case e.Action
             Case NotifyCollectionChangedAction.Add
                 For Each param In e.NewItems
@@ -185,6 +186,13 @@ Public Class Query
             Case NotifyCollectionChangedAction.Remove
                 For Each param In e.OldItems
                     param.Query = Nothing
+                Next
+            Case NotifyCollectionChangedAction.Replace
+                For Each param In e.OldItems
+                    param.Query = Nothing
+                Next
+                For Each param In e.NewItems
+                    param.Query = Me
                 Next
         End Select
     End Sub
