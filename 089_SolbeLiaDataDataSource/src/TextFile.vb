@@ -63,7 +63,7 @@ Public Class TextFile
 
             ' The final True lets a byte order mark in the file override the system default
             ' code page.
-            Dim Reader As New StreamReader(dir & shortName, Encoding.Default, True)
+            Using Reader As New StreamReader(dir & shortName, Encoding.Default, True)
             Dim line As String
             line = Reader.ReadLine()
 
@@ -74,9 +74,9 @@ Public Class TextFile
                 ' apostrophe. It applies to the lines after it and also overwrites the
                 ' Separator property, so a later ToXml writes the directive's value.
                 If line.ToLower.StartsWith("set separator ") Then
-                    _separator = line.ToLower.TrimStart("set separator ".ToCharArray).Trim()
+                    _separator = line.Substring("set separator ".Length).Trim(" "c)
                 ElseIf line.ToLower.StartsWith("'set separator ") Then
-                    _separator = line.ToLower.TrimStart("'set separator ".ToCharArray).Trim()
+                    _separator = line.Substring("'set separator ".Length).Trim(" "c)
                 ElseIf line.StartsWith("'") Or line.Trim.Equals(String.Empty) Then
                 Else
                     'If the datarow is missing, add it
@@ -102,12 +102,12 @@ Public Class TextFile
                         End If
                         j = j + 1
                     Next
-                    StructuredTraceSource.Instance.Leave()
                     i = i + 1
                 End If
                 line = Reader.ReadLine
             End While
             Reader.Close()
+            End Using
         End If
 
         Return True
