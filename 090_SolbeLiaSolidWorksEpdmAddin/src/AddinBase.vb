@@ -117,7 +117,7 @@ Public MustInherit Class AddinBase
     ''' </summary>
     Private Sub NewLog(<CallerMemberName> Optional name As String = "Unknown")
         Try
-            Dim regkey As Microsoft.Win32.RegistryKey = RegistryHelper.GetRegistryKey("Software\Garneria Software\ObveVik 6\Service", False)
+            Using regkey As Microsoft.Win32.RegistryKey = RegistryHelper.GetRegistryKey("Software\Garneria Software\ObveVik 6\Service", False)
             Dim logPath As String = RegistryHelper.ReadRegistryValue(regkey, "LogPath", True)
             Dim logFlag As Boolean = False
             Boolean.TryParse(RegistryHelper.ReadRegistryValue(regkey, "Logging", True), logFlag)
@@ -125,6 +125,7 @@ Public MustInherit Class AddinBase
 
             _log = New Log(logFileName)
             _log.SaveFlag = logFlag
+            End Using
         Catch ex As Exception
 
             _log = New Log("C:\ProgramData\GarneRia Software\ObveVik 6\Logs\Epdm")
@@ -494,8 +495,8 @@ Public MustInherit Class AddinBase
 
     Private Sub ShowProgressAndThrow(params As ProgressParameters, unknownMessage As String)
         Dim result As ProgressResult = ShowProgress(params)
-        If result.Result = False Then
-            If Not result.Exception Is Nothing Then
+        If result Is Nothing OrElse result.Result = False Then
+            If result IsNot Nothing AndAlso Not result.Exception Is Nothing Then
                 Throw result.Exception
             Else
                 Throw New EpdmAddinException(unknownMessage)
@@ -524,6 +525,8 @@ Public MustInherit Class AddinBase
             pt.Start(params)
 
             _progressReady.WaitOne()
+            _progressReady.Dispose()
+            _progressReady = Nothing
 
             result = _result
         End If
@@ -1520,7 +1523,7 @@ Public MustInherit Class AddinBase
 
         Dim a As System.Reflection.Assembly = GetType(AddinBase).Assembly
         Dim appconfigResourceName As String = "SolbeLia.SolidWorks.EpdmAddin.app.config"
-        log.AppendLine("Reading stream from assembly: {0}", a.GetType.FullName)
+        log.AppendLine("Reading stream from assembly: {0}", a.FullName)
         log.AppendLine("Reading resource name: {0}", appconfigResourceName)
 
         Using stream As IO.Stream = a.GetManifestResourceStream(appconfigResourceName)
@@ -1651,9 +1654,9 @@ Public MustInherit Class AddinBase
         parameters.OutputAssembly = IO.Path.Combine(targetPath, "SolbeLia.SolidWorks.GeneratedAddIn.dll")
 
         Dim results = provider.CompileAssemblyFromDom(parameters, unit)
-        ' CompilerResults.Errors also holds warnings, so a warning alone also skips copying the
+        ' CompilerResults.Errors also holds warnings, so only real errors skip copying the
         ' two dependent assemblies next to the output.
-        If results.Errors.Count = 0 Then
+        If Not results.Errors.HasErrors Then
             Dim f As IO.FileInfo = New IO.FileInfo(GetType(AddinBase).Assembly.Location)
 
             f.CopyTo(IO.Path.Combine(targetPath, f.Name), True)

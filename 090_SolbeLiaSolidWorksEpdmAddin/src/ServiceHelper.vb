@@ -250,6 +250,7 @@ Public Class ServiceHelper
             msg.AppendLine(String.Format("Registry path: {0}\{1}\{2}", "HKEY_CURRENT_USER", key, timeoutValueName))
             Throw New PingException(msg.ToString)
         End If
+        key.Close()
 
         ' This branch runs when the first ping threw. It checks the executable, optionally ends
         ' matching processes, starts the service and waits one second before the ping loop.
