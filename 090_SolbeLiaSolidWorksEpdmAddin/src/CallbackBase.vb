@@ -96,6 +96,8 @@ Public Class CallbackBase(Of T As CallbackResult)
                 _client.UnregisterListener(callbackId)
             End If
             _client.Close()
+        ElseIf _client IsNot Nothing AndAlso _client.State = CommunicationState.Faulted Then
+            _client.Abort()
         End If
         If _factory IsNot Nothing Then
             _factory.Close()
@@ -159,13 +161,14 @@ Public Class CallbackBase(Of T As CallbackResult)
     Public Overridable Sub OnActivityAborted(id As Guid) Implements IWorkflowActivityServiceCallback.OnActivityAborted
         ' Abort and exception both set Cancel, so callers treat them the same as a cancelled
         ' completion.
-        _isCompleted = True
         _cancel = True
         _message = String.Format("Aborted {0}", id.ToString)
         If Not _operation Is Nothing Then
             _operation.Message = "Activity aborted"
 
         End If
+        Thread.MemoryBarrier()
+        _isCompleted = True
     End Sub
 
     Public Overridable Sub OnActivityCompleted(id As Guid, isMarkedAsCancelled As Boolean, message As String, taskVariables As Dictionary(Of String, String)) Implements IWorkflowActivityServiceCallback.OnActivityCompleted
@@ -175,7 +178,6 @@ Public Class CallbackBase(Of T As CallbackResult)
             _onCompleted.Invoke()
         End If
 
-        _isCompleted = True
         ' Cancel follows the service's flag, so a plain completion leaves it false.
         _cancel = isMarkedAsCancelled
         Dim ops = String.Empty
@@ -192,15 +194,18 @@ Public Class CallbackBase(Of T As CallbackResult)
         If Not _operation Is Nothing Then
             _operation.Message = ops
         End If
+        Thread.MemoryBarrier()
+        _isCompleted = True
     End Sub
 
     Public Overridable Sub OnActivityException(id As Guid, exceptionMessage As String) Implements IWorkflowActivityServiceCallback.OnActivityException
-        _isCompleted = True
         _cancel = True
         _message = String.Format("Activity {0} exception: {1}", id.ToString, exceptionMessage)
         If Not _operation Is Nothing Then
             _operation.Message = String.Format("Exception: {0}", exceptionMessage)
         End If
+        Thread.MemoryBarrier()
+        _isCompleted = True
     End Sub
 
     ''' <summary>

@@ -23,8 +23,9 @@ Public Class TaskLaunchCallback
     End Function
 
     Public Overrides Sub OnActivityCompleted(id As Guid, isMarkedAsCancelled As Boolean, message As String, taskVariables As Dictionary(Of String, String))
-        MyBase.OnActivityCompleted(id, isMarkedAsCancelled, message, taskVariables)
-        ' Kept so CreateResult can hand the service's task variables back to the calling task.
+        ' Kept so CreateResult can hand the service's task variables back to the calling task; set
+        ' before the base marks the activity completed, so the waiter never reads the old value.
         _variables = taskVariables
+        MyBase.OnActivityCompleted(id, isMarkedAsCancelled, message, taskVariables)
     End Sub
 End Class
