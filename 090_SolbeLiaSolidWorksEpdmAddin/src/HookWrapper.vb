@@ -68,9 +68,15 @@ Public Class HookWrapper
                         If filev Is Nothing Then Return False
                         Dim cfp = filev.Value
                         If String.IsNullOrEmpty(cfp) Then Return False
-                        ' The prefix tested is the command's parent folder local path,
+                        ' The prefix tested is the condition folder's local path,
                         ' compared case-insensitively through ToUpper.
-                        If Not cfp.ToUpper().StartsWith(folder.LocalPath.ToUpper()) Then Continue For
+                        Dim condFolder As IEdmFolder8 = Nothing
+                        Try
+                            condFolder = TryCast(vault.GetObject(EdmObjectType.EdmObject_Folder, fc.Id), IEdmFolder8)
+                        Catch ex As Exception
+                        End Try
+                        If condFolder Is Nothing Then Continue For
+                        If Not cfp.ToUpper().StartsWith(condFolder.LocalPath.ToUpper()) Then Continue For
                         hasFolder = True
                     Else
                         ' commandpath is folder

@@ -100,4 +100,19 @@ Public Class AddinTests
         Assert.False(hook.IsValid(EdmCmdType.EdmCmd_PreState, other, Nothing))
     End Sub
 
+    ''' <summary>A hook on a folder and its subfolders takes a file below that folder and not a file elsewhere.</summary>
+    <Fact>
+    Public Sub HookOnAFolderTakesOnlyFilesBelowThatFolder()
+        Dim vault As New EdmVault5()
+        vault.LoginAuto(TestVault.VaultName, 0)
+        Dim hookOn = Function(folderId As Integer) HookWrapper.Create(New HookDefinition With {.Id = "Folder", .Type = New CommandType With {
+            .CommandId = EdmCmdType.EdmCmd_PreState, .Conditions = {New EpdmVaultFolder With {.Id = folderId, .IncludeSubFolders = True}}}})
+        Dim part = New CommandData With {.Variables = {
+            New CommandVariable With {.Type = CommandVariableType.ParentFolderId, .Value = "4"},
+            New CommandVariable With {.Type = CommandVariableType.FilePath, .Value = TestVault.PartPath}}}
+
+        Assert.True(hookOn(4).IsValid(EdmCmdType.EdmCmd_PreState, part, vault))
+        Assert.False(hookOn(3).IsValid(EdmCmdType.EdmCmd_PreState, part, vault))
+    End Sub
+
 End Class
