@@ -108,19 +108,18 @@ Public Class Log
 
     Public Sub Save()
         If SaveFlag Then
-            ' Drops the empty line left open by the last AppendLine. A line holding text that was
-            ' never ended is still written.
-            If String.IsNullOrEmpty(_currentLine.Message) Then
-                _lines.Remove(_currentLine)
-            End If
             Dim directory As String = IO.Path.GetDirectoryName(Me.Path)
             If IO.Directory.Exists(directory) = False Then
                 IO.Directory.CreateDirectory(directory)
             End If
             ' False overwrites any earlier file at Path rather than appending.
             Using writer As New IO.StreamWriter(Me.Path, False)
+                ' Skips the empty line left open by the last AppendLine. A line holding text that was
+                ' never ended is still written.
                 For Each line In _lines
-                    writer.WriteLine(line.ToString())
+                    If line IsNot _currentLine OrElse Not String.IsNullOrEmpty(line.Message) Then
+                        writer.WriteLine(line.ToString())
+                    End If
                 Next
                 ' A new LogLine takes the current time, so the footer records when the save
                 ' happened.
