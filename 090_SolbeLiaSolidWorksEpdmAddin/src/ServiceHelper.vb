@@ -147,10 +147,12 @@ Public Class ServiceHelper
             log.AppendLine("Factory state after ping: {0}", clientFactory.State.ToString)
             log.AppendLine("Client state after ping: {0}", client.State.ToString)
         Finally
-            ' Only an opened channel is closed here. The factory is closed whether or not the
-            ' channel opened or the ping succeeded.
+            ' Only an opened channel is closed here; any other is aborted. The factory is closed
+            ' whether or not the channel opened or the ping succeeded.
             If Not client Is Nothing AndAlso client.State = ServiceModel.CommunicationState.Opened Then
                 client.Close()
+            ElseIf Not client Is Nothing Then
+                client.Abort()
             End If
 
             If Not clientFactory Is Nothing Then
@@ -268,7 +270,7 @@ Public Class ServiceHelper
                 log.AppendLine("Kill all running processes...")
                 Dim name As String = String.Empty
                 Try
-                    name = Path.GetFileName(servicePath)
+                    name = Path.GetFileNameWithoutExtension(servicePath)
 
                     Dim processes() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcesses
                     For Each proc As System.Diagnostics.Process In processes
@@ -383,10 +385,16 @@ Public Class ServiceHelper
 
 
         Dim profile As ObveVikService.Profile
-        client.Open()
-        profile = client.LoadProfile(path)
-        client.Close()
-        clientFactory.Close()
+        Try
+            client.Open()
+            profile = client.LoadProfile(path)
+            client.Close()
+            clientFactory.Close()
+        Catch
+            client.Abort()
+            clientFactory.Abort()
+            Throw
+        End Try
         Return profile
     End Function
 
@@ -403,10 +411,17 @@ Public Class ServiceHelper
         Dim clientFactory As New System.ServiceModel.Configuration.ConfigurationDuplexChannelFactory(Of ObveVikService.IWorkflowActivityServiceChannel)(callback, ServiceEndpointName, Nothing, configuration)
         Dim client As ObveVikService.IWorkflowActivityServiceChannel = clientFactory.CreateChannel
 
-        client.Open()
-        Dim result As Boolean = client.AbortActivity(taskId)
-        client.Close()
-        clientFactory.Close()
+        Dim result As Boolean
+        Try
+            client.Open()
+            result = client.AbortActivity(taskId)
+            client.Close()
+            clientFactory.Close()
+        Catch
+            client.Abort()
+            clientFactory.Abort()
+            Throw
+        End Try
         Return result
     End Function
 
