@@ -14,6 +14,7 @@ Public Class TaskLaunchCallback
 
     Sub New(operation As RunActionOperation, port As Int32)
         MyBase.New(operation, port)
+        _variables = New Dictionary(Of String, String)
     End Sub
 
     Public Overrides Function CreateResult() As TaskLaunchResult
