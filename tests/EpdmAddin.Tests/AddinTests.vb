@@ -115,4 +115,11 @@ Public Class AddinTests
         Assert.False(hookOn(3).IsValid(EdmCmdType.EdmCmd_PreState, part, vault))
     End Sub
 
+    ''' <summary>A profile counts as the vault's only inside the view's folder, whatever the letter case.</summary>
+    <Fact>
+    Public Sub VaultProfileIsOneInsideTheViewFolder()
+        Assert.True(VaultHelper.IsVaultProfile(TestVault.ProfilePath.ToUpperInvariant()))
+        Assert.False(VaultHelper.IsVaultProfile(TestVault.View & "2" & TestVault.ProfilePath.Substring(TestVault.View.Length)))
+    End Sub
+
 End Class
