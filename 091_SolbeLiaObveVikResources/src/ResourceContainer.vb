@@ -15,8 +15,8 @@ Public Class ResourceContainer
 #Region " Public Fields "
 
     ''' <summary>
-    ''' This default dictionary is created once, when the property is registered. Every instance
-    ''' that never sets Resources returns that same object.
+    ''' This default dictionary is created once, when the property is registered. Each instance
+    ''' sets its own dictionary in the constructor, so the default is not shared between them.
     ''' </summary>
     Public Shared ReadOnly ResourcesProperty As DependencyProperty = _
         DependencyProperty.Register("Resources", GetType(ResourceDictionary), GetType(ResourceContainer), _
@@ -45,6 +45,11 @@ Public Class ResourceContainer
     Private _macroFolderPath As String
     Private _macroFiles As ObservableCollection(Of IO.FileInfo) = New ObservableCollection(Of IO.FileInfo)
     Private _selectedMacroFile As String
+
+    Public Sub New()
+        MyBase.New()
+        SetValue(ResourcesProperty, New ResourceDictionary())
+    End Sub
 
 #Region " Public Interface "
 

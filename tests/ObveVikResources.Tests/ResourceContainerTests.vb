@@ -44,4 +44,16 @@ Public Class ResourceContainerTests
         End Try
     End Sub
 
+    ''' <summary>Resources put into one container stay out of another.</summary>
+    <Fact>
+    Public Sub ResourcesOfOneContainerStayOutOfAnother()
+        ' Late bound: the test builds against the WPF stand-in, not the ResourceDictionary the container is built against.
+        Dim first As Object = New ResourceContainer()
+        Dim second As Object = New ResourceContainer()
+
+        first.Resources.Add("Documents", New Object())
+
+        Assert.False(second.Resources.Contains("Documents"))
+    End Sub
+
 End Class
