@@ -261,6 +261,10 @@ Partial Public Class DataTableSelector
                 Dim dataViewBinding As New Binding("DataView")
                 dataViewBinding.Source = viewSource
                 ComboBox.SetBinding(ItemsControl.ItemsSourceProperty, dataViewBinding)
+
+                ' Applies filter properties that were set before the source was attached. A
+                ' source without a view yet has nothing to filter.
+                If viewSource.DataView IsNot Nothing Then UpdateDataFilter()
             End If
         End If
 
@@ -279,8 +283,8 @@ Partial Public Class DataTableSelector
 #Region " Utility Methods "
 
     ''' <summary>
-    ''' Keeps at most one filter on the view. It does nothing while there is no source, so filter
-    ''' properties set earlier take effect only on their next change.
+    ''' Keeps at most one filter on the view. It does nothing while there is no source; filter
+    ''' properties set earlier are applied when a source with a view is attached.
     ''' </summary>
     Private Sub UpdateDataFilter()
 
