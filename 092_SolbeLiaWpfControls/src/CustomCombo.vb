@@ -78,7 +78,7 @@ Public Class CustomCombo
                     currentDisplayValue = rowView(0).ToString
                 End If
 
-                If Not (currentDisplayValue.Equals(Text)) Then
+                If Not (currentDisplayValue.Equals(Text)) AndAlso CurrentValue Is SelectedItem Then
                     ' Text is captured first because clearing the selection runs
                     ' OnSelectionChanged. That sets CurrentValue to Nothing and so blanks Text.
                     Dim userValue As String = Text
