@@ -81,6 +81,8 @@ Partial Public Class DataTableEditor
     End If
 
     If e.Property Is DataTableProperty AndAlso e.NewValue IsNot Nothing Then
+      ' Pending column edits belong to the previous table and are not carried over.
+      _columnNamesBeingEdited = Nothing
       EditRows()
     End If
 
@@ -96,8 +98,8 @@ Partial Public Class DataTableEditor
       e.Column.SortDirection = System.ComponentModel.ListSortDirection.Ascending
       orderBy = " ASC"
     Else
-      ' Each click cycles through ascending, descending and unsorted, giving for example "Price
-      ' ASC", "Price DESC", or an empty string that clears the sort.
+      ' Each click cycles through ascending, descending and unsorted, giving for example "[Price]
+      ' ASC", "[Price] DESC", or an empty string that clears the sort.
       Select Case e.Column.SortDirection
         Case ListSortDirection.Ascending
           e.Column.SortDirection = ListSortDirection.Descending
@@ -109,7 +111,9 @@ Partial Public Class DataTableEditor
       End Select
     End If
 
-    DataTable.DefaultView.Sort = columnName & orderBy
+    ' The view takes the text between the outer brackets as the name as it is, without escapes.
+    DataTable.DefaultView.Sort = If(String.IsNullOrEmpty(columnName), String.Empty,
+                                    "[" & columnName & "]") & orderBy
     ' Marking the event handled stops the grid's own sorting, so only the view's Sort string
     ' applies.
     e.Handled = True
