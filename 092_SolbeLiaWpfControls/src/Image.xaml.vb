@@ -67,12 +67,12 @@ Partial Public Class Image
         fileName = System.IO.Path.GetFullPath(fileName)
 
         If System.IO.File.Exists(fileName) Then
-            ' The extension is compared upper-cased. Other extensions such as ".PNG" leave the
+            ' The extension is compared upper-cased. Other extensions such as ".TXT" leave the
             ' previous Content in place.
             Select Case System.IO.Path.GetExtension(fileName).ToUpper
                 Case ".XAML"
                     Me.Content = CreateUIElementContent(fileName)
-                Case ".BMP", ".JPG", ".GIF"
+                Case ".BMP", ".JPG", ".JPEG", ".GIF", ".PNG"
                     Me.Content = CreateImageContent(fileName)
             End Select
         Else
@@ -96,7 +96,7 @@ Partial Public Class Image
         Try
             ' The file can disappear after the Exists check, so FileMode.Open can throw. That
             ' case, a parse error, or a root that is not a UIElement all produce the error label.
-            fs = New FileStream(source, FileMode.Open)
+            fs = New FileStream(source, FileMode.Open, FileAccess.Read, FileShare.Read)
             result = DirectCast(System.Windows.Markup.XamlReader.Load(fs), UIElement)
 
         Catch ex As Exception
