@@ -234,8 +234,8 @@ Partial Public Class SelectionBox
                 Me.MessageArea.Opacity = 0
                 Me.SelectionListBox.Opacity = 1
             End If
-            ' A binding or a direct SetValue skips the opacity swap above but still triggers
-            ' OnPropertyChanged. Setting the current value again raises no event.
+            ' A binding or a direct SetValue skips the opacity swap above, but OnPropertyChanged
+            ' applies it for those too. Setting the current value again raises no event.
             SetValue(IsActivatedProperty, value)
         End Set
     End Property
@@ -361,6 +361,27 @@ Partial Public Class SelectionBox
             SetBorderActivationStyle()
         End If
 
+        If e.Property Is IsActivatedProperty OrElse e.Property Is MessageProperty Then
+            UpdateMessageOverlay()
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' Shows the message over the list while the box is inactive and the message is non-empty.
+    ''' The named parts are Nothing until InitializeComponent has connected them.
+    ''' </summary>
+    Private Sub UpdateMessageOverlay()
+        If Me.MessageArea Is Nothing OrElse Me.SelectionListBox Is Nothing Then
+            Return
+        End If
+        If (Not IsActivated) AndAlso (Not [String].IsNullOrEmpty(Message)) Then
+            Me.MessageArea.Opacity = 1
+            Me.SelectionListBox.Opacity = 0
+        Else
+            Me.MessageArea.Opacity = 0
+            Me.SelectionListBox.Opacity = 1
+        End If
     End Sub
 
 #Region "Border"
