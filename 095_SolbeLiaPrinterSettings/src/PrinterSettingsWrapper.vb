@@ -78,6 +78,7 @@ Public Class PrinterSettingsWrapper
     ''' </summary>
     Private Sub CreateDialog()
         _pageSetupDialog = New PageSetupDialog()
+        _pageSetupDialog.AllowMargins = False
         _pageSettings = New System.Drawing.Printing.PageSettings()
         _printerSettings = New System.Drawing.Printing.PrinterSettings()
 
