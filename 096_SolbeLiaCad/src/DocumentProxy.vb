@@ -114,10 +114,10 @@ Public Class DocumentProxy
     End Sub
 
     ''' <summary>
-    ''' Listeners see Closed as soon as the wrapped document starts closing.
+    ''' Listeners see Closing as soon as the wrapped document starts closing.
     ''' </summary>
     Private Sub _actualDocument_Closing(sender As Object, e As EventArgs) Handles _actualDocument.Closing
-        RaiseEvent Closed(Me, e)
+        RaiseEvent Closing(Me, e)
     End Sub
 
     ''' <summary>
@@ -277,6 +277,7 @@ Public Class DocumentProxy
         ' The new path is read from the document that raised the event, so later disposal
         ' messages and Equals use the new name.
         Me._fullPath = Me._actualDocument.FullPath
+        Me._hash = Nothing
         RaiseEvent NameChanged(Me, e)
     End Sub
 
@@ -487,12 +488,12 @@ Public Class DocumentProxy
     End Sub
 
     ''' <summary>
-    ''' Computed once from the path at the first call and then kept.
+    ''' Computed from the path at the first call and kept until the name changes.
     ''' </summary>
     Private _hash As Integer?
     Public Overrides Function GetHashCode() As Integer
         If Not Me._hash.HasValue Then
-            Me._hash = Me.FullPath.GetHashCode
+            Me._hash = StringComparer.CurrentCultureIgnoreCase.GetHashCode(Me.FullPath)
         End If
 
         Return Me._hash.Value
