@@ -291,7 +291,8 @@ Public Class AsynchronousDataObject
                 ' The parent returns to UpToDateWithSource only when every child is up to
                 ' date. A child that is still Uninitialized keeps the parent in its current
                 ' state.
-                If _children.Where(Function(a) Not a.DataState = DataState.UpToDateWithSource).Select(Function(a) a).Count = 0 Then
+                If _children.Where(Function(a) Not a.DataState = DataState.UpToDateWithSource).Select(Function(a) a).Count = 0 _
+                    AndAlso Not _proxies.Any(Function(p) p.DataState = DataState.ChangedByUser) Then
                     DataState = DataState.UpToDateWithSource
                 End If
             ' An Uninitialized child leaves the parent's state unchanged.
@@ -306,9 +307,10 @@ Public Class AsynchronousDataObject
                 DataState = DataState.ChangedByUser
             Case DataState.UpToDateWithSource
                 ' Unlike children, an Uninitialized proxy does not block this. Only a proxy
-                ' that is ChangedByUser keeps the owner marked as changed.
+                ' or child that is ChangedByUser keeps the owner marked as changed.
                 If _proxies.Where(Function(p) p.DataState = DataState.ChangedByUser) _
-                    .Select(Function(p) p).Count = 0 Then
+                    .Select(Function(p) p).Count = 0 _
+                    AndAlso Not _children.Any(Function(a) a.DataState = DataState.ChangedByUser) Then
                     DataState = DataState.UpToDateWithSource
                 End If
             Case DataState.Uninitialized
@@ -697,6 +699,8 @@ Public Class ValueProxy
     End Sub
 
     Protected Sub RaiseValueEvents()
+
+        If _owner Is Nothing Then Return
 
         ' Order is the proxy's own "Value" notice, then ValueChanged, then the owner's notice
         ' named after the registered property, so bindings to the owner's property refresh

@@ -358,9 +358,8 @@ Public Class AsynchronousDataObject
 
         Dim c As AsynchronousDataObject = CType(sender, AsynchronousDataObject)
         ' An uninitialized child leaves this object's state unchanged. A child changed by the
-        ' user marks this object ChangedByUser at once. Only these child events reach this
-        ' handler, so a parent state set here is not checked against this object's own
-        ' proxies.
+        ' user marks this object ChangedByUser at once. A proxy of this object that is
+        ' ChangedByUser keeps it ChangedByUser when a child becomes up to date.
         Select Case c.DataState
             Case Library.DataState.Uninitialized
             Case Library.DataState.ChangedByUser
@@ -379,7 +378,8 @@ Public Class AsynchronousDataObject
                 ' The sender is itself up to date, so only the other children can block.
                 ' Example: three children, two up to date and one uninitialized, give a count
                 ' of 1 and the state does not change.
-                If q.Count = 0 Then
+                If q.Count = 0 AndAlso _
+                    Not Me._proxies.Any(Function(p) p.DataState = DataState.ChangedByUser) Then
                     Me.DataState = Library.DataState.UpToDateWithSource
                 End If
         End Select
@@ -406,7 +406,7 @@ Public Class AsynchronousDataObject
             Case Library.DataState.UpToDateWithSource
                 ' The value just updated itself and has gotten the 
                 ' 'DataState.UpToDateWithSource' State, but if some
-                ' other values are changed by the user, the owner
+                ' other values or children are changed by the user, the owner
                 ' object stays out of sync as well.
                 Dim q = _
                   From p2 As ValueProxy In Me._proxies _
@@ -415,7 +415,8 @@ Public Class AsynchronousDataObject
                      DataState.ChangedByUser _
                   Select p2
 
-                If q.Count = 0 Then
+                If q.Count = 0 AndAlso _
+                    Not Me._children.Any(Function(c) c.DataState = DataState.ChangedByUser) Then
                     Me.DataState = Library.DataState.UpToDateWithSource
                 End If
         End Select
@@ -858,6 +859,9 @@ Public Class ValueProxy
     ''' Raises other events when the value of the property has been Changed.
     ''' </summary>
     Protected Sub RaiseValueEvents()
+        ' A proxy disposed before its queued call runs has no owner left to notify.
+        If Me._owner Is Nothing Then Return
+
         ' Order is fixed: the proxy's own "Value" notification, then ValueChanged, then the
         ' owner's notification. The owner's notification carries PropertyName, so the name
         ' given to RegisterProperty must match the owner's public property name for bindings
