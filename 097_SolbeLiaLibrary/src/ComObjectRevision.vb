@@ -173,7 +173,7 @@ Public MustInherit Class ComObjectRevision
 
                 ' The revision counts as registered only if LocalServer32 names a file that
                 ' exists on disk.
-                If File.Exists(CType(key.GetValue(String.Empty), String)) Then
+                If File.Exists(GetServerPath(CType(key.GetValue(String.Empty), String))) Then
 
                     Me._exists = True
 
@@ -218,5 +218,40 @@ Public MustInherit Class ComObjectRevision
         End If
 
     End Sub
+
+    ' Returns the executable path from a LocalServer32 command line, without quotes or arguments.
+    Private Shared Function GetServerPath(commandLine As String) As String
+
+        If commandLine Is Nothing Then Return Nothing
+
+        Dim value As String = commandLine.Trim()
+
+        If value.StartsWith("""") Then
+
+            Dim endIndex As Integer = value.IndexOf(""""c, 1)
+
+            If endIndex > 0 Then Return value.Substring(1, endIndex - 1)
+
+            Return value.Substring(1)
+
+        End If
+
+        If File.Exists(value) Then Return value
+
+        Dim spaceIndex As Integer = value.IndexOf(" "c)
+
+        While spaceIndex > 0
+
+            Dim candidate As String = value.Substring(0, spaceIndex)
+
+            If File.Exists(candidate) Then Return candidate
+
+            spaceIndex = value.IndexOf(" "c, spaceIndex + 1)
+
+        End While
+
+        Return value
+
+    End Function
 
 End Class
