@@ -102,7 +102,7 @@ Public Class Encryption
 
 
     Public Shared Function GetRandomBytes(bits As Integer) As Byte()
-        Dim retVal As Byte() = New Byte(CInt(bits / 8)) {}
+        Dim retVal As Byte() = New Byte((bits + 7) \ 8 - 1) {}
         Dim rng As RandomNumberGenerator = RandomNumberGenerator.Create()
         rng.GetBytes(retVal)
         Return retVal
