@@ -134,6 +134,8 @@ Namespace SolbeLia.SolidWorks.CadSession
                         Return TryCast(runningObject, SldWorks)
                     End If
                 End If
+                Marshal.ReleaseComObject(ctx)
+                Marshal.ReleaseComObject(monikers(0))
             End While
 
             'Nothing found

@@ -110,6 +110,12 @@ Public Class RotHelper
 
                 End If
 
+                Marshal.ReleaseComObject(context)
+
+                Marshal.ReleaseComObject(monikers(0))
+
+                monikers(0) = Nothing
+
             End While
 
             Return items
@@ -128,9 +134,9 @@ Public Class RotHelper
 
             End If
 
-            If monikers(1) IsNot Nothing Then
+            If monikers(0) IsNot Nothing Then
 
-                Marshal.ReleaseComObject(monikers(1))
+                Marshal.ReleaseComObject(monikers(0))
 
             End If
 
