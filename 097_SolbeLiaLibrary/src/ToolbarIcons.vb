@@ -63,7 +63,7 @@ Public Class ToolbarIconGenerator
         ' Recorded before drawing, so Dispose still removes the file if a later step throws.
         _genratedFiles.Add(toolbarImageFilename)
 
-        Dim toolbarImage As New Drawing.Bitmap(width, height)
+        Using toolbarImage As New Drawing.Bitmap(width, height)
         Using g As Graphics = Graphics.FromImage(toolbarImage)
 
             Dim currentX As Integer = 0
@@ -89,6 +89,7 @@ Public Class ToolbarIconGenerator
         End Using
 
         toolbarImage.Save(toolbarImageFilename)
+        End Using
 
         Return toolbarImageFilename
 
