@@ -12,6 +12,7 @@ Public MustInherit Class Worker(Of T)
     Private ReadOnly _name As String
     Private _isCanceled As Boolean
     Private _isWorking As Boolean
+    Private ReadOnly _startLock As New Object()
 
     Public Sub New()
         MyBase.New()
@@ -46,7 +47,10 @@ Public MustInherit Class Worker(Of T)
     ''' it runs on the caller's thread, and exceptions go to observers instead of the caller.
     ''' </summary>
     Public Sub Start(async As Boolean) Implements IWorker(Of T).Start
-        If _isWorking Then Throw New InvalidOperationException("Worker is already started.")
+        SyncLock _startLock
+            If _isWorking Then Throw New InvalidOperationException("Worker is already started.")
+            _isWorking = True
+        End SyncLock
         If async Then
             System.Threading.ThreadPool.QueueUserWorkItem(AddressOf StartWork)
         Else
