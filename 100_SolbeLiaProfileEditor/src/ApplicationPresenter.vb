@@ -171,7 +171,9 @@ Public Class ApplicationPresenter
       _historyUi.Close()
       ' Clearing the field makes the next toggle create a new window instead of closing again.
       _historyUi = Nothing
-      _historyPresenter.Dispose()
+      If _historyPresenter IsNot Nothing Then
+        _historyPresenter.Dispose()
+      End If
       _historyPresenter = Nothing
     End If
   End Sub
@@ -195,6 +197,10 @@ Public Class ApplicationPresenter
     registrySettings.HistoryViewLeft = _historyUi.Left
     registrySettings.HistoryViewTop = _historyUi.Top
     _historyUi = Nothing
+    If _historyPresenter IsNot Nothing Then
+      _historyPresenter.Dispose()
+      _historyPresenter = Nothing
+    End If
   End Sub
 
   Private Sub _application_PropertyChanged(sender As Object, e As PropertyChangedEventArgs) Handles _application.PropertyChanged
