@@ -40,12 +40,15 @@ Public Class ViewProxy
 
   Private Sub DataContextChanged(sender As Object, e As DependencyPropertyChangedEventArgs) Handles _frameworkElement.DataContextChanged, _frameworkContentElement.DataContextChanged
     Dim vf As IViewFactory
-    ' An InvalidOperationException while resolving clears Value instead of escaping the event
-    ' handler.
+    ' An InvalidOperationException or ResolutionFailedException while resolving clears Value
+    ' instead of escaping the event handler.
     Try
       Dim vft = GetType(IViewFactory)
       vf = EnterpriseLibrary.Unity.CurrentContainer.Resolve(Of IViewFactory)()
     Catch ex As InvalidOperationException
+      Value = Nothing
+      Return
+    Catch ex As ResolutionFailedException
       Value = Nothing
       Return
     End Try

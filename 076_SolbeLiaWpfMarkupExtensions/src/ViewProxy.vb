@@ -48,6 +48,9 @@ Public Class ViewProxy
         Catch ex As InvalidOperationException
             Value = Nothing
             Return
+        Catch ex As ResolutionFailedException
+            Value = Nothing
+            Return
         End Try
 
         If viewFactory Is Nothing Then

@@ -43,6 +43,9 @@ Public Class ViewProxy
         Catch ex As InvalidOperationException
             Value = Nothing '<-- Can't even get the view factory resolved
             Return
+        Catch ex As ResolutionFailedException
+            Value = Nothing '<-- Can't even get the view factory resolved
+            Return
         End Try
 
         If viewFactory Is Nothing Then

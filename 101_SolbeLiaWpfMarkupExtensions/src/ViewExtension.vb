@@ -122,11 +122,14 @@ Public Class ViewProxy
         Dim viewFactory As IViewFactory
 
         Dim viewFactoryType As Type = GetType(IViewFactory)
-        ' Only InvalidOperationException is caught, so any other exception leaves this event
-        ' handler.
+        ' Only InvalidOperationException and ResolutionFailedException are caught, so any other
+        ' exception leaves this event handler.
         Try
             viewFactory = Unity.CurrentContainer.Resolve(Of IViewFactory)()
         Catch ex As InvalidOperationException
+            Value = Nothing
+            Return
+        Catch ex As ResolutionFailedException
             Value = Nothing
             Return
         End Try
