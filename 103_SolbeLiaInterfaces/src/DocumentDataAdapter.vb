@@ -16,6 +16,7 @@ Public Class DocumentDataAdapter
     ''' </summary>
     Private WithEvents _adapters As New DocumentDataAdapterCollection
     Private _selectionProvider As ISelectionProvider
+    Private ReadOnly _attachedAdapters As New List(Of IDocumentDataAdapter)
 
     Public ReadOnly Property Adapters() As DocumentDataAdapterCollection
         Get
@@ -371,8 +372,15 @@ Public Class DocumentDataAdapter
     Private Sub _adapters_CollectionChanged(ByVal sender As Object, ByVal e As NotifyCollectionChangedEventArgs) Handles _adapters.CollectionChanged
         ' A Replace reports both OldItems and NewItems. Handling old before new keeps exactly one
         ' subscription when an adapter replaces itself.
-        If e.OldItems IsNot Nothing Then
-            For Each item As IDocumentDataAdapter In e.OldItems
+        Dim oldItems As System.Collections.IList = e.OldItems
+        Dim newItems As System.Collections.IList = e.NewItems
+        If e.Action = NotifyCollectionChangedAction.Reset Then
+            oldItems = _attachedAdapters.ToArray()
+            newItems = _adapters.ToArray()
+        End If
+
+        If oldItems IsNot Nothing Then
+            For Each item As IDocumentDataAdapter In oldItems
                 ' Detached so a removed adapter neither raises notices through this aggregate nor
                 ' keeps its selection provider.
                 item.SelectionProvider = Nothing
@@ -381,11 +389,12 @@ Public Class DocumentDataAdapter
                 RemoveHandler item.InvalidateDocument, AddressOf InvalidateDocumentHandler
                 RemoveHandler item.DocumentNameChanged, AddressOf DocumentNameChangedHandler
                 RemoveHandler item.EntityRenamed, AddressOf EntityRenamedHandler
+                _attachedAdapters.Remove(item)
             Next
         End If
 
-        If e.NewItems IsNot Nothing Then
-            For Each item As IDocumentDataAdapter In e.NewItems
+        If newItems IsNot Nothing Then
+            For Each item As IDocumentDataAdapter In newItems
                 ' Receives the provider current at the moment of adding.
                 item.SelectionProvider = SelectionProvider
 
@@ -393,6 +402,7 @@ Public Class DocumentDataAdapter
                 AddHandler item.InvalidateDocument, AddressOf InvalidateDocumentHandler
                 AddHandler item.DocumentNameChanged, AddressOf DocumentNameChangedHandler
                 AddHandler item.EntityRenamed, AddressOf EntityRenamedHandler
+                _attachedAdapters.Add(item)
             Next
         End If
     End Sub
