@@ -133,6 +133,9 @@ Public Class ParameterLink
         End If
 
         If e.Property Is AdapterProperty Then
+            If e.OldValue IsNot Nothing AndAlso e.OldValue IsNot e.NewValue Then
+                DirectCast(e.OldValue, IParameterLinkAdapter).ParameterLinks.Remove(Me)
+            End If
             ' The Contains check prevents a second registration when the same adapter is assigned
             ' again.
             If Me.Adapter IsNot Nothing AndAlso Not Me.Adapter.ParameterLinks.Contains(Me) Then
@@ -265,7 +268,7 @@ Public Class ParameterLink
 
             ' When reusing parameters, its gets trickier. If this parameter is a reused one,
             ' find the first parameter link that is based on the declaring parameter.
-            If targetPLs.Count = 0 Then
+            If targetPLs.Count = 0 AndAlso Me.ParameterDefinitions IsNot Nothing Then
                 ' For a reused parameter, the ParameterPath of its definition is looked up as a
                 ' TargetParameterRef instead. This finds the link stored for the declaring
                 ' parameter. Only the first matching definition counts.
@@ -529,7 +532,7 @@ Public Class ParameterLink
 
     Public Property Value() As Object
         Get
-            Return CType(GetValue(ValueProperty), String)
+            Return GetValue(ValueProperty)
         End Get
         Set(ByVal value As Object)
             SetValue(ValueProperty, value)
