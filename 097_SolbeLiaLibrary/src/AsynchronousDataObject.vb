@@ -728,6 +728,12 @@ Public Class ValueProxy
             If disposing Then
 
                 ' all child objects here...
+                For Each operation As DispatcherOperation In _dispatcherOperations
+                    RemoveHandler operation.Completed, AddressOf OnOperationCompleted
+                    RemoveHandler operation.Aborted, AddressOf OnOperationAborted
+                Next
+                _dispatcherOperations.Clear()
+
                 If _owner IsNot Nothing Then
                     ' Removing itself detaches the owner's handler. After this, Owner returns
                     ' Nothing.

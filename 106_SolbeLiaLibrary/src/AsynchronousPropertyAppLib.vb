@@ -893,6 +893,14 @@ Public Class ValueProxy
         If Not Me._isDisposed Then
             If disposing Then
                 ' free managed resources
+                For Each operation As DispatcherOperation In Me._dispatcherOperations
+                    RemoveHandler operation.Completed, _
+                        AddressOf Me.OnOperationCompleted
+                    RemoveHandler operation.Aborted, _
+                        AddressOf Me.OnOperationAborted
+                Next
+                Me._dispatcherOperations.Clear()
+
                 If Not Me._owner Is Nothing Then
                     ' Removes the definition from the object.
                     Me._owner.RemoveProxy(Me)

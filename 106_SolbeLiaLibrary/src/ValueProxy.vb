@@ -140,6 +140,8 @@ Public Class ValueProxy(Of T)
     End Sub
 
     Private Sub _writeOperation_Completed(sender As Object, e As EventArgs) Handles _writeOperation.Completed
+        ' A proxy disposed meanwhile has no owner to report to.
+        If IsDisposed Then Return
         ' Get result and cleanup
         Dim r = CType(_writeOperation.Result, Boolean)
         _writeOperation = Nothing
@@ -173,6 +175,7 @@ Public Class ValueProxy(Of T)
     End Sub
 
     Private Sub _fetchOperation_Completed(sender As Object, e As EventArgs) Handles _fetchOperation.Completed
+        If IsDisposed Then Return
         StructuredTraceSource.Instance.Enter()
         ' Get result and cleanup
         Dim r As FetchOperationResult(Of T) = _fetchOperation.Result
