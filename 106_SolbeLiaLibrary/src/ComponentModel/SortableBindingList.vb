@@ -94,7 +94,7 @@ Public Class SortableBindingList(Of T)
         Dim PropertyDescriptorCollection As PropertyDescriptorCollection = Nothing
         ' With no accessors, return the cached top-level properties of T. Otherwise return the
         ' properties of the last accessor's type, which is used when binding to a nested list.
-        If ListAccessors Is Nothing Then
+        If ListAccessors Is Nothing OrElse ListAccessors.Length = 0 Then
             PropertyDescriptorCollection = PropertyDescriptors
         Else
             PropertyDescriptorCollection = ListBindingHelper.GetListItemProperties(ListAccessors(ListAccessors.Length - 1).PropertyType, ListAccessors)
