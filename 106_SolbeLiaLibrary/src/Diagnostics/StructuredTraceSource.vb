@@ -57,6 +57,7 @@ Public Class StructuredTraceSource
             ' We want to get the originating assembly
             Dim thisMethod As MethodBase = CallingMethod(1)
             Dim a As Assembly = thisMethod.DeclaringType.Assembly
+            SyncLock _traceSourceInstances
             Dim assemblyKey = StructuredTraceSource.GetAssemblyKey(a)
             If _traceSourceInstances.ContainsKey(assemblyKey) Then
                 Return _traceSourceInstances(assemblyKey)
@@ -65,6 +66,7 @@ Public Class StructuredTraceSource
                 _traceSourceInstances.Add(assemblyKey, trace)
                 Return trace
             End If
+            End SyncLock
         End Get
     End Property
 
