@@ -15,6 +15,7 @@ Public Class FileInfoStack
             Dim a = listString.Split(";".ToCharArray)
             ' The string lists newest first, so it is reversed to push the oldest first and leave
             ' the newest on top.
+            a = a.Take(_maxCount).ToArray()
             Array.Reverse(a)
             For Each s As String In a
                 If Array.IndexOf(a, s) > (_maxCount - 1) Then
@@ -52,12 +53,12 @@ Public Class FileInfoStack
     Public Overloads Sub Push(fileInfo As FileInfo)
         ' Enumeration starts at the top, so Last is the oldest entry, and it is dropped when the
         ' list is full.
-        If Count >= _maxCount Then
-            Remove(Me.Last())
-        End If
         ' A path already listed moves to the top instead of appearing twice.
         If Contains(fileInfo) Then
             Remove(fileInfo)
+        End If
+        If Count >= _maxCount Then
+            Remove(Me.Last())
         End If
         MyBase.Push(fileInfo)
         OnStackChanged(EventArgs.Empty)
