@@ -15,6 +15,7 @@ Public Class MessagePump
     Private WithEvents _jobDispatcher As Dispatcher
     Private _messagePumpThread As Thread
     Private _pendingOperations As New PendingOperationCollection
+    Private _jobDispatcherReady As New ManualResetEvent(False)
 
 
 #Region "Constructors"
@@ -50,6 +51,7 @@ Public Class MessagePump
         ' Assigned on the pump thread, not by the constructor; Application.Run pumps Win32
         ' messages, which also drives this Dispatcher.
         _jobDispatcher = Dispatcher.CurrentDispatcher
+        _jobDispatcherReady.Set()
         Try
             System.Windows.Forms.Application.Run()
         Catch ex As Exception
@@ -65,6 +67,7 @@ Public Class MessagePump
         ' Shows in trace lines via NameOrId; an empty name falls back to the thread id.
         t.Name = _threadName
         t.Start()
+        _jobDispatcherReady.WaitOne()
         Return t
     End Function
 #End Region
@@ -108,14 +111,14 @@ Public Class MessagePump
 #Region "Posting event handlers"
     Private Sub OnDispatcherOperationCompleted(sender As Object, e As EventArgs)
         Dim dop = CType(sender, DispatcherOperation)
-        RemoveHandler dop.Aborted, AddressOf OnDispatcherOperationCompleted
+        RemoveHandler dop.Completed, AddressOf OnDispatcherOperationCompleted
         RemoveHandler dop.Aborted, AddressOf OnDispatcherOperationAborted
         RemoveOperation(dop)
     End Sub
 
     Private Sub OnDispatcherOperationAborted(sender As Object, e As EventArgs)
         Dim dop = CType(sender, DispatcherOperation)
-        RemoveHandler dop.Aborted, AddressOf OnDispatcherOperationCompleted
+        RemoveHandler dop.Completed, AddressOf OnDispatcherOperationCompleted
         RemoveHandler dop.Aborted, AddressOf OnDispatcherOperationAborted
         RemoveOperation(dop)
     End Sub
