@@ -30,10 +30,15 @@ Public Class SortableObservableCollection(Of T)
         Dim sortedItems As List(Of T) = items.ToList()
 
         ' sort
-        For Each item As T In sortedItems
+        For i As Integer = 0 To sortedItems.Count - 1
             ' Each item moves to its final index in sorted order, so items already placed are
-            ' not shifted again. This raises one Move notification per item.
-            Move(IndexOf(item), sortedItems.IndexOf(item))
+            ' not shifted again. This raises one Move notification per item. The search starts
+            ' at i, so equal items resolve to an occurrence not yet placed.
+            Dim j As Integer = i
+            While Not EqualityComparer(Of T).Default.Equals(Me.Items(j), sortedItems(i))
+                j += 1
+            End While
+            Move(j, i)
         Next
     End Sub
 End Class

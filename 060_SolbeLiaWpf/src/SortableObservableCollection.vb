@@ -33,9 +33,14 @@ Public Class SortableObservableCollection(Of T)
         Dim sortedItems = items.ToList()
 
         ' After step i, positions 0 to i hold their final items; e.g. c,a,b becomes a,c,b,
-        ' then a,b,c. Each item causes one Move notification.
-        For Each item As T In sortedItems
-            Me.Move(Me.IndexOf(item), sortedItems.IndexOf(item))
+        ' then a,b,c. Each item causes one Move notification. The search starts at i, so equal
+        ' items resolve to an occurrence not yet placed.
+        For i As Integer = 0 To sortedItems.Count - 1
+            Dim j As Integer = i
+            While Not EqualityComparer(Of T).Default.Equals(Me.Items(j), sortedItems(i))
+                j += 1
+            End While
+            Me.Move(j, i)
         Next
     End Sub
 

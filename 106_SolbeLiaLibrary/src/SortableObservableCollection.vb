@@ -58,11 +58,15 @@ Public Class SortableObservableCollection(Of T)
             ' Take a snapshot before moving. OrderBy reads Me.Items, which the moves change.
             Dim sortedItems = items.ToList()
 
-            For Each item As T In sortedItems
+            For i As Integer = 0 To sortedItems.Count - 1
                 ' Each item goes to its sorted index in turn. For [c,a,b], a moves 1→0, giving
-                ' [a,c,b]; b moves 2→1, giving [a,b,c]. IndexOf uses Equals, so equal items
-                ' resolve to their first occurrence.
-                Me.Move(Me.IndexOf(item), sortedItems.IndexOf(item))
+                ' [a,c,b]; b moves 2→1, giving [a,b,c]. The search starts at the sorted index,
+                ' so equal items resolve to an occurrence not yet placed.
+                Dim j As Integer = i
+                While Not EqualityComparer(Of T).Default.Equals(Me.Items(j), sortedItems(i))
+                    j += 1
+                End While
+                Me.Move(j, i)
             Next
 
         Else

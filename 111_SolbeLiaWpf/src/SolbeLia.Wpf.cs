@@ -538,17 +538,22 @@ namespace SolbeLia.Wpf
         }
 
         /// <summary>
-        /// Each item is moved to its sorted position in turn. IndexOf finds the first equal item,
-        /// so duplicates that compare equal may not end up in a stable order. Each Move raises a
+        /// Each item is moved to its sorted position in turn. The search starts at that position,
+        /// so equal items resolve to an occurrence not yet placed. Each Move raises a
         /// collection change instead of a single reset, and the cost grows with the square of the
         /// count.
         /// </summary>
         private void InternalSort(IEnumerable<T> items)
         {
             List<T> sortedItems = items.ToList();
-            foreach (var item in sortedItems)
+            for (int i = 0; i < sortedItems.Count; i++)
             {
-                Move(this.IndexOf(item), sortedItems.IndexOf(item));
+                int j = i;
+                while (!EqualityComparer<T>.Default.Equals(this.Items[j], sortedItems[i]))
+                {
+                    j++;
+                }
+                Move(j, i);
             }
         }
     }
