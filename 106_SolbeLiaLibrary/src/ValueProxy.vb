@@ -18,6 +18,7 @@ Public Class ValueProxy(Of T)
     Private _equalsMethod As Func(Of T, T, Boolean) = AddressOf AreEqual
     Private _disposeMethod As Action(Of T) = AddressOf DisposeValue
     Private _dispatcherOperations As New List(Of Windows.Threading.DispatcherOperation)
+    Private _committedValue As T
 
     Protected Friend Sub New(owner As AsynchronousDataObject, propertyName As String, initialValue As T, Optional getMethod As Func(Of FetchOperationResult(Of T)) = Nothing, Optional setMethod As Func(Of T, Boolean) = Nothing, Optional updateMethod As Action(Of T) = Nothing, Optional equalsMethod As Func(Of T, T, Boolean) = Nothing, Optional disposeMethod As Action(Of T) = Nothing)
         MyBase.New(owner, propertyName)
@@ -127,6 +128,7 @@ Public Class ValueProxy(Of T)
 
         ' Only commit value if it is not in sync with server
         If DataState = DataState.ChangedByUser Then
+            _committedValue = Me.Value
             If Owner.Async Then
                 ' The argument is read now, so edits made after this call are not part of this
                 ' write.
@@ -151,7 +153,7 @@ Public Class ValueProxy(Of T)
     Private Sub CompleteWriteOperation(result As Boolean)
         If result Then
             ' A failed write leaves ChangedByUser, so a later Commit tries again.
-            OriginalValue = CachedValue
+            OriginalValue = _committedValue
             UpdateDataState()
         End If
     End Sub
@@ -226,7 +228,7 @@ Public Class ValueProxy(Of T)
                         ' run.
                         Me.DataState = DataState.UpToDateWithSource
                     End If
-                Else
+                ElseIf Me.DataState <> DataState.ChangedByUser Then
                     ' Data is now changed
                     If _updateMethod Is Nothing Then
                         CachedValue = result.Value
