@@ -33,7 +33,7 @@ Public Class AssyBrowser
 
         ' The type is looked up as "<assembly name>.<type name>", so typeName must be a type
         ' directly in the namespace that equals the assembly name.
-        Dim smtTypeName As String = String.Format("{0}.{1}", Me._assyString, typeName)
+        Dim smtTypeName As String = String.Format("{0}.{1}", assyName.Name, typeName)
         ' Load assembly
         Dim assy As Assembly = Assembly.Load(assyName)
         ' Load type from assembly
@@ -51,13 +51,13 @@ Public Class AssyBrowser
     Public Function GetEnumValues(ByVal enumTypeName As String, Optional ByVal removePrefix As String = "") As IEnumerable(Of EnumValue)
         Dim assyName As New AssemblyName(Me._assyString)
 
-        Dim smtTypeName As String = String.Format("{0}.{1}", Me._assyString, enumTypeName)
+        Dim smtTypeName As String = String.Format("{0}.{1}", assyName.Name, enumTypeName)
         ' Load assembly
         Dim assy As Assembly = Assembly.Load(assyName)
         ' Load type from assembly
         Dim res As Type = assy.[GetType](smtTypeName)
         ' Only enum types are accepted; any other type name raises ArgumentException.
-        If res.IsEnum Then
+        If res IsNot Nothing AndAlso res.IsEnum Then
             Return EnumHelper.GetEnumsOrderedByName(res, removePrefix)
         Else
             Throw New ArgumentException(String.Format("Type name {0} is not an enum type.", enumTypeName))
