@@ -157,7 +157,11 @@ Public Class SetDefaultValueCommandInfo
                 Return Nothing
             End If
             Dim arg As System.Reflection.BindingFlags = System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.Public
-            Dim properties As System.Reflection.PropertyInfo() = Me.CommandType.GetProperties(arg)
+            Dim cmdType As Type = Me.CommandType
+            If cmdType Is Nothing Then
+                Return Nothing
+            End If
+            Dim properties As System.Reflection.PropertyInfo() = cmdType.GetProperties(arg)
             Return (From p As System.Reflection.PropertyInfo In properties
                     Where String.Equals(p.Name, _propertyName, StringComparison.InvariantCultureIgnoreCase)
                     Select p).FirstOrDefault()
