@@ -670,14 +670,14 @@ Public Class ReplaceAllComponentsCommand
   Public Overrides ReadOnly Property ObjectName As String
     Get
       ' Derives the model name from a selection name. For "Bracket-Default@Assembly1", the text
-      ' before the first '@' is "Bracket-Default", and the text before its first '-' is
+      ' before the first '@' is "Bracket-Default", and the text before its last '-' is
       ' "Bracket". Without a '-' the whole part before '@' is returned, and without an '@' the
-      ' selection name is returned as it is. The cut is at the first hyphen, so
-      ' "Side-Plate-2@Asm" yields "Side".
+      ' selection name is returned as it is. The cut is at the last hyphen, so
+      ' "Side-Plate-2@Asm" yields "Side-Plate".
       Dim pos = SelectionName.IndexOf("@"c)
       If (pos > -1) Then
         Dim modelConfigFileName = SelectionName.Substring(0, pos)
-        Dim posConfig = modelConfigFileName.IndexOf("-"c)
+        Dim posConfig = modelConfigFileName.LastIndexOf("-"c)
         If (posConfig > -1) Then
           Return modelConfigFileName.Substring(0, posConfig)
         Else

@@ -73,6 +73,25 @@ Public Class CommandTests
         Assert.Equal("S1", component.ComponentReference)
     End Sub
 
+    ' Replacing all instances of a component whose file name holds a hyphen replaces that one, not another that starts alike.
+    <Fact>
+    Public Sub ReplaceAllInstancesOfAComponentWithAHyphenInItsName()
+        Dim folder = NewFolder()
+        Dim assembly = NewFile(folder, "Drive.SLDASM")
+        Dim sideBar = NewFile(folder, "SideBar.SLDPRT")
+        Dim longPlate = NewFile(folder, "LongPlate.SLDPRT")
+        Dim sw As New SldWorks()
+        Dim session = NewSession(sw)
+        Run(session, New OpenDocumentCommand(assembly))
+        Run(session, New InsertComponentCommand(sideBar, "B1"))
+        Run(session, New InsertComponentCommand(NewFile(folder, "Side-Plate.SLDPRT"), "P1"))
+
+        Run(session, New ReplaceAllComponentsCommand("Side-Plate-1@Drive", longPlate))
+
+        Dim components = DirectCast(DirectCast(sw.GetOpenDocument(assembly), AssemblyDoc).GetComponents(True), Object()).Cast(Of Component2)()
+        Assert.Equal({sideBar, longPlate}, components.Select(Function(c) c.GetPathName()))
+    End Sub
+
     ' Give a component's part a material; running a macro reports the host's failure (the stand-in has no macro engine).
     <Fact>
     Public Sub SetMaterialAndRunAMacro()
