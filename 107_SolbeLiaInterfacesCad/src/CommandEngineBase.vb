@@ -88,6 +88,7 @@ Public MustInherit Class CommandEngineBase : Implements ICommandFactory
         For Each _disposee In _disposees
             _disposee.Dispose()
         Next
+        _disposees.Clear()
         ' The table is cleared only after this loop, because changing a dictionary while
         ' enumerating its keys throws.
         For Each name In _objectHandles.Keys
