@@ -219,8 +219,8 @@ Public MustInherit Class SolidWorksAddInCommand
 
     Public Overrides ReadOnly Property Value As Object
         Get
-            ' LoadSolidWorksAddInCommand overrides this to return Nothing, while Unload and
-            ' Disable keep returning ProgId.
+            ' LoadSolidWorksAddInCommand overrides this and also returns ProgId, as do Unload
+            ' and Disable.
             Return ProgId
         End Get
     End Property
@@ -260,7 +260,7 @@ Public Class LoadSolidWorksAddInCommand
 
     Public Overrides ReadOnly Property Value As Object
         Get
-            Return Nothing
+            Return ProgId
         End Get
     End Property
 
