@@ -68,7 +68,7 @@ Public Class CreateFileCommandInfo
 
 	Public Overrides ReadOnly Property ObjectName As String
 		Get
-			Return _downloadUri.ToString
+			Return If(_downloadUri Is Nothing, String.Empty, _downloadUri.ToString)
 		End Get
 	End Property
 
