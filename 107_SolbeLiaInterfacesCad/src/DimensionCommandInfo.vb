@@ -51,6 +51,9 @@ Public Class DimensionCommandInfo
   <DisplayName("Effective dimension name")>
   Public ReadOnly Property EffectiveDimensionName As String
     Get
+      If String.IsNullOrEmpty(DimensionName) Then
+        Return DimensionName
+      End If
       Dim atIndex As Integer = DimensionName.LastIndexOf("@"c)
       If atIndex > 0 Then
         Dim extension As String

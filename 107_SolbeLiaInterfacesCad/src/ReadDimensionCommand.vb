@@ -166,8 +166,10 @@ Public MustInherit Class DimensionCommandBase
     <Description("Dimension name to use when executing command")>
     Public ReadOnly Property EffectiveDimensionName As String
         Get
-            ' DimensionName must not be Nothing here, since LastIndexOf is called on it; an empty
-            ' name is returned as is.
+            ' A Nothing or empty name is returned as is.
+            If String.IsNullOrEmpty(Me.DimensionName) Then
+                Return Me.DimensionName
+            End If
             Dim effectiveName As String
 
             ' Look for file name in dimension name
