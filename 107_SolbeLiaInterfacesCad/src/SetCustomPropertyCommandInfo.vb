@@ -40,7 +40,7 @@ Public Class SetCustomPropertyCommandInfo
   Public Overrides ReadOnly Property EffectiveSelectionName As String
     Get
       If SelectionName.Contains("@@") Then
-        Dim atIndex As Integer = SelectionName.IndexOf("@")
+        Dim atIndex As Integer = SelectionName.IndexOf("@@", StringComparison.Ordinal)
         Dim propertyName As String = SelectionName.Substring(0, atIndex)
         Dim builder As StringBuilder
         Dim componentPart As String = SelectionName.Substring(atIndex + 2)
