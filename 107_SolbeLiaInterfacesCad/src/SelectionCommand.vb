@@ -394,7 +394,10 @@ Public Class SetViewScaleCommand
                 End If
             Else
                 ' Scale given as a number
-                Double.TryParse(Me.RawValue, NumberStyles.Float, CultureInfo.CurrentCulture, Me.ViewScale)
+                Dim parsedScale As Double
+                If Double.TryParse(Me.RawValue, NumberStyles.Float, CultureInfo.CurrentCulture, parsedScale) Then
+                    Me.ViewScale = parsedScale
+                End If
             End If
         End If
     End Sub
