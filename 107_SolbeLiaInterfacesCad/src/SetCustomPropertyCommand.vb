@@ -199,20 +199,9 @@ Public Class ReadCustomPropertyCommand
 
     Public Overrides ReadOnly Property EffectiveSelectionName As String
         Get
-            ' The first "@" is taken as the start of the separator. Only the selection part after
-            ' it goes through the component rule, and the property name is kept as is.
-            If SelectionName.Contains("@@") Then
-                Dim atindex As Integer = SelectionName.IndexOf("@")
-                Dim property_name As String = SelectionName.Substring(0, atindex)
-                Dim selection As String = SelectionName.Substring(atindex + 2)
-
-                Dim sbName As New System.Text.StringBuilder
-                sbName.Append(property_name)
-                sbName.Append("@@")
-                sbName.Append(ComponentSelectionName(selection))
-                Return sbName.ToString
-            End If
-            Return SelectionName
+            ' The property name is stored apart, so only the selection part goes through the
+            ' component rule, as in the set command.
+            Return ComponentSelectionName(SelectionName)
         End Get
     End Property
 

@@ -50,6 +50,22 @@ Public Class CommandTests
         Assert.Contains("4711", File.ReadAllText(copy))
     End Sub
 
+    ' A component's property is read from the component the prefixed name resolves to, where the set command wrote it.
+    <Fact>
+    Public Sub ReadAComponentPropertyThroughTheFileNamePrefix()
+        Dim folder = NewFolder()
+        Dim assembly = NewFile(folder, "Drive.SLDASM")
+        Dim session = NewSession(New SldWorks())
+        Run(session, New OpenDocumentCommand(assembly))
+        Run(session, New InsertComponentCommand(NewFile(folder, "N_Shaft.SLDPRT"), "S1"))
+
+        Run(session, New SetCustomPropertyCommand With {.SelectionName = "PartNo@@Shaft-1", .PropertyValue = "4711", .FileNamePrefix = "N_"})
+        Dim read As New ReadCustomPropertyCommand With {.SelectionName = "PartNo@@Shaft-1", .FileNamePrefix = "N_"}
+        Run(session, read)
+
+        Assert.Equal("4711", read.PropertyValue)
+    End Sub
+
     ' In an assembly: insert a component, suppress it, then replace it with another part.
     <Fact>
     Public Sub InsertSuppressAndReplaceAComponent()
