@@ -56,7 +56,6 @@ Public Class DoubleRange
         Try
           singleCellRange.Value = Value
           OnValueChanged(EventArgs.Empty)
-          OnValueChanged(EventArgs.Empty)
         Catch ex As ConnectionLostException
           Dim translator As ITranslationProvider = ServiceContainer.GetService(Of ITranslationProvider)()
           Dim text As New StringBuilder()
