@@ -256,7 +256,16 @@ Public Class ExecuteCommand
       _process.EnableRaisingEvents = True
       _process.Start()
     Catch ex As Exception
-      ProjectPresenter.ServiceContainer.GetService(Of IMessageService).ReportMessage(ex)
+      If _process IsNot Nothing Then
+        _process.Dispose()
+        _process = Nothing
+      End If
+      Dim projectPresenterFound As IProjectPresenter = ProjectPresenter
+      If projectPresenterFound IsNot Nothing Then
+        projectPresenterFound.ServiceContainer.GetService(Of IMessageService).ReportMessage(ex)
+      Else
+        MessageBox.Show(ex.Message)
+      End If
     End Try
     ' A stored process makes UpdateCanExecute disable the command until Exited clears it.
     UpdateCanExecute()
