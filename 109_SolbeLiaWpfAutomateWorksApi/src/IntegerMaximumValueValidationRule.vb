@@ -3,7 +3,7 @@ Imports System.Windows.Controls
 
 
 ''' <summary>
-''' Nothing and non-numeric input are rejected before CInt. CInt rounds before the inclusive
+''' Nothing and non-numeric input are rejected before conversion. The value is rounded before the inclusive
 ''' comparison: with a maximum of 10, both 10 and "10.4" pass, while "10.6" rounds to 11 and
 ''' fails.
 ''' </summary>
@@ -26,7 +26,7 @@ Public Class IntegerMaximumValueValidationRule
       Return New ValidationResult(False, $"'{value}' is not a numeric expression.")
     End If
 
-    If CInt(value) > Me._maxValue Then
+    If Math.Round(CDbl(value)) > Me._maxValue Then
       Return New ValidationResult(False, $"Value should be less than {Me._maxValue}")
     End If
 
