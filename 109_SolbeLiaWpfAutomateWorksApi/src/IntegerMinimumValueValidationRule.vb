@@ -25,7 +25,14 @@ Public Class IntegerMinimumValueValidationRule
       Return New ValidationResult(False, $"'{value}' is not a numeric expression.")
     End If
 
-    If CInt(value) < Me._minValue Then
+    Dim intValue As Integer
+    Try
+      intValue = CInt(value)
+    Catch ex As OverflowException
+      Return New ValidationResult(False, $"'{value}' is outside the range of Integer.")
+    End Try
+
+    If intValue < Me._minValue Then
       Return New ValidationResult(False, $"Value should be greater than {Me._minValue}")
     End If
 
