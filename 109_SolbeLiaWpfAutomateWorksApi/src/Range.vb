@@ -287,12 +287,16 @@ Public MustInherit Class Range
 #Region "IDisposable Support"
 
   ''' <summary>
-  ''' This only drops references. Clearing the WithEvents fields also detaches their event
+  ''' This drops references and disposes the indirect name helper. Clearing the WithEvents fields also detaches their event
   ''' handlers.
   ''' </summary>
   Protected Overridable Sub Dispose(Disposing As Boolean)
     If Not disposedValue Then
       If Disposing Then
+        If _rangeNameHelper IsNot Nothing Then
+          _rangeNameHelper.Dispose()
+          _rangeNameHelper = Nothing
+        End If
         _targetObject = Nothing
         _range = Nothing
       End If
