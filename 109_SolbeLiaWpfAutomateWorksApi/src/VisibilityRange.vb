@@ -33,7 +33,7 @@ Public Class VisibilityRange
   ''' <param name="hiddenValue">An instance representing hidden value.</param>
   ''' <param name="indirect">If <c>false</c> Excel formula reference (e.g. "R1C1" or "A1") to the cell. Otherwise, the name of name using native Excel mechanism.</param>
   Friend Sub New(ByVal targetObject As FrameworkElement, ByVal rangeName As String, ByVal visibleValue As Object, ByVal collapsedValue As Object, ByVal hiddenValue As Object, ByVal indirect As Boolean)
-    MyBase.New(targetObject, rangeName, False, False)
+    MyBase.New(targetObject, rangeName, indirect, False)
     _visibleValue = visibleValue
     _collapsedValue = collapsedValue
     _hiddenValue = hiddenValue
