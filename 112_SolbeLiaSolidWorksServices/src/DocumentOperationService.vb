@@ -49,6 +49,7 @@ Public Class DocumentOperationService
             SolidWorks.QuitDoc(document.FullPath)
         End If
 
+        Return Not IsOpenDocument(document.FullPath)
     End Function
 
     Public Function OpenDocument(ByVal document As IDocumentInfo) As Boolean Implements IDocumentOperationService.OpenDocument
@@ -463,6 +464,7 @@ Public Class DocumentOperationService
             SolidWorks.QuitDoc(path)
         End If
 
+        Return Not IsOpenDocument(path)
     End Function
 
     Public Function SaveDocument2(ByVal path As String) As Boolean Implements IDocumentOperationService.SaveDocument2
@@ -515,10 +517,11 @@ Public Class DocumentOperationService
             Else
                 cpm.Set(name, value)
             End If
+            result = True
 
         End If
 
-        Return True
+        Return result
     End Function
 
     Public Function OpenDocumentResolved(ByVal path As String) As Boolean Implements IDocumentOperationService.OpenDocumentResolved
@@ -572,10 +575,11 @@ Public Class DocumentOperationService
             Else
                 cpm.Set(name, value)
             End If
+            result = True
 
         End If
 
-        Return True
+        Return result
     End Function
 
     ''' <summary>
@@ -614,6 +618,9 @@ Public Class DocumentOperationService
         If document.Type = DocumentType.Assembly Then
 
             Dim model As ModelDoc2 = _solidWorks.GetOpenDocument(document.FullPath)
+            If model Is Nothing Then
+                Return False
+            End If
 
             ' Select the component
             Dim searchName As String = oldName
@@ -638,7 +645,7 @@ Public Class DocumentOperationService
             End If
 
         End If
-        ' Returned when the document is not an assembly or the component could not be
+        ' Returned when the document is not an open assembly or the component could not be
         ' selected.
         Return False
     End Function
