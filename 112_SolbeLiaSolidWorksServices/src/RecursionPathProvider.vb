@@ -131,6 +131,10 @@ Public Class RecursionPathProvider
             basePath = basePath & Path.DirectorySeparatorChar
         End If
         currentPath = Path.GetDirectoryName(basePath)
+        'A root base path has no directory name, so the root is the only folder.
+        If currentPath Is Nothing Then
+            Return rootFolder.TrimEnd(Path.DirectorySeparatorChar)
+        End If
 
         'Trim off the root folder. We'll add it back in when we return
         'the result path.
