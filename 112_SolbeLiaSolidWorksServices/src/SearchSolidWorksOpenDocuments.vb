@@ -33,10 +33,10 @@ Public Class SearchSolidWorksOpenDocuments
                 Dim modelDoc As Global.SolidWorks.Interop.sldworks.ModelDoc2
                 ' Every element must be a ModelDoc2, because CType throws on any other type.
                 modelDoc = CType(value, Global.SolidWorks.Interop.sldworks.ModelDoc2)
-                Dim file As New IO.FileInfo(modelDoc.GetPathName)
+                Dim file As IO.FileInfo = If(String.IsNullOrEmpty(modelDoc.GetPathName), Nothing, New IO.FileInfo(modelDoc.GetPathName))
                 ' Documents whose path does not exist on disk are left out. The document
                 ' argument plays no part in the result.
-                If file.Exists Then files.Add(file)
+                If file IsNot Nothing AndAlso file.Exists Then files.Add(file)
             End While
         End If
 
@@ -67,7 +67,7 @@ Public Class SearchReferencedDocumentsOptionFolders
         Dim folders As String = Me.SolidWorks.GetUserPreferenceStringValue(Global.SolidWorks.Interop.swconst.swUserPreferenceStringValue_e.swFileLocationsDocuments)
 
         'The result for swFileLocationsDocuments contains a semicolon delimited string containing the folder path.
-        Dim foldersArray() As String = folders.Split(";"c)
+        Dim foldersArray() As String = folders.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
         Dim dirInfo As IO.DirectoryInfo
         Dim subFolders As List(Of String)
         For Each item As String In foldersArray
@@ -218,7 +218,7 @@ Public Class SearchActiveDocumentFolder
         Dim contextModel As Global.SolidWorks.Interop.sldworks.ModelDoc2
         contextModel = TryCast(Me.SolidWorks.ActiveDoc, Global.SolidWorks.Interop.sldworks.ModelDoc2)
 
-        If Not contextModel Is Nothing Then
+        If Not contextModel Is Nothing AndAlso Not String.IsNullOrEmpty(contextModel.GetPathName) Then
             Dim dirInfo As New System.IO.DirectoryInfo(IO.Path.GetDirectoryName(contextModel.GetPathName))
             If dirInfo.Exists Then
                 ' FolderPath must be set before the base call. It must end with a separator,
@@ -293,7 +293,7 @@ Public Class SearchFolderStructureRule
         ' Relies on the trailing separator on _folderPath. Without it, this would be the
         ' parent folder.
         Dim folderNameOnly As String = IO.Path.GetDirectoryName(_folderPath)
-        Dim dirInfo As New IO.DirectoryInfo(folderNameOnly)
+        Dim dirInfo As New IO.DirectoryInfo(If(folderNameOnly, _folderPath))
         If dirInfo.Exists Then
             documents = GetFiles(dirInfo)
             For Each fileInfo As System.IO.FileInfo In documents
@@ -302,7 +302,7 @@ Public Class SearchFolderStructureRule
                 End If
             Next
         End If
-        If SearchSubFolders Then RecurseSubfolders(dirInfo, files)
+        If SearchSubFolders AndAlso dirInfo.Exists Then RecurseSubfolders(dirInfo, files)
 
         Return files.Values.ToArray
     End Function
