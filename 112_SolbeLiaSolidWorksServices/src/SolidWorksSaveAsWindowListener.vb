@@ -79,7 +79,7 @@ Imports SolidWorks.Interop.swconst
     Private Function Document_FileSavePostNotify(saveType As Integer, fileName As String) As Integer Handles _assembly.FileSavePostNotify, _drawing.FileSavePostNotify, _part.FileSavePostNotify
         _newFileName = fileName
 
-        If _saveReferencingDrawing Then
+        If _saveReferencingDrawing AndAlso saveType <> CInt(swFileSaveTypes_e.swFileSave) Then
             SaveDrawing()
         End If
     End Function
