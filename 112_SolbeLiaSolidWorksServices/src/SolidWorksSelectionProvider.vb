@@ -163,7 +163,6 @@ Partial Public Class SolidWorksSelectionProvider
             End If
             ClearSelections()
             OnSelectionsChanged()
-            Trace.Unindent()
         Catch ex As Exception
             UnhandledException(ex)
         Finally
