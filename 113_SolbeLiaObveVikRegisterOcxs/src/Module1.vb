@@ -54,7 +54,7 @@ Module Module1
                     ' set as the working directory. RegSvr32 therefore registers the copy there,
                     ' never the file in the ocx folder.
                     startInfo.Arguments = String.Format("/s ""{0}""", ocxFileInfo.Name)
-                    Dim regSvr32Process As Process = Process.Start(startInfo)
+                    Using regSvr32Process As Process = Process.Start(startInfo)
                     ' The wait is 10 seconds per file. Timeouts and non-zero exit codes are only
                     ' printed, and the loop goes on.
                     If regSvr32Process.WaitForExit(10000) Then
@@ -67,6 +67,7 @@ Module Module1
                         Console.WriteLine("Timeout occured when running regsvre32.")
                         regSvr32Process.Kill()
                     End If
+                    End Using
                 Next
             End If
         Else
