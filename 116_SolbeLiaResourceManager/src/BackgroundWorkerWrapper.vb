@@ -77,6 +77,7 @@ Public Class BackgroundWorkerWrapper
         Dim Result As Object = Nothing
         RaiseEvent DoWork(e.Argument, Result)
         e.Result = Result
+        e.Cancel = _backgroundWorker.CancellationPending
     End Sub
 
     ''' <summary>
@@ -88,7 +89,11 @@ Public Class BackgroundWorkerWrapper
     End Sub
 
     Private Sub _backgroundWorker_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles _backgroundWorker.RunWorkerCompleted
-        RaiseEvent RunWorkerCompleted(e.Result, e.Cancelled)
+        Dim Result As Object = Nothing
+        If e.Error Is Nothing AndAlso Not e.Cancelled Then
+            Result = e.Result
+        End If
+        RaiseEvent RunWorkerCompleted(Result, e.Cancelled)
     End Sub
 
     Public Event DoWork(ByVal Argument As Object, ByRef Result As Object)

@@ -115,4 +115,21 @@ Public Class ResourceManagerTests
         Assert.Equal(42, _result)
     End Sub
 
+    Private Sub Worker_Fails(argument As Object, ByRef result As Object)
+        Throw New IOException("Disk full")
+    End Sub
+
+    <Fact>
+    Public Sub AFailedRunStillReportsItsCompletion()
+        Dim worker As New BackgroundWorkerWrapper
+        AddHandler worker.DoWork, AddressOf Worker_Fails
+        AddHandler worker.RunWorkerCompleted, AddressOf Worker_RunWorkerCompleted
+        _result = "none"
+
+        worker.RunWorkerAsync(1)
+
+        Assert.True(_completed.Wait(TimeSpan.FromSeconds(10)))
+        Assert.Null(_result)
+    End Sub
+
 End Class
