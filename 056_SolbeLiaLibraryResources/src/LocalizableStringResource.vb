@@ -131,7 +131,7 @@ Public Class LocalizableStringResource
         ' Load or SaveAs must have set a file name first.
         System.Diagnostics.Trace.TraceInformation(Me.GetType().Name + System.Reflection.MethodBase.GetCurrentMethod().Name)
         ''                                                                      Check for a valid File Name
-        If _FileName.Equals(String.Empty) Then Throw New ApplicationException()
+        If String.IsNullOrEmpty(_FileName) Then Throw New ApplicationException()
 
         ' Only the rows changed since the last load or save are merged onto a fresh read of the
         ' file, so rows already in the file but not held in memory are kept. A new file gets all
@@ -146,11 +146,12 @@ Public Class LocalizableStringResource
 
             ''                                                                  Merge the change set into the dataset
             Try
-                ' A failed merge is only logged; the write below still runs and the in-memory
-                ' changes are still accepted.
-                ds.Merge(dsChangeSet)
+                ' A failed merge is logged and rethrown, so nothing is written and the in-memory
+                ' changes stay pending.
+                If dsChangeSet IsNot Nothing Then ds.Merge(dsChangeSet)
             Catch ex As Exception
                 StructuredTraceSource.Instance.TraceData(TraceEventType.Error, 0, ex)
+                Throw
             End Try
 
             ''                                                                  Write the XML file back to disk

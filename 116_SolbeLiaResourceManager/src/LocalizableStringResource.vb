@@ -106,7 +106,7 @@ Public Class LocalizableStringResource
 
         System.Diagnostics.Trace.TraceInformation(Me.GetType.Name + System.Reflection.MethodInfo.GetCurrentMethod.Name)
 
-        If _FileName.Equals(String.Empty) Then
+        If String.IsNullOrEmpty(_FileName) Then
             Throw New ApplicationException
         End If
         Try
@@ -118,11 +118,12 @@ Public Class LocalizableStringResource
 
             Try
 
-                original.Merge(changed)
+                If changed IsNot Nothing Then original.Merge(changed)
 
             Catch ex As Exception
 
                 System.Diagnostics.Trace.TraceError(ex.Message)
+                Throw
 
             End Try
 
