@@ -184,7 +184,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.Automation.Peers {
 			// Raises nothing when the state is unchanged, so clients receive only real
 			// transitions.
 			if (isExpanded != wasExpanded)
-				this.RaisePropertyChangedEvent(ExpandCollapsePatternIdentifiers.ExpandCollapseStateProperty, ((isExpanded ? ExpandCollapseState.Expanded : ExpandCollapseState.Collapsed)), ((wasExpanded ? ExpandCollapseState.Expanded : ExpandCollapseState.Collapsed)));
+				this.RaisePropertyChangedEvent(ExpandCollapsePatternIdentifiers.ExpandCollapseStateProperty, ((wasExpanded ? ExpandCollapseState.Expanded : ExpandCollapseState.Collapsed)), ((isExpanded ? ExpandCollapseState.Expanded : ExpandCollapseState.Collapsed)));
 		}
 
 		[MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
@@ -192,7 +192,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.Automation.Peers {
 			// Treats two nulls as equal and a null versus false as different. For example, null to
 			// false raises Indeterminate to Off, while false to false raises nothing.
 			if (!((isChecked.HasValue == wasChecked.HasValue) && (isChecked.GetValueOrDefault() == wasChecked.GetValueOrDefault())))
-				this.RaisePropertyChangedEvent(TogglePatternIdentifiers.ToggleStateProperty, ToToggleState(isChecked), ToToggleState(wasChecked));
+				this.RaisePropertyChangedEvent(TogglePatternIdentifiers.ToggleStateProperty, ToToggleState(wasChecked), ToToggleState(isChecked));
 		}
 
 		/// <summary>
