@@ -40,9 +40,9 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.Automation.Peers {
 
 				foreach (Group group in tab.Items) {
 					// Groups with no peer are skipped. A group that the base has already collected
-					// is added to the list a second time.
+					// is not added to the list a second time.
 					AutomationPeer peer = UIElementAutomationPeer.CreatePeerForElement(group);
-					if (peer != null)
+					if ((peer != null) && (!children.Contains(peer)))
 						children.Add(peer);
 				}
 			}
