@@ -143,7 +143,7 @@ Public Class TranslateExtension
                 targetProperty = CType(provideValueTarget.TargetProperty, DependencyProperty).Name
             ElseIf TypeOf provideValueTarget.TargetProperty Is PropertyInfo Then
                 targetProperty = CType(provideValueTarget.TargetProperty, PropertyInfo).Name
-            ElseIf provideValueTarget.TargetProperty.GetType().Equals(GetType(PropertyDescriptor)) Then
+            ElseIf TypeOf provideValueTarget.TargetProperty Is PropertyDescriptor Then
                 targetProperty = CType(provideValueTarget.TargetProperty, PropertyDescriptor).Name
             End If
         End If

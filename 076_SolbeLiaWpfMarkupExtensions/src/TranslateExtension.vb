@@ -189,7 +189,7 @@ Public Class TranslateExtension
                 translationKeyPropertyName = DirectCast(target.TargetProperty, DependencyProperty).Name
             ElseIf TypeOf target.TargetProperty Is PropertyInfo Then
                 translationKeyPropertyName = DirectCast(target.TargetProperty, PropertyInfo).Name
-            ElseIf target.TargetProperty.[GetType]().Equals(GetType(PropertyDescriptor)) Then
+            ElseIf TypeOf target.TargetProperty Is PropertyDescriptor Then
                 translationKeyPropertyName = DirectCast(target.TargetProperty, PropertyDescriptor).Name
             End If
         End If

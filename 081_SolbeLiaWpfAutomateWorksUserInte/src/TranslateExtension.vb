@@ -136,7 +136,7 @@ Public Class TranslateExtension
         If TypeOf provideTarget.TargetProperty Is PropertyInfo Then
           targetProperty = (DirectCast(provideTarget.TargetProperty, PropertyInfo)).Name
         Else
-          If provideTarget.TargetProperty.[GetType]().Equals(GetType(PropertyDescriptor)) Then
+          If TypeOf provideTarget.TargetProperty Is PropertyDescriptor Then
             targetProperty = (DirectCast(provideTarget.TargetProperty, PropertyDescriptor)).Name
           End If
         End If

@@ -180,14 +180,14 @@ Public Class TranslateExtension
         Dim targetObject As FrameworkElement = TryCast(provideValueTarget.TargetObject, FrameworkElement)
         Dim targetPropertyName As String = Nothing
         If provideValueTarget.TargetProperty IsNot Nothing Then
-            ' The runtime type is compared exactly, except that any PropertyInfo matches. A
-            ' TargetProperty of any other type leaves the name Nothing, and the key gets no
-            ' property segment.
+            ' The runtime type is compared exactly, except that any PropertyInfo or
+            ' PropertyDescriptor matches. A TargetProperty of any other type leaves the name
+            ' Nothing, and the key gets no property segment.
             If provideValueTarget.TargetProperty.[GetType]().Equals(GetType(DependencyProperty)) Then
                 targetPropertyName = (CType(provideValueTarget.TargetProperty, DependencyProperty)).Name
             ElseIf TypeOf provideValueTarget.TargetProperty Is PropertyInfo Then
                 targetPropertyName = (CType(provideValueTarget.TargetProperty, PropertyInfo)).Name
-            ElseIf provideValueTarget.TargetProperty.[GetType]().Equals(GetType(PropertyDescriptor)) Then
+            ElseIf TypeOf provideValueTarget.TargetProperty Is PropertyDescriptor Then
                 targetPropertyName = (CType(provideValueTarget.TargetProperty, PropertyDescriptor)).Name
             End If
         End If
