@@ -80,7 +80,7 @@ Public Class Translate
     ''' </summary>
     Private ReadOnly Property ShortKey() As String
         Get
-            If Not Me._key.Contains(".") Then
+            If Me._key Is Nothing OrElse Not Me._key.Contains(".") Then
                 Return Me._key
             End If
 
