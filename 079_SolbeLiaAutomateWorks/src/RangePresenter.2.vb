@@ -57,7 +57,11 @@ Friend MustInherit Class RangePresenter
             If _nativeRange Is Nothing Then
                 Return False
             End If
-            Return _nativeRange.HasFormula
+            Dim formulaState As Object = _nativeRange.HasFormula
+            If TypeOf formulaState Is System.DBNull Then
+                Return True
+            End If
+            Return CBool(formulaState)
         End Get
     End Property
 
@@ -99,11 +103,14 @@ Friend MustInherit Class RangePresenter
                 Dim rows As Microsoft.Office.Interop.Excel.Range = worksheet.Rows
                 nativeRowRange = CType(rows(rowIndex), Range)
                 ' Cells is relative to the row range, so row 5 and column 3 give cell C5.
-                cellRange = CType(nativeRowRange.Cells(1, columnIndex), Range)
-                ' The row, rows and sheets wrappers are released here. The cell range is kept and
+                Dim rowCells As Range = nativeRowRange.Cells
+                cellRange = CType(rowCells(1, columnIndex), Range)
+                ' The row cells, row, rows, worksheet and sheets wrappers are released here. The cell range is kept and
                 ' is released by the new presenter on Dispose.
+                Runtime.InteropServices.Marshal.ReleaseComObject(rowCells)
                 Runtime.InteropServices.Marshal.ReleaseComObject(nativeRowRange)
                 Runtime.InteropServices.Marshal.ReleaseComObject(rows)
+                Runtime.InteropServices.Marshal.ReleaseComObject(worksheet)
                 Runtime.InteropServices.Marshal.ReleaseComObject(sheets)
                 Return New SingleCellRange(parent, cellRange.Address(), cellRange)
             Catch ex As System.Runtime.InteropServices.COMException
@@ -134,8 +141,13 @@ Friend MustInherit Class RangePresenter
                 Dim sheets As Sheets = workbook.Worksheets
                 Dim worksheet As Microsoft.Office.Interop.Excel.Worksheet = sheets(sheetName)
                 Try
-                    range_ = worksheet.Range(worksheet.Cells(startRowIndex, startColumnIndex),
-                                             worksheet.Cells(startRowIndex + rowCount - 1, startColumnIndex + columnCount - 1))
+                    Dim cells As Range = worksheet.Cells
+                    Dim firstCell As Range = CType(cells(startRowIndex, startColumnIndex), Range)
+                    Dim lastCell As Range = CType(cells(startRowIndex + rowCount - 1, startColumnIndex + columnCount - 1), Range)
+                    range_ = worksheet.Range(firstCell, lastCell)
+                    Runtime.InteropServices.Marshal.ReleaseComObject(firstCell)
+                    Runtime.InteropServices.Marshal.ReleaseComObject(lastCell)
+                    Runtime.InteropServices.Marshal.ReleaseComObject(cells)
                     ' The empty address is fine because the constructor rebuilds the address from
                     ' the range.
                     rangePresenter = New MultiCellRange(parent, String.Empty, range_)
@@ -149,6 +161,8 @@ Friend MustInherit Class RangePresenter
                             Throw
                     End Select
                 End Try
+                Runtime.InteropServices.Marshal.ReleaseComObject(worksheet)
+                Runtime.InteropServices.Marshal.ReleaseComObject(sheets)
             Catch ex As System.Runtime.InteropServices.COMException
                 Select Case (ex.ErrorCode)
                     Case -2147023174
@@ -272,11 +286,11 @@ Friend MustInherit Class RangePresenter
         Select Case direction
             Case Direction.Up
                 ' Offset keeps the range size, so a block of several cells moves as a whole block.
-                nextNativeRange = _nativeRange.Offset(-1)
+                If _nativeRange.Row > 1 Then nextNativeRange = _nativeRange.Offset(-1)
             Case Direction.Down
                 nextNativeRange = _nativeRange.Offset(1)
             Case Direction.Left
-                nextNativeRange = _nativeRange.Offset(0, -1)
+                If _nativeRange.Column > 1 Then nextNativeRange = _nativeRange.Offset(0, -1)
             Case Direction.Right
                 nextNativeRange = _nativeRange.Offset(0, 1)
         End Select
@@ -301,7 +315,7 @@ Friend MustInherit Class RangePresenter
                 ' A3 and returns A4.
                 nextNativeRange = _nativeRange.End(XlDirection.xlUp)
                 If Not nextNativeRange.Value() Is Nothing Then
-                    nextNativeRange = nextNativeRange.Offset(-1)
+                    nextNativeRange = If(nextNativeRange.Row > 1, nextNativeRange.Offset(-1), Nothing)
                 End If
             Case Direction.Down
                 nextNativeRange = _nativeRange.End(XlDirection.xlDown)
@@ -311,7 +325,7 @@ Friend MustInherit Class RangePresenter
             Case Direction.Left
                 nextNativeRange = _nativeRange.End(XlDirection.xlToLeft)
                 If Not nextNativeRange.Value() Is Nothing Then
-                    nextNativeRange = nextNativeRange.Offset(0, -1)
+                    nextNativeRange = If(nextNativeRange.Column > 1, nextNativeRange.Offset(0, -1), Nothing)
                 End If
             Case Direction.Right
                 nextNativeRange = _nativeRange.End(XlDirection.xlToRight)

@@ -73,7 +73,12 @@ Friend MustInherit Class RangePresenter
                 Return False
             End If
 
-            Return _nativeRange.HasFormula
+            ' A range with and without formulas gives DBNull: some cell holds one.
+            Dim l_formulaState As Object = _nativeRange.HasFormula
+            If TypeOf l_formulaState Is DBNull Then
+                Return True
+            End If
+            Return CBool(l_formulaState)
         End Get
     End Property
 
@@ -118,11 +123,14 @@ Friend MustInherit Class RangePresenter
                     Dim rangeByRow As Range = rows.Item(rowIndex)
                     ' Takes the whole row, then column n within it. For example, row 5 and
                     ' column 3 give C5.
-                    innerRange = rangeByRow.Cells.Item(1, columnIndex)
+                    Dim l_rowCells As Range = rangeByRow.Cells
+                    innerRange = l_rowCells.Item(1, columnIndex)
                     ' innerRange is not released here: the new presenter owns it and releases
                     ' it in Dispose.
+                    Marshal.ReleaseComObject(l_rowCells)
                     Marshal.ReleaseComObject(rangeByRow)
                     Marshal.ReleaseComObject(rows)
+                    Marshal.ReleaseComObject(l_worksheet)
                     Marshal.ReleaseComObject(sheets)
                     Return New SingleCellRange(parent, innerRange.Address, innerRange)
                 Catch e As COMException
@@ -164,7 +172,13 @@ Friend MustInherit Class RangePresenter
                     Dim sheets As Sheets = .Worksheets
                     Dim l_worksheet As Worksheet = sheets(sheetName)
                     Try
-                        outerRange = l_worksheet.Range(l_worksheet.Cells(startRowIndex, startColumnIndex), l_worksheet.Cells(startRowIndex + rowCount - 1, startColumnIndex + columnCount - 1))
+                        Dim l_cells As Range = l_worksheet.Cells
+                        Dim l_first As Range = l_cells(startRowIndex, startColumnIndex)
+                        Dim l_last As Range = l_cells(startRowIndex + rowCount - 1, startColumnIndex + columnCount - 1)
+                        outerRange = l_worksheet.Range(l_first, l_last)
+                        Marshal.ReleaseComObject(l_first)
+                        Marshal.ReleaseComObject(l_last)
+                        Marshal.ReleaseComObject(l_cells)
                         ' An empty address is enough, because the constructor rebuilds it from
                         ' the range.
                         multiRange = New MultiCellRange(parent, String.Empty, outerRange)
@@ -180,6 +194,8 @@ Friend MustInherit Class RangePresenter
                                 Throw
                         End Select
                     End Try
+                    Marshal.ReleaseComObject(l_worksheet)
+                    Marshal.ReleaseComObject(sheets)
 
                 Catch e As COMException
                     Select Case e.ErrorCode
@@ -335,16 +351,16 @@ Friend MustInherit Class RangePresenter
         Dim targetRange As Range = Nothing
         Select Case direction
             Case Direction.Up
-                targetRange = _nativeRange.Offset(-1)
+                If _nativeRange.Row > 1 Then targetRange = _nativeRange.Offset(-1)
             Case Direction.Down
                 targetRange = _nativeRange.Offset(1)
             Case Direction.Left
-                targetRange = _nativeRange.Offset(0, -1)
+                If _nativeRange.Column > 1 Then targetRange = _nativeRange.Offset(0, -1)
             Case Direction.Right
                 targetRange = _nativeRange.Offset(0, 1)
         End Select
 
-        ' Reached only when direction matched no case.
+        ' Reached when direction matched no case, or at the sheet's top or left edge.
         If targetRange Is Nothing Then
             Return Nothing
         End If
@@ -368,7 +384,7 @@ Friend MustInherit Class RangePresenter
             Case Direction.Up
                 targetRange = _nativeRange.End(XlDirection.xlUp)
                 If targetRange.Value IsNot Nothing Then
-                    targetRange = targetRange.Offset(-1)
+                    targetRange = If(targetRange.Row > 1, targetRange.Offset(-1), Nothing)
                 End If
             Case Direction.Down
                 targetRange = _nativeRange.End(XlDirection.xlDown)
@@ -378,7 +394,7 @@ Friend MustInherit Class RangePresenter
             Case Direction.Left
                 targetRange = _nativeRange.End(XlDirection.xlToLeft)
                 If targetRange.Value IsNot Nothing Then
-                    targetRange = targetRange.Offset(0, -1)
+                    targetRange = If(targetRange.Column > 1, targetRange.Offset(0, -1), Nothing)
                 End If
             Case Direction.Right
                 targetRange = _nativeRange.End(XlDirection.xlToRight)

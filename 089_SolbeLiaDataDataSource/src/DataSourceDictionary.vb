@@ -28,6 +28,7 @@ Public Class DataSourceDictionary
     StructuredTraceSource.Instance.TraceInformation("Creating DataSources...")
 
     Try
+      StructuredTraceSource.Instance.Enter()
       ' ===============================================================================================
       ' Parse FileSystemDataSources
       ' -----------------------------------------------------------------------------------------------
@@ -85,9 +86,9 @@ Public Class DataSourceDictionary
           fileSource.DirectoryName = defaultDirectoryName
         End If
 
-        ' DataSetRef has to be present on the element, even if empty, because its Length is read
-        ' here. An id that names no known data set leaves DataSet unset and is not an error.
-        If My.InternalXmlHelper.AttributeValue(fileSystemElement, xNameDataSetRef).Length > 0 Then
+        ' A missing or empty DataSetRef, or an id that names no known data set, leaves DataSet
+        ' unset and is not an error.
+        If Not String.IsNullOrEmpty(My.InternalXmlHelper.AttributeValue(fileSystemElement, xNameDataSetRef)) Then
           ' dataSets must be the concrete DataSetDictionary, otherwise this cast throws and the
           ' whole parse fails.
           If CType(dataSets, DataSetDictionary).ContainsKey(My.InternalXmlHelper.AttributeValue(fileSystemElement, xNameDataSetRef)) Then
@@ -216,7 +217,7 @@ Public Class DataSourceDictionary
 
         dbSource.ConnectionString = My.InternalXmlHelper.AttributeValue(sourceDatabaseDataSource, xNameConnectionString)
 
-        If My.InternalXmlHelper.AttributeValue(sourceDatabaseDataSource, xNameDataSetRef).Length > 0 Then
+        If Not String.IsNullOrEmpty(My.InternalXmlHelper.AttributeValue(sourceDatabaseDataSource, xNameDataSetRef)) Then
           If CType(dataSets, DataSetDictionary).ContainsKey(My.InternalXmlHelper.AttributeValue(sourceDatabaseDataSource, xNameDataSetRef)) Then
             dbSource.DataSet = CType(dataSets, DataSetDictionary)(My.InternalXmlHelper.AttributeValue(sourceDatabaseDataSource, xNameDataSetRef))
           End If
@@ -225,6 +226,7 @@ Public Class DataSourceDictionary
         If sourceDatabaseDataSource.Elements.Count > 0 Then
           ' Create Query
           StructuredTraceSource.Instance.TraceInformation("Creating Queries...")
+          StructuredTraceSource.Instance.Enter()
           For Each sourceQuery As XElement In sourceDatabaseDataSource.Elements(xNameQuery)
             Dim newQuery As Query = New Query
 
@@ -540,8 +542,12 @@ Public Class DataSourceDictionary
   End Sub
 
   Private Function GetDataTableSource(ByVal table As System.Data.DataTable) As Interfaces.Data.IDataTableSource Implements Interfaces.Data.IDataSourceDictionary.GetDataTableSource
-    ' TryCast passes on Nothing when the table is not of the derived DataTable type.
-    Return GetDataTableSource(TryCast(table, DataTable))
+    ' Returns Nothing when the table is not of the derived DataTable type.
+    Dim derivedTable As DataTable = TryCast(table, DataTable)
+    If derivedTable Is Nothing Then
+      Return Nothing
+    End If
+    Return GetDataTableSource(derivedTable)
   End Function
 
   Private ReadOnly Property IDataSourceDictionary_Item(ByVal key As String) As Interfaces.Data.IDataSource Implements Interfaces.Data.IDataSourceDictionary.Item

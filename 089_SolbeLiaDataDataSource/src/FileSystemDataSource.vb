@@ -111,6 +111,7 @@ Public Class FileSystemDataSource : Inherits DataSource
 		Catch ex As Exception
 			' Trace error data and throw exception
 			StructuredTraceSource.Instance.TraceData(TraceEventType.[Error], 0, String.Format("Error: {0}", ex.Message))
+			StructuredTraceSource.Instance.Leave()
 			Throw
 		End Try
 
@@ -142,7 +143,7 @@ Public Class FileSystemDataSource : Inherits DataSource
 			End If
 
 			' Locate DataTableSource by for association to DataTable
-			Dim df = From tsx As DataTableSource In Me.DataTableSources Where tsx.TableRef.Equals(table.Id) Select tsx
+			Dim df = From tsx As DataTableSource In Me.DataTableSources Where tsx.TableRef IsNot Nothing AndAlso tsx.TableRef.Equals(table.Id) Select tsx
 			If df.Count > 0 Then
 				success = df.First().FillTable(table, fillData)
 			Else
@@ -162,6 +163,7 @@ Public Class FileSystemDataSource : Inherits DataSource
 		Catch ex As Exception
 			' Trace error data and throw exception
 			StructuredTraceSource.Instance.TraceData(TraceEventType.[Error], 0, String.Format("Error: {0}", ex.Message))
+			StructuredTraceSource.Instance.Leave()
 			Throw
 		End Try
 
@@ -169,7 +171,7 @@ Public Class FileSystemDataSource : Inherits DataSource
 		StructuredTraceSource.Instance.TraceInformation("DataTable filled successfully")
 		StructuredTraceSource.Instance.Leave()
 
-		Return True
+		Return success
 	End Function
 
 	''' <summary>

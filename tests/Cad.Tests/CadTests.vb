@@ -58,6 +58,15 @@ Public Class ParameterEditTests
 
         Assert.Equal(ConfigurationSpecificity.Specific, doc.ConfigurationSpecificity)
     End Sub
+
+    <Fact>
+    Public Sub AttributeOptionsSavedWithoutNamespaceGiveTheStoredBehavior()
+        Dim context As New FakeContext(DocumentContextType.FileSystem)
+        Dim doc = context.Add(Path.Combine("parts", "v41.sldprt"))
+        doc.Values("Options@Attributes") = "<Options><Option Name=""Configuration"" Value=""Specific""/></Options>"
+
+        Assert.Equal(ConfigurationSpecificity.Specific, doc.ConfigurationSpecificity)
+    End Sub
 End Class
 
 Public Class DocumentContextServiceTests
@@ -81,6 +90,23 @@ Public Class DocumentContextServiceTests
         Assert.Equal("model.sldasm", proxy.FileName)
         Assert.Null(service.GetDocument(Path.Combine("parts", "missing.sldprt")))
         Assert.Same(cad, service.GetContext(DocumentContextType.CadSession))
+    End Sub
+
+    <Fact>
+    Public Sub AProxyGoesOnWithTheFileWhenItsCadDocumentCloses()
+        Dim service As New DocumentContextService()
+        Dim files As New FakeContext(DocumentContextType.FileSystem)
+        Dim cad As New FakeContext(DocumentContextType.CadSession)
+        Dim onDisk = files.Add(Path.Combine("parts", "model.sldprt"))
+        Dim open = cad.Add(onDisk.FullPath)
+        service.AddContext(files)
+        service.AddContext(cad)
+        Dim proxy = DirectCast(service.GetDocument(open.FullPath), DocumentProxy)
+        Assert.Same(open, proxy.WrappedDocument)
+
+        open.Close()
+
+        Assert.Same(onDisk, proxy.WrappedDocument)
     End Sub
 End Class
 

@@ -50,6 +50,22 @@ Public Class CommandTests
         Assert.Contains("4711", File.ReadAllText(copy))
     End Sub
 
+    ' A component's property is read from the component the prefixed name resolves to, where the set command wrote it.
+    <Fact>
+    Public Sub ReadAComponentPropertyThroughTheFileNamePrefix()
+        Dim folder = NewFolder()
+        Dim assembly = NewFile(folder, "Drive.SLDASM")
+        Dim session = NewSession(New SldWorks())
+        Run(session, New OpenDocumentCommand(assembly))
+        Run(session, New InsertComponentCommand(NewFile(folder, "N_Shaft.SLDPRT"), "S1"))
+
+        Run(session, New SetCustomPropertyCommand With {.SelectionName = "PartNo@@Shaft-1", .PropertyValue = "4711", .FileNamePrefix = "N_"})
+        Dim read As New ReadCustomPropertyCommand With {.SelectionName = "PartNo@@Shaft-1", .FileNamePrefix = "N_"}
+        Run(session, read)
+
+        Assert.Equal("4711", read.PropertyValue)
+    End Sub
+
     ' In an assembly: insert a component, suppress it, then replace it with another part.
     <Fact>
     Public Sub InsertSuppressAndReplaceAComponent()
@@ -71,6 +87,25 @@ Public Class CommandTests
 
         Assert.Equal(longShaft, component.GetPathName(), ignoreCase:=True)
         Assert.Equal("S1", component.ComponentReference)
+    End Sub
+
+    ' Replacing all instances of a component whose file name holds a hyphen replaces that one, not another that starts alike.
+    <Fact>
+    Public Sub ReplaceAllInstancesOfAComponentWithAHyphenInItsName()
+        Dim folder = NewFolder()
+        Dim assembly = NewFile(folder, "Drive.SLDASM")
+        Dim sideBar = NewFile(folder, "SideBar.SLDPRT")
+        Dim longPlate = NewFile(folder, "LongPlate.SLDPRT")
+        Dim sw As New SldWorks()
+        Dim session = NewSession(sw)
+        Run(session, New OpenDocumentCommand(assembly))
+        Run(session, New InsertComponentCommand(sideBar, "B1"))
+        Run(session, New InsertComponentCommand(NewFile(folder, "Side-Plate.SLDPRT"), "P1"))
+
+        Run(session, New ReplaceAllComponentsCommand("Side-Plate-1@Drive", longPlate))
+
+        Dim components = DirectCast(DirectCast(sw.GetOpenDocument(assembly), AssemblyDoc).GetComponents(True), Object()).Cast(Of Component2)()
+        Assert.Equal({sideBar, longPlate}, components.Select(Function(c) c.GetPathName()))
     End Sub
 
     ' Give a component's part a material; running a macro reports the host's failure (the stand-in has no macro engine).
