@@ -6,7 +6,7 @@ using SolbeLia.Library.Application.PropertyGrid;
 
 namespace SolbeLia.ObveVik
 {
-    public class PrintGridPresenter : CheckableTableViewGridPresenter
+    public partial class PrintGridPresenter : CheckableTableViewGridPresenter
     {
         private async Task PerformPrintGridUpdate()
         {
