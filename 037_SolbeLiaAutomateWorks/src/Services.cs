@@ -107,8 +107,10 @@ namespace SolbeLia.AutomateWorks
         {
             _documentContextService = new WDoc(RequestCreateContext, RequestDestroyContext);
 
-            // _materialDatabasePathProvider is only assigned further down, when a SolidWorks
-            // instance was passed in, so at this point it is still null.
+            // _materialDatabasePathProvider is assigned here when a SolidWorks instance was passed
+            // in; otherwise it is still null at this point.
+            if (_solidWorks is not null)
+                _materialDatabasePathProvider = new WSws.SolidWorksMaterialDatabasePathService(_solidWorks);
             _materialDatabaseService = new WSws.SolidWorksMaterialDatabaseService(_materialDatabasePathProvider);
 
             var licenseStr = GetDocMgrLicenseKey();
@@ -142,7 +144,6 @@ namespace SolbeLia.AutomateWorks
             }
             else
             {
-                _materialDatabasePathProvider = new WSws.SolidWorksMaterialDatabasePathService(_solidWorks);
                 // With a supplied instance the CAD session context is registered at once,
                 // alongside the file system and PDM contexts.
                 _cadSessionContext = new WSws.DocumentContext(_solidWorks, _documentContextService);
@@ -289,6 +290,8 @@ namespace SolbeLia.AutomateWorks
                 System.Diagnostics.Trace.WriteLine("Creating new Cad Session Context into DocumentContextService", GetType().Name);
 
                 _solidWorks = _watchDog.SolidWorks;
+                _materialDatabasePathProvider = new WSws.SolidWorksMaterialDatabasePathService(_solidWorks);
+                _materialDatabaseService = new WSws.SolidWorksMaterialDatabaseService(_materialDatabasePathProvider);
                 _cadSessionContext = new WSws.DocumentContext(_solidWorks, _documentContextService);
                 _documentContextService.AddContext(_cadSessionContext);
             }

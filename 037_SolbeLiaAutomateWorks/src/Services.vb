@@ -63,6 +63,7 @@ Namespace Global.SolbeLia.AutomateWorks
         Private Sub InitializeServices()
             _documentContextService = New SolbeLia.SolidWorks.CadSession.DocumentContextService(AddressOf RequestCreateContext, AddressOf RequestDestroyContext)
 
+            If _solidWorks IsNot Nothing Then _materialDatabasePathProvider = New SolidWorksMaterialDatabasePathService(_solidWorks)
             _materialDatabaseService = New SolidWorksMaterialDatabaseService(_materialDatabasePathProvider)
 
             Dim licenseStr = GetDocMgrLicenseKey()
@@ -85,7 +86,6 @@ Namespace Global.SolbeLia.AutomateWorks
                     _watchDog.Start()
                 End If
             Else
-                _materialDatabasePathProvider = New SolidWorksMaterialDatabasePathService(_solidWorks)
                 _cadSessionContext = New SolbeLia.SolidWorks.CadSession.DocumentContext(_solidWorks, _documentContextService)
                 _documentContextService.AddContext(_cadSessionContext)
             End If
@@ -172,6 +172,8 @@ Namespace Global.SolbeLia.AutomateWorks
             ElseIf _solidWorks Is Nothing Then
                 Trace.WriteLine("Creating new Cad Session Context into DocumentContextService", Me.GetType().Name)
                 _solidWorks = _watchDog.SolidWorks
+                _materialDatabasePathProvider = New SolidWorksMaterialDatabasePathService(_solidWorks)
+                _materialDatabaseService = New SolidWorksMaterialDatabaseService(_materialDatabasePathProvider)
                 _cadSessionContext = New SolbeLia.SolidWorks.CadSession.DocumentContext(_solidWorks, _documentContextService)
                 _documentContextService.AddContext(_cadSessionContext)
             End If

@@ -36,6 +36,7 @@ Public Class AddInTests
         Dim application = DirectCast(addIn.Application, AutomateWorksApplication)
         Assert.IsType(Of AutomateWorksHomeMode)(application.ActiveMode)
         Assert.NotNull(addIn.GetService(Of IDocumentContextService)().GetContext(DocumentContextType.CadSession))
+        Assert.Empty(addIn.GetService(Of IMaterialDatabaseService)().GetDatabases())
         ' Inside SolidWorks the add-in runs a configurator's steps itself, not through its own RPC service.
         Assert.IsType(Of LocalCommandEngine)(application.CreateEngine(Nothing))
 
