@@ -136,8 +136,8 @@ namespace SolbeLia.ObveVik
                 }
                 _application.SubmitVerbose(this, "Connecting to SolidWorks...");
 
-                // On the native client path this returns without adding a CAD session context or a
-                // material path provider, even after a successful connection.
+                // On the native client path a successful connection raises SolidWorksChanged, whose
+                // handler adds the CAD session context and the material path provider.
                 if (_watchDog.TryConnectToSolidWorks())
                 {
                     _application.SubmitVerbose(this, "Successfully connected to SolidWorks.");
@@ -154,6 +154,7 @@ namespace SolbeLia.ObveVik
             // This point is reached only when a SldWorks instance was passed in or the add-in
             // connected at startup.
             _materialDatabasePathProvider = new SolidWorksMaterialDatabasePathService(_solidWorks);
+            _materialDatabaseService = new SolidWorksMaterialDatabaseService(_materialDatabasePathProvider);
             _cadSessionContext = new SolidWorks.CadSession.DocumentContext(_solidWorks, _documentContextService);
             _documentContextService.AddContext(_cadSessionContext);
 
@@ -270,6 +271,8 @@ namespace SolbeLia.ObveVik
             if (_solidWorks == null)
             {
                 _solidWorks = _watchDog.SolidWorks;
+                _materialDatabasePathProvider = new SolidWorksMaterialDatabasePathService(_solidWorks);
+                _materialDatabaseService = new SolidWorksMaterialDatabaseService(_materialDatabasePathProvider);
                 _cadSessionContext = new SolidWorks.CadSession.DocumentContext(_solidWorks, _documentContextService);
                 _documentContextService.AddContext(_cadSessionContext);
             }

@@ -128,8 +128,8 @@ Namespace SolbeLia.ObveVik
                 End If
                 _application.SubmitVerbose(Me, "Connecting to SolidWorks...")
 
-                ' On the native client path this returns without adding a CAD session context or a
-                ' material path provider, even after a successful connection.
+                ' On the native client path a successful connection raises SolidWorksChanged, whose
+                ' handler adds the CAD session context and the material path provider.
                 If _watchDog.TryConnectToSolidWorks() Then
                     _application.SubmitVerbose(Me, "Successfully connected to SolidWorks.")
                     _solidWorks = _watchDog.SolidWorks
