@@ -220,9 +220,7 @@ namespace SolbeLia.Scripting
             {
                 parameterTypes = new Type[parameters.Length];
 
-                // The index only advances past non-null entries, so a null argument leaves its
-                // slot null and the next argument's type is written into that same slot; the
-                // trailing slots stay null.
+                // Each argument fills its own slot; a null argument leaves its slot null.
                 int i = 0;
 
                 foreach (object par in parameters)
@@ -230,12 +228,12 @@ namespace SolbeLia.Scripting
                     if (par != null)
                     {
                         parameterTypes[i] = par.GetType();
-                        i++;
                     }
                     else
                     {
                         parameterTypes[i] = null;
                     }
+                    i++;
                 }
             }
             #endregion
@@ -543,21 +541,23 @@ namespace SolbeLia.Scripting
             // Prepare parameters
             CompilerParameters param = new CompilerParameters();
             param.GenerateInMemory = false;
-            // TempFiles are kept (true) together with debug information so the generated source
-            // can be debugged; EnableDebug is not consulted here. A missing TEMP variable passes
+            // TempFiles are kept together with debug information when EnableDebug is set, so the
+            // generated source can be debugged. A missing TEMP variable passes
             // null.
-            param.TempFiles = new TempFileCollection(System.Environment.GetEnvironmentVariable("TEMP"), true);
-            param.IncludeDebugInformation = true;
+            param.TempFiles = new TempFileCollection(System.Environment.GetEnvironmentVariable("TEMP"), _enableDebug);
+            param.IncludeDebugInformation = _enableDebug;
 
             return codeProvider.CompileAssemblyFromDom(param, new CodeCompileUnit[] { snippetUnit, domUnit });
         }
 
         private bool UpdateErrors(CompilerResults result)
         {
+            _compileErrors.Clear();
+
             if (result.Errors.HasErrors)
             {
-                // Only errors are collected; warnings are dropped. The collection is not cleared
-                // here, so errors from earlier failed compiles pile up unless Reset is called.
+                // Only errors are collected; warnings are dropped. The collection is cleared
+                // first, so only errors from this compile are reported.
                 foreach (CompilerError error in result.Errors)
                 {
                     if (!error.IsWarning)
@@ -621,8 +621,9 @@ namespace SolbeLia.Scripting
             StructuredTraceSource.Instance.TraceInformation("Obtaining method information...");
 
             // This includes inherited public methods such as those from ActualScriptBase and
-            // System.Object, as well as property accessors. _methods is not cleared, so
-            // recompiling adds duplicates.
+            // System.Object, as well as property accessors. _methods is cleared first, so
+            // recompiling does not add duplicates.
+            _methods.Clear();
             MethodInfo[] methods = _scriptObject.GetType().GetMethods();
 
             foreach (MethodInfo info in methods)
