@@ -52,7 +52,7 @@ namespace SolbeLia.Scripting
                 _language = value;
                 _scriptControl.Language = value;
                 // Changing the language sets the control's language immediately, but previously
-                // added code stays loaded until Reset.
+                // added code stays loaded until Reset or the next Compile.
                 _isCompiled = false;
             }
         }
@@ -98,6 +98,7 @@ namespace SolbeLia.Scripting
             _isCompiled = null;
             _scriptObject = null;
             _compileErrors.Clear();
+            _methods.Clear();
             try
             {
                 //check whether there's an extra method that needs to be injected
@@ -141,6 +142,7 @@ namespace SolbeLia.Scripting
                         }
                     }   
                 }                
+                _scriptControl.Reset();
                 _scriptControl.AddCode(_script);
                 _scriptObject = _scriptControl.CodeObject;
             }
@@ -165,8 +167,7 @@ namespace SolbeLia.Scripting
             }
 
             // Runs after a 0x800A03EA failure as well, so Methods lists whatever procedures the
-            // control already holds. Methods is not cleared here, so repeated Compile calls
-            // without Reset add duplicate names.
+            // control already holds. Methods is cleared at the start of each Compile.
             foreach (Procedure procedure in _scriptControl.Procedures)
             {
                 Method m = new Method();
