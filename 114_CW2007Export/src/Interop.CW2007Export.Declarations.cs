@@ -150,32 +150,6 @@ namespace CW2007Export
         event __cExport_FinishTraverseNotifyEventHandler __cExport_Event.FinishTraverseNotify { add { add_FinishTraverseNotify(value); } remove { remove_FinishTraverseNotify(value); } }
         event __cExport_ReportStatusEventHandler __cExport_Event.ReportStatus { add { add_ReportStatus(value); } remove { remove_ReportStatus(value); } }
         event __cExport_ValidateComponentEventHandler __cExport_Event.ValidateComponent { add { add_ValidateComponent(value); } remove { remove_ValidateComponent(value); } }
-
-        /// <summary>
-        /// Unadvises every sink still connected and releases the connection point; Dispose calls it.
-        /// </summary>
-        public void Finalize()
-        {
-            global::System.Threading.Monitor.Enter(this);
-            try
-            {
-                if (this.m_ConnectionPoint != null)
-                {
-                    foreach (__cExport_SinkHelper pSinkHelper in this.m_aEventSinkHelpers)
-                    {
-                        this.m_ConnectionPoint.Unadvise(pSinkHelper.m_dwCookie);
-                    }
-                    global::System.Runtime.InteropServices.Marshal.ReleaseComObject(this.m_ConnectionPoint);
-                }
-            }
-            catch (global::System.Exception)
-            {
-            }
-            finally
-            {
-                global::System.Threading.Monitor.Exit(this);
-            }
-        }
     }
 
     public partial class cExportClass

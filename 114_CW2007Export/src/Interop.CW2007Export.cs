@@ -24,12 +24,32 @@ namespace CW2007Export
         #region IDisposable Members
     
         /// <summary>
-        /// Runs the finalizer's cleanup right away. It then suppresses finalization so the garbage
-        /// collector does not run that cleanup a second time.
+        /// Unadvises every helper and releases the connection point right away. It then suppresses
+        /// finalization so the garbage collector does not run that cleanup a second time.
         /// </summary>
         public void Dispose()
         {
-            this.Finalize();
+            global::System.Threading.Monitor.Enter(this);
+            try
+            {
+                if (this.m_ConnectionPoint != null)
+                {
+                    int count = this.m_aEventSinkHelpers.Count;
+                    for (int i = 0; i < count; i++)
+                    {
+                        __cExport_SinkHelper pSinkHelper = (__cExport_SinkHelper)this.m_aEventSinkHelpers[i];
+                        this.m_ConnectionPoint.Unadvise(pSinkHelper.m_dwCookie);
+                    }
+                    global::System.Runtime.InteropServices.Marshal.ReleaseComObject(
+                        this.m_ConnectionPoint);
+                    this.m_ConnectionPoint = null;
+                    this.m_aEventSinkHelpers = null;
+                }
+            }
+            finally
+            {
+                global::System.Threading.Monitor.Exit(this);
+            }
             global::System.GC.SuppressFinalize(this);
         }
     
