@@ -77,7 +77,7 @@ Public Class CommandLineTests
         Return part
     End Function
 
-    ' Issue 26, 1 and 6: with the refusing licence stand-in a mode the add-in's menu gates (a properties mode) is
+    ' With the refusing licence stand-in a mode the add-in's menu gates (a properties mode) is
     ' refused with a message; the home mode, which the menu always offers, runs; an unknown mode is shown. Refusals end
     ' with exit code 1.
     <Fact>
@@ -93,7 +93,7 @@ Public Class CommandLineTests
         Assert.Contains("Mode not found: Drawing", errors)
     End Sub
 
-    ' Issue 26, 2: the profile given replaces the active profile of the registry for the run.
+    ' The profile given replaces the active profile of the registry for the run.
     <Fact>
     Public Sub RunsTheProfileItIsGiven()
         Using general = Registry.CurrentUser.CreateSubKey("Software\GarneRia Software\ObveVik 6\General")
@@ -109,7 +109,7 @@ Public Class CommandLineTests
         End Using
     End Sub
 
-    ' Issue 26, 3 and 4: the document given is read through the Document Manager, which the file system context
+    ' The document given is read through the Document Manager, which the file system context
     ' makes by its ProgId (the stand-in's class factory here).
     <Fact>
     Public Sub ReadsTheDocumentItIsGiven()
@@ -121,7 +121,7 @@ Public Class CommandLineTests
         Assert.Equal("Default", document.ActiveConfigurationName)
     End Sub
 
-    ' Issue 26, 5: in the application as the command line makes it (a console host, no CAD session) the properties
+    ' In the application as the command line makes it (a console host, no CAD session) the properties
     ' mode reads a part through the Document Manager, and its applied edit reaches the file. The test begins behind
     ' the licence check: it makes the mode as the mode factory does.
     <Fact>

@@ -69,7 +69,7 @@ Public Class ConsoleJobsTests
         Return New FileInfo(assembly)
     End Function
 
-    ' Issue 26 item 7, issue 30 items 2-4: the table of the properties mode, filled from an assembly (its row, then its
+    ' The table of the properties mode, filled from an assembly (its row, then its
     ' components'), exported to CSV, XML (no decimal separator given) and a spreadsheet. Under Mono each export stops
     ' where the exporter's pre-process step names WF4 (System.Activities), which Mono lacks; the table the exporters
     ' write is checked.
@@ -93,7 +93,7 @@ Public Class ConsoleJobsTests
                      grid.EnumerateItems().Select(Function(row) String.Join(" ", grid.Columns.Values.Select(Function(c) CStr(row.ColumnValue(c.Id))))))
     End Sub
 
-    ' Issue 30 item 1: -Mode with -Document: the properties mode shows the document the standalone sequencer opens
+    ' -Mode with -Document: the properties mode shows the document the standalone sequencer opens
     ' after the mode (the console refuses the mode; the one begun behind the check stays active).
     <Fact>
     Public Sub StandaloneSequencer_ShowsTheDocumentItOpensInThePropertiesMode()
@@ -108,7 +108,7 @@ Public Class ConsoleJobsTests
         Assert.Equal("Bracket", mode.SelectedItem.Variable("Description").Value)
     End Sub
 
-    ' Issue 26 item 8: a format variable joins the values of the variables it names, and follows an edit of one.
+    ' A format variable joins the values of the variables it names, and follows an edit of one.
     <Fact>
     Public Sub FormatVariable_JoinsTheValuesItNames()
         Dim application = Start("Tables.cwpx")
@@ -123,7 +123,7 @@ Public Class ConsoleJobsTests
         Assert.Equal("100-002-Bracket", label.Value)
     End Sub
 
-    ' Issue 30 item 5: an inline custom expression reads the item's variables by their names. Issue 34: Code runs the
+    ' An inline custom expression reads the item's variables by their names. Code runs the
     ' custom expression that ExprRule holds (empty at first), once ExprRule is edited and applied.
     <Fact>
     Public Sub CustomExpression_JoinsTheValuesItNames()

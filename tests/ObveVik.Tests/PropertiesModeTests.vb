@@ -7,7 +7,7 @@ Public Class PropertiesModeTests
 
     ' The properties mode as the add-in shows it: the profile's properties mode is activated on the document open in
     ' SOLIDWORKS, its variables read the document's custom properties; an edit is pending until the mode applies it.
-    ' The part is in the Document Manager's form, its properties' types named (issue 30 item 8).
+    ' The part is in the Document Manager's form, its properties' types named.
     <Fact>
     Public Sub ReadEditAndApplyTheActiveDocumentsProperties()
         Dim part = Path.Combine(DocumentJobsHost.NewFolder(), "Bracket.SLDPRT")

@@ -140,7 +140,7 @@ Public Class AddInJobsTests
 
     ''' <summary>
     ''' Job 4: the Profile Editor reaches the running add-in through IObveVikAddIn, asking SolidWorks for it by the class id
-    ''' the editor names (010, which 075's start uses; issue 22 item 5): it loads another profile, and reloads the active
+    ''' the editor names (010, which 075's start uses): it loads another profile, and reloads the active
     ''' one from its file after saving it.
     ''' </summary>
     <Fact>
@@ -218,7 +218,7 @@ Public Class AddInJobsTests
     End Sub
 
     ''' <summary>
-    ''' Issue 22 item 1: the application shows itself in a task pane of SolidWorks, which holds the add-in's element host;
+    ''' The application shows itself in a task pane of SolidWorks, which holds the add-in's element host;
     ''' the root view shows the active mode's view through the view factory it finds in the container, the add-in's.
     ''' Under Mono the WPF views themselves don't load, so the host shows none.
     ''' </summary>
@@ -232,7 +232,7 @@ Public Class AddInJobsTests
     End Sub
 
     ''' <summary>
-    ''' Issue 22 item 3: the Activation command opens the activation mode; its texts come from the string file beside the
+    ''' The Activation command opens the activation mode; its texts come from the string file beside the
     ''' add-in, which the application also puts in the container for the views and rules.
     ''' </summary>
     <Fact>
@@ -250,7 +250,7 @@ Public Class AddInJobsTests
     End Sub
 
     ''' <summary>
-    ''' Issue 22 item 6: the programs the add-in starts are beside it: Edit profile is on (ProfileEditor.exe), and the
+    ''' The programs the add-in starts are beside it: Edit profile is on (ProfileEditor.exe), and the
     ''' licence activator that the ObveVik activation provider (057) runs answers (refused at the activation address of the
     ''' settings, 127.0.0.1) instead of not being found.
     ''' </summary>
@@ -279,7 +279,7 @@ Public Class AddInJobsTests
     End Sub
 
     ''' <summary>
-    ''' Issue 22 item 7: Save with new number while no profile is loaded does what it does with nothing to save: nothing.
+    ''' Save with new number while no profile is loaded does what it does with nothing to save: nothing.
     ''' </summary>
     <Fact>
     Public Sub SaveWithNewNumberWithoutAProfileDoesNothing()
@@ -297,7 +297,7 @@ Public Class AddInJobsTests
     End Sub
 
     ''' <summary>
-    ''' Issue 22 item 8: the activation mode offers the licence server's port test, on the host and port of the settings.
+    ''' The activation mode offers the licence server's port test, on the host and port of the settings.
     ''' </summary>
     <Fact>
     Public Sub ActivationModeOffersTheLicenceServerPortTest()
@@ -315,7 +315,7 @@ Public Class AddInJobsTests
     End Sub
 
     ''' <summary>
-    ''' Issue 30 item 6: leaving the activation mode keeps its settings under the product ObveVik is licensed as; the
+    ''' Leaving the activation mode keeps its settings under the product ObveVik is licensed as; the
     ''' add-in returns home and unloads.
     ''' </summary>
     <Fact>
@@ -331,7 +331,7 @@ Public Class AddInJobsTests
     End Sub
 
     ''' <summary>
-    ''' Issue 22 item 9: Help is on and opens the online help, unless the settings turn it off: then the help file beside
+    ''' Help is on and opens the online help, unless the settings turn it off: then the help file beside
     ''' the add-in, which is not in the repository.
     ''' </summary>
     <Fact>

@@ -8,7 +8,7 @@ Imports <xmlns:fn="http://www.solbelia.com/Schemas/Cad/FileNames.1.2.0.xsd">
 Imports <xmlns:pd="http://www.solbelia.com/Schemas/Cad/ParameterDefinition.1.1.0.xsd">
 
 ''' <summary>
-''' Issue 26 item 9: copying through the Document Manager as the copy controller (030 CopyController) does it: the
+''' Copying through the Document Manager as the copy controller (030 CopyController) does it: the
 ''' documents in a document collection over the file system context, the assembly's root component flattened, new
 ''' names proposed by the profile's file-name definition for the components the user checks, and the profile's copy processor (024) run on a resource
 ''' container that holds what the add-in puts in it (the documents, its services with the document operations over the

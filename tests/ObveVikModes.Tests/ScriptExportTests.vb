@@ -7,7 +7,7 @@ Imports <xmlns:dm="http://www.solbelia.com/Schemas/Cad/DocumentManager.1.2.0.xsd
 Imports <xmlns:set="http://www.solbelia.com/Schemas/Settings.1.1.0.xsd">
 
 ''' <summary>
-''' Issue 30 item 7: an export script run over an offline assembly as a profile's processor command runs it (030
+''' An export script run over an offline assembly as a profile's processor command runs it (030
 ''' RunComponentProcessorCommand): the processor made by the factory from its definition, executed on the assembly's
 ''' root component with the application settings, where the script's last export path is kept, in the container.
 ''' </summary>
