@@ -1,13 +1,13 @@
-// Members of GalleryBase that GalleryItem calls under their obfuscated names.
+// Members of GalleryBase that GalleryItem calls.
 using QuaneniaSoftware.Windows.Controls.Ribbon.Controls;
 
 namespace QuaneniaSoftware.Windows.Controls.Ribbon.Controls.Primitives {
 	public abstract partial class GalleryBase {
-		internal void a(GalleryItem item, ExecuteReason reason) {
+		internal void OnItemClicked(GalleryItem item, ExecuteReason reason) {
 			this.NotifyClick(item, reason);
 		}
 
-		internal void a(GalleryItem item) {
+		internal void OnItemMouseEntered(GalleryItem item) {
 			this.NotifyMouseEnter(item);
 		}
 	}

@@ -1,5 +1,5 @@
 // Types of the global namespace that the ribbon's code names but its source lacks: the obfuscator's
-// string table (Module), two renamed helpers (gs, g2) and the window interop (RibbonWindowInterop).
+// string table (Module), two renamed helpers (RibbonFonts, IScreenTipCommandSource) and the window interop (RibbonWindowInterop).
 using System;
 using System.Linq;
 using System.Windows;
@@ -17,14 +17,14 @@ internal static class Module {
 }
 
 /// <summary>Tells whether the ribbon's smaller UI font applies (the system has the Segoe UI font).</summary>
-internal static class gs {
-	internal static bool a() {
+internal static class RibbonFonts {
+	internal static bool HasSegoeUI() {
 		return QuaneniaSoftware.Windows.Controls.Ribbon.Ribbon.SystemHasSegoeUIFont;
 	}
 }
 
 /// <summary>An element whose screen tip may come from its command.</summary>
-internal interface g2 {
+internal interface IScreenTipCommandSource {
 	ICommand Command { get; }
 }
 

@@ -62,7 +62,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.Input {
 
 	/// <summary>Finds the UI provider of a command.</summary>
 	internal static class RibbonCommandUIManager {
-		internal static IRibbonCommandUIProvider a(ICommand command) {
+		internal static IRibbonCommandUIProvider GetProvider(ICommand command) {
 			return command as IRibbonCommandUIProvider;
 		}
 	}

@@ -27,7 +27,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.Controls.Primitives {
 	}
 
 	/// <summary>The base of the ribbon's command controls.</summary>
-	public abstract class ControlBase : Control, ICommandSource, IVariantControl, ILabelProvider, g2 {
+	public abstract class ControlBase : Control, ICommandSource, IVariantControl, ILabelProvider, IScreenTipCommandSource {
 		private EventHandler canExecuteChangedHandler;
 
 		public static readonly RoutedEvent ClickEvent = EventManager.RegisterRoutedEvent("Click", RoutingStrategy.Bubble, typeof(EventHandler<ExecuteRoutedEventArgs>), typeof(ControlBase));
@@ -170,7 +170,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.Controls.Primitives {
 	}
 
 	/// <summary>The base of the ribbon's items controls (groups, menus, galleries).</summary>
-	public abstract class ItemsControlBase : ItemsControl, ICommandSource, IVariantControl, ILabelProvider, IManagedCommand, g2 {
+	public abstract class ItemsControlBase : ItemsControl, ICommandSource, IVariantControl, ILabelProvider, IManagedCommand, IScreenTipCommandSource {
 		private EventHandler canExecuteChangedHandler;
 
 		public static readonly DependencyProperty CommandProperty = DependencyProperty.Register("Command", typeof(ICommand), typeof(ItemsControlBase), new FrameworkPropertyMetadata(null, (d, e) => ((ItemsControlBase)d).OnCommandChanged((ICommand)e.OldValue, (ICommand)e.NewValue)));
@@ -327,7 +327,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.Controls.Primitives {
 	/// <summary>The round button that opens the application menu.</summary>
 	public class ApplicationButton : ButtonBase {
 		/// <summary>Handles a mouse press on the application menu's image of this button as a click.</summary>
-		internal void a(MouseButtonEventArgs e, bool fromApplicationMenu) {
+		internal void HandleMouseDownFromMenu(MouseButtonEventArgs e, bool fromApplicationMenu) {
 			e.Handled = true;
 			this.RaiseClickEvent(new ExecuteRoutedEventArgs(ExecuteReason.Mouse));
 		}

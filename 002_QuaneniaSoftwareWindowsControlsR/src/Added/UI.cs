@@ -77,10 +77,10 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.UI {
 		}
 
 		/// <summary>Ensures that the service's events and properties are registered.</summary>
-		internal static void d() {
+		internal static void EnsureRegistered() {
 		}
 
-		internal static DependencyObject b(DependencyObject element) {
+		internal static DependencyObject GetOwningPopupControl(DependencyObject element) {
 			return FindOwningPopup(element);
 		}
 
@@ -138,7 +138,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.UI {
 	public class KeyTipService {
 		private static readonly KeyTipService current = new KeyTipService();
 
-		public static readonly DependencyProperty AccessTextProperty = DependencyProperty.RegisterAttached("AccessText", typeof(string), typeof(KeyTipService), new FrameworkPropertyMetadata(null, null, a));
+		public static readonly DependencyProperty AccessTextProperty = DependencyProperty.RegisterAttached("AccessText", typeof(string), typeof(KeyTipService), new FrameworkPropertyMetadata(null, null, CoerceAccessText));
 		public static readonly DependencyProperty CustomKeyTipPlacementCallbackProperty = DependencyProperty.RegisterAttached("CustomKeyTipPlacementCallback", typeof(CustomKeyTipPlacementCallback), typeof(KeyTipService), new FrameworkPropertyMetadata(null));
 		public static readonly DependencyProperty IsKeyTipScopeProperty = DependencyProperty.RegisterAttached("IsKeyTipScope", typeof(bool), typeof(KeyTipService), new FrameworkPropertyMetadata(false));
 
@@ -150,7 +150,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.UI {
 		}
 
 		/// <summary>Coerces key tip access text to upper case.</summary>
-		internal static object a(DependencyObject d, object value) {
+		internal static object CoerceAccessText(DependencyObject d, object value) {
 			string text = value as string;
 			return (text == null) ? value : text.ToUpper(CultureInfo.CurrentCulture);
 		}
@@ -261,7 +261,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.UI {
 		/// <summary>Returns the command UI provider that supplies the element's screen tip, or null.</summary>
 		internal static object GetScreenTipSource(DependencyObject obj) {
 			ICommandSource source = obj as ICommandSource;
-			return (source == null) ? null : RibbonCommandUIManager.a(source.Command);
+			return (source == null) ? null : RibbonCommandUIManager.GetProvider(source.Command);
 		}
 	}
 
@@ -271,7 +271,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.UI {
 			ProcessContextMenuOpened(contextMenu);
 		}
 
-		internal static bool a(DependencyObject element, bool checkPopups) {
+		internal static bool IsInMiniToolBar(DependencyObject element, bool checkPopups) {
 			return IsMiniToolBarElement(element, checkPopups);
 		}
 	}

@@ -44,7 +44,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.Controls {
             Control.IsTabStopProperty.OverrideMetadata(typeof(ApplicationMenu), new FrameworkPropertyMetadata(false));
             FrameworkElement.DefaultStyleKeyProperty.OverrideMetadata(typeof(ApplicationMenu), new FrameworkPropertyMetadata(typeof(ApplicationMenu)));
 
-            ItemsControlBase.KeyTipAccessTextProperty.OverrideMetadata(typeof(ApplicationMenu), new FrameworkPropertyMetadata("F", null, KeyTipService.a));
+            ItemsControlBase.KeyTipAccessTextProperty.OverrideMetadata(typeof(ApplicationMenu), new FrameworkPropertyMetadata("F", null, KeyTipService.CoerceAccessText));
             KeyTipService.IsKeyTipScopeProperty.OverrideMetadata(typeof(ApplicationMenu), new FrameworkPropertyMetadata(true));
 
             UIElement.FocusableProperty.OverrideMetadata(typeof(ApplicationMenu), new FrameworkPropertyMetadata(false));
@@ -180,7 +180,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.Controls {
             if (this.ApplicationButton != null) {
                 if ((this.ApplicationButton.Visibility == System.Windows.Visibility.Visible) && (this.ApplicationButton.IsMouseOver)) {
                     if ((this.applicationButtonReference != null) && (this.applicationButtonReference.IsAlive))
-                        ((ApplicationButton)this.applicationButtonReference.Target).a(e, true);
+                        ((ApplicationButton)this.applicationButtonReference.Target).HandleMouseDownFromMenu(e, true);
                 }
             }
         }

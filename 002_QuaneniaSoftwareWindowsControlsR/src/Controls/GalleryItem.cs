@@ -112,7 +112,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.Controls {
             if (e.OriginalSource == item) {
                 GalleryBase gallery = item.Gallery;
                 if (gallery != null) {
-                    gallery.a(item, ExecuteReason.Unknown);
+                    gallery.OnItemClicked(item, ExecuteReason.Unknown);
                     e.Handled = true;
                 }
             }
@@ -177,7 +177,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.Controls {
 
             GalleryBase gallery = this.Gallery;
             if(gallery != null)
-                gallery.a(this);
+                gallery.OnItemMouseEntered(this);
 
             Rect bounds = new Rect(new Point(0, 0), this.RenderSize);
             bool isMouseOverBounds = bounds.Contains(e.GetPosition(this));

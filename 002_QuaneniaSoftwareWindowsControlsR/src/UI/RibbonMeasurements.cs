@@ -291,7 +291,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.UI {
 		/// <value>The size, in DIPs (1/96th inch per unit), of the font for Ribbon elements.</value>
 		public static double UIFontSize {
 			get {
-				if (gs.a())
+				if (RibbonFonts.HasSegoeUI())
 					return (SystemFonts.MenuFontSize * 0.75 - 1) / 0.75;
 				else
 					return SystemFonts.MenuFontSize;

@@ -64,7 +64,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.UI
 			EventManager.RegisterClassHandler( typeof( UIElement ), ScreenTipTargetQueryEvent, new ScreenTipTargetQueryEventHandler( ScreenTipService.OnScreenTipTargetQuery ) );
 			EventManager.RegisterClassHandler( typeof( ContentElement ), ScreenTipTargetQueryEvent, new ScreenTipTargetQueryEventHandler( ScreenTipService.OnScreenTipTargetQuery ) );
 
-			PopupControlService.d();
+			PopupControlService.EnsureRegistered();
 		}
 
 		private static object GetScreenTipDescription( DependencyObject obj, object value )
@@ -72,10 +72,10 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.UI
 			if ( value != null )
 				return value;
 
-			g2 element = obj as g2;
+			IScreenTipCommandSource element = obj as IScreenTipCommandSource;
 			if ( element != null && element.Command != null )
 			{
-				IRibbonCommandUIProvider provider = RibbonCommandUIManager.a( element.Command );
+				IRibbonCommandUIProvider provider = RibbonCommandUIManager.GetProvider( element.Command );
 				if ( provider != null )
 					return provider.ScreenTipDescription;
 			}
@@ -88,10 +88,10 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.UI
 			if ( value != null )
 				return value;
 
-			g2 element = obj as g2;
+			IScreenTipCommandSource element = obj as IScreenTipCommandSource;
 			if ( ( element != null ) && ( element.Command != null ) )
 			{
-				IRibbonCommandUIProvider provider = RibbonCommandUIManager.a( element.Command );
+				IRibbonCommandUIProvider provider = RibbonCommandUIManager.GetProvider( element.Command );
 				if ( provider != null )
 				{
 					return provider.ScreenTipFooter;
@@ -105,10 +105,10 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.UI
 			if ( value != null )
 				return value;
 
-			g2 element = obj as g2;
+			IScreenTipCommandSource element = obj as IScreenTipCommandSource;
 			if ( ( element != null ) && ( element.Command != null ) )
 			{
-				IRibbonCommandUIProvider provider = RibbonCommandUIManager.a( element.Command );
+				IRibbonCommandUIProvider provider = RibbonCommandUIManager.GetProvider( element.Command );
 				if ( provider != null )
 				{
 					return provider.ScreenTipHeader;
@@ -122,10 +122,10 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.UI
 			if ( value != null )
 				return value;
 
-			g2 element = obj as g2;
+			IScreenTipCommandSource element = obj as IScreenTipCommandSource;
 			if ( ( element != null ) && ( element.Command != null ) )
 			{
-				IRibbonCommandUIProvider provider = RibbonCommandUIManager.a( element.Command );
+				IRibbonCommandUIProvider provider = RibbonCommandUIManager.GetProvider( element.Command );
 				if ( provider != null )
 				{
 					return provider.ScreenTipHelpUri;
@@ -139,10 +139,10 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.UI
 			if ( value != null )
 				return value;
 
-			g2 element = obj as g2;
+			IScreenTipCommandSource element = obj as IScreenTipCommandSource;
 			if ( element != null && element.Command != null )
 			{
-				IRibbonCommandUIProvider provider = RibbonCommandUIManager.a( element.Command );
+				IRibbonCommandUIProvider provider = RibbonCommandUIManager.GetProvider( element.Command );
 				if ( provider != null )
 					return provider.ScreenTipImageSource;
 			}
@@ -158,7 +158,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.UI
 		internal static ScreenTip CreateScreenTip( DependencyObject obj )
 		{
 			ScreenTip toolTip = new ScreenTip();
-			Group item = PopupControlService.b( obj ) as Group;
+			Group item = PopupControlService.GetOwningPopupControl( obj ) as Group;
 			if ( item == null )
 				item = ( Group ) VisualTreeHelperExtended.GetCurrentOrAncestor( obj, typeof( Group ) );
 			if ( item != null )
@@ -286,7 +286,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.UI
 		private void UpdateScreenTipTarget( DependencyObject element )
 		{
 			DependencyObject potentialTarget = element;
-			if ( IsInContextMenu( element ) || MiniToolBarService.a( element, false ) || !QueryScreenTipTarget( ref element ) )
+			if ( IsInContextMenu( element ) || MiniToolBarService.IsInMiniToolBar( element, false ) || !QueryScreenTipTarget( ref element ) )
 			{
 				this.CloseScreenTip( true );
 				this.LastMouseOverWithScreenTip = null;
