@@ -96,13 +96,13 @@ Namespace SolbeLia.ObveVik
     Public Class VariableValueDictionary
         Implements IDictionary
 
-        Private ReadOnly _t As Type
+        Private ReadOnly _valueType As Type
         Private ReadOnly _variableIds As Dictionary(Of String, String)
         Private _variableSource As ISelection
 
-        Friend Sub New(ByVal t As Type, ByVal variableIds As Dictionary(Of String, String))
+        Friend Sub New(ByVal valueType As Type, ByVal variableIds As Dictionary(Of String, String))
             _variableIds = variableIds
-            _t = t
+            _valueType = valueType
         End Sub
 
         Friend Property VariableSource() As ISelection
@@ -121,7 +121,7 @@ Namespace SolbeLia.ObveVik
                     ' VariableSource, which must be set before any known key is read. ChangeType
                     ' uses the invariant culture, so with a Double target the text "2.5" becomes
                     ' 2.5 whatever the machine culture is.
-                    Return Convert.ChangeType(_variableSource.VariableValue(_variableIds(CStr(key))), _t, System.Globalization.CultureInfo.InvariantCulture)
+                    Return Convert.ChangeType(_variableSource.VariableValue(_variableIds(CStr(key))), _valueType, System.Globalization.CultureInfo.InvariantCulture)
                 End If
                 ' Keys that are not variable ids return Nothing instead of throwing.
                 Return Nothing
