@@ -79,26 +79,26 @@ Namespace SolbeLia.SolidWorks.CadSession
 				' expected for that probe; otherwise the next type string is tried, and the sketch
 				' probe is the last.
 				SelectById(doc, selectionName, "BOMFEATURE")
-				If swSelectionMgr.GetSelectedObjectType3(1, -1) <> 97 Then
+				If swSelectionMgr.GetSelectedObjectType3(1, -1) <> swSelectType_e.swSelBOMFEATURES Then
 					SelectById(doc, selectionName, "BODYFEATURE")
-					If swSelectionMgr.GetSelectedObjectType3(1, -1) <> 22 Then
+					If swSelectionMgr.GetSelectedObjectType3(1, -1) <> swSelectType_e.swSelBODYFEATURES Then
 						SelectById(doc, selectionName, "COMPPATTERN")
-						If swSelectionMgr.GetSelectedObjectType3(1, -1) <> 37 Then
+						If swSelectionMgr.GetSelectedObjectType3(1, -1) <> swSelectType_e.swSelCOMPPATTERN Then
 							SelectById(doc, selectionName, "PLANE")
-							If swSelectionMgr.GetSelectedObjectType3(1, -1) <> 4 Then
+							If swSelectionMgr.GetSelectedObjectType3(1, -1) <> swSelectType_e.swSelDATUMPLANES Then
 								SelectById(doc, selectionName, "AXIS")
-								If swSelectionMgr.GetSelectedObjectType3(1, -1) <> 5 Then
+								If swSelectionMgr.GetSelectedObjectType3(1, -1) <> swSelectType_e.swSelDATUMAXES Then
 									SelectById(doc, selectionName, "COORDSYS")
-									If swSelectionMgr.GetSelectedObjectType3(1, -1) <> 61 Then
+									If swSelectionMgr.GetSelectedObjectType3(1, -1) <> swSelectType_e.swSelCOORDSYS Then
 										SelectById(doc, selectionName, "FTRFOLDER")
-										If swSelectionMgr.GetSelectedObjectType3(1, -1) = 94 Then
+										If swSelectionMgr.GetSelectedObjectType3(1, -1) = swSelectType_e.swSelFTRFOLDER Then
 											feature = swSelectionMgr.GetSelectedObject6(1, 0)
 											feature = feature.GetNextFeature()
 										Else
 											SelectById(doc, selectionName, "MATE")
-											If swSelectionMgr.GetSelectedObjectType3(1, -1) <> 21 Then
+											If swSelectionMgr.GetSelectedObjectType3(1, -1) <> swSelectType_e.swSelMATES Then
 												SelectById(doc, selectionName, "SKETCH")
-												If swSelectionMgr.GetSelectedObjectType3(1, -1) <> 9 Then
+												If swSelectionMgr.GetSelectedObjectType3(1, -1) <> swSelectType_e.swSelSKETCHES Then
 													Throw New SelectionFailedException("Failed to determine selection type.", Command.EffectiveSelectionName)
 												End If
 											End If
@@ -112,7 +112,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 
 				' Same type code as the BOMFEATURE probe: BOM features are held separately from
 				' ordinary features.
-				If swSelectionMgr.GetSelectedObjectType3(1, -1) = 97 Then
+				If swSelectionMgr.GetSelectedObjectType3(1, -1) = swSelectType_e.swSelBOMFEATURES Then
 					bomFeature = swSelectionMgr.GetSelectedObject6(1, 0)
 				Else
 					feature = swSelectionMgr.GetSelectedObject6(1, 0)

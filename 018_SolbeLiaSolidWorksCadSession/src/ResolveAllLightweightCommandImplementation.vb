@@ -1,5 +1,6 @@
 Imports SolbeLia.Interfaces.Cad
 Imports SolidWorks.Interop.sldworks
+Imports SolidWorks.Interop.swconst
 
 Namespace SolbeLia.SolidWorks.CadSession
 	''' <summary>
@@ -48,7 +49,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 				SelectById(doc, selectionName, "COMPONENT")
 				' Nothing is resolved and no error is raised when the selected type code is not
 				' 20.
-				If swSelectionMgr.GetSelectedObjectType2(1) = 20 Then
+				If swSelectionMgr.GetSelectedObjectType2(1) = swSelectType_e.swSelCOMPONENTS Then
 					Dim component As Component2
 					component = CType(swSelectionMgr.GetSelectedObjectsComponent(1), Component2)
 
