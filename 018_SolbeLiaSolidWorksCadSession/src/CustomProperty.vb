@@ -1,4 +1,5 @@
 Imports SWLib = SolidWorks.Interop.sldworks
+Imports SolidWorks.Interop.swconst
 Imports casLib = SolbeLia.Interfaces.Cad
 Imports CadLib = SolbeLia.Cad
 Namespace SolbeLia.SolidWorks.CadSession
@@ -22,7 +23,7 @@ Public Class CustomProperty
 
 
         _parameterName = Me.Info.Name
-        _parameterType = 30 'text; alternatives 3 = number, 5 = double, 11 = yes/no, 64 = date, 105 = equation
+        _parameterType = swCustomInfoType_e.swCustomInfoText 'text; alternatives 3 = number, 5 = double, 11 = yes/no, 64 = date, 105 = equation
 
         'handle the case where the user has specified a custom property type in their name - which is the only way to modify the property type
         'after the property has been created.  For example, if the property already exists of type "text" (30)
@@ -38,15 +39,15 @@ Public Class CustomProperty
             _parameterName = _parameterName.Substring(0, pos)
             Select Case keyString.ToLower()
                 Case "text"
-                    _parameterType = 30
+                    _parameterType = swCustomInfoType_e.swCustomInfoText
                 Case "number"
-                    _parameterType = 3
+                    _parameterType = swCustomInfoType_e.swCustomInfoNumber
                 Case "date"
-                    _parameterType = 64
+                    _parameterType = swCustomInfoType_e.swCustomInfoDate
                 Case "yesno"
-                    _parameterType = 11
+                    _parameterType = swCustomInfoType_e.swCustomInfoYesOrNo
                 Case "double"
-                    _parameterType = 5
+                    _parameterType = swCustomInfoType_e.swCustomInfoDouble
                 Case "equation"
                     _parameterType = 105
             End Select
@@ -75,7 +76,7 @@ Public Class CustomProperty
             Dim isLinked As Boolean
             If propMgr IsNot Nothing Then
                 ' When Get6 returns 1, the evaluated value is reported as Nothing.
-                If propMgr.Get6(_parameterName, context.ReadCachedValues, linkValueOut, evaluatedValueOut, wasResolved, isLinked) = 1 Then
+                If propMgr.Get6(_parameterName, context.ReadCachedValues, linkValueOut, evaluatedValueOut, wasResolved, isLinked) = swCustomInfoGetResult_e.swCustomInfoGetResult_NotPresent Then
                     evaluatedValueOut = Nothing
                 End If
             End If
@@ -160,7 +161,7 @@ Public Class CustomProperty
                         Info.Feature.Document.SetSaveFlag()
                     End If
                 ElseIf _useNewerApi Then
-                    If propMgr.Add3(name, 30, value.Expression, 1) <> 1 Then
+                    If propMgr.Add3(name, swCustomInfoType_e.swCustomInfoText, value.Expression, swCustomPropertyAddOption_e.swCustomPropertyDeleteAndAdd) <> 1 Then
                         System.Diagnostics.Trace.TraceError(String.Format("Failed to add custom property {0}", name), MyBase.GetType().Name)
                     Else
                         Info.Feature.Document.SetSaveFlag()
@@ -179,7 +180,7 @@ Public Class CustomProperty
                 ' still sets the save flag.
                 If String.IsNullOrEmpty(value.Expression) Then Return
                 If _useNewerApi Then
-                    If propMgr.Add3(name, _parameterType, value.Expression, 1) <> 1 Then
+                    If propMgr.Add3(name, _parameterType, value.Expression, swCustomPropertyAddOption_e.swCustomPropertyDeleteAndAdd) <> 1 Then
                         System.Diagnostics.Trace.TraceError(String.Format("Failed to add custom property {0}", name), MyBase.GetType().Name)
                     End If
                 Else

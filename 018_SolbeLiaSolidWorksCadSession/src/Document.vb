@@ -1032,25 +1032,25 @@ Partial Public Class Document
 		' the native unit codes. The same holds for the mass and volume getters below.
 		Dim extension = Me.NativeDocument.Extension()
 		' Linear units
-		Return CType(extension.GetUserPreferenceInteger(47, swUserPreferenceOption_e.swDetailingNoOptionSpecified), LengthUnit)
+		Return CType(extension.GetUserPreferenceInteger(swUserPreferenceIntegerValue_e.swUnitsLinear, swUserPreferenceOption_e.swDetailingNoOptionSpecified), LengthUnit)
 	End Function
 
 	Public Overrides Function GetUnitMassPropMassLength() As LengthUnit
 		Dim extension = Me.NativeDocument.Extension()
 		' Mass property length units
-		Return CType(extension.GetUserPreferenceInteger(258, swUserPreferenceOption_e.swDetailingNoOptionSpecified), LengthUnit)
+		Return CType(extension.GetUserPreferenceInteger(swUserPreferenceIntegerValue_e.swUnitsMassPropLength, swUserPreferenceOption_e.swDetailingNoOptionSpecified), LengthUnit)
 	End Function
 
 	Public Overrides Function GetUnitMassPropMass() As MassUnit
 		Dim extension = Me.NativeDocument.Extension()
 		' Mass property mass units
-		Return CType(extension.GetUserPreferenceInteger(259, swUserPreferenceOption_e.swDetailingNoOptionSpecified), MassUnit)
+		Return CType(extension.GetUserPreferenceInteger(swUserPreferenceIntegerValue_e.swUnitsMassPropMass, swUserPreferenceOption_e.swDetailingNoOptionSpecified), MassUnit)
 	End Function
 
 	Public Overrides Function GetUnitMassPropMassVolume() As VolumeUnit
 		Dim extension = Me.NativeDocument.Extension()
 		' Mass property volume units
-		Return CType(extension.GetUserPreferenceInteger(260, swUserPreferenceOption_e.swDetailingNoOptionSpecified), VolumeUnit)
+		Return CType(extension.GetUserPreferenceInteger(swUserPreferenceIntegerValue_e.swUnitsMassPropVolume, swUserPreferenceOption_e.swDetailingNoOptionSpecified), VolumeUnit)
 	End Function
 
 #Region " GENERIC USER PREFERENCES SETTING TO SOLIDWORKS APPLICATION "
@@ -1262,9 +1262,9 @@ Partial Public Class Document
 		' previous one is not restored.
 		If Not currentConf = configurationName Then _nativeDocument.ShowConfiguration2(configurationName)
 		' Length, mass and volume units of the mass properties
-		Dim contextPreferences = _nativeDocument.GetUserPreferenceIntegerValue(258)
-		Dim contextPreferences1 = _nativeDocument.GetUserPreferenceIntegerValue(259)
-		Dim contextPreferences2 = _nativeDocument.GetUserPreferenceIntegerValue(260)
+		Dim contextPreferences = _nativeDocument.GetUserPreferenceIntegerValue(swUserPreferenceIntegerValue_e.swUnitsMassPropLength)
+		Dim contextPreferences1 = _nativeDocument.GetUserPreferenceIntegerValue(swUserPreferenceIntegerValue_e.swUnitsMassPropMass)
+		Dim contextPreferences2 = _nativeDocument.GetUserPreferenceIntegerValue(swUserPreferenceIntegerValue_e.swUnitsMassPropVolume)
 		' Units are read before the mass property is created. Without a mass property all values
 		' are 0, but the units still apply. The constructor takes the mass unit first, then
 		' length, then volume.

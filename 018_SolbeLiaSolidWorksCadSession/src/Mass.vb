@@ -152,7 +152,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 
                     ' The document's mass unit decides the conversion, because the override call
                     ' expects kilograms.
-                    Dim massPropMass As swUnitsMassPropMass_e = CType(nativeDocument.GetUserPreferenceIntegerValue(259), swUnitsMassPropMass_e)
+                    Dim massPropMass As swUnitsMassPropMass_e = CType(nativeDocument.GetUserPreferenceIntegerValue(swUserPreferenceIntegerValue_e.swUnitsMassPropMass), swUnitsMassPropMass_e)
 
                     ' For example, 2.5 g becomes 0.0025 kg and 500 mg becomes 0.0005 kg, while
                     ' pounds are divided by PoundsPerKg. Units with no case here pass through

@@ -35,9 +35,9 @@ Public Class SetVisibilityCommandImplementation
                 If visibility Then
                     ' 1 shows and 0 hides; the second argument 1 limits the change to this
                     ' configuration.
-                    component.SetVisibility(CInt(1), CInt(1), Nothing)
+                    component.SetVisibility(CInt(Global.SolidWorks.Interop.swconst.swComponentVisibilityState_e.swComponentVisible), CInt(Global.SolidWorks.Interop.swconst.swInConfigurationOpts_e.swThisConfiguration), Nothing)
                 Else
-                    component.SetVisibility(CInt(0), CInt(1), Nothing)
+                    component.SetVisibility(CInt(Global.SolidWorks.Interop.swconst.swComponentVisibilityState_e.swComponentHidden), CInt(Global.SolidWorks.Interop.swconst.swInConfigurationOpts_e.swThisConfiguration), Nothing)
                 End If
 
                 activeDoc.ClearSelection()

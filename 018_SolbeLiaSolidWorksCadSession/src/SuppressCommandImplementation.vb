@@ -204,12 +204,12 @@ Namespace SolbeLia.SolidWorks.CadSession
                                 If bodyFeature.IsSuppressed = True Then
                                     changeSuppression = True
                                 Else
-                                    changeSuppression = bodyFeature.SetSuppression2(0, 1, Nothing)
+                                    changeSuppression = bodyFeature.SetSuppression2(0, swInConfigurationOpts_e.swThisConfiguration, Nothing)
                                 End If
                             ElseIf bodyFeature.IsSuppressed = False Then
                                 changeSuppression = True
                             Else
-                                changeSuppression = bodyFeature.SetSuppression2(1, 1, Nothing)
+                                changeSuppression = bodyFeature.SetSuppression2(1, swInConfigurationOpts_e.swThisConfiguration, Nothing)
                             End If
                         End If
                         ' The selection is cleared only on success. A throw leaves it in place.
