@@ -617,19 +617,19 @@ Partial Public Class Document
 	End Function
 
 	Public Overrides Function SaveAs(ByVal fileName As String) As Boolean
-		Dim saveAsOptions As Integer = 1
+		Dim saveAsOptions As Integer = swSaveAsOptions_e.swSaveAsOptions_Silent
 		Dim errors As Integer
 		Dim warnings As Integer
-		Return NativeDocument.SaveAs4(fileName, 0, saveAsOptions, errors, warnings)
+		Return NativeDocument.SaveAs4(fileName, swSaveAsVersion_e.swSaveAsCurrentVersion, saveAsOptions, errors, warnings)
 	End Function
 
 	Public Overrides Function SaveAsCopy(ByVal fileName As String) As SolbeLia.Interfaces.Cad.IDocument
-		Dim saveAsOptions As Integer = 3
+		Dim saveAsOptions As Integer = swSaveAsOptions_e.swSaveAsOptions_Silent Or swSaveAsOptions_e.swSaveAsOptions_Copy
 		Dim errors As Integer
 		Dim warnings As Integer
 		' The copy is opened as a document only when SaveAs4 succeeds; otherwise Nothing is
 		' returned.
-		If NativeDocument.SaveAs4(fileName, 0, saveAsOptions, errors, warnings) Then
+		If NativeDocument.SaveAs4(fileName, swSaveAsVersion_e.swSaveAsCurrentVersion, saveAsOptions, errors, warnings) Then
 			Return CType(Context.ContextService, IDocumentContext).GetDocument(fileName)
 		End If
 		Return Nothing
@@ -715,7 +715,7 @@ Partial Public Class Document
 		Try
 			' Do not raise any events when exporting the file
 			swContext.SolidWorks = Nothing
-			exported = NativeDocument.Extension.SaveAs(fileName, 0, saveOption, pdfData, errors, warnings)
+			exported = NativeDocument.Extension.SaveAs(fileName, swSaveAsVersion_e.swSaveAsCurrentVersion, saveOption, pdfData, errors, warnings)
 		Finally
 			' Restore application object and raising events
 			swContext.SolidWorks = swApplication
@@ -803,10 +803,10 @@ Partial Public Class Document
 						Dim vTransformation As Double() = New Double(11) {0, 0, 0, 1, 0, 0, 0, 1, 0, 0, 0, 1}
 						exportResult = part.ExportToDWG2(fileName, NativeDocument.GetPathName, exportToDWG, True, vTransformation, False, False, saveOption, Nothing)
 					Else
-						exportResult = NativeDocument.Extension.SaveAs3(fileName, 0, saveOption, Nothing, Nothing, errors, warnings)
+						exportResult = NativeDocument.Extension.SaveAs3(fileName, swSaveAsVersion_e.swSaveAsCurrentVersion, saveOption, Nothing, Nothing, errors, warnings)
 					End If
 				Else
-					exportResult = NativeDocument.Extension.SaveAs3(fileName, 0, saveOption, Nothing, Nothing, errors, warnings)
+					exportResult = NativeDocument.Extension.SaveAs3(fileName, swSaveAsVersion_e.swSaveAsCurrentVersion, saveOption, Nothing, Nothing, errors, warnings)
 				End If
 			Finally
 				swContext.SolidWorks = swApplication
