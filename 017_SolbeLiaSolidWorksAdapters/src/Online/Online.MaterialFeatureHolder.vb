@@ -275,7 +275,7 @@ Namespace Online
                                     Dim rootComponent As SW.Component2 = document.ConfigurationManager.ActiveConfiguration.GetRootComponent3(True)
 
                                     If Not rootComponent Is Nothing Then
-                                        rootComponent.SetMaterialPropertyValues2(rgb, 1, CType(ParentDocument.ActiveConfiguration, Object))
+                                        rootComponent.SetMaterialPropertyValues2(rgb, CInt(Global.SolidWorks.Interop.swconst.swInConfigurationOpts_e.swThisConfiguration), CType(ParentDocument.ActiveConfiguration, Object))
                                     End If
                                 Else
                                     CType(document, SW.ModelDoc2).MaterialPropertyValues = rgb
