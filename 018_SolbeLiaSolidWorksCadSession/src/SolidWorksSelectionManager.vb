@@ -524,7 +524,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 		Private Function CreateSelectionInfo(ByVal index As Integer) As ISelectionInfo
 			If _modelDoc Is Nothing Then Return Nothing
 
-			Dim selectedObjectPath As Object = _selectionManager.GetSelectedObject6(index, -1)
+			Dim selectedObject As Object = _selectionManager.GetSelectedObject6(index, -1)
 			Dim selectedObjectType As SwConst.swSelectType_e = CType(_selectionManager.GetSelectedObjectType(index), SwConst.swSelectType_e)
 			Dim selectedObjectsComponent As Component2 = Nothing
 			Dim selectedObjectsDrawingView As SW.View = _selectionManager.GetSelectedObjectsDrawingView2(index, -1)
@@ -558,7 +558,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 			End If
 
 			Dim selectionParameters As SelectionParameters = New SelectionParameters()
-			selectionParameters.SelectedObject = selectedObjectPath
+			selectionParameters.SelectedObject = selectedObject
 			selectionParameters.ModelDoc = _modelDoc
 			selectionParameters.SelectedObjectsComponent = selectedObjectsComponent
 			selectionParameters.SwSelectionType = selectedObjectType
@@ -566,7 +566,7 @@ Namespace SolbeLia.SolidWorks.CadSession
 			Dim identifier As NativeIdentifier = Nothing
 			Try
 				Dim id As Array = Nothing
-				id = _modelDoc.Extension.GetPersistReference3(selectedObjectPath)
+				id = _modelDoc.Extension.GetPersistReference3(selectedObject)
 				If id IsNot Nothing Then
 					identifier = New NativeIdentifier(id)
 				End If
