@@ -617,19 +617,19 @@ Partial Public Class Document
 	End Function
 
 	Public Overrides Function SaveAs(ByVal fileName As String) As Boolean
-		Dim saveAsOptions As Integer = 1
+		Dim saveAsOptions As Integer = swSaveAsOptions_e.swSaveAsOptions_Silent
 		Dim errors As Integer
 		Dim warnings As Integer
-		Return NativeDocument.SaveAs4(fileName, 0, saveAsOptions, errors, warnings)
+		Return NativeDocument.SaveAs4(fileName, swSaveAsVersion_e.swSaveAsCurrentVersion, saveAsOptions, errors, warnings)
 	End Function
 
 	Public Overrides Function SaveAsCopy(ByVal fileName As String) As SolbeLia.Interfaces.Cad.IDocument
-		Dim saveAsOptions As Integer = 3
+		Dim saveAsOptions As Integer = swSaveAsOptions_e.swSaveAsOptions_Silent Or swSaveAsOptions_e.swSaveAsOptions_Copy
 		Dim errors As Integer
 		Dim warnings As Integer
 		' The copy is opened as a document only when SaveAs4 succeeds; otherwise Nothing is
 		' returned.
-		If NativeDocument.SaveAs4(fileName, 0, saveAsOptions, errors, warnings) Then
+		If NativeDocument.SaveAs4(fileName, swSaveAsVersion_e.swSaveAsCurrentVersion, saveAsOptions, errors, warnings) Then
 			Return CType(Context.ContextService, IDocumentContext).GetDocument(fileName)
 		End If
 		Return Nothing
@@ -715,7 +715,7 @@ Partial Public Class Document
 		Try
 			' Do not raise any events when exporting the file
 			swContext.SolidWorks = Nothing
-			exported = NativeDocument.Extension.SaveAs(fileName, 0, saveOption, pdfData, errors, warnings)
+			exported = NativeDocument.Extension.SaveAs(fileName, swSaveAsVersion_e.swSaveAsCurrentVersion, saveOption, pdfData, errors, warnings)
 		Finally
 			' Restore application object and raising events
 			swContext.SolidWorks = swApplication
@@ -803,10 +803,10 @@ Partial Public Class Document
 						Dim vTransformation As Double() = New Double(11) {0, 0, 0, 1, 0, 0, 0, 1, 0, 0, 0, 1}
 						exportResult = part.ExportToDWG2(fileName, NativeDocument.GetPathName, exportToDWG, True, vTransformation, False, False, saveOption, Nothing)
 					Else
-						exportResult = NativeDocument.Extension.SaveAs3(fileName, 0, saveOption, Nothing, Nothing, errors, warnings)
+						exportResult = NativeDocument.Extension.SaveAs3(fileName, swSaveAsVersion_e.swSaveAsCurrentVersion, saveOption, Nothing, Nothing, errors, warnings)
 					End If
 				Else
-					exportResult = NativeDocument.Extension.SaveAs3(fileName, 0, saveOption, Nothing, Nothing, errors, warnings)
+					exportResult = NativeDocument.Extension.SaveAs3(fileName, swSaveAsVersion_e.swSaveAsCurrentVersion, saveOption, Nothing, Nothing, errors, warnings)
 				End If
 			Finally
 				swContext.SolidWorks = swApplication
@@ -1032,25 +1032,25 @@ Partial Public Class Document
 		' the native unit codes. The same holds for the mass and volume getters below.
 		Dim extension = Me.NativeDocument.Extension()
 		' Linear units
-		Return CType(extension.GetUserPreferenceInteger(47, swUserPreferenceOption_e.swDetailingNoOptionSpecified), LengthUnit)
+		Return CType(extension.GetUserPreferenceInteger(swUserPreferenceIntegerValue_e.swUnitsLinear, swUserPreferenceOption_e.swDetailingNoOptionSpecified), LengthUnit)
 	End Function
 
 	Public Overrides Function GetUnitMassPropMassLength() As LengthUnit
 		Dim extension = Me.NativeDocument.Extension()
 		' Mass property length units
-		Return CType(extension.GetUserPreferenceInteger(258, swUserPreferenceOption_e.swDetailingNoOptionSpecified), LengthUnit)
+		Return CType(extension.GetUserPreferenceInteger(swUserPreferenceIntegerValue_e.swUnitsMassPropLength, swUserPreferenceOption_e.swDetailingNoOptionSpecified), LengthUnit)
 	End Function
 
 	Public Overrides Function GetUnitMassPropMass() As MassUnit
 		Dim extension = Me.NativeDocument.Extension()
 		' Mass property mass units
-		Return CType(extension.GetUserPreferenceInteger(259, swUserPreferenceOption_e.swDetailingNoOptionSpecified), MassUnit)
+		Return CType(extension.GetUserPreferenceInteger(swUserPreferenceIntegerValue_e.swUnitsMassPropMass, swUserPreferenceOption_e.swDetailingNoOptionSpecified), MassUnit)
 	End Function
 
 	Public Overrides Function GetUnitMassPropMassVolume() As VolumeUnit
 		Dim extension = Me.NativeDocument.Extension()
 		' Mass property volume units
-		Return CType(extension.GetUserPreferenceInteger(260, swUserPreferenceOption_e.swDetailingNoOptionSpecified), VolumeUnit)
+		Return CType(extension.GetUserPreferenceInteger(swUserPreferenceIntegerValue_e.swUnitsMassPropVolume, swUserPreferenceOption_e.swDetailingNoOptionSpecified), VolumeUnit)
 	End Function
 
 #Region " GENERIC USER PREFERENCES SETTING TO SOLIDWORKS APPLICATION "
@@ -1262,9 +1262,9 @@ Partial Public Class Document
 		' previous one is not restored.
 		If Not currentConf = configurationName Then _nativeDocument.ShowConfiguration2(configurationName)
 		' Length, mass and volume units of the mass properties
-		Dim contextPreferences = _nativeDocument.GetUserPreferenceIntegerValue(258)
-		Dim contextPreferences1 = _nativeDocument.GetUserPreferenceIntegerValue(259)
-		Dim contextPreferences2 = _nativeDocument.GetUserPreferenceIntegerValue(260)
+		Dim contextPreferences = _nativeDocument.GetUserPreferenceIntegerValue(swUserPreferenceIntegerValue_e.swUnitsMassPropLength)
+		Dim contextPreferences1 = _nativeDocument.GetUserPreferenceIntegerValue(swUserPreferenceIntegerValue_e.swUnitsMassPropMass)
+		Dim contextPreferences2 = _nativeDocument.GetUserPreferenceIntegerValue(swUserPreferenceIntegerValue_e.swUnitsMassPropVolume)
 		' Units are read before the mass property is created. Without a mass property all values
 		' are 0, but the units still apply. The constructor takes the mass unit first, then
 		' length, then volume.
