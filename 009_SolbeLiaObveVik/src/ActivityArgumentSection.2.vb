@@ -41,8 +41,7 @@ Namespace SolbeLia.ObveVik
         Protected Overrides Function CreateElement() As XElement
             ' New arguments get a fresh GUID Id and default to a string type, stored as
             ' "System.String".
-            Dim ele = <cw:ActivityArgument Id=<%= Guid.NewGuid.ToString %> Type=<%= GetType(String).FullName %>/>
-            Return ele
+            Return <cw:ActivityArgument Id=<%= Guid.NewGuid.ToString %> Type=<%= GetType(String).FullName %>/>
         End Function
 
 

@@ -78,8 +78,7 @@ Namespace SolbeLia.ObveVik
         ''' </summary>
         Protected Overrides Function CreateElement() As XElement
             If Parent Is Nothing Then
-                Dim e As XElement = <cw:Activities/>
-                Return e
+                Return <cw:Activities/>
             Else
                 Return CType(Parent, ActivitiesSection).Element
             End If

@@ -62,8 +62,7 @@ Namespace SolbeLia.ObveVik
         ''' Id.
         ''' </summary>
         Protected Overrides Function CreateElement() As XElement
-            Dim e As XElement = <cw:Command Id=<%= Guid.NewGuid().ToString() %>/>
-            Return e
+            Return <cw:Command Id=<%= Guid.NewGuid().ToString() %>/>
         End Function
     End Class
 End Namespace

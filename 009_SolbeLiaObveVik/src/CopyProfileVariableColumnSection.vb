@@ -38,8 +38,7 @@ Namespace SolbeLia.ObveVik
 
     Protected Overrides Function CreateElement() As XElement
       ' Newly created sections start with their own GUID Id.
-      Dim e As XElement = <cw:CopyProfileVariableColumn Id=<%= Guid.NewGuid.ToString() %>/>
-      Return e
+      Return <cw:CopyProfileVariableColumn Id=<%= Guid.NewGuid.ToString() %>/>
     End Function
 
   End Class

@@ -291,8 +291,7 @@ Namespace SolbeLia.ObveVik
 
         Protected Overrides Function CreateElement() As XElement
             ' Each new element gets a fresh GUID as its Id.
-            Dim ele = <cw:CreateSectionFeature Id=<%= Guid.NewGuid.ToString %>/>
-            Return ele
+            Return <cw:CreateSectionFeature Id=<%= Guid.NewGuid.ToString %>/>
         End Function
 
         Friend Overrides Function GetElementToSerialize() As XElement

@@ -61,8 +61,7 @@ Namespace SolbeLia.ObveVik
         ''' Each new CSV export element gets its own GUID Id.
         ''' </summary>
         Protected Overrides Function CreateElement() As XElement
-            Dim e As XElement = <cw:CsvExport Id=<%= Guid.NewGuid().ToString() %>/>
-            Return e
+            Return <cw:CsvExport Id=<%= Guid.NewGuid().ToString() %>/>
         End Function
     End Class
 End Namespace

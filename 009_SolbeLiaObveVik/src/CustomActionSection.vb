@@ -37,8 +37,7 @@ Public Class CustomActionsSection
   End Sub
 
   Protected Overrides Function CreateElement() As XElement
-    Dim e As XElement = <cw:CustomActions Id=<%= Guid.NewGuid().ToString %>/>
-    Return e
+    Return <cw:CustomActions Id=<%= Guid.NewGuid().ToString %>/>
   End Function
 End Class
 
@@ -80,8 +79,7 @@ Public Class BuiltinCustomActionSection
 
   Protected Overrides Function CreateElement() As XElement
     ' This writes the same element name as CustomActionsSection, but without an Id.
-    Dim e As XElement = <cw:CustomActions/>
-    Return e
+    Return <cw:CustomActions/>
   End Function
 
   Protected Overrides Sub ParseLegacyData()
@@ -191,8 +189,7 @@ Public Class CustomActionReferenceSection
   End Sub
 
   Protected Overrides Function CreateElement() As XElement
-    Dim e As XElement = <cw:CustomActionReference Id=<%= Guid.NewGuid().ToString %>/>
-    Return e
+    Return <cw:CustomActionReference Id=<%= Guid.NewGuid().ToString %>/>
   End Function
 
   Friend Overrides Function GetPotentialValuesFor(prop As ProfileSectionProperty) As IEnumerable(Of Object)
@@ -279,8 +276,7 @@ Public Class CustomActionSection
   End Property
 
   Protected Overrides Function CreateElement() As XElement
-    Dim e As XElement = <cw:CustomAction Id=<%= Guid.NewGuid().ToString %>/>
-    Return e
+    Return <cw:CustomAction Id=<%= Guid.NewGuid().ToString %>/>
   End Function
 
   Protected Overrides Sub ParseLegacyData()
@@ -362,8 +358,7 @@ Public Class MakeIndependentActionSection
   End Property
 
   Protected Overrides Function CreateElement() As XElement
-    Dim e As XElement = <cw:MakeIndependentAction Id=<%= Guid.NewGuid().ToString %>/>
-    Return e
+    Return <cw:MakeIndependentAction Id=<%= Guid.NewGuid().ToString %>/>
   End Function
 
   ''' <summary>
@@ -459,8 +454,7 @@ Public Class ActivityActionStepSection
   End Property
 
   Protected Overrides Function CreateElement() As XElement
-    Dim e As XElement = <cw:ActivityActionStep Id=<%= Guid.NewGuid().ToString %>/>
-    Return e
+    Return <cw:ActivityActionStep Id=<%= Guid.NewGuid().ToString %>/>
   End Function
 
   Public Overrides ReadOnly Property DisplayName As String
@@ -491,8 +485,7 @@ Public Class ClearVariableValueActionStepSection
   End Sub
 
   Protected Overrides Function CreateElement() As XElement
-    Dim e As XElement = <cw:ClearVariableValueActionStep Id=<%= Guid.NewGuid().ToString %>/>
-    Return e
+    Return <cw:ClearVariableValueActionStep Id=<%= Guid.NewGuid().ToString %>/>
   End Function
 
   Public Overrides ReadOnly Property DisplayName As String
@@ -522,8 +515,7 @@ Public Class ApplyDefaultValueActionStepSection
   End Sub
 
   Protected Overrides Function CreateElement() As XElement
-    Dim e As XElement = <cw:ApplyDefaultValueActionStep Id=<%= Guid.NewGuid().ToString %>/>
-    Return e
+    Return <cw:ApplyDefaultValueActionStep Id=<%= Guid.NewGuid().ToString %>/>
   End Function
 
   Public Overrides ReadOnly Property DisplayName As String
@@ -560,8 +552,7 @@ Friend Class StoreVariableValueActionStepSection
   End Sub
 
   Protected Overrides Function CreateElement() As XElement
-    Dim e As XElement = <cw:StoreVariableValueActionStep Id=<%= Guid.NewGuid().ToString %>/>
-    Return e
+    Return <cw:StoreVariableValueActionStep Id=<%= Guid.NewGuid().ToString %>/>
   End Function
 
   Public Overrides ReadOnly Property DisplayName As String

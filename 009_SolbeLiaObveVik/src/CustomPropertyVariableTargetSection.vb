@@ -38,8 +38,7 @@ Public Class CustomPropertyVariableTargetSection
     End Property
 
     Protected Overrides Function CreateElement() As XElement
-        Dim e As XElement = <var:CustomProperty Id=<%= Guid.NewGuid().ToString() %>/>
-        Return e
+        Return <var:CustomProperty Id=<%= Guid.NewGuid().ToString() %>/>
     End Function
 
 End Class

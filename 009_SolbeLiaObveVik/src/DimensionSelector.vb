@@ -102,8 +102,7 @@ Namespace SolbeLia.ObveVik
         Public Overrides Function ToXml() As XElement
             ' In VB XML literals, an attribute whose embedded value is Nothing is left out.
             ' Attributes absent on load therefore stay absent here.
-            Dim e As XElement = <var:DimensionSelector Name=<%= _name %> TargetVariableRef=<%= _targetVariableRef %> Value=<%= _value %> Expression=<%= _expression %> SelectionData=<%= _selectionData %>/>
-            Return e
+            Return <var:DimensionSelector Name=<%= _name %> TargetVariableRef=<%= _targetVariableRef %> Value=<%= _value %> Expression=<%= _expression %> SelectionData=<%= _selectionData %>/>
         End Function
 
         ''' <summary>
@@ -111,8 +110,7 @@ Namespace SolbeLia.ObveVik
         ''' SelectionData are dropped.
         ''' </summary>
         Friend Overrides Function ToXmlWithoutValues() As XElement
-            Dim e As XElement = <var:DimensionSelector Name=<%= _name %> TargetVariableRef=<%= _targetVariableRef %>/>
-            Return e
+            Return <var:DimensionSelector Name=<%= _name %> TargetVariableRef=<%= _targetVariableRef %>/>
         End Function
 
         ''' <summary>

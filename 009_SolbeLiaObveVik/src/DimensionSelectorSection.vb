@@ -120,8 +120,7 @@ Public Class DimensionSelectorSection
     ' Protected Methods (1) 
 
     Protected Overrides Function CreateElement() As XElement
-        Dim result As XElement = <var:DimensionSelector Id=<%= Guid.NewGuid.ToString %>/>
-        Return result
+        Return <var:DimensionSelector Id=<%= Guid.NewGuid.ToString %>/>
     End Function
 
     ' Friend Methods (2) 

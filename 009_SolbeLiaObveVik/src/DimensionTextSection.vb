@@ -71,8 +71,7 @@ Public Class DimensionTextSection
     End Function
 
     Protected Overrides Function CreateElement() As XElement
-        Dim result As XElement = <var:DimensionText Id=<%= Guid.NewGuid.ToString %>/>
-        Return result
+        Return <var:DimensionText Id=<%= Guid.NewGuid.ToString %>/>
     End Function
 
     Protected Overrides Sub ParseLegacyData()

@@ -284,8 +284,7 @@ Namespace SolbeLia.ObveVik
         End Property
 
         Protected Overrides Function CreateElement() As XElement
-            Dim result As XElement = <cw:ClassificationRules xmlns:cw="http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd"/>
-            Return result
+            Return <cw:ClassificationRules xmlns:cw="http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd"/>
         End Function
     End Class
 
@@ -313,8 +312,7 @@ Namespace SolbeLia.ObveVik
         End Property
 
         Protected Overrides Function CreateElement() As XElement
-            Dim result As XElement = <cw:ClassificationRules xmlns:cw="http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd"/>
-            Return result
+            Return <cw:ClassificationRules xmlns:cw="http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd"/>
         End Function
     End Class
 
@@ -346,8 +344,7 @@ Namespace SolbeLia.ObveVik
         End Property
 
         Protected Overrides Function CreateElement() As XElement
-            Dim result As XElement = <cw:ClassificationVariables xmlns:cw="http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd"/>
-            Return result
+            Return <cw:ClassificationVariables xmlns:cw="http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd"/>
         End Function
     End Class
 
@@ -375,8 +372,7 @@ Namespace SolbeLia.ObveVik
         End Property
 
         Protected Overrides Function CreateElement() As XElement
-            Dim result As XElement = <cw:ClassificationDefaultValues xmlns:cw="http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd"/>
-            Return result
+            Return <cw:ClassificationDefaultValues xmlns:cw="http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd"/>
         End Function
     End Class
 
@@ -397,8 +393,7 @@ Namespace SolbeLia.ObveVik
         End Sub
 
         Protected Overrides Function CreateElement() As XElement
-            Dim result As XElement = <cw:GlobalClassifications xmlns:cw="http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd"/>
-            Return result
+            Return <cw:GlobalClassifications xmlns:cw="http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd"/>
         End Function
 
 

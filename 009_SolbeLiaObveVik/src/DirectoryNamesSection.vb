@@ -34,8 +34,7 @@ Public Class DirectoryNamesSection
 
     Protected Overrides Function CreateElement() As System.Xml.Linq.XElement
         ' Unlike the block elements, the container element is created without an Id.
-        Dim e As System.Xml.Linq.XElement = <fn:DirectoryNameDefinitions/>
-        Return e
+        Return <fn:DirectoryNameDefinitions/>
     End Function
 End Class
 
@@ -57,8 +56,7 @@ Public Class ParentValueSection
     Protected Overrides Function CreateElement() As System.Xml.Linq.XElement
         ' Each new block gets a freshly generated GUID as its Id, so blocks created separately get
         ' distinct Ids.
-        Dim e As System.Xml.Linq.XElement = <fn:ParentValue Id=<%= Guid.NewGuid.ToString %>/>
-        Return e
+        Return <fn:ParentValue Id=<%= Guid.NewGuid.ToString %>/>
     End Function
 End Class
 
@@ -89,8 +87,7 @@ Public Class PageNameSection
     End Property
 
     Protected Overrides Function CreateElement() As System.Xml.Linq.XElement
-        Dim e As System.Xml.Linq.XElement = <fn:PageName Id=<%= Guid.NewGuid.ToString %>/>
-        Return e
+        Return <fn:PageName Id=<%= Guid.NewGuid.ToString %>/>
     End Function
 End Class
 
@@ -121,8 +118,7 @@ Public Class PageNumberSection
     End Sub
 
     Protected Overrides Function CreateElement() As System.Xml.Linq.XElement
-        Dim e As System.Xml.Linq.XElement = <fn:PageNumber Id=<%= Guid.NewGuid.ToString %>/>
-        Return e
+        Return <fn:PageNumber Id=<%= Guid.NewGuid.ToString %>/>
     End Function
 End Class
 
@@ -142,8 +138,7 @@ Public Class OriginalValueSection
     End Sub
 
     Protected Overrides Function CreateElement() As System.Xml.Linq.XElement
-        Dim e As System.Xml.Linq.XElement = <fn:OriginalValue Id=<%= Guid.NewGuid.ToString %>/>
-        Return e
+        Return <fn:OriginalValue Id=<%= Guid.NewGuid.ToString %>/>
     End Function
 End Class
 
@@ -167,8 +162,7 @@ Public Class GuidSection
     End Sub
 
     Protected Overrides Function CreateElement() As System.Xml.Linq.XElement
-        Dim e As System.Xml.Linq.XElement = <fn:Guid Id=<%= Guid.NewGuid.ToString %>/>
-        Return e
+        Return <fn:Guid Id=<%= Guid.NewGuid.ToString %>/>
     End Function
 
     <PropertyCategory("GeneralProperties")>
@@ -204,8 +198,7 @@ Public Class TimestampSection
     End Sub
 
     Protected Overrides Function CreateElement() As System.Xml.Linq.XElement
-        Dim e As System.Xml.Linq.XElement = <fn:Timestamp Id=<%= Guid.NewGuid.ToString %>/>
-        Return e
+        Return <fn:Timestamp Id=<%= Guid.NewGuid.ToString %>/>
     End Function
 
     <PropertyCategory("GeneralProperties")>
@@ -263,8 +256,7 @@ Public Class VariableValueSection
     Protected Overrides Function CreateElement() As System.Xml.Linq.XElement
         ' A new block references no variable and stores UseParentValueWhenEmpty as "False". Until
         ' a variable is chosen, DisplayName shows "?" in quotes.
-        Dim e As System.Xml.Linq.XElement = <fn:Parameter Id=<%= Guid.NewGuid.ToString %> ParameterRef=<%= String.Empty %> UseParentValueWhenEmpty=<%= False.ToString(Globalization.CultureInfo.InvariantCulture) %>/>
-        Return e
+        Return <fn:Parameter Id=<%= Guid.NewGuid.ToString %> ParameterRef=<%= String.Empty %> UseParentValueWhenEmpty=<%= False.ToString(Globalization.CultureInfo.InvariantCulture) %>/>
     End Function
 
     <PropertyCategory("GeneralProperties")>
@@ -319,8 +311,7 @@ Public Class VaultRootSection
     End Sub
 
     Protected Overrides Function CreateElement() As System.Xml.Linq.XElement
-        Dim e As System.Xml.Linq.XElement = <fn:VaultRoot Id=<%= Guid.NewGuid.ToString %> VaultRef=<%= String.Empty %>/>
-        Return e
+        Return <fn:VaultRoot Id=<%= Guid.NewGuid.ToString %> VaultRef=<%= String.Empty %>/>
     End Function
 
     <PropertyCategory("GeneralProperties")>
@@ -365,8 +356,7 @@ Public Class StringLiteralSection
     End Sub
 
     Protected Overrides Function CreateElement() As System.Xml.Linq.XElement
-        Dim e As System.Xml.Linq.XElement = <fn:String Id=<%= Guid.NewGuid.ToString %> Value=<%= String.Empty %>/>
-        Return e
+        Return <fn:String Id=<%= Guid.NewGuid.ToString %> Value=<%= String.Empty %>/>
     End Function
 
     <IsEditableProperty()>

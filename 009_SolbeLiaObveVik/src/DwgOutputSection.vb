@@ -75,8 +75,7 @@ Namespace SolbeLia.ObveVik
 
         Protected Overrides Function CreateElement() As XElement
             ' Every call makes a fresh Id, so each newly created element gets its own identity.
-            Dim me_e = <cw:DwgOutput Id=<%= Guid.NewGuid.ToString %>/>
-            Return me_e
+            Return <cw:DwgOutput Id=<%= Guid.NewGuid.ToString %>/>
         End Function
 
         Public Overrides Function RequiresActivatingDocument() As Boolean

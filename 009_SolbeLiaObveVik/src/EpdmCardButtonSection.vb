@@ -91,8 +91,7 @@ Namespace SolbeLia.ObveVik
 
 
         Protected Overrides Function CreateElement() As XElement
-            Dim oResult As XElement = <cw:EpdmCardButtonDefinition Id="TempId"/>
-            Return oResult
+            Return <cw:EpdmCardButtonDefinition Id="TempId"/>
         End Function
 
 

@@ -202,8 +202,7 @@ Public Class EpdmHooksSection
     End Sub
 
     Protected Overrides Function CreateElement() As System.Xml.Linq.XElement
-        Dim elmt = <cw:Hooks/>
-        Return elmt
+        Return <cw:Hooks/>
     End Function
 
 End Class

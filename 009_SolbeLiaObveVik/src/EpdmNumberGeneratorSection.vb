@@ -34,8 +34,7 @@ Namespace SolbeLia.ObveVik
         End Property
 
         Protected Overrides Function CreateElement() As XElement
-            Dim en = <EpdmNumberGenerator Id=<%= Guid.NewGuid.ToString %>></EpdmNumberGenerator>
-            Return en
+            Return <EpdmNumberGenerator Id=<%= Guid.NewGuid.ToString %>></EpdmNumberGenerator>
         End Function
 
         <IsProfileSectionReference>

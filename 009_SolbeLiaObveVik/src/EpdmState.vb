@@ -11,8 +11,7 @@ Public Class EpdmState
 
     Public Overrides Function ToXml() As XElement
         ' Only StateId is written; other attributes of the parsed element are not carried over.
-        Dim element = <cw:EpdmState StateId=<%= Me.StateId %>/>
-        Return element
+        Return <cw:EpdmState StateId=<%= Me.StateId %>/>
     End Function
 
     Public Shared Function Parse(ByVal e As XElement) As EpdmState

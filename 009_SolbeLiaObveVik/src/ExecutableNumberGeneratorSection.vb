@@ -64,8 +64,7 @@ Namespace SolbeLia.ObveVik
 
     Protected Overrides Function CreateElement() As XElement
       ' Every newly created element gets a fresh GUID as its Id.
-      Dim element = <cw:ExecutableNumberGenerator Id=<%= Guid.NewGuid().ToString() %>/>
-      Return element
+      Return <cw:ExecutableNumberGenerator Id=<%= Guid.NewGuid().ToString() %>/>
     End Function
 
     ''' <summary>

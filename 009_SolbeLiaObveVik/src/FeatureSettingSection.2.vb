@@ -31,8 +31,7 @@ Namespace SolbeLia.ObveVik
         Protected Overrides Function CreateElement() As XElement
             ' New settings get a fresh GUID Id and default to a string type, stored as
             ' "System.String".
-            Dim ele = <cw:FeatureSetting Id=<%= Guid.NewGuid.ToString %> Type=<%= GetType(String).FullName %>/>
-            Return ele
+            Return <cw:FeatureSetting Id=<%= Guid.NewGuid.ToString %> Type=<%= GetType(String).FullName %>/>
         End Function
     End Class
 

@@ -54,8 +54,7 @@ Public Class FeaturesSection
     Protected Overrides Function CreateElement() As System.Xml.Linq.XElement
         ' The cw prefix comes from this file's Imports, so the new empty list is created in the
         ' profile's schema namespace.
-        Dim el As XElement = <cw:Features/>
-        Return el
+        Return <cw:Features/>
     End Function
 
 End Class

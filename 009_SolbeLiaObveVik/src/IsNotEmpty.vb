@@ -23,8 +23,7 @@ Namespace SolbeLia.ObveVik
     End Function
 
     Public Overrides Function ToXml() As XElement
-      Dim ifValElement As XElement = <var:IsNotEmpty Id="TempId"/>
-      Return ifValElement
+      Return <var:IsNotEmpty Id="TempId"/>
     End Function
 
     Public Overrides ReadOnly Property InvalidMessage As String

@@ -269,8 +269,7 @@ Namespace SolbeLia.ObveVik
         ''' A new section starts with an empty CachePath and one empty Data child.
         ''' </summary>
         Protected Overrides Function CreateElement() As XElement
-            Dim result = <cw:Lists CachePath=""><cw:Data/></cw:Lists>
-            Return result
+            Return <cw:Lists CachePath=""><cw:Data/></cw:Lists>
         End Function
 
         ''' <summary>

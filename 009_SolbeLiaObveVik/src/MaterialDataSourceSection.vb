@@ -25,8 +25,7 @@ Namespace SolbeLia.ObveVik
 
         Protected Overrides Function CreateElement() As XElement
             ' Every new element gets a fresh GUID Id, so two created sections never share an Id.
-            Dim result = <cw:MaterialDataSource Id=<%= Guid.NewGuid.ToString() %>/>
-            Return result
+            Return <cw:MaterialDataSource Id=<%= Guid.NewGuid.ToString() %>/>
         End Function
 
         ''' <summary>

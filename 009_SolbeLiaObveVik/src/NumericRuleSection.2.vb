@@ -47,8 +47,7 @@ Namespace SolbeLia.ObveVik
         Protected Overrides Function CreateElement() As XElement
             ' New numeric rules default to LessThan with a fresh Id and no Value, so until a Value
             ' is set the comparer built from it returns False for every input.
-            Dim element As XElement = <cw:NumericRule Id=<%= Guid.NewGuid().ToString() %> Operator=<%= NumericRuleOperator.LessThan %>/>
-            Return element
+            Return <cw:NumericRule Id=<%= Guid.NewGuid().ToString() %> Operator=<%= NumericRuleOperator.LessThan %>/>
         End Function
 
         Private _comperer As Func(Of String, Boolean)

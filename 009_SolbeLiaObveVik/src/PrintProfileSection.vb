@@ -169,8 +169,7 @@ Namespace SolbeLia.ObveVik
 #Region "Overrides"
 
         Protected Overrides Function CreateElement() As XElement
-            Dim me_e = <cw:PrintProfile Id=<%= Guid.NewGuid.ToString %>/>
-            Return me_e
+            Return <cw:PrintProfile Id=<%= Guid.NewGuid.ToString %>/>
         End Function
 
         Protected Overrides Sub ParseLegacyData()

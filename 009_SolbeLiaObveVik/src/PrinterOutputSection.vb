@@ -30,8 +30,7 @@ Namespace SolbeLia.ObveVik
 #Region "Overrides"
 
         Protected Overrides Function CreateElement() As XElement
-            Dim e = <cw:PrinterOutput Id=<%= Guid.NewGuid.ToString %>/>
-            Return e
+            Return <cw:PrinterOutput Id=<%= Guid.NewGuid.ToString %>/>
         End Function
 
         Public Overrides Function GetHelpTopic(ByVal groupName As String) As Tuple(Of String, String)

@@ -20,8 +20,7 @@ Public Class OnApplyCustomActionReferencesSection
   End Sub
 
   Protected Overrides Function CreateElement() As XElement
-    Dim e As XElement = <cw:OnApplyCustomActionReferences/>
-    Return e
+    Return <cw:OnApplyCustomActionReferences/>
   End Function
 End Class
 
@@ -42,8 +41,7 @@ Public Class CustomActionReferencesSection
   Protected Overrides Function CreateElement() As XElement
     ' This name ends in "Section", unlike its siblings. Changing it would stop saved elements of
     ' this kind from matching.
-    Dim e As XElement = <cw:CustomActionReferencesSection/>
-    Return e
+    Return <cw:CustomActionReferencesSection/>
   End Function
 End Class
 
@@ -62,8 +60,7 @@ Public Class ForEachItemCustomActionReferencesSection
   End Sub
 
   Protected Overrides Function CreateElement() As XElement
-    Dim e As XElement = <cw:ForEachItemCustomActionReferences/>
-    Return e
+    Return <cw:ForEachItemCustomActionReferences/>
   End Function
 End Class
 End Namespace

@@ -22,8 +22,7 @@ Namespace SolbeLia.ObveVik
 
     Protected Overrides Function CreateElement() As XElement
       ' New controls start with NewNumberTitle set to "New".
-      Dim el As XElement = <cw:NumberSequenceControl Id=<%= Guid.NewGuid().ToString() %> NewNumberTitle="New"/>
-      Return el
+      Return <cw:NumberSequenceControl Id=<%= Guid.NewGuid().ToString() %> NewNumberTitle="New"/>
     End Function
 
   End Class
@@ -150,8 +149,7 @@ Namespace SolbeLia.ObveVik
 
 
     Protected Overrides Function CreateElement() As XElement
-      Dim el As XElement = <cw:CommandButton Id=<%= Guid.NewGuid().ToString() %>/>
-      Return el
+      Return <cw:CommandButton Id=<%= Guid.NewGuid().ToString() %>/>
     End Function
 
     ''' <summary>

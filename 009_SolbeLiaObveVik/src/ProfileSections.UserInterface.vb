@@ -52,8 +52,7 @@ Namespace SolbeLia.ObveVik
 
 
     Protected Overrides Function CreateElement() As XElement
-      Dim el As XElement = <cw:Variable Id=<%= Guid.NewGuid().ToString() %>/>
-      Return el
+      Return <cw:Variable Id=<%= Guid.NewGuid().ToString() %>/>
     End Function
 
     Protected Overrides Sub ParseLegacyData()

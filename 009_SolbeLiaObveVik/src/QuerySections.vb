@@ -48,8 +48,7 @@ Namespace SolbeLia.ObveVik
 
 		Protected Overrides Function CreateElement() As XElement
 			' New columns get a GUID Id, so their parameter name is "@" followed by that GUID.
-			Dim result As XElement = <cw:Column Id=<%= Guid.NewGuid.ToString() %>/>
-			Return result
+			Return <cw:Column Id=<%= Guid.NewGuid.ToString() %>/>
 		End Function
 
 		Protected Overrides Sub ParseLegacyData()

@@ -332,8 +332,7 @@ Namespace SolbeLia.ObveVik
     End Sub
 
     Protected Overrides Function CreateElement() As XElement
-      Dim element = <cw:CopyMode Id=<%= Guid.NewGuid().ToString() %>/>
-      Return element
+      Return <cw:CopyMode Id=<%= Guid.NewGuid().ToString() %>/>
     End Function
 
   End Class
@@ -378,8 +377,7 @@ Namespace SolbeLia.ObveVik
     End Property
 
     Protected Overrides Function CreateElement() As XElement
-      Dim element = <cw:Modes/>
-      Return element
+      Return <cw:Modes/>
     End Function
 
   End Class
@@ -426,8 +424,7 @@ Namespace SolbeLia.ObveVik
 #End Region
 
     Protected Overrides Function CreateElement() As XElement
-      Dim element = <cw:PrintMode Id=<%= Guid.NewGuid().ToString() %>/>
-      Return element
+      Return <cw:PrintMode Id=<%= Guid.NewGuid().ToString() %>/>
     End Function
 
     Protected Overrides Sub ParseLegacyData()

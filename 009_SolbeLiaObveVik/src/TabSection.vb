@@ -55,8 +55,7 @@ Partial Public Class TabSection
     ''' </summary>
     Protected Overrides Function CreateElement() As XElement
         ' Every new tab element gets a fresh GUID Id.
-        Dim retval = <cw:TabItem Id=<%= System.Guid.NewGuid().ToString() %>/>
-        Return retval
+        Return <cw:TabItem Id=<%= System.Guid.NewGuid().ToString() %>/>
     End Function
 
     '--------------------------------------------------------------------------------------------------------------------------

@@ -38,8 +38,7 @@ Namespace SolbeLia.ObveVik
     End Sub
 
     Protected Overrides Function CreateElement() As System.Xml.Linq.XElement
-      Dim e As XElement = <cw:Commands/>
-      Return e
+      Return <cw:Commands/>
     End Function
 
   End Class

@@ -25,8 +25,7 @@ Namespace SolbeLia.ObveVik
 #Region "Protected Overrides"
 
     Protected Overrides Function CreateElement() As XElement
-      Dim result = <cw:Exports/>
-      Return result
+      Return <cw:Exports/>
     End Function
 
 #End Region

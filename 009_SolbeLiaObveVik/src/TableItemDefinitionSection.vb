@@ -23,8 +23,7 @@ Public Class TableItemReferencesSection
     End Sub
 
     Protected Overrides Function CreateElement() As XElement
-        Dim e = <cw:TableItemReferences/>
-        Return e
+        Return <cw:TableItemReferences/>
     End Function
 End Class
 
@@ -125,8 +124,7 @@ Public Class VariableColumnSection
 
     Protected Overrides Function CreateElement() As XElement
         ' A newly created column element always carries a fresh Id.
-        Dim e = <cw:VariableColumn Id=<%= Guid.NewGuid.ToString %>/>
-        Return e
+        Return <cw:VariableColumn Id=<%= Guid.NewGuid.ToString %>/>
     End Function
 
     Public Overrides ReadOnly Property DisplayName As String
@@ -420,8 +418,7 @@ Public Class TableItemDefinitionSection
     End Function
 
     Protected Overrides Function CreateElement() As XElement
-        Dim e = <cw:TableItemDefinition Id=<%= Guid.NewGuid %>/>
-        Return e
+        Return <cw:TableItemDefinition Id=<%= Guid.NewGuid %>/>
     End Function
 
     Private _cachedMapper As Func(Of IDictionary(Of String, Object), IDictionary(Of String, Object)) = Nothing
@@ -616,8 +613,7 @@ Public Class TableItemReferenceDefinitionSection
         End Set
     End Property
     Protected Overrides Function CreateElement() As XElement
-        Dim e = <cw:TableItemReferenceDefinition Id=<%= Guid.NewGuid %>/>
-        Return e
+        Return <cw:TableItemReferenceDefinition Id=<%= Guid.NewGuid %>/>
     End Function
 
 End Class

@@ -48,8 +48,7 @@ Namespace SolbeLia.ObveVik
     End Sub
 
     Protected Overrides Function CreateElement() As System.Xml.Linq.XElement
-      Dim e As XElement = <cw:TableViews/>
-      Return e
+      Return <cw:TableViews/>
     End Function
 
     Public Overrides Function ToString() As String

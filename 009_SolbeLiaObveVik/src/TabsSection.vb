@@ -66,8 +66,7 @@ Partial Public Class TabsSection
 	Protected Overrides Function CreateElement() As XElement
 		' Every new element gets a fresh GUID Id. Legacy UserInterface conversion maps TabControl
 		' elements to this class.
-		Dim retval = <cw:TabControl Id=<%= System.Guid.NewGuid().ToString() %>/>
-		Return retval
+		Return <cw:TabControl Id=<%= System.Guid.NewGuid().ToString() %>/>
 	End Function
 
 	'--------------------------------------------------------------------------------------------------------------------------

@@ -24,8 +24,7 @@ Namespace SolbeLia.ObveVik
         End Sub
 
         Protected Overrides Function CreateElement() As XElement
-            Dim en = <TextFile Id=<%= Guid.NewGuid.ToString %>></TextFile>
-            Return en
+            Return <TextFile Id=<%= Guid.NewGuid.ToString %>></TextFile>
         End Function
 
         Public Overrides ReadOnly Property IsBuiltinSection As Boolean

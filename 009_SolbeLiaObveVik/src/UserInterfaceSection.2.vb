@@ -91,8 +91,7 @@ Partial Public Class UserInterfaceSection
 	'----------------------------------------------------------------------------------------------------------------------------
 	Protected Overrides Function CreateElement() As XElement
 		' Every new user interface element gets a fresh GUID Id.
-		Dim retval = <cw:UserInterface Id=<%= System.Guid.NewGuid().ToString() %>/>
-		Return retval
+		Return <cw:UserInterface Id=<%= System.Guid.NewGuid().ToString() %>/>
 	End Function
 
 	'--------------------------------------------------------------------------------------------------------------------------

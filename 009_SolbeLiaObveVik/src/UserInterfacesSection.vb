@@ -36,8 +36,7 @@ Partial Public Class UserInterfacesSection
 	'----------------------------------------------------------------------------------------------------------------------------
 	Protected Overrides Function CreateElement() As XElement
 		' A single wrapper element, so unlike user-defined sections it carries no Id.
-		Dim retval = <cw:UserInterfaces/>
-		Return retval
+		Return <cw:UserInterfaces/>
 	End Function
 
 	'--------------------------------------------------------------------------------------------------------------------------

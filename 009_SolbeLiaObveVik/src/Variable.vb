@@ -48,8 +48,7 @@ Namespace SolbeLia.ObveVik
         Protected Overrides Function CreateElement() As XElement
             ' Each call creates a new random GUID, so every newly created group element gets a
             ' distinct Id.
-            Dim result As XElement = <var:VariableDefinitionGroup Id=<%= System.Guid.NewGuid().ToString() %> xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
-            Return result
+            Return <var:VariableDefinitionGroup Id=<%= System.Guid.NewGuid().ToString() %> xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
         End Function
 
         Protected Overrides Function GetTypeForTypeName() As System.Type

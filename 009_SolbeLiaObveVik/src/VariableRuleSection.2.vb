@@ -104,8 +104,7 @@ Namespace SolbeLia.ObveVik
         ''' </remarks>
         Protected Overrides Function CreateElement() As XElement
             ' New variable rules default to the Equals operator with a fresh Id.
-            Dim element As XElement = <cw:VariableRule Id=<%= Guid.NewGuid().ToString() %> Operator=<%= VariableRuleOperator.Equals %>/>
-            Return element
+            Return <cw:VariableRule Id=<%= Guid.NewGuid().ToString() %> Operator=<%= VariableRuleOperator.Equals %>/>
         End Function
 
         ''' <summary>

@@ -44,8 +44,7 @@ Namespace SolbeLia.ObveVik
         End Function
 
         Protected Overrides Function CreateElement() As XElement
-            Dim result As XElement = <var:MinLength xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
-            Return result
+            Return <var:MinLength xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
         End Function
 
         Public Overrides ReadOnly Property InvalidMessage As String
@@ -87,8 +86,7 @@ Namespace SolbeLia.ObveVik
         End Property
 
         Protected Overrides Function CreateElement() As XElement
-            Dim result As XElement = <var:MaxLength xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
-            Return result
+            Return <var:MaxLength xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
         End Function
 
         Protected Overrides Function InternalIsValid(ByVal value As String) As Boolean
@@ -166,8 +164,7 @@ Namespace SolbeLia.ObveVik
         End Function
 
         Protected Overrides Function CreateElement() As XElement
-            Dim result As XElement = <var:ExactString xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
-            Return result
+            Return <var:ExactString xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
         End Function
 
         Public Overrides ReadOnly Property InvalidMessage As String
@@ -219,8 +216,7 @@ Namespace SolbeLia.ObveVik
         End Function
 
         Protected Overrides Function CreateElement() As XElement
-            Dim result As XElement = <var:IsMatch xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
-            Return result
+            Return <var:IsMatch xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
         End Function
 
         Public Overrides ReadOnly Property InvalidMessage As String
@@ -263,8 +259,7 @@ Namespace SolbeLia.ObveVik
         End Function
 
         Protected Overrides Function CreateElement() As XElement
-            Dim result As XElement = <var:StartsWith xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
-            Return result
+            Return <var:StartsWith xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
         End Function
 
         Public Overrides ReadOnly Property InvalidMessage As String
@@ -304,8 +299,7 @@ Namespace SolbeLia.ObveVik
         End Function
 
         Protected Overrides Function CreateElement() As XElement
-            Dim result As XElement = <var:EndsWith xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
-            Return result
+            Return <var:EndsWith xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
         End Function
 
         Public Overrides ReadOnly Property InvalidMessage As String
@@ -358,8 +352,7 @@ Namespace SolbeLia.ObveVik
         End Function
 
         Protected Overrides Function CreateElement() As XElement
-            Dim result As XElement = <var:IsRegexMatch xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
-            Return result
+            Return <var:IsRegexMatch xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
         End Function
 
         Public Overrides ReadOnly Property InvalidMessage As String
@@ -406,8 +399,7 @@ Namespace SolbeLia.ObveVik
         End Function
 
         Protected Overrides Function CreateElement() As XElement
-            Dim result As XElement = <var:ActivityValidition xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
-            Return result
+            Return <var:ActivityValidition xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
         End Function
     End Class
 
@@ -443,8 +435,7 @@ Namespace SolbeLia.ObveVik
         End Function
 
         Protected Overrides Function CreateElement() As XElement
-            Dim result As XElement = <var:IsInteger xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
-            Return result
+            Return <var:IsInteger xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
         End Function
 
         Public Overrides ReadOnly Property InvalidMessage As String
@@ -487,8 +478,7 @@ Namespace SolbeLia.ObveVik
         End Function
 
         Protected Overrides Function CreateElement() As XElement
-            Dim result As XElement = <var:IsDecimal xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
-            Return result
+            Return <var:IsDecimal xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
         End Function
 
         Public Overrides ReadOnly Property InvalidMessage As String
@@ -543,8 +533,7 @@ Namespace SolbeLia.ObveVik
         End Function
 
         Protected Overrides Function CreateElement() As XElement
-            Dim result As XElement = <var:MinInteger xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
-            Return result
+            Return <var:MinInteger xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
         End Function
 
         Public Overrides ReadOnly Property InvalidMessage As String
@@ -598,8 +587,7 @@ Namespace SolbeLia.ObveVik
         End Function
 
         Protected Overrides Function CreateElement() As XElement
-            Dim result As XElement = <var:MaxInteger xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
-            Return result
+            Return <var:MaxInteger xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
         End Function
 
         Public Overrides ReadOnly Property InvalidMessage As String
@@ -642,8 +630,7 @@ Namespace SolbeLia.ObveVik
         End Function
 
         Protected Overrides Function CreateElement() As XElement
-            Dim result As XElement = <var:IsNumeric xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
-            Return result
+            Return <var:IsNumeric xmlns:var="http://www.solbelia.com/Schemas/VariableDefinition.1.0.0.xsd"/>
         End Function
     End Class
 End Namespace

@@ -141,8 +141,7 @@ Namespace SolbeLia.ObveVik
         ''' Each new XML export element gets its own GUID Id.
         ''' </summary>
         Protected Overrides Function CreateElement() As XElement
-            Dim e As XElement = <cw:XmlExport Id=<%= Guid.NewGuid().ToString() %>/>
-            Return e
+            Return <cw:XmlExport Id=<%= Guid.NewGuid().ToString() %>/>
         End Function
     End Class
 End Namespace

@@ -25,8 +25,7 @@ Namespace SolbeLia.ObveVik
         End Property
 
         Protected Overrides Function CreateElement() As XElement
-            Dim en = <XmlNumberGenerator Id=<%= Guid.NewGuid.ToString %>></XmlNumberGenerator>
-            Return en
+            Return <XmlNumberGenerator Id=<%= Guid.NewGuid.ToString %>></XmlNumberGenerator>
         End Function
 
         <IsFileInfoProperty("Counter Files(*.cwnumx)|*.cwnumx|All files (*.*)|*.*")>

@@ -87,13 +87,11 @@ Public MustInherit Class ReleaseNotesQueryBase
     End Function
 
     Protected Function CreateAffectsVersionElement(ByVal versionRef As String) As XElement
-        Dim e As XElement = <rel:AffectsVersion VersionRef=<%= versionRef %> xmlns:rel="http://www.solbelia.com/Schemas/ReleaseNotes.1.1.0.xsd"/>
-        Return e
+        Return <rel:AffectsVersion VersionRef=<%= versionRef %> xmlns:rel="http://www.solbelia.com/Schemas/ReleaseNotes.1.1.0.xsd"/>
     End Function
 
     Protected Function CreateFixVersionElement(ByVal versionRef As String) As XElement
-        Dim e As XElement = <rel:FixVersion VersionRef=<%= versionRef %> xmlns:rel="http://www.solbelia.com/Schemas/ReleaseNotes.1.1.0.xsd"/>
-        Return e
+        Return <rel:FixVersion VersionRef=<%= versionRef %> xmlns:rel="http://www.solbelia.com/Schemas/ReleaseNotes.1.1.0.xsd"/>
     End Function
 
     ' Properties
