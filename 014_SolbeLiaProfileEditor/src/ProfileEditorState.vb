@@ -94,8 +94,7 @@ Public Class ProfileEditorState
             Try
                 Using fs As New FileStream(fileRes, FileMode.Open)
                     Dim formatter As New DataContractSerializer(GetType(ProfileEditorState))
-                    Dim s = CType(formatter.ReadObject(fs), ProfileEditorState)
-                    Return s
+                    Return CType(formatter.ReadObject(fs), ProfileEditorState)
                 End Using
             Catch ex As SerializationException
                 ' Something went wrong in serialization, just return a new state.

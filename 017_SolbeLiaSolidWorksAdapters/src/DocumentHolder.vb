@@ -322,8 +322,7 @@ Public Class DocumentHolder
 
     Public Overrides Function ToString() As String
         Dim shortName = Path.GetFileName(_fullPath)
-        Dim result = String.Format("{0} for {1}", Me.GetType.Name, shortName)
-        Return result
+        Return String.Format("{0} for {1}", Me.GetType.Name, shortName)
     End Function
 
 End Class

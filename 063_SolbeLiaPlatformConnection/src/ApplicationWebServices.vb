@@ -24,8 +24,7 @@ Public Class ApplicationWebServices
 
     Public Async Function GetLoginTicket() As Task(Of LoginTicketResult)
         Dim uriBuilder = Me.UriBuilder.WithPath("ticket/get?runasctx=preferred")
-        Dim result As LoginTicketResult = Await Api.GetObject(Of LoginTicketResult)(uriBuilder)
-        Return result
+        Return Await Api.GetObject(Of LoginTicketResult)(uriBuilder)
     End Function
 
 End Class

@@ -12,8 +12,7 @@ Public Class Passport
     ''' </summary>
     Public Async Function GetLoginTicket() As Task(Of LoginTicketResult)
         Dim ub = UriBuilder.WithPath("/login?action=get_auth_params")
-        Dim result As LoginTicketResult = Await Api.GetObject(Of LoginTicketResult)(ub)
-        Return result
+        Return Await Api.GetObject(Of LoginTicketResult)(ub)
 
     End Function
 

@@ -170,8 +170,7 @@ Public Class TextFile
                                     DataTableRef=<%= Me.TableRef %>
                                     Separator=<%= Me.Separator %>/>
 
-        Dim result As XElement = e
-        Return result
+        Return e
     End Function
 
 End Class

@@ -163,8 +163,7 @@ Public Class XmlFile
                                     DataTableRef=<%= Me.TableRef %>
                                     StylesheetName=<%= Me.StyleSheetName %>/>
 
-        Dim result As XElement = e
-        Return result
+        Return e
     End Function
 
 End Class

@@ -84,8 +84,7 @@ Partial Public Class Image
 
 #Region "Image handling"
     Private Function CreateImageContent(ByVal source As String) As System.Windows.Controls.Image
-        Dim result = New System.Windows.Controls.Image With {.Source = New System.Windows.Media.Imaging.BitmapImage(New System.Uri(source))}
-        Return result
+        Return New System.Windows.Controls.Image With {.Source = New System.Windows.Media.Imaging.BitmapImage(New System.Uri(source))}
     End Function
 #End Region
 

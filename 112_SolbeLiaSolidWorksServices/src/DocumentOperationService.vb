@@ -289,8 +289,7 @@ Public Class DocumentOperationService
     Public Function EditRebuildDocument(ByVal document As IDocumentInfo) As Boolean Implements IDocumentOperationService.EditRebuildDocument
         Dim model As ModelDoc2 = _solidWorks.GetOpenDocument(document.FullPath)
         ' The document must already be open here; CanEditRebuildDocument does not check that.
-        Dim result As Boolean = model.EditRebuild3()
-        Return result
+        Return model.EditRebuild3()
     End Function
 
     Public Function CanActivateFeature(ByVal document As IDocumentInfo, ByVal feature As IFeatureInfo) As Boolean Implements IDocumentOperationService.CanActivateFeature

@@ -21,8 +21,7 @@ Namespace SolbeLia.ObveVik.Activities
     ''' A new setting is built on each run. Prompt is set later by the base UpdateList.
     ''' </summary>
     Protected Overrides Function GetItem(c As NativeActivityContext) As IPromptOption
-      Dim result = New BooleanSetting With {.Value = Me.Value.Get(c)}
-      Return result
+      Return New BooleanSetting With {.Value = Me.Value.Get(c)}
     End Function
 
   End Class

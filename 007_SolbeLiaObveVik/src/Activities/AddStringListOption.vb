@@ -28,8 +28,7 @@ Namespace SolbeLia.ObveVik.Activities
     ''' AddPromptOption.UpdateList.
     ''' </summary>
     Protected Overrides Function GetItem(c As NativeActivityContext) As IPromptOption
-      Dim result = New StringListSetting With {.Value = Me.Value.Get(c), .Height = Me.Height.Get(c)}
-      Return result
+      Return New StringListSetting With {.Value = Me.Value.Get(c), .Height = Me.Height.Get(c)}
     End Function
 
   End Class

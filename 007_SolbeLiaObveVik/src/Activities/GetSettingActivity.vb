@@ -151,8 +151,7 @@ Namespace SolbeLia.ObveVik.Activities
 
 			Dim stgName As String = Me.SettingName.[Get](context)
 
-			Dim result As Setting = sectionPath.Settings(stgName)
-			Return result
+			Return sectionPath.Settings(stgName)
 		End Function
 
 		''' <summary>Name of the sub-section inside ActivitySettings section of resource file</summary>
