@@ -196,7 +196,7 @@ namespace SolbeLia.Wpf
             }
             catch (Exception ex)
             {
-                Trace.WriteLine((object)ex);
+                Trace.WriteLine(ex);
                 throw;
             }
         }

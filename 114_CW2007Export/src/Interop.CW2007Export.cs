@@ -77,7 +77,7 @@ namespace CW2007Export
                 ref tmpGuid, out tmp);
     
             this.m_ConnectionPoint = 
-                ((global::System.Runtime.InteropServices.ComTypes.IConnectionPoint)(tmp));
+                tmp;
     
             this.m_aEventSinkHelpers = new global::System.Collections.ArrayList();
         }

@@ -288,7 +288,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.Controls {
 		/// </summary>
 		internal bool IsOnMinimizedRibbonPopup {
 			get {
-				Ribbon ribbon = PopupControlService.FindOwningPopup((DependencyObject)this) as Ribbon;
+				Ribbon ribbon = PopupControlService.FindOwningPopup(this) as Ribbon;
 				if (ribbon != null)
 					return ribbon.IsMinimized;
 

@@ -22,7 +22,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.Controls {
             double maxWidth = 0;
             for (int index = 0; index < Math.Min(3, this.Children.Count); index++) {
                 marginSizes[index] = this.Children[index].DesiredSize;
-                paddedMarginSizes[index] = (Size)RibbonControlService.GetPaddedMargin(this.Children[index]);
+                paddedMarginSizes[index] = RibbonControlService.GetPaddedMargin(this.Children[index]);
                 maxWidth = Math.Max(maxWidth, paddedMarginSizes[index].Width);
             }
             if (!isVertical)

@@ -431,7 +431,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.Controls {
 		/// Gets an enumerator for the logical child elements of this element.
 		/// </summary>
 		protected override IEnumerator LogicalChildren {
-			get { return ((Collection<Group>)Items).GetEnumerator(); }
+			get { return Items.GetEnumerator(); }
 		}
 
 		/// <summary>

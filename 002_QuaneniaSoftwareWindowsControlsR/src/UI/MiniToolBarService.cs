@@ -65,7 +65,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.UI {
 				if (this.popupReference.IsAlive) {
 					popup = (Popup)this.popupReference.Target;
 					popup.IsOpen = false;
-					((ContentControl)popup.Child).Content = (object)null;
+					((ContentControl)popup.Child).Content = null;
 					this.popupReference = null;
 					this.quickDismissed = false;
 					this.quickDismissedInitialClientDistance = 0;
@@ -102,7 +102,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.UI {
 			if ((this.popupReference != null) && (this.popupReference.IsAlive)) {
 				popup = (Popup)this.popupReference.Target;
 				toolBar = (QuaneniaSoftware.Windows.Controls.Ribbon.Controls.MiniToolBar)((ContentControl)popup.Child).Content;
-				this.quickDismissedInitialClientDistance = this.GetClientDistance(toolBar, Mouse.GetPosition((IInputElement)toolBar));
+				this.quickDismissedInitialClientDistance = this.GetClientDistance(toolBar, Mouse.GetPosition(toolBar));
 				toolBar.Opacity = 1;
 			}
 		}
@@ -142,7 +142,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.UI {
 			if ((!e.Handled) && (this.popupReference != null) && (this.popupReference.IsAlive)) {
 				popup = (Popup)this.popupReference.Target;
 				toolBar = (QuaneniaSoftware.Windows.Controls.Ribbon.Controls.MiniToolBar)((ContentControl)popup.Child).Content;
-				this.UpdateOpacity(toolBar, e.GetPosition((IInputElement)toolBar));
+				this.UpdateOpacity(toolBar, e.GetPosition(toolBar));
 			}
 		}
 

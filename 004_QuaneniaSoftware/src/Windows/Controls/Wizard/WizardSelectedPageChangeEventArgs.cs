@@ -71,7 +71,7 @@ namespace QuaneniaSoftware.Windows.Controls.Wizard {
 		/// <param name="genericHandler">The delegate to invoke.</param>
 		/// <param name="genericTarget">The object on which to invoke the delegate.</param>
 		protected override void InvokeEventHandler(Delegate genericHandler, object genericTarget) {
-			((EventHandler<WizardSelectedPageChangeEventArgs>)genericHandler)((object)genericTarget, this);
+			((EventHandler<WizardSelectedPageChangeEventArgs>)genericHandler)(genericTarget, this);
 		}
 		#endregion
 
