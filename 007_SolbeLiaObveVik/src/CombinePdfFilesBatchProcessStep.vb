@@ -40,7 +40,7 @@ inputStreams.Add(New FileStream(fileSection.FullPath, FileMode.Open, FileAccess.
      Dim pdfFiles = context.GetObject(Of Dictionary(Of String, List(Of FileInfo)))("PdfFiles")
      ' A ";"-separated list of output names matching the keys written by
      ' ExportPdfBatchProcessStep, for example "a;b". Names with no exported files are skipped.
-     For Each pdfOutput In CType(outputSection, CombinedPdfOutputSection).IncludedPdfOutputs.Split(";"c)
+     For Each pdfOutput In outputSection.IncludedPdfOutputs.Split(";"c)
       If pdfFiles IsNot Nothing AndAlso pdfFiles.ContainsKey(pdfOutput) Then combineFiles.AddRange(pdfFiles(pdfOutput))
      Next
      ' Without name ordering, files keep the order of the list and then the export order.

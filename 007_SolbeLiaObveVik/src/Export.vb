@@ -292,7 +292,7 @@ Namespace SolbeLia.ObveVik
         Public ReadOnly Iterator Property Columns() As IEnumerable(Of ExportColumn)
             Get
                 ' ExportSection must derive from ProfileSection, or DirectCast throws.
-                Dim variables As VariablesSection = DirectCast(Me.ExportSection, ProfileSection).RootSection.Variables
+                Dim variables As VariablesSection = Me.ExportSection.RootSection.Variables
                 For Each tableColumn As TableViewColumnPresenter In Me._tableView.Columns.Values
                     Dim column As VariableColumnPresenter = TryCast(tableColumn, VariableColumnPresenter)
                     Dim columnName As String = tableColumn.Name

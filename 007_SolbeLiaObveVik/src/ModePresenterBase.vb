@@ -81,7 +81,7 @@ Namespace SolbeLia.ObveVik
             Me._mode = Nothing
             If Me._homeCommand IsNot Nothing Then
                 ' Field cleared after disposal so a second Dispose skips it.
-                DirectCast(Me._homeCommand, PresenterBase).Dispose()
+                Me._homeCommand.Dispose()
                 Me._homeCommand = Nothing
             End If
         End Sub

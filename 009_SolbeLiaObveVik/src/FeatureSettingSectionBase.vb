@@ -146,7 +146,7 @@ Namespace SolbeLia.ObveVik
         If t.IsValueType Then
           result = Activator.CreateInstance(t)
         Else
-          result = CObj(Nothing)
+          result = Nothing
         End If
       Else
         If GetType(IO.FileSystemInfo).IsAssignableFrom(t) Then

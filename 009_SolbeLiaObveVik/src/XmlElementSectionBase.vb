@@ -402,7 +402,7 @@ Partial Public MustInherit Class XmlElementSectionBase
 
         Dim childReferences As List(Of XElement) = New List(Of XElement)()
         ' The elements of the features that created children go into ExternalReferences.
-        CType(Me, ProfileSection).EnumerateChildren(Sub(s) If s.CreatedByFeature IsNot Nothing Then parentReferences.Add(s.CreatedByFeature.Element))
+        Me.EnumerateChildren(Sub(s) If s.CreatedByFeature IsNot Nothing Then parentReferences.Add(s.CreatedByFeature.Element))
 
         ' Embedding elements that already have a parent adds copies, so the live tree is not
         ' modified.

@@ -178,11 +178,11 @@ Public Class Color
                 ' Empty.
                 Select Case itsDocument.GetType()
                     Case swDocumentTypes_e.swDocPART
-                        nativeMaterialValues = New ArrayList(CType(CType(itsDocument, SolidWorksAlias.ModelDoc2).MaterialPropertyValues, Array))
+                        nativeMaterialValues = New ArrayList(CType(itsDocument.MaterialPropertyValues, Array))
                     Case swDocumentTypes_e.swDocASSEMBLY
-                        Dim nativeConfiguration As SolidWorksAlias.Configuration = CType(itsDocument, SolidWorksAlias.ModelDoc2).GetConfigurationByName(Me.Configuration.Name)
+                        Dim nativeConfiguration As SolidWorksAlias.Configuration = itsDocument.GetConfigurationByName(Me.Configuration.Name)
                         Dim nativeComponent As SolidWorksAlias.Component2 = CType(nativeConfiguration, SolidWorksAlias.IConfiguration).GetRootComponent
-                        nativeMaterialValues = New ArrayList(CType(CType(nativeComponent, SolidWorksAlias.Component2).GetMaterialPropertyValues2(swInConfigurationOpts_e.swThisConfiguration, CType(nativeConfiguration, SolidWorksAlias.IConfiguration).Name), Array))
+                        nativeMaterialValues = New ArrayList(CType(nativeComponent.GetMaterialPropertyValues2(swInConfigurationOpts_e.swThisConfiguration, CType(nativeConfiguration, SolidWorksAlias.IConfiguration).Name), Array))
                 End Select
             End If
         Else
@@ -221,9 +221,9 @@ Public Class Color
                     Case swDocumentTypes_e.swDocPART
                         nativeDocument.MaterialPropertyValues = values
                     Case swDocumentTypes_e.swDocASSEMBLY
-                        Dim nativeConfiguration As SolidWorksAlias.Configuration = CType(nativeDocument, SolidWorksAlias.ModelDoc2).GetConfigurationByName(Me.Configuration.Name)
+                        Dim nativeConfiguration As SolidWorksAlias.Configuration = nativeDocument.GetConfigurationByName(Me.Configuration.Name)
                         Dim nativeComponent As SolidWorksAlias.Component2 = CType(nativeConfiguration, SolidWorksAlias.IConfiguration).GetRootComponent
-                        CType(nativeComponent, SolidWorksAlias.Component2).SetMaterialPropertyValues2(values, swInConfigurationOpts_e.swThisConfiguration, CType(nativeConfiguration, SolidWorksAlias.IConfiguration).Name)
+                        nativeComponent.SetMaterialPropertyValues2(values, swInConfigurationOpts_e.swThisConfiguration, CType(nativeConfiguration, SolidWorksAlias.IConfiguration).Name)
                 End Select
             End If
 

@@ -818,7 +818,7 @@ Public Class Document
             propertyNames = Array.CreateInstance(GetType(String), 0)
         End If
 
-        CType(propertyNames, Array).Cast(Of String).ToList().ForEach(
+        propertyNames.Cast(Of String).ToList().ForEach(
             Sub(name)
                 Dim valueout As String = String.Empty
                 ' The type and link outputs are discarded; only the returned text value is

@@ -104,7 +104,7 @@ Public Class ComponentProcessor
     ''' </summary>
     Private Shared Sub IsCheckedChangedCallback(ByVal d As DependencyObject, ByVal e As DependencyPropertyChangedEventArgs)
         Dim e2 As New PropertyChangedEventArgs(IsCheckedProperty.Name)
-        DirectCast(DirectCast(d, DependencyObject), Component.ComponentData).Component.AttachedPropertyChanged(e2)
+        DirectCast(d, Component.ComponentData).Component.AttachedPropertyChanged(e2)
     End Sub
 
 
@@ -144,7 +144,7 @@ Public Class ComponentProcessor
     ''' </summary>
     Private Shared Sub IsLibraryComponentChangedCallback(ByVal d As DependencyObject, ByVal e As DependencyPropertyChangedEventArgs)
         Dim e2 As New PropertyChangedEventArgs(IsLibraryComponentProperty.Name)
-        DirectCast(DirectCast(d, DependencyObject), Component.ComponentData).Component.AttachedPropertyChanged(e2)
+        DirectCast(d, Component.ComponentData).Component.AttachedPropertyChanged(e2)
     End Sub
 
     ''' <summary>

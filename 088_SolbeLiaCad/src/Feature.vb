@@ -331,7 +331,7 @@ Public MustInherit Class Feature
     ''' </summary>
     Public Overridable Sub Rename(newName As String)
         If ParentFeature Is Nothing Then
-            CType(Document, Document).RenameFeature(CType(Me, IFeature), newName)
+            CType(Document, Document).RenameFeature(Me, newName)
             Return
         End If
 

@@ -590,7 +590,7 @@ Public MustInherit Class AddinBase
 
             'Check if the local file's version is older than the current 
             'version in the vault.
-            Dim CurrentVersion As Integer = CType(poSelFile, IEdmFile5).GetLocalVersionNo(poLocalFolder.ID)
+            Dim CurrentVersion As Integer = poSelFile.GetLocalVersionNo(poLocalFolder.ID)
             Dim VaultVersion As Integer = poSelFile.CurrentVersion
             ' Fetches only when the vault holds a newer version than the local copy.
             If VaultVersion > CurrentVersion Then

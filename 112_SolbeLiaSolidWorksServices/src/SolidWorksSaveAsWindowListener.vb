@@ -231,7 +231,7 @@ Imports SolidWorks.Interop.swconst
         If Me.Dispatcher.Thread IsNot Thread.CurrentThread Then
             ' The dialog text must be set on the dispatcher thread, so calls from other threads
             ' are re-posted there. ContextIdle lets pending UI work run first.
-            DirectCast(Me.Dispatcher, Dispatcher).Invoke(New Action(Of Cw.Window)(AddressOf PutFileNameToSaveAsDialog), DispatcherPriority.ContextIdle, dialog)
+            Me.Dispatcher.Invoke(New Action(Of Cw.Window)(AddressOf PutFileNameToSaveAsDialog), DispatcherPriority.ContextIdle, dialog)
         Else
             Dim fileName = Me.DocumentFileName
             ' The delegate is asked again here, so the name reflects the document as it is now.

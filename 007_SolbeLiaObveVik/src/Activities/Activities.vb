@@ -122,7 +122,7 @@ Namespace SolbeLia.ObveVik.Activities
             ' This second check uses the token and completes normally, so enclosing activities
             ' carry on.
             If (cw IsNot Nothing) AndAlso (cw.CancellationToken.IsCancellationRequested) Then
-                OnCompleted(CType(context, NativeActivityContext))
+                OnCompleted(context)
                 Return
             End If
 

@@ -266,7 +266,7 @@ Namespace Online
                                 ' The current values act as the template: the written array has
                                 ' the same length, and elements without a usable integer keep
                                 ' their current value.
-                                Dim list As New ArrayList(CType(CType(document, SW.ModelDoc2).MaterialPropertyValues, Array))
+                                Dim list As New ArrayList(CType(document.MaterialPropertyValues, Array))
                                 Dim rgb As Double() = StringToDoubleArray(CStr(newValue.EvaluatedValue), list)
                                 ' An assembly's colour is set on the root component of the active
                                 ' configuration; any other document sets it on the document
