@@ -103,7 +103,7 @@ Namespace Online
             ' Every Configuration and Data element must carry an unqualified Name attribute, or
             ' reading Value on the missing attribute throws. Names are merged across
             ' configurations: A holding X and Y plus B holding Y gives X, Y.
-            Dim parameterNames As IEnumerable(Of String) = (From xml In XmlDocument.Root.Elements(configurationName).Elements(dataName) Select CType(xml, XElement).Attribute(nameName).Value).Distinct()
+            Dim parameterNames As IEnumerable(Of String) = (From xml In XmlDocument.Root.Elements(configurationName).Elements(dataName) Select xml.Attribute(nameName).Value).Distinct()
 
             For Each parameterName As String In parameterNames
                 ' The full name is the parameter name joined to the feature name, e.g.
@@ -143,16 +143,16 @@ Namespace Online
             End If
 
             ' If names repeat, only the first matching Configuration and Data elements are used.
-            Dim configurationNode As IEnumerable(Of XElement) = From xml In XmlDocument.Root.Elements(configurationName) Where (CType(xml, XElement).Attribute(nameName).Value.Equals(configurationNameString)) Select CType(xml, XElement)
+            Dim configurationNode As IEnumerable(Of XElement) = From xml In XmlDocument.Root.Elements(configurationName) Where (xml.Attribute(nameName).Value.Equals(configurationNameString)) Select xml
             If configurationNode.Count > 0 Then
-                Dim dataNode As IEnumerable(Of XElement) = From xml In configurationNode(0).Elements(dataName) Where (CType(xml, XElement).Attribute(nameName).Value.Equals(parameter.Name)) Select CType(xml, XElement)
+                Dim dataNode As IEnumerable(Of XElement) = From xml In configurationNode(0).Elements(dataName) Where (xml.Attribute(nameName).Value.Equals(parameter.Name)) Select xml
                 If dataNode.Count > 0 Then
                     GetParameterValue.EvaluatedValue = dataNode(0).Value
                 Else
                     ' ParameterLinks falls back to data stored as DimLinks. The link namespace is
                     ' added by text replacement at each "<DimLinks" in the stored value.
                     If parameter.Name = "ParameterLinks" Then
-                        dataNode = From xml In configurationNode(0).Elements(dataName) Where (CType(xml, XElement).Attribute(nameName).Value.Equals("DimLinks")) Select CType(xml, XElement)
+                        dataNode = From xml In configurationNode(0).Elements(dataName) Where (xml.Attribute(nameName).Value.Equals("DimLinks")) Select xml
                         If dataNode.Count > 0 Then
                             GetParameterValue.EvaluatedValue = dataNode(0).Value.Replace("<DimLinks", "<DimLinks xmlns=" & Chr(34) & "http://www.solbelia.com/Schemas/Cad/ParameterLink.2007.3.2.xsd" & Chr(34))
                         End If
@@ -212,7 +212,7 @@ Namespace Online
                 ' otherwise the first existing one is reused.
                 Dim configurationNode As XElement = New XElement(configurationName, _
                                                     New XAttribute(nameName, configurationNameString), New XAttribute(cwadName, attributeSchema))
-                Dim existingConfigurationNodes As IEnumerable(Of XElement) = From xml In XmlDocument.Root.Elements(configurationName) Where (CType(xml, XElement).Attribute(nameName).Value.Equals(configurationNameString)) Select CType(xml, XElement)
+                Dim existingConfigurationNodes As IEnumerable(Of XElement) = From xml In XmlDocument.Root.Elements(configurationName) Where (xml.Attribute(nameName).Value.Equals(configurationNameString)) Select xml
                 If existingConfigurationNodes.Count > 0 Then
                     configurationNode = existingConfigurationNodes(0)
                 Else
@@ -222,7 +222,7 @@ Namespace Online
                 'create new dataNode and if exists update it, otherwise add it to the configuration 
                 Dim propertyNode As XElement = New XElement(dataName, _
                                                New XAttribute(nameName, parameter.Name), New XAttribute(cwadName, attributeSchema))
-                Dim existingPropertyNodes As IEnumerable(Of XElement) = From xml In configurationNode.Elements(dataName) Where (CType(xml, XElement).Attribute(nameName).Value.Equals(parameter.Name)) Select CType(xml, XElement)
+                Dim existingPropertyNodes As IEnumerable(Of XElement) = From xml In configurationNode.Elements(dataName) Where (xml.Attribute(nameName).Value.Equals(parameter.Name)) Select xml
                 If existingPropertyNodes.Count > 0 Then
                     propertyNode = existingPropertyNodes(0)
                 Else
