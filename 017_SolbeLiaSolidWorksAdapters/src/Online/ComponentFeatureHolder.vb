@@ -79,7 +79,7 @@ Namespace Online
         Private ReadOnly Property Component() As SwApp.Component2
             Get
                 If _component Is Nothing Then
-                    _component = CType(DirectCast(Feature, SwApp.Feature).GetSpecificFeature2, SwApp.Component2)
+                    _component = CType(Feature.GetSpecificFeature2, SwApp.Component2)
                     If _component Is Nothing Then
                         Dim swDocument As SwApp.ModelDoc2 = DirectCast(ParentDocument, OnlineDocumentHolder).Document
                         If swDocument IsNot Nothing Then

@@ -54,7 +54,7 @@ Namespace Online
             infoField = CType([Enum].Parse(GetType(SWConst.swSummInfoField_e), infoKey, True), SWConst.swSummInfoField_e)
             ' The configuration argument is not used; summary information belongs to the whole
             ' document.
-            returnValue.EvaluatedValue = CType(CType(ParentDocument, OnlineDocumentHolder).Document, SW.ModelDoc2).SummaryInfo(CType(infoField, Integer))
+            returnValue.EvaluatedValue = CType(ParentDocument, OnlineDocumentHolder).Document.SummaryInfo(CType(infoField, Integer))
             returnValue.Expression = returnValue.EvaluatedValue.ToString()
 
             StructuredTraceSource.Instance.Leave()
@@ -81,9 +81,9 @@ Namespace Online
             infoField = CType([Enum].Parse(GetType(SWConst.swSummInfoField_e), infoKey, True), SWConst.swSummInfoField_e)
 
             ' Writes the Expression, not the EvaluatedValue.
-            CType(CType(ParentDocument, OnlineDocumentHolder).Document, SW.ModelDoc2).SummaryInfo(CType(infoField, Integer)) = newValue.Expression
+            CType(ParentDocument, OnlineDocumentHolder).Document.SummaryInfo(CType(infoField, Integer)) = newValue.Expression
             ' Marks the document modified so the new summary value is saved with it.
-            CType(CType(ParentDocument, OnlineDocumentHolder).Document, SW.ModelDoc2).SetSaveFlag()
+            CType(ParentDocument, OnlineDocumentHolder).Document.SetSaveFlag()
             ' Returns True whenever no exception was thrown.
             returnValue = True
 

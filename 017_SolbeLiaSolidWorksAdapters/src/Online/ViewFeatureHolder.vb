@@ -60,7 +60,7 @@ Namespace Online
         ''' </summary>
         Friend ReadOnly Property View() As SwApp.View
             Get
-                Return CType(DirectCast(Feature, SwApp.Feature).GetSpecificFeature2, SwApp.View)
+                Return CType(Feature.GetSpecificFeature2, SwApp.View)
             End Get
         End Property
 
