@@ -117,7 +117,7 @@ Namespace Online
                     If ParentDocument.Type <> DocumentType.Drawing Then
                         ' Every element of MaterialPropertyValues is scaled to 0-255, not only the
                         ' first three.
-                        Dim list As New ArrayList(CType(CType(CType(ParentDocument, OnlineDocumentHolder).Document, SW.ModelDoc2).MaterialPropertyValues, Array))
+                        Dim list As New ArrayList(CType(CType(ParentDocument, OnlineDocumentHolder).Document.MaterialPropertyValues, Array))
                         returnValue.EvaluatedValue = DoubleArrayToString(list)
                     End If
 
@@ -242,7 +242,7 @@ Namespace Online
 
                         If Not ParentDocument Is Nothing Then
                             ' Marks the document modified so the material change is saved.
-                            CType(CType(ParentDocument, OnlineDocumentHolder).Document, SW.ModelDoc2).SetSaveFlag()
+                            CType(ParentDocument, OnlineDocumentHolder).Document.SetSaveFlag()
                         End If
                     Finally
                         ' Runs even when the write throws, restoring the handlers and the
@@ -275,7 +275,7 @@ Namespace Online
                                     Dim rootComponent As SW.Component2 = document.ConfigurationManager.ActiveConfiguration.GetRootComponent3(True)
 
                                     If Not rootComponent Is Nothing Then
-                                        rootComponent.SetMaterialPropertyValues2(rgb, CInt(Global.SolidWorks.Interop.swconst.swInConfigurationOpts_e.swThisConfiguration), CType(ParentDocument.ActiveConfiguration, Object))
+                                        rootComponent.SetMaterialPropertyValues2(rgb, CInt(Global.SolidWorks.Interop.swconst.swInConfigurationOpts_e.swThisConfiguration), ParentDocument.ActiveConfiguration)
                                     End If
                                 Else
                                     CType(document, SW.ModelDoc2).MaterialPropertyValues = rgb
@@ -306,8 +306,8 @@ Namespace Online
                 components = value.Split(separator)
             End If
 
-            Dim valuesQueue As New Queue(CType(originalValues, ICollection))
-            Dim stringValues As New Queue(Of String)(CType(components, IEnumerable(Of String)))
+            Dim valuesQueue As New Queue(originalValues)
+            Dim stringValues As New Queue(Of String)(components)
 
             While valuesQueue.Count <> 0
                 Dim value1 As Double = CDbl(valuesQueue.Dequeue)
@@ -318,7 +318,7 @@ Namespace Online
                     If Integer.TryParse(stringValue, colorIndex) Then
                         ' VB "/" divides in floating point, so 128 gives about 0.502. Results are
                         ' clamped to 0-1, so 300 gives 1 and -5 gives 0.
-                        value1 = CDbl(colorIndex / CInt(255))
+                        value1 = colorIndex / 255
                         If value1 > 1 Then value1 = 1
                         If value1 < 0 Then value1 = 0
                     End If
@@ -335,11 +335,11 @@ Namespace Online
         ''' </summary>
         Private Function DoubleArrayToString(ByVal list As ArrayList) As String
             Dim sb As New StringBuilder
-            Dim valuesQueue As New Queue(CType(list, ICollection))
+            Dim valuesQueue As New Queue(list)
 
             While valuesQueue.Count <> 0
                 Dim value As Double = CDbl(valuesQueue.Dequeue)
-                Dim colorIndex As Integer = CInt(value * CInt(255))
+                Dim colorIndex As Integer = CInt(value * 255)
                 sb.Append(colorIndex)
                 If valuesQueue.Count > 0 Then sb.Append(",")
             End While
