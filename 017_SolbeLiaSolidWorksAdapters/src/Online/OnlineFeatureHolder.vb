@@ -225,9 +225,7 @@ Namespace Online
     End Function
 
     Public Overrides Function GetParameterValue(ByVal parameter As IParameterInfo, ByVal configuration As IConfigurationInfo) As ParameterValue
-      Dim result As ParameterValue = ParameterValue.Empty
-
-      Return result
+      Return ParameterValue.Empty
 
     End Function
 
