@@ -1305,7 +1305,7 @@ Partial Public Class Document
 			MyBase.SetActiveConfiguration(newConfiguration)
 		End If
 		If Not previousConfiguration Is Nothing AndAlso Not (Configurations.ContainsKey(previousConfiguration.Name) AndAlso Configurations(previousConfiguration.Name) Is previousConfiguration) Then
-			CType(previousConfiguration, IDisposable).Dispose()
+			previousConfiguration.Dispose()
 		End If
 		NotifyOnNext(New ActiveConfigurationChangedFeed(Me))
 		Return 0

@@ -356,7 +356,7 @@ Namespace SolbeLia.SolidWorks.CadSession
                                                                                                           Return False
                                                                                                       Else
                                                                                                           ctxSrv.RemoveContext(result)
-                                                                                                          CType(result, IDisposable).Dispose()
+                                                                                                          result.Dispose()
                                                                                                           Call newSwSess.ExitApp()
                                                                                                           newSwSess = Nothing
                                                                                                           newProcessStarted.WaitForExit()

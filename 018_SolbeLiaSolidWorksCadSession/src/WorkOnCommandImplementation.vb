@@ -19,7 +19,7 @@ Public Class WorkOnCommandImplementation
     End Sub
 
     Public Overrides Sub Execute(token As Threading.CancellationToken)
-        Dim executionContext As ICommandExecutionContext = CType(Context, SolbeLia.Cad.DocumentContext).ExecutionContext
+        Dim executionContext As ICommandExecutionContext = Context.ExecutionContext
         If executionContext Is Nothing Then
             Throw New InvalidOperationException("No execution context available.")
         Else
@@ -56,7 +56,7 @@ Public Class PushContextCommandImplementation
         End Sub
 
         Public Overrides Sub Execute(token As Threading.CancellationToken)
-            Dim executionContext As ICommandExecutionContext = CType(Context, SolbeLia.Cad.DocumentContext).ExecutionContext
+            Dim executionContext As ICommandExecutionContext = Context.ExecutionContext
             If executionContext Is Nothing Then
                 Throw New InvalidOperationException("No execution context available.")
             End If
@@ -92,7 +92,7 @@ Public Class PushContextCommandImplementation
         End Sub
 
         Public Overrides Sub Execute(token As Threading.CancellationToken)
-            Dim executionContext As ICommandExecutionContext = CType(Context, SolbeLia.Cad.DocumentContext).ExecutionContext
+            Dim executionContext As ICommandExecutionContext = Context.ExecutionContext
             If executionContext Is Nothing Then
                 Throw New InvalidOperationException("No execution context available.")
             Else
