@@ -261,7 +261,7 @@ Public Class Color
             If shownParams.Count > 0 AndAlso Integer.TryParse(shownParams.Dequeue(), shownValue) Then
                 ' Scale to 0..1 and clamp: "128" gives 0.502, "300" gives 1, and "-5" gives 0.
                 ' "12.5" does not parse, so the original value stays.
-                valueFromColor = CType(shownValue / maxColorValue, Double)
+                valueFromColor = shownValue / maxColorValue
                 If valueFromColor > 1 Then
                     valueFromColor = 1
                 End If

@@ -88,7 +88,7 @@ Public Class DimensionCommandImplementation
         Select Case dimension.GetType()
             Case 0, 1
                 ' Divided by 1000 before it goes into SystemValue, e.g. 25 becomes 0.025.
-                dimension.SystemValue = CDbl(Me.Command.DimensionValue) / 1000
+                dimension.SystemValue = Me.Command.DimensionValue / 1000
             Case 2
                 ' CInt uses banker's rounding, so 2.5 becomes 2. Value is set directly with no
                 ' unit conversion. Any other type leaves the dimension unchanged without an error.
