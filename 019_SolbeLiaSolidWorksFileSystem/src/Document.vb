@@ -588,7 +588,7 @@ Public Class Document
         System.IO.File.Copy(FullPath, fileName, True)
         Dim copyInfo As New System.IO.FileInfo(fileName)
         copyInfo.IsReadOnly = False
-        Return CType(Context.ContextService, IDocumentContext).GetDocument(fileName)
+        Return Context.ContextService.GetDocument(fileName)
     End Function
 
     ''' <summary>
