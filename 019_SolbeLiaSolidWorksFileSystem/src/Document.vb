@@ -524,7 +524,7 @@ Public Class Document
     Public Overrides Function GetUnitMassPropMassVolume() As VolumeUnit
         If _document Is Nothing Then Return CType(-1, VolumeUnit)
         Try
-            Return CType(_document.GetSwDmSettingInteger(14), VolumeUnit)
+            Return CType(_document.GetSwDmSettingInteger(Global.SolidWorks.Interop.swdocumentmgr.swDmDocumentUnitsIntegerValue_e.swDmUnitsMassPropVolume), VolumeUnit)
         Catch ex As COMException
             Trace.TraceError(ex.Message)
         End Try
@@ -534,7 +534,7 @@ Public Class Document
     Public Overrides Function GetUnitMassPropMassLength() As LengthUnit
         If _document Is Nothing Then Return CType(-1, LengthUnit)
         Try
-            Return CType(_document.GetSwDmSettingInteger(11), LengthUnit)
+            Return CType(_document.GetSwDmSettingInteger(Global.SolidWorks.Interop.swdocumentmgr.swDmDocumentUnitsIntegerValue_e.swDmUnitsMassPropLength), LengthUnit)
         Catch ex As COMException
             Trace.TraceError(ex.Message)
         End Try
@@ -544,7 +544,7 @@ Public Class Document
     Public Overrides Function GetUnitMassPropMass() As MassUnit
         If _document Is Nothing Then Return CType(-1, MassUnit)
         Try
-            Return CType(_document.GetSwDmSettingInteger(13), MassUnit)
+            Return CType(_document.GetSwDmSettingInteger(Global.SolidWorks.Interop.swdocumentmgr.swDmDocumentUnitsIntegerValue_e.swDmUnitsMassPropMass), MassUnit)
         Catch ex As COMException
             Trace.TraceError(ex.Message)
         End Try
@@ -641,9 +641,9 @@ Public Class Document
             Dim massDensity As Double = linqReturn.ElementAtOrDefault(3)
             Dim mass As Double = linqReturn.ElementAtOrDefault(4)
             Try
-                Dim lengthUnitValue As Integer = _document.GetSwDmSettingInteger(11)
-                Dim massUnitValue As Integer = _document.GetSwDmSettingInteger(13)
-                Dim volumeUnitValue As Integer = _document.GetSwDmSettingInteger(14)
+                Dim lengthUnitValue As Integer = _document.GetSwDmSettingInteger(Global.SolidWorks.Interop.swdocumentmgr.swDmDocumentUnitsIntegerValue_e.swDmUnitsMassPropLength)
+                Dim massUnitValue As Integer = _document.GetSwDmSettingInteger(Global.SolidWorks.Interop.swdocumentmgr.swDmDocumentUnitsIntegerValue_e.swDmUnitsMassPropMass)
+                Dim volumeUnitValue As Integer = _document.GetSwDmSettingInteger(Global.SolidWorks.Interop.swdocumentmgr.swDmDocumentUnitsIntegerValue_e.swDmUnitsMassPropVolume)
                 Return New MassProperties(volume, massDensity, mass, CType(massUnitValue, MassUnit), CType(lengthUnitValue, LengthUnit), CType(volumeUnitValue, VolumeUnit))
             Catch ex As COMException
                 ' seems to be a change in SolidWorks 2012, units are returned in a differnt way
