@@ -182,7 +182,7 @@ Public Class DocumentOperationService
             Dim warnings As Integer
             ' Without the Copy flag the open model is saved as newFileName, unlike
             ' SaveDocumentAsCopy, so later lookups should use the new path.
-            result = model.Extension.SaveAs(newFileName, 0, CInt(swSaveAsOptions_e.swSaveAsOptions_Silent), Nothing, errors, warnings)
+            result = model.Extension.SaveAs(newFileName, swSaveAsVersion_e.swSaveAsCurrentVersion, CInt(swSaveAsOptions_e.swSaveAsOptions_Silent), Nothing, errors, warnings)
         End If
         Return result
     End Function
@@ -211,7 +211,7 @@ Public Class DocumentOperationService
 
             Dim errors As Integer
             Dim warnings As Integer
-            result = model.Extension.SaveAs(newFileName, 0, CInt(options), Nothing, errors, warnings)
+            result = model.Extension.SaveAs(newFileName, swSaveAsVersion_e.swSaveAsCurrentVersion, CInt(options), Nothing, errors, warnings)
         End If
         Return result
     End Function
@@ -761,7 +761,7 @@ Public Class DocumentOperationService
 
             Dim errors As Integer
             Dim warnings As Integer
-            result = model.Extension.SaveAs(targetPath, 0, CInt(options), Nothing, errors, warnings)
+            result = model.Extension.SaveAs(targetPath, swSaveAsVersion_e.swSaveAsCurrentVersion, CInt(options), Nothing, errors, warnings)
         End If
         Return result
     End Function

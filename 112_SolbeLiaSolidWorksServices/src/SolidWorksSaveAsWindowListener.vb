@@ -138,7 +138,7 @@ Imports SolidWorks.Interop.swconst
                 ' An open drawing is saved through SOLIDWORKS. A closed one is copied on disk and
                 ' then repointed from the old model to the new one.
                 If drawing IsNot Nothing Then
-                    didSave = drawing.Extension.SaveAs(saveAsFilePath, 0, options, Nothing, errors, warnings)
+                    didSave = drawing.Extension.SaveAs(saveAsFilePath, swSaveAsVersion_e.swSaveAsCurrentVersion, options, Nothing, errors, warnings)
                 Else
                     Try
                         ' File.Copy does not overwrite, so an existing target drawing lands in the
