@@ -33,7 +33,7 @@ Partial Public Class Application
         ' Helpers are keyed by the section Id, not by the activity name.
         Dim helper As ActivityHelper = mode.Activities.Item(activityConfiguration.Id)
 
-        Dim createdByFeature = DirectCast(activityConfiguration.CreatedByFeature, CreateSectionFeatureSection)
+        Dim createdByFeature = activityConfiguration.CreatedByFeature
 
         Dim started = Sub()
                       End Sub
@@ -51,7 +51,7 @@ Partial Public Class Application
                          exceptionOccured = True
                      End Sub
 
-        mode.RunWorkflowActivity(helper, CType(createdByFeature, FeatureSection), parameters,
+        mode.RunWorkflowActivity(helper, createdByFeature, parameters,
                                  started, completed, finished, failed,
                                  token, False, CancellationToken.None)
         Return Not exceptionOccured

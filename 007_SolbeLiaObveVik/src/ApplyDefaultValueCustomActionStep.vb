@@ -30,7 +30,7 @@ Namespace SolbeLia.ObveVik
 					Else
 						' The step's value source stays on the write targets only until the Using
 						' block ends.
-						Using New VariableValueSourceHack(proxy, DirectCast(Me.Section, VariableActionStepSection).ValueSource)
+						Using New VariableValueSourceHack(proxy, Me.Section.ValueSource)
 
 							proxy.ApplyDefaultValue(True)
 						End Using

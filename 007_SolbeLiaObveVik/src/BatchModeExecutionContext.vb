@@ -7,7 +7,7 @@ Namespace SolbeLia.ObveVik
 		Inherits BatchModeExecutionContext
 		Friend Sub New(ByVal mode As BatchMode, ByVal ref As CustomActionReferenceSection)
 			' Passing True makes Children cover unchecked item rows as well.
-			MyBase.New(CType(mode, DocumentManagerMode), ref, True)
+			MyBase.New(mode, ref, True)
 
 		End Sub
 
@@ -182,7 +182,7 @@ Namespace SolbeLia.ObveVik
 		Friend Iterator Function Children() As IEnumerable(Of BatchModeExecutionContext)
 			If _children Is Nothing Then
 				Dim presenter = CType(Me.Mode.Presenter, BatchModePresenter)
-				Dim gridPresenter = CType(presenter.TableViewPresenter.ActiveTab.ContentPresenter, TableViewGridPresenter)
+				Dim gridPresenter = presenter.TableViewPresenter.ActiveTab.ContentPresenter
 				Dim result As New List(Of BatchModeExecutionContext)
 				Dim checkedItems = gridPresenter.EnumerateItems() _
 					.Where(Function(tip) TypeOf tip Is ItemItemPresenter)

@@ -188,7 +188,7 @@ Namespace SolbeLia.ObveVik
 
                 End If
 
-                Dim fileDocumentType = DirectCast(mode.DocumentContextService, IDocumentContext).GetDocumentType(FileName)
+                Dim fileDocumentType = mode.DocumentContextService.GetDocumentType(FileName)
 
                 If String.IsNullOrEmpty(reference.ReferencedFeatureName) Then
 

@@ -111,11 +111,11 @@ Public MustInherit Class CheckableTableViewGridPresenter
 
         ' References with no action, or with an action that has no children, are skipped and leave
         ' connections untouched.
-        For Each a In DirectCast(profile.ForEachCustomActionReferences, ProfileSection).FindChildren(Of CustomActionReferenceSection)(Nothing)
+        For Each a In profile.ForEachCustomActionReferences.FindChildren(Of CustomActionReferenceSection)(Nothing)
             If        (a.CustomAction IsNot Nothing) AndAlso
-               (DirectCast(a.CustomAction, ProfileSection).Children.Count() <> 0) Then
+               (a.CustomAction.Children.Count() <> 0) Then
 
-                Dim stepDefs = DirectCast(a.CustomAction, ProfileSection).FindChildren(Of ConnectionActionStepSection)(Nothing)
+                Dim stepDefs = a.CustomAction.FindChildren(Of ConnectionActionStepSection)(Nothing)
 
                 ' Connections are opened for each action and flushed after it, so each action sees
                 ' only the vaults its own steps name.

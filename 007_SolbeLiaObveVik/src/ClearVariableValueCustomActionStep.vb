@@ -31,7 +31,7 @@ Namespace SolbeLia.ObveVik
 					Else
 						' The step's value source applies only while the value is written, and is
 						' put back on dispose.
-						Using New VariableValueSourceHack(proxy, DirectCast(Me.Section, VariableActionStepSection).ValueSource)
+						Using New VariableValueSourceHack(proxy, Me.Section.ValueSource)
 
 							proxy.Value = Nothing
 						End Using

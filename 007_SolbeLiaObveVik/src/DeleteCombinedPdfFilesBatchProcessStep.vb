@@ -11,7 +11,7 @@ Namespace SolbeLia.ObveVik
    MyBase.DoExecute(context, token)
 
    Dim combinedPdfFilesToDelete = context.GetObject(Of List(Of FileInfo))("CombinedPdfFilesToDelete")
-   Dim grid = CType(Me(context).Presenter.TableViewPresenter.ActiveTab.ContentPresenter, TableViewGridPresenter)
+   Dim grid = Me(context).Presenter.TableViewPresenter.ActiveTab.ContentPresenter
    ' The list exists only when a combine step purged its sources. Files that are already gone are
    ' skipped, and each deletion is reported in the grid output.
    If combinedPdfFilesToDelete IsNot Nothing Then

@@ -29,7 +29,7 @@ Namespace SolbeLia.ObveVik
 
         Private ReadOnly Property SelectionManager As SolbeLia.Interfaces.Cad.ISelectionManager
             Get
-                Return TryCast(_parent.DocumentManagerModePresenter.Mode, DocumentManagerMode)?.SelectionManager
+                Return _parent.DocumentManagerModePresenter.Mode?.SelectionManager
             End Get
         End Property
 

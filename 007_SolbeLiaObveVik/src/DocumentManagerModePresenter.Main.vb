@@ -190,7 +190,7 @@ Namespace SolbeLia.ObveVik
 
         Private ReadOnly Property IDocumentManagerModePresenter_TableViewPresenter As ITableViewPresenter Implements IDocumentManagerModePresenter.TableViewPresenter
             Get
-                Return TryCast(TableViewPresenter, ITableViewPresenter)
+                Return TableViewPresenter
             End Get
         End Property
 

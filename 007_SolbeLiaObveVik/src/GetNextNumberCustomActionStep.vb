@@ -40,7 +40,7 @@ Namespace SolbeLia.ObveVik
 								application.SubmitError("Failed to run step {0}: number generator is not selected.", Me.Section.DisplayName)
 
 							Else
-								Using New VariableValueSourceHack(proxy, DirectCast(Me.Section, VariableActionStepSection).ValueSource)
+								Using New VariableValueSourceHack(proxy, Me.Section.ValueSource)
 
 									proxy.Value = numberGenerator.GetNextNumber()
 								End Using

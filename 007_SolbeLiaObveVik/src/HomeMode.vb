@@ -95,7 +95,7 @@ Namespace SolbeLia.ObveVik
 
             ' A new unsaved profile, or the auto-reload setting, forces a profile load. In that
             ' case the incremental list sync is not enqueued here.
-            If CType(Application.Profile, VersionedXmlDocument).DocumentIsNewAndHasNotYetBeenSaved OrElse
+            If Application.Profile.DocumentIsNewAndHasNotYetBeenSaved OrElse
                settings.ReloadProfileAutomatically Then
 
                 Application.EnqueueTask(Sub() LoadProfile(settings.ActiveProfile), "Load profile")
@@ -113,7 +113,7 @@ Namespace SolbeLia.ObveVik
 
             ' With event handling disabled no subscription is made, so the field stays Nothing and
             ' Terminate skips disposing it.
-            If CType(Application, Application).Settings.DisableHomeModeEventHandling Then
+            If Application.Settings.DisableHomeModeEventHandling Then
                 Dim context = DocumentContextService.GetContext(DocumentContextType.CadSession)
                 If context IsNot Nothing Then
                     context.DisableEvents()
@@ -278,7 +278,7 @@ Namespace SolbeLia.ObveVik
         Private Sub _license_IsValidChanged(sender As Object, e As EventArgs) Handles _license.IsValidChanged
             ' This may fire after Terminate or during a security check. Each guard suppresses the
             ' warning in one of those cases.
-            If Not Me.IsDisposed AndAlso _license IsNot Nothing AndAlso Not _license.IsValid AndAlso Application IsNot Nothing AndAlso Not CType(Application, ObveVik.Application).IsCheckingSecurity Then
+            If Not Me.IsDisposed AndAlso _license IsNot Nothing AndAlso Not _license.IsValid AndAlso Application IsNot Nothing AndAlso Not Application.IsCheckingSecurity Then
                 Dim pres = Application.Presenter
                 If pres IsNot Nothing AndAlso pres.Notifications IsNot Nothing Then
                     pres.Notifications.Notify("License is not valid. Please activate license to continue using ObveVik.", Nothing)

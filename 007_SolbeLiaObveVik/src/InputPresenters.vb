@@ -382,7 +382,7 @@ Namespace SolbeLia.ObveVik
         Private Sub Execute()
             Dim proxy = TryCast(VariableProxy?.VariableType, VariableProxy.CommandVariableTypeProxy)
             If proxy Is Nothing OrElse proxy.Activity Is Nothing Then Return
-            Dim mode = DirectCast(DocumentManagerModePresenter.Mode, DocumentManagerMode)
+            Dim mode = DocumentManagerModePresenter.Mode
             mode.Application.ExecuteWorkflowActivity(CancellationToken.None, proxy.Activity.Name, New Dictionary(Of String, Object))
         End Sub
 

@@ -580,14 +580,14 @@ Namespace SolbeLia.ObveVik
     ''' ColumnWidths.
     ''' </summary>
     Public Overrides Function GetColumnWidthSettings() As SolbeLia.Library.Settings.Section
-      Return CType(Me.Mode.Application.Settings, SolbeLia.Library.Settings.SettingResource).Sections("DocumentManagerMode").
+      Return Me.Mode.Application.Settings.Sections("DocumentManagerMode").
                                Sections("TableColumns").
                                Sections(_tableDefinition.Id).
                                Sections("ColumnWidths")
     End Function
 
     Public Overrides Function GetColumnSortSettings() As SolbeLia.Library.Settings.Section
-      Return CType(Me.Mode.Application.Settings, SolbeLia.Library.Settings.SettingResource).Sections("DocumentManagerMode").
+      Return Me.Mode.Application.Settings.Sections("DocumentManagerMode").
                                Sections("TableColumns").
                                Sections(_tableDefinition.Id).
                                Sections("ColumnSortOrders")

@@ -160,7 +160,7 @@ Namespace SolbeLia.ObveVik
 
             Dim configurationContext As IDocumentContextService = context.Application.GetService(Of IDocumentContextService)()
             Dim drawingContext = configurationContext.GetContext(DocumentContextType.FileSystem)
-            Dim drawingExtension As String = DirectCast(configurationContext, IDocumentContext).GetFileExtension(DocumentType.Drawing)
+            Dim drawingExtension As String = configurationContext.GetFileExtension(DocumentType.Drawing)
 
             Dim groupedItems As IEnumerable(Of IGrouping(Of String, Item))
             Dim overrideFileNameSections = Me.Section.FindChildren(Of OverrideFileNameSection)(Nothing)

@@ -328,7 +328,7 @@ Public Class MakeIndependentMode
 
         ' Despite the variable name, this holds the drawing file extension. It is used below to
         ' find the drawing that sits beside the source file.
-        Dim assemblyExtension = CType(svc, IDocumentContext).GetFileExtension(DocumentType.Drawing)
+        Dim assemblyExtension = svc.GetFileExtension(DocumentType.Drawing)
 
         Dim groups As IEnumerable(Of IGrouping(Of String, Item))
         Dim [overrides] = _modeSection.FindChildren(Of OverrideFileNameSection)(Nothing)

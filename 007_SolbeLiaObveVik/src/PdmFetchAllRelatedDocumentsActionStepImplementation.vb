@@ -42,7 +42,7 @@ Namespace SolbeLia.ObveVik
 
                     ' This cast throws InvalidCastException if the step's connection is not an
                     ' EpdmVaultSection.
-                    Dim vault = CType(CType(Section, ConnectionActionStepSection).Connection, EpdmVaultSection)
+                    Dim vault = CType(Section.Connection, EpdmVaultSection)
                     Dim name = vault.VaultName
                     If String.IsNullOrEmpty(name) Then
                         notify("Failed to fetch documents: vault name not set.")

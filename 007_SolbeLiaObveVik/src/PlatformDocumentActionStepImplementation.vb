@@ -31,7 +31,7 @@ Namespace SolbeLia.ObveVik
         Protected Function CreateCredentials() As SolbeLia.Platform.Connection.PlatformCredentials
             ' This cast throws InvalidCastException when the step's connection is not a
             ' PlatformConnectionSection.
-            Dim section = CType(CType(Me.Section, ConnectionActionStepSection).Connection, PlatformConnectionSection)
+            Dim section = CType(Me.Section.Connection, PlatformConnectionSection)
             Dim credentials As SolbeLia.Platform.Connection.PlatformCredentials
             ' Only Passport yields PassportCredentials. Every other method gets AgentCredentials.
             ' Both take the same security context, user name and decrypted password.
@@ -53,7 +53,7 @@ Namespace SolbeLia.ObveVik
         ''' Each call builds a new client from tenant, region and server, and nothing is cached.
         ''' </summary>
         Protected Function CreateApi() As SolbeLia.Platform.Connection.PlatformApi
-            Dim section = CType(CType(Me.Section, ConnectionActionStepSection).Connection, PlatformConnectionSection)
+            Dim section = CType(Me.Section.Connection, PlatformConnectionSection)
             Return New SolbeLia.Platform.Connection.PlatformApi _
                 (section.TenantId,
                 section.Region,

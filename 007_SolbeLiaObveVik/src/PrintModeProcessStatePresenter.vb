@@ -54,7 +54,7 @@ Namespace SolbeLia.ObveVik
             End If
             If batch Is Nothing Then batch = CreateBatchExport(presenter, mode)
 
-            Dim profile = TryCast(mode.Application.Profile.Root.FindChild(Of PrintProfileSection)(batch.BatchProfileRef), PrintProfileSection)
+            Dim profile = mode.Application.Profile.Root.FindChild(Of PrintProfileSection)(batch.BatchProfileRef)
             Dim documentContext As IDocumentContext
             If profile IsNot Nothing AndAlso profile.PrintInBackground Then
                 documentContext = mode.StartNewCadSession(profile.HideBackgroundProcess, profile.MaximizeBackgroundProcess, profile.BackgroundProcessWindowWidth, profile.BackgroundProcessWindowHeight)

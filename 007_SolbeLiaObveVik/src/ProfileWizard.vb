@@ -64,7 +64,7 @@ Namespace SolbeLia.ObveVik
                 If result Then
                     ' Profile must be a VersionedXmlDocument, or the cast throws. It is saved only
                     ' when Show returns True.
-                    DirectCast(_app.Profile, Library.Xml.VersionedXmlDocument).Save()
+                    _app.Profile.Save()
                 End If
 
                 ' The bounds are stored whatever Show returned, so a cancelled wizard still

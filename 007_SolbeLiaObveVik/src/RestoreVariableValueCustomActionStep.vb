@@ -30,9 +30,9 @@ Namespace SolbeLia.ObveVik
 					If proxy Is Nothing Then
 						application.SubmitError("Failed to restore variable value on {0}: variable does not exist.", item.Id)
 					Else
-						Using New VariableValueSourceHack(proxy, DirectCast(Me.Section, VariableActionStepSection).ValueSource)
+						Using New VariableValueSourceHack(proxy, Me.Section.ValueSource)
 
-							proxy.Value = CStr(value)
+							proxy.Value = value
 						End Using
 					End If
 				Next

@@ -25,7 +25,7 @@ Namespace SolbeLia.ObveVik
                 Dim currentMode = Me.Mode(context)
                 Dim presenter = DirectCast(DirectCast(currentMode.Presenter, BatchModePresenter).CurrentStatePresenter, PrintModeProcessStatePresenter)
 
-                Dim printProfile = DirectCast(currentMode.Application.Profile.Root, ProfileSection).FindChild(Of PrintProfileSection)(ProfileRef)
+                Dim printProfile = currentMode.Application.Profile.Root.FindChild(Of PrintProfileSection)(ProfileRef)
                 If printProfile IsNot Nothing Then
                     For Each crs In printProfile.ForEachCustomActionReferences.FindChildren(Of CustomActionReferenceSection)()
                         If crs.CustomAction IsNot Nothing Then

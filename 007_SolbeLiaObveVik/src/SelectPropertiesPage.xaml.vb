@@ -125,7 +125,7 @@ Namespace SolbeLia.ObveVik
                 _userInterface.AddChild(_groupBox, Nothing)
             End If
 
-            Dim _variable_input_box = CType(_groupBox.AddChild(Of VariableInputSection)(Nothing, Nothing, Nothing), VariableInputSection)
+            Dim _variable_input_box = _groupBox.AddChild(Of VariableInputSection)(Nothing, Nothing, Nothing)
 
             ' Binds the input box to the variable created above, so the box edits that property.
             _variable_input_box.Variable = _variable

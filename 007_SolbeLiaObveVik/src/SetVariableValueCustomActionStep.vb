@@ -30,7 +30,7 @@ Namespace SolbeLia.ObveVik
 						application.SubmitError("Failed to set variable value on {0}: variable does not exist.", item.Id)
 					Else
 						' Target value sources revert once the assignment is done.
-						Using New VariableValueSourceHack(proxy, DirectCast(Me.Section, VariableActionStepSection).ValueSource)
+						Using New VariableValueSourceHack(proxy, Me.Section.ValueSource)
 
 							proxy.Value = Me.Section.Value
 						End Using

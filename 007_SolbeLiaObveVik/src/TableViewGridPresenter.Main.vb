@@ -29,14 +29,14 @@ Namespace SolbeLia.ObveVik
         Protected Sub New(tableView As TableViewPresenter)
             MyBase.New(tableView.ServiceContainer)
             _tableView = tableView
-            _mode = DirectCast(tableView.DocumentManagerModePresenter.Mode, DocumentManagerMode)
+            _mode = tableView.DocumentManagerModePresenter.Mode
         End Sub
 
         Protected Sub New(tab As TableViewTabPresenter)
             MyBase.New(tab.ServiceContainer)
             _tab = tab
             _tableView = tab.TableView
-            _mode = DirectCast(tab.TableView.DocumentManagerModePresenter.Mode, DocumentManagerMode)
+            _mode = tab.TableView.DocumentManagerModePresenter.Mode
         End Sub
 
         Public ReadOnly Property Mode As DocumentManagerMode

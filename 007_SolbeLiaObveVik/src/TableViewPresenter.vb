@@ -84,8 +84,8 @@ Public MustInherit Class TableViewPresenter
   ''' </summary>
   Protected Overrides Sub Dispose(disposing As Boolean)
     MyBase.Dispose(disposing)
-    DirectCast(_attachView, IDisposable).Dispose()
-    DirectCast(_detachView, IDisposable).Dispose()
+    _attachView.Dispose()
+    _detachView.Dispose()
   End Sub
 
   Public Sub GotFocus()

@@ -137,7 +137,7 @@ Namespace SolbeLia.ObveVik
 				If Not String.IsNullOrEmpty(definition.LinkTypeVariableRef) Then
 					' An unresolved reference leaves empty source and target lists. LinkType then
 					' reads as an empty string and its setter writes nothing.
-					Dim variableSection As VariableSection = DirectCast(DirectCast(DirectCast(variable.Definition, ProfileSection).RootSection.Variables, ProfileSection).FindChild(definition.LinkTypeVariableRef, False), VariableSection)
+					Dim variableSection As VariableSection = DirectCast(variable.Definition.RootSection.Variables.FindChild(definition.LinkTypeVariableRef, False), VariableSection)
 					If variableSection Is Nothing Then
 						Me._linkTypeVariableSources = New VariableTargetSection(-1) {}
 						Me._linkTypeVariableTargets = New VariableTargetSection(-1) {}
@@ -150,7 +150,7 @@ Namespace SolbeLia.ObveVik
 					Me._linkTypeVariableTargets = New VariableTargetSection(-1) {}
 				End If
 				If Not String.IsNullOrEmpty(definition.GroupFilterVariableRef) Then
-					Dim variableSection2 As VariableSection = DirectCast(DirectCast(DirectCast(variable.Definition, ProfileSection).RootSection.Variables, ProfileSection).FindChild(definition.GroupFilterVariableRef, False), VariableSection)
+					Dim variableSection2 As VariableSection = DirectCast(variable.Definition.RootSection.Variables.FindChild(definition.GroupFilterVariableRef, False), VariableSection)
 					If variableSection2 Is Nothing Then
 						Me._groupFilterVariableSources = New VariableTargetSection(-1) {}
 						Me._groupFilterVariableTargets = New VariableTargetSection(-1) {}

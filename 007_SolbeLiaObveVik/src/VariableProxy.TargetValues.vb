@@ -82,7 +82,7 @@ Namespace SolbeLia.ObveVik
                             Case VariableValueSource.None
                                 'Overwrite the value in each related item.
                                 For Each source As IVariableSource In Me.VariableSources
-                                    Dim vp As VariableProxy = source(CType(Me.Definition, XmlElementSectionBase).Id)
+                                    Dim vp As VariableProxy = source(Me.Definition.Id)
                                     If vp IsNot Nothing Then Me.SetValueForProxy(variableTarget, vp, value)
                                 Next
                         End Select
@@ -147,7 +147,7 @@ Namespace SolbeLia.ObveVik
                             Case VariableValueSource.None
                                 'Overwrite the value in each related item.
                                 For Each source As IVariableSource In Me.VariableSources
-                                    Dim vp As VariableProxy = source(CType(Me.Definition, XmlElementSectionBase).Id)
+                                    Dim vp As VariableProxy = source(Me.Definition.Id)
                                     If vp IsNot Nothing Then Me.SetValueForProxy(variableTarget, vp, value)
                                 Next
                             ' Any other target goes through the same level selection used for

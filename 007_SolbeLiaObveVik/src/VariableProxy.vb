@@ -250,7 +250,7 @@ Namespace SolbeLia.ObveVik
                 ' Levels are OR-combined as flags, starting from Information. One Warning type and
                 ' one Error type give Information Or Warning Or Error, and IsValid looks only at
                 ' the Error bit.
-                _validationLevel = _validationErrors.Aggregate(ValidationLevel.Information, Function(level, vt) level Or DirectCast(vt.Parent, ValidationSectionBase).Level)
+                _validationLevel = _validationErrors.Aggregate(ValidationLevel.Information, Function(level, vt) level Or vt.Parent.Level)
             End If
 
 

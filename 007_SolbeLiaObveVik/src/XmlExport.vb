@@ -95,7 +95,7 @@ Namespace SolbeLia.ObveVik
         If Not System.IO.Path.IsPathRooted(stylesheetFileName) Then
           ' A relative stylesheet name is resolved against the folder of the profile document, not
           ' the working directory.
-          stylesheetFileName = System.IO.Path.GetDirectoryName(CType(Table.Mode.Application.Profile, VersionedXmlDocument).FullPath) & System.IO.Path.DirectorySeparatorChar & stylesheetFileName
+          stylesheetFileName = System.IO.Path.GetDirectoryName(Table.Mode.Application.Profile.FullPath) & System.IO.Path.DirectorySeparatorChar & stylesheetFileName
         End If
 
         Dim styleSheetFileInfo As System.IO.FileInfo = New System.IO.FileInfo(stylesheetFileName)

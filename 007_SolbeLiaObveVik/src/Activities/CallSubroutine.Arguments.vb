@@ -339,7 +339,7 @@ Public Class SubroutineInArgumentsFactory
                     ' Without a mode section, the shared subroutines of the root profile are
                     ' searched.
                     If modeSection Is Nothing Then
-                        profile = CType(CType(helper.ActivitySection, ProfileSection).RootSection.SharedActivities.SubRoutine, ProfileSection).FindChild(Of ActivitySection)(useProfile.Value)
+                        profile = CType(helper.ActivitySection, ProfileSection).RootSection.SharedActivities.SubRoutine.FindChild(Of ActivitySection)(useProfile.Value)
                     Else
                         profile = CType(modeSection.Activities.SubRoutine, ProfileSection).FindChild(Of ActivitySection)(useProfile.Value)
                     End If

@@ -197,7 +197,7 @@ Namespace SolbeLia.ObveVik.Activities
             If _includeParts Then
                 ' The extension comes from the document context and is appended straight to the
                 ' pattern.
-                Dim partPattern = _searchPattern & DirectCast(_documentManagerMode.DocumentContextService, Interfaces.Cad.IDocumentContext).GetFileExtension(Interfaces.Cad.DocumentType.Part)
+                Dim partPattern = _searchPattern & _documentManagerMode.DocumentContextService.GetFileExtension(Interfaces.Cad.DocumentType.Part)
                 Dim partFiles = System.IO.Directory.EnumerateFiles(_directoryName, partPattern, searchOption)
                 For Each fileName In partFiles
                     If Not fileName.Contains("~") Then
@@ -207,7 +207,7 @@ Namespace SolbeLia.ObveVik.Activities
             End If
 
             If _includeAssemblies Then
-                Dim assemblyPattern = _searchPattern & DirectCast(_documentManagerMode.DocumentContextService, Interfaces.Cad.IDocumentContext).GetFileExtension(Interfaces.Cad.DocumentType.Assembly)
+                Dim assemblyPattern = _searchPattern & _documentManagerMode.DocumentContextService.GetFileExtension(Interfaces.Cad.DocumentType.Assembly)
                 Dim assemblyFiles = System.IO.Directory.EnumerateFiles(_directoryName, assemblyPattern, searchOption)
                 For Each fileName In assemblyFiles
                     If Not fileName.Contains("~$") Then
@@ -217,7 +217,7 @@ Namespace SolbeLia.ObveVik.Activities
             End If
 
             If _includeDrawings Then
-                Dim drawingPattern = _searchPattern & DirectCast(_documentManagerMode.DocumentContextService, Interfaces.Cad.IDocumentContext).GetFileExtension(Interfaces.Cad.DocumentType.Drawing)
+                Dim drawingPattern = _searchPattern & _documentManagerMode.DocumentContextService.GetFileExtension(Interfaces.Cad.DocumentType.Drawing)
                 Dim drawingFiles = System.IO.Directory.EnumerateFiles(_directoryName, drawingPattern, searchOption)
                 For Each fileName In drawingFiles
                     If Not fileName.Contains("~$") Then

@@ -105,7 +105,7 @@ Public Class ReadTextFileSettings
             End If
             fileName = directoryName + fileName
         End If
-        Dim settingsSeparator = CStr(Me.Separator.Get(context))
+        Dim settingsSeparator = Me.Separator.Get(context)
         ' An empty separator throws before the file is opened.
         If String.IsNullOrEmpty(settingsSeparator) Then
             Throw New InvalidOperationException("Settings separator is not set")

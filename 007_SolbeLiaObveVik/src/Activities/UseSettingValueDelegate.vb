@@ -80,7 +80,7 @@ Namespace SolbeLia.ObveVik.Activities
 			' application's current profile. A missing section throws rather than falling back to
 			' DefaultValue.
 			Dim featureSetting As FeatureSettingSection =
-				DirectCast(currentProfile.Root.Features, ProfileSection).FindChild(Of FeatureSettingSection)(settingFeatureUniqueName)
+				currentProfile.Root.Features.FindChild(Of FeatureSettingSection)(settingFeatureUniqueName)
 
 			If featureSetting Is Nothing Then
 				Throw New InvalidOperationException(String.Format("Feature setting {0} was not found in profile.", settingFeatureUniqueName))
@@ -123,17 +123,17 @@ Namespace SolbeLia.ObveVik.Activities
 
 			' CategoryName is the display name of the parent feature. It is empty when the parent
 			' is not a FeatureSection.
-			Dim parentFeature As FeatureSection = TryCast(DirectCast(settingFeature, ProfileSection).Parent, FeatureSection)
+			Dim parentFeature As FeatureSection = TryCast(settingFeature.Parent, FeatureSection)
 
 			If parentFeature Is Nothing Then
 				handlerArguments("CategoryName") = String.Empty
 			Else
-				handlerArguments("CategoryName") = DirectCast(parentFeature, ProfileSection).DisplayName
+				handlerArguments("CategoryName") = parentFeature.DisplayName
 			End If
 
 			' The handler receives the setting's Name, not the unique id given in
 			' FeatureSettingFeatureRef.
-			handlerArguments("SettingName") = DirectCast(settingFeature, FeatureSettingSectionBase).Name
+			handlerArguments("SettingName") = settingFeature.Name
 			handlerArguments("Value") = settingValue
 
 			' These keys must match the argument names of UseSettingValueDelegate. OnCompleted
