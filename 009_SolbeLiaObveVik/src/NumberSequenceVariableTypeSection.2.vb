@@ -34,7 +34,7 @@ Public Class NumberSequenceVariableTypeSection
             generator = NumberGenerator
             ' With no generator selected, the provider is given an empty id.
             If (generator IsNot Nothing) Then
-                generatorId = DirectCast(generator, XmlElementSectionBase).Id
+                generatorId = generator.Id
             End If
             ' Parent must be a VariableSection; any other parent type makes DirectCast throw
             ' InvalidCastException.

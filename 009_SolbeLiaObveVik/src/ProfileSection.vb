@@ -1104,9 +1104,9 @@ Namespace SolbeLia.ObveVik
                 Else
                     section._createdByFeature.Target = Me
                     If getParentFeature Is Nothing Then
-                        Me.RootSection.Features.AddChild(CType(section._createdByFeature, ProfileSection))
+                        Me.RootSection.Features.AddChild(section._createdByFeature)
                     Else
-                        getParentFeature.Invoke.AddChild(CType(section._createdByFeature, ProfileSection))
+                        getParentFeature.Invoke.AddChild(section._createdByFeature)
                     End If
                 End If
             End If

@@ -192,9 +192,9 @@ Namespace SolbeLia.ObveVik
                     ' "no value" can be chosen.
                     Dim nullValues() As Object = {New NullPlaceholder}
                     Dim enumValues = [Enum].GetValues(enumType).Cast(Of Object)()
-                    Return nullValues.Union(enumValues.Select(Function(v2) CType(v2, Object)))
+                    Return nullValues.Union(enumValues.Select(Function(v2) v2))
                 Else
-                    Return [Enum].GetValues(enumType).Cast(Of Object).Select(Function(v2) CType(v2, Object))
+                    Return [Enum].GetValues(enumType).Cast(Of Object).Select(Function(v2) v2)
                 End If
             End Get
         End Property

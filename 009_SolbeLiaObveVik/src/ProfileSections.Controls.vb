@@ -269,7 +269,7 @@ Namespace SolbeLia.ObveVik
     Protected Overrides Sub ParseLegacyData()
       If TypeOf Me.Parent Is ClassificationSectionBase Then
         ' ClassificationDefaultValues must be a BuiltinProfileSection, or the cast fails.
-        Dim fid = DirectCast(DirectCast(Me.Parent, ClassificationSectionBase).ClassificationDefaultValues, BuiltinProfileSection).Id
+        Dim fid = DirectCast(Me.Parent, ClassificationSectionBase).ClassificationDefaultValues.Id
         Dim feature = Me.CreatedByFeature
         If feature IsNot Nothing Then
           ' The feature that created this section is re-pointed to the classification's

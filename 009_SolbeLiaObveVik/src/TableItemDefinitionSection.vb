@@ -581,7 +581,7 @@ Public Class TableItemDefinitionSection
                                  ' twice, once under its id and once under its equation name, and
                                  ' the second run can see the first run's output.
                                  ids.ForEach(Sub(id As String)
-                                                 result(id) = transforms(id)(CType(result, IDictionary(Of String, Object)))
+                                                 result(id) = transforms(id)(result)
                                              End Sub)
                                  Return result
                              End Function

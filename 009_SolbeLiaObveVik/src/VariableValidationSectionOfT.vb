@@ -179,7 +179,7 @@ Namespace SolbeLia.ObveVik
                 Dim classification = DirectCast(Parent, ClassificationSectionBase)
                 ' CType throws InvalidCastException if VariableValidations is not a
                 ' BuiltinProfileSection.
-                Dim id = CType(classification.VariableValidations, BuiltinProfileSection).Id
+                Dim id = classification.VariableValidations.Id
 
                 Dim feature = CreatedByFeature
 

@@ -277,7 +277,7 @@ Public Class VariablesSection
 
             ' The same filter is stored under the variable's Id and its equation name. A later
             ' variable with an equal key replaces an earlier one.
-            mapper(CType(v, XmlElementSectionBase).Id) = filter
+            mapper(v.Id) = filter
             mapper(v.EquationVariableName) = filter
         Next
 
