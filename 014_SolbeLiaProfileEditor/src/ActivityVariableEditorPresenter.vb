@@ -34,7 +34,7 @@ Public Class ActivityVariableEditorPresenter
             Function(where)
                 Dim variableTarget As VariableTargetSection = Me.Parent.VariableTarget
                 Dim newActivity As ActivitySection
-                Dim sharedActivities As SharedActivitiesSection = DirectCast(Me.Parent.Parent.SectionPresenter.Section, ProfileSection).RootSection.SharedActivities
+                Dim sharedActivities As SharedActivitiesSection = Me.Parent.Parent.SectionPresenter.Section.RootSection.SharedActivities
                 ' The new activity is added and its children are created with validation
                 ' suppressed, so the half-built activity is not validated step by step.
                 Using presenter.Mode.SuppressValidation()
@@ -52,7 +52,7 @@ Public Class ActivityVariableEditorPresenter
         ' activities show up, and every ReadVariable child must be an ActivitySection or the
         ' cast throws.
         _readActivity = New SelectedSectionProperty(Of ActivitySection)(ServiceContainer, AddressOf CommitChanges, Sub(section, editorClosed) Me.Parent.Parent.ProfileEditorModePresenter.RequestEditorForNewSection(section, editorClosed, False) _
-            , Function() DirectCast(Me.Parent.Parent.SectionPresenter.Section, ProfileSection).RootSection.SharedActivities.ReadVariable.Children.Select(Function(s) DirectCast(s, ActivitySection)), addActivity _
+            , Function() Me.Parent.Parent.SectionPresenter.Section.RootSection.SharedActivities.ReadVariable.Children.Select(Function(s) DirectCast(s, ActivitySection)), addActivity _
             , Function() Me.TargetType.ReadValueActivityRef, AddressOf Me.Parent.Parent.ProfileEditorModePresenter.TrySetSelectedProfileSection _
             , Nothing, Function(section) New SelectedSection(Of ActivitySection)(Me.ServiceContainer, section, Function(s) s.Name), Nothing, Nothing)
         ' Builds the selectable entries only after the property is fully set up.
@@ -65,7 +65,7 @@ Public Class ActivityVariableEditorPresenter
             Function(where)
                 Dim variableTarget As VariableTargetSection = Me.Parent.VariableTarget
                 Dim newActivity As ActivitySection
-                Dim sharedActivities As SharedActivitiesSection = DirectCast(Me.Parent.Parent.SectionPresenter.Section, ProfileSection).RootSection.SharedActivities
+                Dim sharedActivities As SharedActivitiesSection = Me.Parent.Parent.SectionPresenter.Section.RootSection.SharedActivities
                 Using presenter.Mode.SuppressValidation()
                     ' Same as the read side, but the activity is added to the shared
                     ' WriteVariable list.
@@ -77,7 +77,7 @@ Public Class ActivityVariableEditorPresenter
                 Return newActivity
             End Function
         _writeActivity = New SelectedSectionProperty(Of ActivitySection)(ServiceContainer, AddressOf CommitChanges, Sub(section, editorClosed) Me.Parent.Parent.ProfileEditorModePresenter.RequestEditorForNewSection(section, editorClosed, False) _
-            , Function() DirectCast(Me.Parent.Parent.SectionPresenter.Section, ProfileSection).RootSection.SharedActivities.WriteVariable.Children.Select(Function(s) DirectCast(s, ActivitySection)), addActivity _
+            , Function() Me.Parent.Parent.SectionPresenter.Section.RootSection.SharedActivities.WriteVariable.Children.Select(Function(s) DirectCast(s, ActivitySection)), addActivity _
             , Function() Me.TargetType.WriteValueActivityRef, AddressOf Me.Parent.Parent.ProfileEditorModePresenter.TrySetSelectedProfileSection _
             , Nothing, Function(section) New SelectedSection(Of ActivitySection)(Me.ServiceContainer, section, Function(s) s.Name), Nothing, Nothing)
         _writeActivity.CreateSections()

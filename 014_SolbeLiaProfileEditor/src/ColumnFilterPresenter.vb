@@ -75,7 +75,7 @@ Public Class ColumnFilterPresenter
                                      _parent.UserMadeChanges()
                                  End Sub
         Dim getSections = Function() As IEnumerable(Of VariableSection)
-                              Dim allVariables = DirectCast(_parent.Parent.SectionPresenter.Section, ProfileSection).RootSection.Variables.AllVariables
+                              Dim allVariables = _parent.Parent.SectionPresenter.Section.RootSection.Variables.AllVariables
                               Dim sections As New List(Of VariableSection)
                               ' The leading Nothing entry lets the user clear the variable.
                               sections.Add(Nothing)
@@ -102,7 +102,7 @@ Public Class ColumnFilterPresenter
         Dim createNewVariable = Function(where As CreateNewSection) As VariableSection
                                     Dim variableType = _parent.VariableTypePresenter.VariableType
                                     Dim newSection As VariableSection
-                                    Dim defaultGroup = DirectCast(Parent.Parent.SectionPresenter.Section, ProfileSection).RootSection.Variables.DefaultGroup
+                                    Dim defaultGroup = Parent.Parent.SectionPresenter.Section.RootSection.Variables.DefaultGroup
                                     ' Validation stays suppressed until CreateChildren has run, so
                                     ' the new variable is never checked half-built. It resumes
                                     ' when the Using block ends, before the section is returned.

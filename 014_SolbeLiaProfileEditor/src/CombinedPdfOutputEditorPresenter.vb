@@ -17,7 +17,7 @@ Public Class CombinedPdfOutputEditorPresenter
 
     Friend Sub New(section As CombinedPdfOutputSectionPresenter, editorClosed As ObveVik.EditorClosedDelegate)
         MyBase.New(section, editorClosed)
-        _useUpperCaseFileExtension = CType(section.Section, PrintModeDocumentExportSection).UseUpperCaseFileExtension
+        _useUpperCaseFileExtension = section.Section.UseUpperCaseFileExtension
         _showHelpCommand = New ShowHelpTopicCommand(ServiceContainer, Function() section.Section.GetHelpTopic(String.Empty))
     End Sub
 

@@ -60,14 +60,14 @@ Public Class CommandVariableTypeEditorPresenter
             ' ActivityTypeSection has type "OnCommand" follow. DirectCast throws if an
             ' activity's parent is another section type.
             Return (New ActivitySection(0) {}) _
-                .Union((DirectCast(Parent.SectionPresenter.RootSectionPresenter.Profile.Root, ProfileSection)).FindChildren(Of ActivitySection)().Where(Function(a) DirectCast(DirectCast(a, ProfileSection).Parent, ActivityTypeSection).ActivityType = "OnCommand"))
+                .Union((Parent.SectionPresenter.RootSectionPresenter.Profile.Root).FindChildren(Of ActivitySection)().Where(Function(a) DirectCast(a.Parent, ActivityTypeSection).ActivityType = "OnCommand"))
         End Function)
         Dim sectionSelector As Func(Of ActivitySection, SelectedSection(Of ActivitySection)) =
             Function(section)
                 Return New SelectedSection(Of ActivitySection)(Me.ServiceContainer, section, Function() section.Name)
             End Function
         Dim currentMode = Me.Parent.ProfileEditorModePresenter
-        Dim propertyMode = DirectCast(Me.Parent.SectionPresenter.Section, ProfileSection).RootSection.Modes.FindChildren(Of UserDefinedModeSection)().FirstOrDefault
+        Dim propertyMode = Me.Parent.SectionPresenter.Section.RootSection.Modes.FindChildren(Of UserDefinedModeSection)().FirstOrDefault
         Dim currentSection = Me.Parent.SectionPresenter.Section
         ' The current choice is matched by activity Id, and an empty string is used when no
         ' activity is set.

@@ -38,10 +38,10 @@ Public Class CreateSectionFeatureEditorPresenter
         ' The inner editor is built only when the feature is not suppressed and its inner
         ' section exists and is not an ActivitySection. CType throws if that section is not a
         ' ProfileSection. If the factory returns Nothing, InnerEditor stays Nothing.
-        If Not CType(SectionPresenter.Section, FeatureSection).IsSuppressed Then
+        If Not SectionPresenter.Section.IsSuppressed Then
             Dim s As XmlElementSectionBase = SectionPresenter.Section.Section
             If Not s Is Nothing AndAlso Not TypeOf s Is ActivitySection Then
-                Dim p As ProfileSectionPresenter = ServiceContainer.GetService(Of SectionPresenterFactory)().Create(ProfileEditorModePresenter, CType(s, ProfileSection))
+                Dim p As ProfileSectionPresenter = ServiceContainer.GetService(Of SectionPresenterFactory)().Create(ProfileEditorModePresenter, s)
                 If p IsNot Nothing Then
                     _innerEditor = p.CreateEditor(EditorClosed, False)
                     _innerEditor.Activated()

@@ -77,7 +77,7 @@ Public Class AddCustomActionMenuItem
 
     Protected Overrides Sub DoExecute(parameter As Object)
         MyBase.DoExecute(parameter)
-        Dim newAction = DirectCast(Me.SectionPresenter.Section.AddChild(Of CustomActionReferenceSection)(Nothing, Nothing, Nothing), CustomActionReferenceSection)
+        Dim newAction = Me.SectionPresenter.Section.AddChild(Of CustomActionReferenceSection)(Nothing, Nothing, Nothing)
         newAction.CustomAction = _customAction
         ' The rebuild runs directly, not through the application task queue.
         Me.ProfileEditorModePresenter.Mode.Rebuild()

@@ -506,7 +506,7 @@ Public Class DefaultValueTypeEditorPresenter(Of T As DefaultValueType)
     Public ReadOnly Property IsAttachedToVariable As Boolean
         Get
             ' The cast to the base type reaches IsAttachedToVariable on the value object.
-            Return DirectCast(DefaultValueTypePresenter.DefaultValueType, DefaultValueType).IsAttachedToVariable
+            Return DefaultValueTypePresenter.DefaultValueType.IsAttachedToVariable
         End Get
     End Property
     Friend Shadows ReadOnly Property DefaultValueTypePresenter As DefaultValueTypePresenter(Of T)
@@ -632,8 +632,8 @@ Public Class NumberSequenceDefaultValueEditorPresenter
              ' The section is added and its children created with validation suppressed. A rebuild
              ' and queued validation are requested before the suppression ends.
              Using editorMode.SuppressValidation
-                 Dim newSection As XmlNumberGeneratorSection = DirectCast(importsSection, ProfileSection).AddChild(Of XmlNumberGeneratorSection)(Function() editorMode.GetDefaultTargetFeature(s), Nothing, Nothing)
-                 DirectCast(newSection, ProfileSection).CreateChildren()
+                 Dim newSection As XmlNumberGeneratorSection = importsSection.AddChild(Of XmlNumberGeneratorSection)(Function() editorMode.GetDefaultTargetFeature(s), Nothing, Nothing)
+                 newSection.CreateChildren()
                  modePresenter.RebuildAndEnqueueValidation()
                  result = newSection
              End Using

@@ -29,7 +29,7 @@ Public MustInherit Class EditorDetailsPresenter(Of T As EditorPresenter)
 
     End Sub
     Friend Sub UserMadeChanges()
-        DirectCast(Parent, EditorPresenter).UserMadeChanges()
+        Parent.UserMadeChanges()
 
     End Sub
 

@@ -73,7 +73,7 @@ Public Class EditorPresenter
         Get
             Dim create = SectionPresenter.Section.CreatedByFeature
             If create Is Nothing Then Return False
-            Return CType(create, FeatureSection).IsReadOnly
+            Return create.IsReadOnly
         End Get
     End Property
 

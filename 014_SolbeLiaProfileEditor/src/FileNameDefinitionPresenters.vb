@@ -58,7 +58,7 @@ Public MustInherit Class FileNameDefinitionEditorPresenterBase
   Friend Sub New(section As FileNameDefinitionSectionPresenterBase, editorClosed As EditorClosedDelegate)
     MyBase.New(section, editorClosed)
     _createNemwPresenter = New CreateNewDefinitionElementPresenter(Me)
-    _previewHelpCommand = New ShowHelpTopicCommand(ServiceContainer, Function() CType(section.Section, ProfileSection).GetHelpTopic("Preview"))
+    _previewHelpCommand = New ShowHelpTopicCommand(ServiceContainer, Function() section.Section.GetHelpTopic("Preview"))
   End Sub
 
   Public ReadOnly Property PreviewHelpCommand As ShowHelpTopicCommand
@@ -635,7 +635,7 @@ Public Class ParameterPresenter
             AddressOf FilenameEditor.ProfileEditorModePresenter.RequestEditorForNewSection,
             Function() FilenameEditor.ProfileEditorModePresenter.Mode.Profile.Root.Variables.AllVariables,
             Function(where) FilenameEditor.ProfileEditorModePresenter.Mode.CreateNewVariableSection(FilenameEditor.SectionPresenter.Section, where),
-            Function() CType(Me.Element, ProfileSection).Property("Parameter").Value,
+            Function() Me.Element.Property("Parameter").Value,
             Function(p) False,
             Nothing,
             Function(var) New SelectedVariable(Me.ServiceContainer, var),

@@ -17,8 +17,8 @@ Public Class MaterialListEditorPresenter
     Private _databasesHelpCommand As ShowHelpTopicCommand
     Friend Sub New(section As MaterialListSectionPresenter, ByVal editorClosed As EditorClosedDelegate)
         MyBase.New(section, editorClosed)
-        _helpCommand = New ShowHelpTopicCommand(ServiceContainer, Function() DirectCast(section.Section, ListSection).GetHelpTopic("Settings"))
-        _databasesHelpCommand = New ShowHelpTopicCommand(ServiceContainer, Function() DirectCast(section.Section, ListSection).GetHelpTopic("Databases"))
+        _helpCommand = New ShowHelpTopicCommand(ServiceContainer, Function() section.Section.GetHelpTopic("Settings"))
+        _databasesHelpCommand = New ShowHelpTopicCommand(ServiceContainer, Function() section.Section.GetHelpTopic("Databases"))
     End Sub
     Public ReadOnly Property HelpCommand As ShowHelpTopicCommand
         Get

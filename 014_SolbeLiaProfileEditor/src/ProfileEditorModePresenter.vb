@@ -15,7 +15,7 @@ Public Class SelectedFileNameDefinition
   Public ReadOnly Property Id As String
     Get
       ' Throws InvalidCastException if the section is not an XmlElementSection.
-      Return DirectCast(Me.Section, ProfileSection).Id
+      Return Me.Section.Id
     End Get
   End Property
 

@@ -31,7 +31,7 @@ Public Class ProfileEditorModeRecentFilesPresenter
             Dim result As String
             ' Application must be an ApplicationBase whose Settings is a SettingResource, or
             ' DirectCast throws.
-            result = DirectCast(DirectCast(_mode.Application, ApplicationBase).Settings, SettingResource).Sections("General").Settings("RecentlyOpenedDocuments").Value
+            result = DirectCast(_mode.Application.Settings, SettingResource).Sections("General").Settings("RecentlyOpenedDocuments").Value
             Return result
         End Get
     End Property
@@ -40,7 +40,7 @@ Public Class ProfileEditorModeRecentFilesPresenter
         ' With no serializer set, the stored list is left unchanged.
         If (Me.Serialize IsNot Nothing) Then
             Dim data As String = Me.Serialize.Invoke()
-            DirectCast(DirectCast(_mode.Application, ApplicationBase).Settings, SettingResource).Sections("General").Settings("RecentlyOpenedDocuments").Value = data
+            DirectCast(_mode.Application.Settings, SettingResource).Sections("General").Settings("RecentlyOpenedDocuments").Value = data
         End If
 
     End Sub

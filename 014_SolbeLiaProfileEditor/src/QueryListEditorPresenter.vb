@@ -13,7 +13,7 @@ Public Class QueryListEditorPresenter
         MyBase.New(section, editorClosed)
         ' The help topic is looked up through the lambda only when the command runs, not at
         ' construction.
-        Me._queryHelpCommand = New ShowHelpTopicCommand(Me.ServiceContainer, Function() CType(section.Section, ListSection).GetHelpTopic("Query"))
+        Me._queryHelpCommand = New ShowHelpTopicCommand(Me.ServiceContainer, Function() section.Section.GetHelpTopic("Query"))
     End Sub
 
     Public ReadOnly Property [QueryHelpCommand] As ShowHelpTopicCommand

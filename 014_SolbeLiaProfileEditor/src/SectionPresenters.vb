@@ -46,7 +46,7 @@ Public Class CreateSectionFeatureSectionPresenter
 
         ' This section's own failure goes in as an error, while failures in its children go in
         ' only as warnings.
-        If Not CType(Me.Section, FeatureSection).IsRebuiltCorrectly Then
+        If Not Me.Section.IsRebuiltCorrectly Then
             result.TryAddError(New ChildSectionHasErrorsWarning(Me.ServiceContainer))
         End If
         Return result
@@ -116,7 +116,7 @@ Public Class CreateSectionFeatureSectionPresenter
                         ' The classification is searched for among the created section's
                         ' ancestors. When none is found the target shows as "?" and
                         ' IconResourceKey is left as it was.
-                        Dim cls = CType(createdSection, ProfileSection).FindParent(Of ClassificationSectionBase)()
+                        Dim cls = createdSection.FindParent(Of ClassificationSectionBase)()
                         If cls Is Nothing Then
                             Me.Header = $"Add {v.Name} to {"?"}"
                         Else
@@ -131,13 +131,13 @@ Public Class CreateSectionFeatureSectionPresenter
                     Dim name = String.Format("{0}.{1}", GetType(ProfileSection).Namespace, Me.Section.SectionTypeName)
                     Me.IconResourceKey = GetType(ProfileSection).Assembly.GetType(name)
                     If pp Is Nothing Then
-                        Me.Header = $"Create {Me.Section.SectionTypeName} {CType(createdSection, ProfileSection).DisplayName} into {targetName}"
+                        Me.Header = $"Create {Me.Section.SectionTypeName} {createdSection.DisplayName} into {targetName}"
                     Else
                         ' An empty or missing Name/Header value falls back to the section's
                         ' DisplayName.
                         Dim g = Function() As String
                                     Dim value = CStr(pp.GetValue(createdSection))
-                                    Return If(String.IsNullOrEmpty(value), CType(createdSection, ProfileSection).DisplayName, value)
+                                    Return If(String.IsNullOrEmpty(value), createdSection.DisplayName, value)
                                 End Function
 
                         Me.Header = $"Create {Me.Section.SectionTypeName} {g()} into {targetName}"
@@ -191,7 +191,7 @@ Public Class FileBasedFeatureSectionPresenter
             recursiveValidate(child)
         Next
 
-        If Not CType(Me.Section, FeatureSection).IsRebuiltCorrectly Then
+        If Not Me.Section.IsRebuiltCorrectly Then
             result.TryAddError(New ChildSectionHasErrorsWarning(Me.ServiceContainer))
         End If
         Return result
@@ -247,7 +247,7 @@ Public Class SetActivityArgumentFeatureSectionPresenter
             recursiveValidate(child)
         Next
 
-        If Not CType(Me.Section, FeatureSection).IsRebuiltCorrectly Then
+        If Not Me.Section.IsRebuiltCorrectly Then
             result.TryAddError(New ChildSectionHasErrorsWarning(Me.ServiceContainer))
         End If
         Return result
@@ -296,7 +296,7 @@ Public Class FeatureSettingSectionPresenter
             recursiveValidate(child)
         Next
 
-        If Not CType(Me.Section, FeatureSection).IsRebuiltCorrectly Then
+        If Not Me.Section.IsRebuiltCorrectly Then
             result.TryAddError(New ChildSectionHasErrorsWarning(Me.ServiceContainer))
         End If
         Return result

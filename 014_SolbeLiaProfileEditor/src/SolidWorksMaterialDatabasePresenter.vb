@@ -43,7 +43,7 @@ Public Class SolidWorksMaterialDatabasePresenter
         modePresenter = Editor.ProfileEditorModePresenter
         ' The rebuild is queued on the application with a cancellation token rather than run
         ' here.
-        DirectCast(modePresenter.Mode.Application, ApplicationBase).EnqueueTask(Sub(token) modePresenter.Rebuild(token, True), "Rebuild", Nothing, Nothing, False, False)
+        modePresenter.Mode.Application.EnqueueTask(Sub(token) modePresenter.Rebuild(token, True), "Rebuild", Nothing, Nothing, False, False)
 
     End Sub
     Public ReadOnly Property AddToListCommand As Global.SolbeLia.Library.SimpleCommand

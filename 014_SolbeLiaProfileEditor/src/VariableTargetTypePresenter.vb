@@ -251,7 +251,7 @@ Public Class AttributeVariableTargetTypePresenter
         End If
         ' The result of the section's Clone is cast back to the section type. The new presenter
         ' takes a new id but still compares equal to this one.
-        Return New AttributeVariableTargetTypePresenter(ServiceContainer, CType(DirectCast(TargetType, DetachedXmlElementSection).Clone(), AttributeVariableTargetSection))
+        Return New AttributeVariableTargetTypePresenter(ServiceContainer, CType(TargetType.Clone(), AttributeVariableTargetSection))
     End Function
 End Class
 
@@ -294,7 +294,7 @@ Public Class CustomPropertyVariableTargetTypePresenter
         If TargetType Is Nothing Then
             Return New CustomPropertyVariableTargetTypePresenter(ServiceContainer)
         End If
-        Return New CustomPropertyVariableTargetTypePresenter(ServiceContainer, CType(DirectCast(TargetType, DetachedXmlElementSection).Clone(), CustomPropertyVariableTargetSection))
+        Return New CustomPropertyVariableTargetTypePresenter(ServiceContainer, CType(TargetType.Clone(), CustomPropertyVariableTargetSection))
     End Function
 End Class
 
@@ -338,6 +338,6 @@ Public Class EpdmVariableTargetTypePresenter
         If TargetType Is Nothing Then
             Return New EpdmVariableTargetTypePresenter(ServiceContainer)
         End If
-        Return New EpdmVariableTargetTypePresenter(ServiceContainer, CType(DirectCast(TargetType, DetachedXmlElementSection).Clone(), EpdmVariableTargetSection))
+        Return New EpdmVariableTargetTypePresenter(ServiceContainer, CType(TargetType.Clone(), EpdmVariableTargetSection))
     End Function
 End Class

@@ -88,7 +88,7 @@ Public Class VariableValidationEditorBase (Of T As VariableValidationSection)
     ' The fields are set directly rather than through the property setter, so a revert does not
     ' call UserMadeChanges.
     MyBase.RevertChanges()
-    _validationTypePresenter = VariableValidationTypePresenter.FromVariableValidation(ServiceContainer, DirectCast(SectionPresenter.Section, VariableValidationSection).Type)
+    _validationTypePresenter = VariableValidationTypePresenter.FromVariableValidation(ServiceContainer, SectionPresenter.Section.Type)
     _validationTypeEditor = _validationTypePresenter.CreatePresenter(Me)
     _validationTypeEditor.RevertChanges()
     OnPropertyChanged("ValidationTypePresenter")
@@ -101,7 +101,7 @@ Public Class VariableValidationEditorBase (Of T As VariableValidationSection)
     If (editor.Property.PropertyInfo.Name = NameOf(VariableValidationSection.ClassificationVariable) AndAlso String.IsNullOrEmpty(editor.Value)) Then
       Return False
     ElseIf (editor.Property.PropertyInfo.Name = NameOf(VariableValidationSection.Variable) AndAlso
-        DirectCast(SectionPresenter.Section, VariableValidationSection).ClassificationVariable IsNot Nothing) Then
+        SectionPresenter.Section.ClassificationVariable IsNot Nothing) Then
       Return False
     Else
       Return MyBase.IncludeEditor(editor)

@@ -165,7 +165,7 @@ Public MustInherit Class AllowEmptyVariableValidationTypeEditorPresenter(Of T As
         MyBase.RevertChanges()
         ' The field is assigned directly, so reverting does not flag the parent editor as
         ' changed.
-        _allowEmptyValue = CType(ValidationTypePresenter.VariableValidationType, AllowEmptyVariableValidationType).AllowEmptyValue
+        _allowEmptyValue = ValidationTypePresenter.VariableValidationType.AllowEmptyValue
     End Sub
     
 End Class

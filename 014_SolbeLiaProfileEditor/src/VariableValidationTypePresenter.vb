@@ -33,12 +33,12 @@ Public MustInherit Class VariableValidationTypePresenter
 
     ' Only the runtime type of the wrapped rules is compared, so two rules of the same kind with
     ' different settings count as equal.
-    Return DirectCast(type.VariableValidationType, Object).GetType() Is DirectCast(VariableValidationType, Object).GetType()
+    Return type.VariableValidationType.GetType() Is VariableValidationType.GetType()
   End Function
 
   Public Overrides Function GetHashCode() As Integer
     ' The hash uses the same runtime type as Equals, so equal presenters get equal hashes.
-    Return DirectCast(VariableValidationType, Object).GetType().GetHashCode()
+    Return VariableValidationType.GetType().GetHashCode()
   End Function
 
   ''' <summary>
@@ -50,7 +50,7 @@ Public MustInherit Class VariableValidationTypePresenter
     End If
 
     ' The match is on the exact type, so a subclass of a listed rule type falls to Case Else.
-    Select Case DirectCast(validation, Object).GetType()
+    Select Case validation.GetType()
       Case GetType (IsNotEmptyValidationType)
         Return New IsNotEmptyValidationPresenter(serviceContainer, DirectCast(validation, IsNotEmptyValidationType))
       Case GetType (MinLengthValidationType)

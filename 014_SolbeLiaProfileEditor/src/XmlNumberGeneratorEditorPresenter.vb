@@ -327,7 +327,7 @@ Public Class XmlNumberGeneratorEditorPresenter
         If Me.SectionPresenter.Section.FileName Is Nothing Then
             ' Default file name when the section has none. Example: a section named "Drawing"
             ' gets "Drawing.cwnumx".
-            Me("FileName").Expression = String.Format("{0}.cwnumx", CType(Me.SectionPresenter.Section, ObveVik.NumberGeneratorSectionBase).Name)
+            Me("FileName").Expression = String.Format("{0}.cwnumx", Me.SectionPresenter.Section.Name)
         End If
 
         Me.LoadCounterDocument()
