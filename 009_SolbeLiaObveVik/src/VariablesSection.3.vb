@@ -43,9 +43,7 @@ Public Class VariablesSection
 
     Public ReadOnly Property AllVariables As IEnumerable(Of VariableSection)
         Get
-            Dim result As IEnumerable(Of VariableSection)
-            result = FindChildren(Of VariableSection)(Nothing)
-            Return result
+            Return FindChildren(Of VariableSection)(Nothing)
         End Get
     End Property
 

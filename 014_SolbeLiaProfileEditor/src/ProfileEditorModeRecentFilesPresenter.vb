@@ -28,11 +28,9 @@ Public Class ProfileEditorModeRecentFilesPresenter
 
     Public Overrides ReadOnly Property SerializedData As String
         Get
-            Dim result As String
             ' Application must be an ApplicationBase whose Settings is a SettingResource, or
             ' DirectCast throws.
-            result = DirectCast(_mode.Application.Settings, SettingResource).Sections("General").Settings("RecentlyOpenedDocuments").Value
-            Return result
+            Return DirectCast(_mode.Application.Settings, SettingResource).Sections("General").Settings("RecentlyOpenedDocuments").Value
         End Get
     End Property
 

@@ -177,8 +177,7 @@ Namespace SolbeLia.ObveVik.Activities
             ' ToList takes the whole listing once up front, so files added or removed during the
             ' loop are not seen. GetFiles throws if the folder does not exist. For example,
             ' "*.txt" with TopDirectoryOnly returns only files directly inside the folder.
-            Dim result As Generic.IEnumerator(Of FileInfo) = item.GetFiles(pattern, options).ToList.GetEnumerator
-            Return result
+            Return item.GetFiles(pattern, options).ToList.GetEnumerator
 
         End Function
 
@@ -221,8 +220,7 @@ Namespace SolbeLia.ObveVik.Activities
             Dim options As SearchOption = MyBase.SearchOption.Get(context)
             ' The listing is taken once, as in GetFiles. AllDirectories also returns every nested
             ' subfolder.
-            Dim result As Generic.IEnumerator(Of DirectoryInfo) = directory.GetDirectories(pattern, options).ToList.GetEnumerator
-            Return result
+            Return directory.GetDirectories(pattern, options).ToList.GetEnumerator
 
         End Function
 
