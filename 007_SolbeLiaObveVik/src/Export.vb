@@ -291,7 +291,6 @@ Namespace SolbeLia.ObveVik
         ''' </summary>
         Public ReadOnly Iterator Property Columns() As IEnumerable(Of ExportColumn)
             Get
-                ' ExportSection must derive from ProfileSection, or DirectCast throws.
                 Dim variables As VariablesSection = Me.ExportSection.RootSection.Variables
                 For Each tableColumn As TableViewColumnPresenter In Me._tableView.Columns.Values
                     Dim column As VariableColumnPresenter = TryCast(tableColumn, VariableColumnPresenter)

@@ -62,8 +62,7 @@ Namespace SolbeLia.ObveVik
                 End If
                 Dim result = _ui.Show(True)
                 If result Then
-                    ' Profile must be a VersionedXmlDocument, or the cast throws. It is saved only
-                    ' when Show returns True.
+                    ' The profile is saved only when Show returns True.
                     _app.Profile.Save()
                 End If
 

@@ -23,8 +23,8 @@ Namespace SolbeLia.ObveVik
 				For Each item In context.Selections
 					If context.SkipExecutionFor(item) Then Continue For
 					Dim identifier As String = Me.Section.Id
-					' The value is read before the item's variable is checked. It is converted
-					' with CStr, so the variable always receives a string.
+					' The value is read before the item's variable is checked. RestoreValue returns
+					' a string, so the variable always receives a string.
 					Dim value = context.RestoreValue(identifier)
 					Dim proxy = item.Item(variable.Id)
 					If proxy Is Nothing Then

@@ -268,7 +268,6 @@ Namespace SolbeLia.ObveVik
 
     Protected Overrides Sub ParseLegacyData()
       If TypeOf Me.Parent Is ClassificationSectionBase Then
-        ' ClassificationDefaultValues must be a BuiltinProfileSection, or the cast fails.
         Dim fid = DirectCast(Me.Parent, ClassificationSectionBase).ClassificationDefaultValues.Id
         Dim feature = Me.CreatedByFeature
         If feature IsNot Nothing Then

@@ -177,8 +177,6 @@ Namespace SolbeLia.ObveVik
             ' legacy parsing runs.
             If TypeOf Parent Is ClassificationSectionBase Then
                 Dim classification = DirectCast(Parent, ClassificationSectionBase)
-                ' CType throws InvalidCastException if VariableValidations is not a
-                ' BuiltinProfileSection.
                 Dim id = classification.VariableValidations.Id
 
                 Dim feature = CreatedByFeature

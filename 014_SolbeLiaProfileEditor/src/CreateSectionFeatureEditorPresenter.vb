@@ -36,8 +36,8 @@ Public Class CreateSectionFeatureEditorPresenter
         MyBase.Activated()
 
         ' The inner editor is built only when the feature is not suppressed and its inner
-        ' section exists and is not an ActivitySection. CType throws if that section is not a
-        ' ProfileSection. If the factory returns Nothing, InnerEditor stays Nothing.
+        ' section exists and is not an ActivitySection. If the factory returns Nothing,
+        ' InnerEditor stays Nothing.
         If Not SectionPresenter.Section.IsSuppressed Then
             Dim s As XmlElementSectionBase = SectionPresenter.Section.Section
             If Not s Is Nothing AndAlso Not TypeOf s Is ActivitySection Then

@@ -505,7 +505,6 @@ Public Class DefaultValueTypeEditorPresenter(Of T As DefaultValueType)
 
     Public ReadOnly Property IsAttachedToVariable As Boolean
         Get
-            ' The cast to the base type reaches IsAttachedToVariable on the value object.
             Return DefaultValueTypePresenter.DefaultValueType.IsAttachedToVariable
         End Get
     End Property

@@ -14,7 +14,6 @@ Public Class SelectedFileNameDefinition
 
   Public ReadOnly Property Id As String
     Get
-      ' Throws InvalidCastException if the section is not an XmlElementSection.
       Return Me.Section.Id
     End Get
   End Property

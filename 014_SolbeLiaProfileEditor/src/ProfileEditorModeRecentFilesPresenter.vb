@@ -28,8 +28,7 @@ Public Class ProfileEditorModeRecentFilesPresenter
 
     Public Overrides ReadOnly Property SerializedData As String
         Get
-            ' Application must be an ApplicationBase whose Settings is a SettingResource, or
-            ' DirectCast throws.
+            ' The application's Settings must be a SettingResource, or DirectCast throws.
             Return DirectCast(_mode.Application.Settings, SettingResource).Sections("General").Settings("RecentlyOpenedDocuments").Value
         End Get
     End Property
