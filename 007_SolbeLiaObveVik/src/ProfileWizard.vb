@@ -62,9 +62,8 @@ Namespace SolbeLia.ObveVik
                 End If
                 Dim result = _ui.Show(True)
                 If result Then
-                    ' Profile must be a VersionedXmlDocument, or the cast throws. It is saved only
-                    ' when Show returns True.
-                    DirectCast(_app.Profile, Library.Xml.VersionedXmlDocument).Save()
+                    ' The profile is saved only when Show returns True.
+                    _app.Profile.Save()
                 End If
 
                 ' The bounds are stored whatever Show returned, so a cancelled wizard still

@@ -177,9 +177,7 @@ Namespace SolbeLia.ObveVik
             ' legacy parsing runs.
             If TypeOf Parent Is ClassificationSectionBase Then
                 Dim classification = DirectCast(Parent, ClassificationSectionBase)
-                ' CType throws InvalidCastException if VariableValidations is not a
-                ' BuiltinProfileSection.
-                Dim id = CType(classification.VariableValidations, BuiltinProfileSection).Id
+                Dim id = classification.VariableValidations.Id
 
                 Dim feature = CreatedByFeature
 
