@@ -43,9 +43,7 @@ Public Class VariablesSection
 
     Public ReadOnly Property AllVariables As IEnumerable(Of VariableSection)
         Get
-            Dim result As IEnumerable(Of VariableSection)
-            result = FindChildren(Of VariableSection)(Nothing)
-            Return result
+            Return FindChildren(Of VariableSection)(Nothing)
         End Get
     End Property
 
@@ -277,7 +275,7 @@ Public Class VariablesSection
 
             ' The same filter is stored under the variable's Id and its equation name. A later
             ' variable with an equal key replaces an earlier one.
-            mapper(CType(v, XmlElementSectionBase).Id) = filter
+            mapper(v.Id) = filter
             mapper(v.EquationVariableName) = filter
         Next
 

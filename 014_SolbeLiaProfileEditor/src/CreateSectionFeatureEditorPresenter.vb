@@ -36,12 +36,12 @@ Public Class CreateSectionFeatureEditorPresenter
         MyBase.Activated()
 
         ' The inner editor is built only when the feature is not suppressed and its inner
-        ' section exists and is not an ActivitySection. CType throws if that section is not a
-        ' ProfileSection. If the factory returns Nothing, InnerEditor stays Nothing.
-        If Not CType(SectionPresenter.Section, FeatureSection).IsSuppressed Then
+        ' section exists and is not an ActivitySection. If the factory returns Nothing,
+        ' InnerEditor stays Nothing.
+        If Not SectionPresenter.Section.IsSuppressed Then
             Dim s As XmlElementSectionBase = SectionPresenter.Section.Section
             If Not s Is Nothing AndAlso Not TypeOf s Is ActivitySection Then
-                Dim p As ProfileSectionPresenter = ServiceContainer.GetService(Of SectionPresenterFactory)().Create(ProfileEditorModePresenter, CType(s, ProfileSection))
+                Dim p As ProfileSectionPresenter = ServiceContainer.GetService(Of SectionPresenterFactory)().Create(ProfileEditorModePresenter, s)
                 If p IsNot Nothing Then
                     _innerEditor = p.CreateEditor(EditorClosed, False)
                     _innerEditor.Activated()

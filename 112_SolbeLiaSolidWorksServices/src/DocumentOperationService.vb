@@ -182,7 +182,7 @@ Public Class DocumentOperationService
             Dim warnings As Integer
             ' Without the Copy flag the open model is saved as newFileName, unlike
             ' SaveDocumentAsCopy, so later lookups should use the new path.
-            result = model.Extension.SaveAs(newFileName, 0, CInt(swSaveAsOptions_e.swSaveAsOptions_Silent), Nothing, errors, warnings)
+            result = model.Extension.SaveAs(newFileName, swSaveAsVersion_e.swSaveAsCurrentVersion, CInt(swSaveAsOptions_e.swSaveAsOptions_Silent), Nothing, errors, warnings)
         End If
         Return result
     End Function
@@ -211,7 +211,7 @@ Public Class DocumentOperationService
 
             Dim errors As Integer
             Dim warnings As Integer
-            result = model.Extension.SaveAs(newFileName, 0, CInt(options), Nothing, errors, warnings)
+            result = model.Extension.SaveAs(newFileName, swSaveAsVersion_e.swSaveAsCurrentVersion, CInt(options), Nothing, errors, warnings)
         End If
         Return result
     End Function
@@ -289,8 +289,7 @@ Public Class DocumentOperationService
     Public Function EditRebuildDocument(ByVal document As IDocumentInfo) As Boolean Implements IDocumentOperationService.EditRebuildDocument
         Dim model As ModelDoc2 = _solidWorks.GetOpenDocument(document.FullPath)
         ' The document must already be open here; CanEditRebuildDocument does not check that.
-        Dim result As Boolean = model.EditRebuild3()
-        Return result
+        Return model.EditRebuild3()
     End Function
 
     Public Function CanActivateFeature(ByVal document As IDocumentInfo, ByVal feature As IFeatureInfo) As Boolean Implements IDocumentOperationService.CanActivateFeature
@@ -762,7 +761,7 @@ Public Class DocumentOperationService
 
             Dim errors As Integer
             Dim warnings As Integer
-            result = model.Extension.SaveAs(targetPath, 0, CInt(options), Nothing, errors, warnings)
+            result = model.Extension.SaveAs(targetPath, swSaveAsVersion_e.swSaveAsCurrentVersion, CInt(options), Nothing, errors, warnings)
         End If
         Return result
     End Function
