@@ -30,12 +30,10 @@ Public Class ApplicationMenuItem
 
         ' Be notified when a property change occurs
         ' in the application
-        AddHandler DirectCast(_applicationPresenter, INotifyPropertyChanged).PropertyChanged,
+        AddHandler _applicationPresenter.PropertyChanged,
             AddressOf OnApplicationPresenterPropertyChanged
-        ' Both the presenter and its application must implement INotifyPropertyChanged. Otherwise
-        ' DirectCast throws InvalidCastException.
-        AddHandler DirectCast(_applicationPresenter.Application,
-                              INotifyPropertyChanged).PropertyChanged,
+        ' The application raises PropertyChanged too; both interfaces inherit INotifyPropertyChanged.
+        AddHandler _applicationPresenter.Application.PropertyChanged,
                                 AddressOf OnApplicationPropertyChanged
 
         ' Set up the initial state of the menu
@@ -60,10 +58,9 @@ Public Class ApplicationMenuItem
 
         ' Be notified when a property change occurs
         ' in the application
-        AddHandler DirectCast(_applicationPresenter, INotifyPropertyChanged).PropertyChanged,
+        AddHandler _applicationPresenter.PropertyChanged,
             AddressOf OnApplicationPresenterPropertyChanged
-        AddHandler DirectCast(_applicationPresenter.Application,
-                              INotifyPropertyChanged).PropertyChanged,
+        AddHandler _applicationPresenter.Application.PropertyChanged,
                                 AddressOf OnApplicationPropertyChanged
 
         ' Set up the initial state of the menu
@@ -88,10 +85,9 @@ Public Class ApplicationMenuItem
 
         ' Be notified when a property change occurs
         ' in the application
-        AddHandler DirectCast(_applicationPresenter, INotifyPropertyChanged).PropertyChanged,
+        AddHandler _applicationPresenter.PropertyChanged,
             AddressOf OnApplicationPresenterPropertyChanged
-        AddHandler DirectCast(_applicationPresenter.Application,
-                              INotifyPropertyChanged).PropertyChanged,
+        AddHandler _applicationPresenter.Application.PropertyChanged,
                                 AddressOf OnApplicationPropertyChanged
 
         ' Set up the initial state of the menu
@@ -113,10 +109,9 @@ Public Class ApplicationMenuItem
 
         ' Be notified when a property change occurs
         ' in the application
-        AddHandler DirectCast(_applicationPresenter, INotifyPropertyChanged).PropertyChanged,
+        AddHandler _applicationPresenter.PropertyChanged,
             AddressOf OnApplicationPresenterPropertyChanged
-        AddHandler DirectCast(_applicationPresenter.Application,
-                              INotifyPropertyChanged).PropertyChanged,
+        AddHandler _applicationPresenter.Application.PropertyChanged,
                                 AddressOf OnApplicationPropertyChanged
 
         ' Set up the initial state of the menu
@@ -142,10 +137,9 @@ Public Class ApplicationMenuItem
 
         ' Be notified when a property change occurs
         ' in the application
-        AddHandler DirectCast(_applicationPresenter, INotifyPropertyChanged).PropertyChanged,
+        AddHandler _applicationPresenter.PropertyChanged,
             AddressOf OnApplicationPresenterPropertyChanged
-        AddHandler DirectCast(_applicationPresenter.Application,
-                              INotifyPropertyChanged).PropertyChanged,
+        AddHandler _applicationPresenter.Application.PropertyChanged,
                                 AddressOf OnApplicationPropertyChanged
 
         ' Set up the initial state of the menu
@@ -210,10 +204,9 @@ Public Class ApplicationMenuItem
     Protected Overrides Sub Dispose(disposing As Boolean)
         MyBase.Dispose(disposing)
         _license = Nothing
-        RemoveHandler DirectCast(_applicationPresenter, INotifyPropertyChanged).PropertyChanged,
+        RemoveHandler _applicationPresenter.PropertyChanged,
             AddressOf OnApplicationPresenterPropertyChanged
-        RemoveHandler DirectCast(_applicationPresenter.Application,
-                              INotifyPropertyChanged).PropertyChanged,
+        RemoveHandler _applicationPresenter.Application.PropertyChanged,
                                 AddressOf OnApplicationPropertyChanged
         _applicationPresenter = Nothing
     End Sub

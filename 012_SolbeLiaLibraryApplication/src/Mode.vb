@@ -281,9 +281,8 @@ Public Class Mode
 
         ' Dispose of the presenter
         If Presenter IsNot Nothing Then
-            ' The presenter must implement IDisposable, or DirectCast throws. Clearing it also
-            ' raises a Presenter change notification.
-            DirectCast(Presenter, IDisposable).Dispose()
+            ' Clearing it also raises a Presenter change notification.
+            Presenter.Dispose()
             Presenter = Nothing
         End If
 

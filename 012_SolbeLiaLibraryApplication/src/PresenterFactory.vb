@@ -34,7 +34,7 @@ Namespace Global.SolbeLia.Library.Application
         Public Function CreatePresenter(presenterInterfaceType As Type) As IPresenter Implements IPresenterFactory.CreatePresenter
             Dim presenterType = FindType(presenterInterfaceType)
             If presenterType Is Nothing Then Return Nothing
-            Return CType(Activator.CreateInstance(presenterType, CType(_application, SolbeLia.Interfaces.Application.IServiceContainer)), IPresenter)
+            Return CType(Activator.CreateInstance(presenterType, _application), IPresenter)
         End Function
 
         Public Function CreatePresenter(parentPresenter As IPresenter, presenterInterfaceType As Type) As IPresenter Implements IPresenterFactory.CreatePresenter
