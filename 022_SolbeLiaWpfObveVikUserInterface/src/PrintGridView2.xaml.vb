@@ -53,9 +53,8 @@ Public Class PrintGridView2
         ' Nothing for other presenter types or a cleared DataContext, so the previous handler is removed and none is added.
         Dim presenter = TryCast(Me.Presenter, PrintGridPresenter)
         If presenter IsNot Nothing Then
-            ' DirectCast throws unless the presenter is also a TableViewGridPresenter; column
-            ' changes rebuild the grid.
-            _columnsSource = DirectCast(presenter, TableViewGridPresenter)
+            ' Column changes rebuild the grid.
+            _columnsSource = presenter
         Else
             _columnsSource = Nothing
         End If
