@@ -62,8 +62,8 @@ Partial Public Class PrinterOutputEditorView
         Dim pageSetup As Forms.PageSetupDialog = New Forms.PageSetupDialog
         pageSetup.EnableMetric = True
         'Set up dialog
-        Dim printerOutputSection As PrinterOutputSection = CType(CType(editorPresenter, GenericEditorPresenter(Of PrinterOutputSectionPresenter)). _
-            SectionPresenter, ProfileSectionPresenter(Of PrinterOutputSection)).Section
+        Dim printerOutputSection As PrinterOutputSection = editorPresenter. _
+            SectionPresenter.Section
         Dim printerSettings As Drawing.Printing.PrinterSettings = printerOutputSection.PrinterSettings
         pageSetup.PrinterSettings = printerSettings
         Dim pageSettings As Drawing.Printing.PageSettings = printerOutputSection.PageSettings

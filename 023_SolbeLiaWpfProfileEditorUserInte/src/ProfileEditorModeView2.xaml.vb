@@ -672,7 +672,7 @@ Public Class ProfileEditorModeView2
 		' Walks up the visual tree to the TabItem that hosts the sender, which is either the
 		' tab itself or its header text.
 		While Not (container Is Nothing Or TypeOf container Is TabItem)
-			container = TryCast(VisualTreeHelper.GetParent(TryCast(container, DependencyObject)), FrameworkElement)
+			container = TryCast(VisualTreeHelper.GetParent(container), FrameworkElement)
 		End While
 		If container Is Nothing Then Return
 
