@@ -93,7 +93,7 @@ Public Class DataRowMultiValueConverter
             ' to the destination array and returns it.
             ' /////////////////////////////////////////////////////////////
             For ValueIndex = 0 To targetTypes.Count - 1
-                SourceIndex = CInt((ValueIndex + ColumnOffset))
+                SourceIndex = (ValueIndex + ColumnOffset)
                 ' With offset 2, 5 columns and 4 targets, the targets read columns 2, 3 and 4,
                 ' and the fourth gets DoNothing.
                 If SourceIndex < Count Then

@@ -374,7 +374,7 @@ Public Class DataSourceDictionary
     For Each source As DataSource In Values
       ' Only sources bound to the very same DataSet instance are considered. This is a reference
       ' comparison.
-      If (source.DataSet Is DirectCast(table, System.Data.DataTable).DataSet) Then
+      If (source.DataSet Is table.DataSet) Then
         For Each tableSource As DataTableSource In source.DataTableSources
           tableRef = tableSource.TableRef
 
@@ -384,7 +384,7 @@ Public Class DataSourceDictionary
             tableRef = IO.Path.GetFileNameWithoutExtension(CType(tableSource, DataFile).FileName)
           End If
 
-          If String.Equals(tableRef, DirectCast(table, System.Data.DataTable).TableName) Then
+          If String.Equals(tableRef, table.TableName) Then
             returnValue.Add(tableSource)
           ElseIf GetType(DataTable).IsAssignableFrom(table.GetType) Then
             ' TableRef could match the Table.Id
