@@ -276,7 +276,7 @@ Inherits Ribbon
   Private Sub NotifyDocumentOpened(path As String)
     ' Assumes the application menu and its RecentDocumentMenu were built by UpdateApplicationMenu
     ' and UpdateRecentFiles.
-    Dim manager As RecentDocumentMenu = CType(CType(MyBase.ApplicationMenu, ApplicationMenu).AdditionalContent, RecentDocumentMenu)
+    Dim manager As RecentDocumentMenu = CType(MyBase.ApplicationMenu.AdditionalContent, RecentDocumentMenu)
 
     ' Replicate the behavior QuaneNia sets out, they call their own menu class and then this method
     ' There is no need to duplicate anything when it is already done

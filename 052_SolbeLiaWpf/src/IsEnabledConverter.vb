@@ -27,7 +27,7 @@ Public Class IsEnabledConverter
 
             ' Any selection bit outside the mask n disables the control before the parameter is
             ' checked.
-            If CInt(CInt(CInt((Not n) And Selection))) > 0 Then
+            If CInt((Not n) And Selection) > 0 Then
                 Return False
             End If
 
