@@ -124,7 +124,7 @@ Public MustInherit Class DocumentPrefixCommand
         Try
             ' Only DirectorySeparatorChar splits the path; the alternate separator stays
             ' inside a segment.
-            Dim segments() As String = path.Split({CChar(IO.Path.DirectorySeparatorChar)})
+            Dim segments() As String = path.Split({IO.Path.DirectorySeparatorChar})
 
             If segments.Count > 0 Then
                 ' A leading separator leaves an empty first segment, which is replaced by the
