@@ -539,8 +539,8 @@ Public Class ComponentProcessor
         If Dispatcher.Thread IsNot Thread.CurrentThread Then
             Dispatcher.Invoke(New Action(Of Component, ComponentProcessorStatus)(AddressOf SetComponentStatus), component, status)
         Else
-            ' component.Data must be a ThreadSafeDependencyObject, or the cast throws.
-            DirectCast(component.Data, ThreadSafeDependencyObject).SetValue(StatusProperty, status)
+            ' component.Data is a ComponentData, a ThreadSafeDependencyObject.
+            component.Data.SetValue(StatusProperty, status)
         End If
     End Sub
 
@@ -548,7 +548,7 @@ Public Class ComponentProcessor
         If Dispatcher.Thread IsNot Thread.CurrentThread Then
             Dispatcher.Invoke(New Action(Of Component, String)(AddressOf SetComponentMessage), component, message)
         Else
-            DirectCast(component.Data, ThreadSafeDependencyObject).SetValue(MessageProperty, message)
+            component.Data.SetValue(MessageProperty, message)
         End If
     End Sub
 
@@ -556,7 +556,7 @@ Public Class ComponentProcessor
         If Dispatcher.Thread IsNot Thread.CurrentThread Then
             Dispatcher.Invoke(New Action(Of Component, ComponentProcessorResult)(AddressOf SetComponentResult), component, result)
         Else
-            DirectCast(component.Data, ThreadSafeDependencyObject).SetValue(ResultProperty, result)
+            component.Data.SetValue(ResultProperty, result)
         End If
     End Sub
 

@@ -622,7 +622,7 @@ InvalidValue:
     End Function
 
     Private Function IsSelectedForCopy(ByVal component As Component) As Boolean
-        Return CBool(CType(component.Data, ThreadSafeDependencyObject).GetValue(IsCheckedProperty))
+        Return CBool(component.Data.GetValue(IsCheckedProperty))
     End Function
 
     Private Function IsDrawing(ByVal component As Component) As Boolean

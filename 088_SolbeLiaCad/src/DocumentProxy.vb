@@ -243,13 +243,12 @@ Public Class DocumentProxy
     End Sub
 
     ''' <summary>
-    ''' The cast throws InvalidCastException if the wrapped document does not implement
-    ''' IParameterSource.
+    ''' The wrapped document is an IDocument, and so an IParameterSource.
     ''' </summary>
     Public Property ConfigurationSpecificity As ConfigurationSpecificity Implements IParameterSource.ConfigurationSpecificity
         Get
             VerifyNotDisposed()
-            Return CType(_actualDocument, IParameterSource).ConfigurationSpecificity
+            Return _actualDocument.ConfigurationSpecificity
         End Get
         Set(value As ConfigurationSpecificity)
             VerifyNotDisposed()
@@ -386,21 +385,21 @@ Public Class DocumentProxy
     Public ReadOnly Property Parameter(parameterPath As String) As IParameter Implements IParameterSource.Parameter
         Get
             VerifyNotDisposed()
-            Return CType(_actualDocument, IParameterSource).Parameter(parameterPath)
+            Return _actualDocument.Parameter(parameterPath)
         End Get
     End Property
 
     Public ReadOnly Property ParameterInfo(parameterPath As String) As IParameterInfo Implements IParameterSource.ParameterInfo
         Get
             VerifyNotDisposed()
-            Return CType(_actualDocument, IParameterSource).ParameterInfo(parameterPath)
+            Return _actualDocument.ParameterInfo(parameterPath)
         End Get
     End Property
 
     Public ReadOnly Property Parameter(parameterPath As String, configurationName As String) As IParameter Implements IParameterSource.Parameter
         Get
             VerifyNotDisposed()
-            Return CType(_actualDocument, IParameterSource).Parameter(parameterPath, configurationName)
+            Return _actualDocument.Parameter(parameterPath, configurationName)
         End Get
     End Property
 
@@ -508,7 +507,7 @@ Public Class DocumentProxy
             If _actualDocument Is Nothing Then
                 Return True
             Else
-                Return CType(_actualDocument, IParameterSource).IsDisposed
+                Return _actualDocument.IsDisposed
             End If
         End Get
     End Property
