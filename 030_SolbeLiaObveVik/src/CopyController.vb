@@ -201,7 +201,7 @@ Partial Public Class CopyController
         If Commands IsNot Nothing Then
             ' FirstOrDefault gives Nothing when the profile configured no copy processor, and then
             ' nothing is enabled.
-            cmd = CType(Commands.Where(Function(c) TypeOf c Is CopyCommand).FirstOrDefault(), ResourceControllerCommand)
+            cmd = Commands.Where(Function(c) TypeOf c Is CopyCommand).FirstOrDefault()
             If cmd IsNot Nothing Then
                 cmd.CanExecute = True
                 CType(cmd, CopyController.CopyCommand).HideLoadingMessage()
@@ -782,10 +782,10 @@ Partial Public Class CopyController
             ' Unchecked or unmapped components keep the original file name.
             Dim d = c.ReferencedDocument
             ' first test the file name
-            If CType(ComponentProcessor.GetIsChecked(c.Data), Boolean) And _documentTypeToFileNameDefinitionIdMap.ContainsKey(c.ReferencedDocument.Type) Then
+            If ComponentProcessor.GetIsChecked(c.Data) And _documentTypeToFileNameDefinitionIdMap.ContainsKey(c.ReferencedDocument.Type) Then
                 Dim fileNameId = _documentTypeToFileNameDefinitionIdMap(c.ReferencedDocument.Type)
                 ' Get the proposed name
-                Dim isLibraryComponent As Boolean = CType(ComponentProcessor.GetIsLibraryComponent(c.Data), Boolean)
+                Dim isLibraryComponent As Boolean = ComponentProcessor.GetIsLibraryComponent(c.Data)
                 If isLibraryComponent Then
                     ' do we use the original file name?
                     If CopyLibraryComponentsUsingOriginalFileName Then
@@ -800,7 +800,7 @@ Partial Public Class CopyController
                 proposedFileName = d.FileName
             End If
             ' now test the folder
-            If CType(ComponentProcessor.GetIsChecked(c.Data), Boolean) And _documentTypeToDirectoryNameDefinitionIdMap.ContainsKey(c.ReferencedDocument.Type) Then
+            If ComponentProcessor.GetIsChecked(c.Data) And _documentTypeToDirectoryNameDefinitionIdMap.ContainsKey(c.ReferencedDocument.Type) Then
                 Dim directory = _documentTypeToDirectoryNameDefinitionIdMap(c.ReferencedDocument.Type)
                 proposedDirectoryName = _fileNameGenerator.GetProposedDirectoryNameFor(c, directory)
                 ' An empty generated folder puts the file straight into TargetFolder. Otherwise
@@ -812,7 +812,7 @@ Partial Public Class CopyController
                     proposedDirectoryName = TargetFolder + Path.DirectorySeparatorChar + proposedDirectoryName
                 End If
             Else
-                If CType(ComponentProcessor.GetIsChecked(c.Data), Boolean) Then
+                If ComponentProcessor.GetIsChecked(c.Data) Then
                     proposedDirectoryName = TargetFolder
                 Else
                     ' An unchecked component gets no target folder.

@@ -358,16 +358,16 @@ Public Class CopyModePresenter
             parameterSubscription.Dispose()
         Next
         For Each parameter In _documentParameters
-            DirectCast(parameter, IDisposable).Dispose()
+            parameter.Dispose()
         Next
         _documentParameters.Clear()
         For Each parameter In _documentParameters
-            DirectCast(parameter, IDisposable).Dispose()
+            parameter.Dispose()
         Next
         _documentParameters.Clear()
         _selectedDocuments.Clear()
         For Each document In _documents.ToArray
-            DirectCast(document, IDisposable).Dispose()
+            document.Dispose()
         Next
         _documents.Clear()
     End Sub

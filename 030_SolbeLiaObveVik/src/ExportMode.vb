@@ -119,7 +119,7 @@ Partial Public Class ExportMode
         ' through Me.Presenter.
         Dim presenter = Me.Presenter
         Me.Presenter = Nothing
-        DirectCast(presenter, IDisposable).Dispose()
+        presenter.Dispose()
         _documents.Dispose()
         MyBase.Terminate()
     End Sub

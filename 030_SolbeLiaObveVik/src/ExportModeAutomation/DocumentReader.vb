@@ -113,14 +113,13 @@ Public Class DocumentReader
             If String.IsNullOrEmpty(cadSessionContext.ActiveDocumentPath) Then
                 Throw New UserFriendlyException("Failed to start reading document: no active document.")
             End If
-            ' DirectCast throws InvalidCastException if the service does not also implement
-            ' IDocumentContext.
-            document = DirectCast(documentContextService, IDocumentContext).CreateDocumentReader(cadSessionContext.ActiveDocumentPath).Read()
+            ' The service is itself an IDocumentContext (IDocumentContextService inherits it).
+            document = documentContextService.CreateDocumentReader(cadSessionContext.ActiveDocumentPath).Read()
         Else
             If Not File.Exists(_rootDocumentPath) Then
                 Throw New UserFriendlyException(String.Format("Failed to get document {0}: file not found.", _rootDocumentPath))
             End If
-            document = DirectCast(documentContextService, IDocumentContext).CreateDocumentReader(_rootDocumentPath).Read()
+            document = documentContextService.CreateDocumentReader(_rootDocumentPath).Read()
         End If
         ' Paths are lower-cased so the same file reached with different casing maps to one entry.
         _documents.Add(document.FullPath.ToLower(), document)
