@@ -213,7 +213,7 @@ Public MustInherit Class ActivityDesignerHelper
                                                                                                                                 ' A setting directly under a user-defined feature
                                                                                                                                 ' shows as "Feature/Setting", e.g. "Hole/Depth". Any
                                                                                                                                 ' other setting shows its bare name.
-                                                                                                                                Dim parent = TryCast(CType(section, ProfileSection).Parent, UserDefinedFeatureSection)
+                                                                                                                                Dim parent = TryCast(section.Parent, UserDefinedFeatureSection)
                                                                                                                                 If parent Is Nothing Then
                                                                                                                                     Return section.Name
                                                                                                                                 End If

@@ -32,9 +32,8 @@ Public Class UseVault
             Throw New ArgumentException("VaultRef is not defined.")
         End If
 
-        ' Fails with InvalidCastException unless the mode is a ModeBase and the profile root is a
-        ' ProfileSection.
-        Dim section = DirectCast(DirectCast(cw.DocumentManagerMode, ModeBase).Application.Profile.Root, ProfileSection).FindChild(Of EpdmVaultSection)(vaultRefValue)
+        ' The vault section is looked up in the profile by VaultRef.
+        Dim section = cw.DocumentManagerMode.Application.Profile.Root.FindChild(Of EpdmVaultSection)(vaultRefValue)
         If section Is Nothing Then
             Throw New InvalidOperationException("Vault section " & vaultRefValue & " not found.")
         End If
