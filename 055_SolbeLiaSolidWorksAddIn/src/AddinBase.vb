@@ -427,7 +427,7 @@ Partial Public MustInherit Class AddinBase : Implements IApplicationHost, IAddIn
         ' synchronously on that thread. The menu must exist and must hold the id.
         System.Windows.Threading.Dispatcher.CurrentDispatcher.Invoke(
             Sub()
-                CType(_contextMenu.MenuItems(id), System.Windows.Input.ICommand).Execute(Nothing)
+                _contextMenu.MenuItems(id).Execute(Nothing)
             End Sub)
     End Sub
 
@@ -440,7 +440,7 @@ Partial Public MustInherit Class AddinBase : Implements IApplicationHost, IAddIn
 
         System.Windows.Threading.Dispatcher.CurrentDispatcher.Invoke(
             Sub()
-                canExecute = CType(_contextMenu.MenuItems(id), System.Windows.Input.ICommand).CanExecute(Nothing)
+                canExecute = _contextMenu.MenuItems(id).CanExecute(Nothing)
             End Sub)
 
         If canExecute Then Return 1 Else Return 0
