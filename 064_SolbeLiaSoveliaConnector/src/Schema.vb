@@ -87,9 +87,7 @@ Public Class SoveliaSchema
     End Sub
     Public Shared Function FromFile(Path As String) As SoveliaSchema
         Dim raw = System.IO.File.ReadAllText(Path)
-        Dim result As SoveliaSchema
-        result = New SoveliaSchema(raw)
-        Return result
+        Return New SoveliaSchema(raw)
     End Function
 End Class
 Public Class SoveliaResources

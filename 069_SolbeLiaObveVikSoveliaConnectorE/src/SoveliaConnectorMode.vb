@@ -75,7 +75,7 @@ Public Class SoveliaConnectorMode
     ''' </summary>
     Friend Sub Connect()
         Execute(Sub()
-                    _connector = New Global.SolbeLia.SoveliaConnector.SoveliaConnector(_modeSection.CacheFolder, DirectCast(Application.Settings, SettingResource), New Uri(_modeSection.BaseAddress), _modeSection.Id, DeviceType)
+                    _connector = New Global.SolbeLia.SoveliaConnector.SoveliaConnector(_modeSection.CacheFolder, Application.Settings, New Uri(_modeSection.BaseAddress), _modeSection.Id, DeviceType)
                     _connector.ReadSettings()
                     Show(New LoginPresenter(Me))
                 End Sub)
