@@ -65,7 +65,7 @@ Partial Public Class SettingsPanel
 
 		Dim editor As ProfileEditor = TryCast(DataContext, ProfileEditor)
 		If editor IsNot Nothing Then
-			Dim root As XElement = DirectCast(editor.Profile, VersionedXmlDocument).Document.Root
+			Dim root As XElement = editor.Profile.Document.Root
 
 			' Determine the number of filename definitions.
 			Dim xfnElements As IEnumerable(Of XElement) = From e In root...<fn:FileNameDefinition> Where e.@Id = "DefaultFileNameDefinition"
