@@ -144,9 +144,7 @@ Public MustInherit Class AddinBase
     End Sub
 
     Private Function CreateKeepAlive() As RunActionOperation
-        Dim result As New RunActionOperation("Start service", Sub(token, operation) ServiceHelper.KeepAlive(Log, token, operation, ServicePort)) With {.Positions = ServiceHelper.GetKeepAliveMaxOperationCount()}
-
-        Return result
+        Return New RunActionOperation("Start service", Sub(token, operation) ServiceHelper.KeepAlive(Log, token, operation, ServicePort)) With {.Positions = ServiceHelper.GetKeepAliveMaxOperationCount()}
     End Function
 
     Private Sub ShowDisabledMessage()
@@ -668,7 +666,7 @@ Public MustInherit Class AddinBase
 
         If Not variable Is Nothing Then
             If Not variable.Value Is Nothing And TypeOf variable.Value Is String Then
-                value = DirectCast(variable.Value, String)
+                value = variable.Value
             End If
         End If
 
