@@ -293,15 +293,15 @@ Public Class ApplicationPresenter
   ''' Creates a new window that displays diagnostic information.
   ''' </summary>
   Friend Function CreateDiagnosticsView() As IUserInterface
-    ' Application must implement IServiceContainer, otherwise CType throws InvalidCastException.
-    Dim userInterfaceFactory = CType(Me.Application, Global.SolbeLia.Interfaces.Application.IServiceContainer).GetService(Of IUserInterfaceFactory)()
+    ' IApplication is an IServiceContainer, so the factories come from the application.
+    Dim userInterfaceFactory = Me.Application.GetService(Of IUserInterfaceFactory)()
     Dim ui = userInterfaceFactory.CreateUserInterface(UserInterfaceType.FixedSize)
     ' The user interface must be a WPF Window, or these casts throw. Topmost is off so the
     ' window does not stay above others.
     CType(ui, System.Windows.Window).Topmost = False
     CType(ui, System.Windows.Window).Title = "Diagnostics"
     Dim diagnostics = New DiagnosticsViewPresenter(Me.Application)
-    Dim viewFactory = CType(Me.Application, Global.SolbeLia.Interfaces.Application.IServiceContainer).GetService(Of IViewFactory)()
+    Dim viewFactory = Me.Application.GetService(Of IViewFactory)()
     ui.View = viewFactory.CreateView(diagnostics)
     Return ui
   End Function
