@@ -69,7 +69,7 @@ Public Class NewConfiguratorCommand
                                   Trace.WriteLine(String.Format("Workbook creationn attempt {0}", mReconnectionAttempts))
                                   ' Only the creation matters here; the returned workbook object
                                   ' is disposed immediately.
-                                  DirectCast(mAdapter.CreateWorkbook(), IDisposable).Dispose()
+                                  mAdapter.CreateWorkbook().Dispose()
                                   iApp.EnqueueTask(mCompletion, "Complete connection", Nothing, Nothing, False, False)
                               Catch ex As System.Runtime.InteropServices.COMException
                                   mReconnectionAttempts -= 1

@@ -102,9 +102,8 @@ Public Class ObveVikExportCommandEditor
     ''' </summary>
     Protected Overrides Sub UpdateCommand()
         MyBase.UpdateCommand()
-        ' ProfilePath lives on ObveVikCommand. The command must derive from it, or DirectCast
-        ' throws InvalidCastException.
-        DirectCast(Command, SolbeLia.Interfaces.Cad.ObveVikCommand).ProfilePath = _profilePath
+        ' ProfilePath lives on ObveVikCommand, which the command derives from.
+        Command.ProfilePath = _profilePath
         Command.ModeName = _modeName
         Command.ExportProfileName = _exportProfileName
 
@@ -117,8 +116,8 @@ Public Class ObveVikExportCommandEditor
     '''             read from the underlying model.</param>
     Public Overrides Sub Activate(ByVal readDataFromModel As Boolean)
         MyBase.Activate(readDataFromModel)
-        ' Same cast as in UpdateCommand. The fields are reloaded whatever readDataFromModel says.
-        _profilePath = DirectCast(Command, SolbeLia.Interfaces.Cad.ObveVikCommand).ProfilePath
+        ' The fields are reloaded whatever readDataFromModel says.
+        _profilePath = Command.ProfilePath
         _modeName = Command.ModeName
         _exportProfileName = Command.ExportProfileName
 

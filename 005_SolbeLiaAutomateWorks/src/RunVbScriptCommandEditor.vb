@@ -65,9 +65,8 @@ Public Class RunVbScriptCommandEditor
         MyBase.UpdateCommand()
         ' The stored value is written, not the converted FileName.
         Command.FileName = _fileName
-        ' Arguments are written through a RunExecutableCommand cast. DirectCast throws
-        ' InvalidCastException if the command is not of that type.
-        DirectCast(Command, RunExecutableCommand).Arguments = _arguments
+        ' Arguments are written through RunExecutableCommand, which the command derives from.
+        Command.Arguments = _arguments
     End Sub
 
     ''' <summary>
@@ -78,7 +77,7 @@ Public Class RunVbScriptCommandEditor
         ' The base activation runs first. The fields are set directly so each notification is
         ' raised once, after both values are loaded.
         MyBase.Activate(readDataFromModel)
-        _arguments = DirectCast(Command, RunExecutableCommand).Arguments
+        _arguments = Command.Arguments
         _fileName = Command.FileName
         OnPropertyChanged(New PropertyChangedEventArgs(NameOf(Arguments)))
         OnPropertyChanged(New PropertyChangedEventArgs(NameOf(FileName)))
