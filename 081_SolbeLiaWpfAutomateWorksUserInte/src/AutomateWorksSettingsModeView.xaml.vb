@@ -67,11 +67,11 @@ Public Class AutomateWorksSettingsModeView
     End Sub
 
     Private Sub AddHandlers(ByVal modePresenter As IPresenter)
-        AddHandler DirectCast(modePresenter, ComponentModel.INotifyPropertyChanged).PropertyChanged, AddressOf Me.PresenterValueChanged
+        AddHandler modePresenter.PropertyChanged, AddressOf Me.PresenterValueChanged
     End Sub
 
     Private Sub RemoveHandlers(ByVal modePresenter As IPresenter)
-        RemoveHandler DirectCast(modePresenter, ComponentModel.INotifyPropertyChanged).PropertyChanged, AddressOf Me.PresenterValueChanged
+        RemoveHandler modePresenter.PropertyChanged, AddressOf Me.PresenterValueChanged
     End Sub
 
     Private Sub PresenterValueChanged(ByVal sender As Object, ByVal e As System.ComponentModel.PropertyChangedEventArgs)

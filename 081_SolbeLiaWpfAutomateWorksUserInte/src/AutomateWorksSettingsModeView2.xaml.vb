@@ -63,12 +63,12 @@ Partial Public Class AutomateWorksSettingsModeView2
     End Sub
 
     Private Sub AddHandlers(ByVal presenter As IPresenter)
-        AddHandler CType(presenter, INotifyPropertyChanged).PropertyChanged,
+        AddHandler presenter.PropertyChanged,
             AddressOf PresenterValueChanged
     End Sub
 
     Private Sub RemoveHandlers(ByVal presenter As IPresenter)
-        RemoveHandler CType(presenter, INotifyPropertyChanged).PropertyChanged,
+        RemoveHandler presenter.PropertyChanged,
             AddressOf PresenterValueChanged
     End Sub
 
