@@ -159,7 +159,7 @@ Public Class ActivateProjectCommand
 			' rethrown.
 			AutomateModePresenter.ActivateProject(ProjectName)
 		Catch ex As Exception
-			CType(AutomateModePresenter, IPresenter).ServiceContainer.GetService(Of IMessageService)().ReportMessage(ex)
+			AutomateModePresenter.ServiceContainer.GetService(Of IMessageService)().ReportMessage(ex)
 		End Try
 		' Refreshed so the command disables once the project is active.
 		UpdateCanExecute()

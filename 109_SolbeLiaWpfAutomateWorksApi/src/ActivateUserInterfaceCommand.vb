@@ -159,7 +159,7 @@ Public Class ActivateUserInterfaceCommand
 			' rethrown.
 			ProjectPresenter.ActivateUserInterface(UserInterfaceName)
 		Catch ex As Exception
-			CType(ProjectPresenter, IPresenter).ServiceContainer.GetService(Of IMessageService)().ReportMessage(ex)
+			ProjectPresenter.ServiceContainer.GetService(Of IMessageService)().ReportMessage(ex)
 		End Try
 		' Refreshed so the command disables once the interface is active.
 		UpdateCanExecute()
