@@ -40,7 +40,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.Customization {
 				else
 					matchesLabel = RibbonControlService.GetLabel(current) == null;
 
-				if (matchesId && matchesLabel && (this[index].Label != null))
+				if (matchesId && matchesLabel)
 					return current;
 			}
 
@@ -77,8 +77,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.Customization {
 
 					if (matchesId && matchesLabel) {
 						if (index == this.Count - 1) {
-							if (this[index].Label != null)
-								return current;
+							return current;
 						}
 						else {
 							DependencyObject result = GetTarget(current, index + 1);
