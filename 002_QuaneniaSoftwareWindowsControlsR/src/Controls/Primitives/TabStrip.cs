@@ -51,7 +51,7 @@ namespace QuaneniaSoftware.Windows.Controls.Ribbon.Controls.Primitives
 			for (j = 0; j < count; j++)
 			{
 				tab = (Tab)Items[j];
-				tab.Measure(new Size(1000 * j, Double.PositiveInfinity));
+				tab.Measure(new Size(1000, Double.PositiveInfinity));
 				tab.UpdateLayout();
 
 				if (tab.IsContextualTab)
