@@ -902,7 +902,9 @@ internal class CSharpLexer : MergableLexerBase
 			case 3:
 			{
 				// Preprocessor directive text up to a single-line comment or the end of the line
-				if (ch != '\n')
+				if ((ch == '/') && (reader.Peek() == '/'))
+					token = LexSingleLineCommentToken(reader);
+				else if (ch != '\n')
 				{
 					bool checkComment = (ch == '/');
 					while (true)
