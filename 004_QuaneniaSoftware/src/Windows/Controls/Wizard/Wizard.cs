@@ -533,7 +533,7 @@ namespace QuaneniaSoftware.Windows.Controls.Wizard {
 			if (!eventArgs.Handled && eventArgs.OldSelectedPage != null) {
 				eventArgs.Source = eventArgs.OldSelectedPage;
 				eventArgs.RoutedEvent = WizardPage.UnselectedEvent;
-				eventArgs.OldSelectedPage.OnSelected(eventArgs);
+				eventArgs.OldSelectedPage.OnUnselected(eventArgs);
 			}
 			if (!eventArgs.Handled && eventArgs.NewSelectedPage != null) {
 				eventArgs.Source = eventArgs.NewSelectedPage;
