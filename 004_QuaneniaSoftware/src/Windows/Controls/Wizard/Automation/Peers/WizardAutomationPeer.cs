@@ -76,7 +76,7 @@ namespace QuaneniaSoftware.Windows.Controls.Wizard.Automation.Peers {
 			// Ask the item container generator for the peer
 			var itemContainerGenerator = this.GetType().InvokeMember("ItemContainerGenerator", BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.GetProperty, null, this, new object[0], System.Globalization.CultureInfo.InvariantCulture);
 			if (itemContainerGenerator != null)
-				selectedPeer = itemContainerGenerator.GetType().InvokeMember("GenerateInnerPeer", BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.GetProperty, null, itemContainerGenerator, new object[] {selectedPage}, System.Globalization.CultureInfo.InvariantCulture) as AutomationPeer;
+				selectedPeer = itemContainerGenerator.GetType().InvokeMember("GenerateInnerPeer", BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.InvokeMethod, null, itemContainerGenerator, new object[] {selectedPage}, System.Globalization.CultureInfo.InvariantCulture) as AutomationPeer;
 			
 			if (selectedPeer == null)
 				return null;
