@@ -112,6 +112,8 @@ Public Class Classification
 
 	Public Shared Function Parse(ByVal classificationManager As ClassificationManager, ByVal element As System.Xml.Linq.XElement) As Classification
 		Dim result As New Classification()
+		' The manager keys the classification by this Id.
+		result._id = element.@Id
 
 		' Every recognised child element becomes a rule, whatever its namespace, because
 		' Rule.Parse matches on the local name alone.
