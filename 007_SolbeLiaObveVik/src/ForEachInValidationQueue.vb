@@ -34,6 +34,9 @@ Namespace SolbeLia.ObveVik
     Protected Overrides Sub Execute(context As System.Activities.NativeActivityContext)
 
       MyBase.Execute(context)
+      ' Placeholder push, so every pass of InternalExecute has a row owned by this activity to pop.
+      Dim stacks As New ResourceStacks(context)
+      stacks.BomRow.Push(Nothing, Me)
       InternalExecute(context, Nothing)
 
     End Sub
@@ -41,6 +44,8 @@ Namespace SolbeLia.ObveVik
     Private Sub InternalExecute(context As System.Activities.NativeActivityContext, instance As System.Activities.ActivityInstance)
 
       Dim stacks As New ResourceStacks(context)
+      ' Removes the previous document's row, or the placeholder on the first pass.
+      stacks.BomRow.Pop(Me)
       Dim obveVik = stacks.ObveVik.Peek
 
       If obveVik.CancellationToken.IsCancellationRequested Then
@@ -56,6 +61,8 @@ Namespace SolbeLia.ObveVik
         ' A failed TryDequeue ends the loop the same as an empty queue.
         If queue.TryDequeue(documentReference) Then
 
+          ' The body works on the dequeued document as the current row.
+          stacks.BomRow.Push(New Api.BomRow(obveVik.DocumentManagerMode, documentReference), Me)
           context.ScheduleActivity(_innerSequence, AddressOf Me.InternalExecute)
 
         Else
