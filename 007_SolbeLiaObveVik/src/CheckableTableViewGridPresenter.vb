@@ -221,23 +221,22 @@ Public MustInherit Class CheckableTableViewGridPresenter
         End If
 
         Trace.WriteLine("Starting to update project variables...")
-        _updateCancellationToken = New CancellationTokenSource()
+        Dim tcs = New CancellationTokenSource()
+        _updateCancellationToken = tcs
         ' Created unstarted, so the cleanup continuation is attached before it runs.
         _updateTask = New Global.System.Threading.Tasks.Task(
             Sub()
-                UpdateProjectVariables(_updateCancellationToken.Token)
+                UpdateProjectVariables(tcs.Token)
             End Sub
         )
 
-        ' Runs on any completion, including cancellation, and releases the task and the token
-        ' source.
+        ' Runs on any completion, including cancellation, and releases this refresh's own task and
+        ' token source. The fields are cleared only while they still hold them, as a newer refresh
+        ' may already have been started.
         _updateTask.ContinueWith(
-            Sub()
-                Dim t = _updateTask
-                Dim tcs = _updateCancellationToken
-
-                _updateTask = Nothing
-                _updateCancellationToken = Nothing
+            Sub(t)
+                Interlocked.CompareExchange(_updateTask, Nothing, t)
+                Interlocked.CompareExchange(_updateCancellationToken, Nothing, tcs)
 
                 t.Dispose()
                 tcs.Dispose()
