@@ -317,11 +317,10 @@ Namespace SolbeLia.ObveVik.Activities
 		''' <param name="result">Delegate result</param>
 		Protected Sub OnSettingDefined(context As NativeActivityContext, instance As ActivityInstance, result As IDictionary(Of String, Object))
 			' The values are written back into this activity's own arguments first, because
-			' GetSetting reads CategoryName and SettingName from them. A bound argument keeps its
-			' value: the delegate supplies only those left unbound.
-			If Me.CategoryName.Expression Is Nothing Then Me.CategoryName.[Set](context, result("CategoryName"))
-			If Me.SettingName.Expression Is Nothing Then Me.SettingName.[Set](context, result("SettingName"))
-			If Me.Value.Expression Is Nothing Then Me.Value.[Set](context, result("Value"))
+			' GetSetting reads CategoryName and SettingName from them.
+			Me.CategoryName.[Set](context, result("CategoryName"))
+			Me.SettingName.[Set](context, result("SettingName"))
+			Me.Value.[Set](context, result("Value"))
 
 			Dim stg As Setting = Me.GetSetting(context)
 
