@@ -114,6 +114,8 @@ Public Class Classification
 		Dim result As New Classification()
 		' The manager keys the classification by this Id.
 		result._id = element.@Id
+		result._name = element.@Name
+		result._description = element.@Description
 
 		' Every recognised child element becomes a rule, whatever its namespace, because
 		' Rule.Parse matches on the local name alone.
