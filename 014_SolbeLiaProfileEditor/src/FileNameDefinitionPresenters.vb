@@ -607,7 +607,6 @@ End Class
 Public Class ParameterPresenter
   Inherits DefinitionElementPresenter(Of VariableValueSection)
   Private _selectedVariable As SelectedSectionProperty(Of VariableSection)
-  Private _useParentValueIfEmpty As Boolean
 
   Friend Sub New(editor As FileNameDefinitionEditorPresenterBase)
     Me.New(editor, New VariableValueSection)
@@ -655,17 +654,16 @@ Public Class ParameterPresenter
   End Property
 
   ''' <summary>
-  ''' The flag is kept only in this presenter's field. A revert builds new presenters, so it
-  ''' starts again as False.
+  ''' The flag is read from and written to the element, so it is saved with the definition.
   ''' </summary>
   Public Property UseParentValueWhenEmpty As Boolean
     Get
-      Return _useParentValueIfEmpty
+      Return Element.UseParentValueWhenEmpty
     End Get
     Set(value As Boolean)
       ' Only a real change is reported, as with the other editable values.
-      If _useParentValueIfEmpty <> value Then
-        _useParentValueIfEmpty = value
+      If Element.UseParentValueWhenEmpty <> value Then
+        Element.UseParentValueWhenEmpty = value
         UpdateDisplayName()
         UserMadeChanges()
       End If
