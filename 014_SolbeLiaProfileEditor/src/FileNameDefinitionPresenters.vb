@@ -120,9 +120,21 @@ Public MustInherit Class FileNameDefinitionEditorPresenterBase
   End Property
   
   ''' <summary>
-  ''' The base commit runs first, and only then is the selection dropped and bound views told.
+  ''' The list is written to the section first: parts deleted from the list are removed, new ones
+  ''' are added, and each follows the one before it. Then the base commit runs, and only then is
+  ''' the selection dropped and bound views told.
   ''' </summary>
   Protected Overrides Sub CommitChanges()
+    Dim section = Me.SectionPresenter.Section
+    For Each e In section.Elements.Where(Function(s) Not _elements.Any(Function(p) p.Element Is s)).ToList()
+      e.Remove()
+    Next
+    Dim previous As FilenameDefinitionElementSection = Nothing
+    For Each p In _elements
+      If p.Element.Parent Is Nothing Then section.AddChild(p.Element)
+      If previous IsNot Nothing AndAlso p.Element.PreviousSibling() IsNot previous Then p.Element.MoveAfter(previous)
+      previous = p.Element
+    Next
     MyBase.CommitChanges()
 
     ' Clears the field directly instead of going through SelectedElement, so committing does not
