@@ -24,11 +24,13 @@ Public Class ItemTableEditorPresenter
 
   ''' <summary>
   ''' The Clear and each Add are queued with BeginInvoke in order, so the clear lands before the
-  ''' new items. The collection is only ever changed on the dispatcher thread.
+  ''' new items. The collection is only ever changed on the dispatcher thread. The variable names
+  ''' are gathered again from none, so names of definitions removed since the last reload go.
   ''' </summary>
   Private Sub UpdateTable()
     ' Remove the table items from the collection
     Dispatcher.BeginInvoke(Sub() _tableItems.Clear())
+    _variableNames = {}
 
     ' Add back the table items
     For Each item As TableItemDefinitionSection In SectionPresenter.Section.FindChildren(Of TableItemDefinitionSection)(Nothing)
