@@ -3,6 +3,9 @@ Imports System.Windows
 Imports SolbeLia.Interfaces.Application
 Imports System.Windows.Controls
 
+<ThemeAttribute("Dark")>
+<ThemeAttribute("Light")>
+<Represents(GetType(SolbeLia.ProfileEditor.IsNotEmptyValidationEditorPresenter))>
 Public Class IsNotEmptyView2
     Implements IView
 
