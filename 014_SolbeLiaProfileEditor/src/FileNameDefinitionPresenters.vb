@@ -120,9 +120,21 @@ Public MustInherit Class FileNameDefinitionEditorPresenterBase
   End Property
   
   ''' <summary>
-  ''' The base commit runs first, and only then is the selection dropped and bound views told.
+  ''' The list is written to the section first: parts deleted from the list are removed, new ones
+  ''' are added, and each follows the one before it. Then the base commit runs, and only then is
+  ''' the selection dropped and bound views told.
   ''' </summary>
   Protected Overrides Sub CommitChanges()
+    Dim section = Me.SectionPresenter.Section
+    For Each e In section.Elements.Where(Function(s) Not _elements.Any(Function(p) p.Element Is s)).ToList()
+      e.Remove()
+    Next
+    Dim previous As FilenameDefinitionElementSection = Nothing
+    For Each p In _elements
+      If p.Element.Parent Is Nothing Then section.AddChild(p.Element)
+      If previous IsNot Nothing AndAlso p.Element.PreviousSibling() IsNot previous Then p.Element.MoveAfter(previous)
+      previous = p.Element
+    Next
     MyBase.CommitChanges()
 
     ' Clears the field directly instead of going through SelectedElement, so committing does not
@@ -607,7 +619,6 @@ End Class
 Public Class ParameterPresenter
   Inherits DefinitionElementPresenter(Of VariableValueSection)
   Private _selectedVariable As SelectedSectionProperty(Of VariableSection)
-  Private _useParentValueIfEmpty As Boolean
 
   Friend Sub New(editor As FileNameDefinitionEditorPresenterBase)
     Me.New(editor, New VariableValueSection)
@@ -655,17 +666,16 @@ Public Class ParameterPresenter
   End Property
 
   ''' <summary>
-  ''' The flag is kept only in this presenter's field. A revert builds new presenters, so it
-  ''' starts again as False.
+  ''' The flag is read from and written to the element, so it is saved with the definition.
   ''' </summary>
   Public Property UseParentValueWhenEmpty As Boolean
     Get
-      Return _useParentValueIfEmpty
+      Return Element.UseParentValueWhenEmpty
     End Get
     Set(value As Boolean)
       ' Only a real change is reported, as with the other editable values.
-      If _useParentValueIfEmpty <> value Then
-        _useParentValueIfEmpty = value
+      If Element.UseParentValueWhenEmpty <> value Then
+        Element.UseParentValueWhenEmpty = value
         UpdateDisplayName()
         UserMadeChanges()
       End If
