@@ -521,4 +521,51 @@ Namespace SolbeLia.SolidWorks.CadSession
 
     End Class
 
+    ''' <summary>
+    ''' Density parameter of a part. It reads and writes the document's material density setting,
+    ''' the one SetDensityCommandImplementation writes, in metric units for the whole document.
+    ''' </summary>
+    Public Class Density
+        Inherits Parameter
+
+#Region "Constructor(s)"
+
+        Friend Sub New(ByVal paramInfo As IParameterInfo, ByVal paramConfiguration As IConfiguration)
+            MyBase.New(paramInfo, paramConfiguration)
+        End Sub
+
+#End Region
+#Region "Overrides"
+
+        Protected Overrides Function ReadValue() As ParameterValue
+            Dim cadDocument As Document = DirectCast(Me.Info.Feature.Document, Document)
+            Dim nativeDocument As ModelDoc2 = cadDocument.NativeDocument
+
+            Dim densityValue As Double = nativeDocument.GetUserPreferenceDoubleValue(swUserPreferenceDoubleValue_e.swMaterialPropertyDensity)
+
+            Dim result As New ParameterValue()
+            ' Uses current-culture text, as in Mass.
+            result.Expression = densityValue.ToString(CultureInfo.CurrentCulture)
+            result.EvaluatedValue = densityValue
+
+            Return result
+        End Function
+
+        ''' <summary>
+        ''' An expression that does not parse as a number leaves the density unchanged.
+        ''' </summary>
+        Protected Overrides Sub WriteValue(ByVal value As ParameterValue)
+            Dim cadDocument As Document = DirectCast(Me.Info.Feature.Document, Document)
+            Dim nativeDocument As ModelDoc2 = cadDocument.NativeDocument
+
+            Dim densityValue As Double
+            If (Double.TryParse(value.Expression, NumberStyles.Float, CultureInfo.CurrentCulture, densityValue) = True) Then
+                nativeDocument.SetUserPreferenceDoubleValue(swUserPreferenceDoubleValue_e.swMaterialPropertyDensity, densityValue)
+            End If
+        End Sub
+
+#End Region
+
+    End Class
+
 End Namespace

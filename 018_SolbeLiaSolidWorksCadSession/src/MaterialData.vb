@@ -48,8 +48,8 @@ Namespace SolbeLia.SolidWorks.CadSession
         End Function
 
         ''' <summary>
-        ''' Text parameters match by lower-cased name, so "Mass" and "mass" map alike. Density, any
-        ''' other unlisted name and any other parameter type give Nothing.
+        ''' Text parameters match by lower-cased name, so "Mass" and "mass" map alike. Any other
+        ''' unlisted name and any other parameter type give Nothing.
         ''' </summary>
         Public Overrides Function CreateParameter(ByVal paramInfo As IParameterInfo, ByVal paramConfiguration As IConfiguration) As IParameter
 
@@ -86,6 +86,9 @@ Namespace SolbeLia.SolidWorks.CadSession
 
                         Case "volumeindocumentunit"
                             Return New Volume(paramInfo, paramConfiguration, True)
+
+                        Case "density"
+                            Return New Density(paramInfo, paramConfiguration)
 
                         Case Else
 

@@ -194,6 +194,23 @@ Public Class CommandTests
         Assert.Equal({"LENGTH", "600"}, read.CustomProperties.Single())
     End Sub
 
+    ' A part's density parameter reads the density the set-density command wrote, and a new value reaches the part.
+    <Fact>
+    Public Sub ReadAndWriteAPartsDensity()
+        Dim plate = NewFile(NewFolder(), "Plate.SLDPRT")
+        Dim sw As New SldWorks()
+        Dim session = NewSession(sw)
+        Run(session, New OpenDocumentCommand(plate))
+        Run(session, New SetDensityCommand(String.Empty, 7850))
+
+        Dim density = session.OpenDocument(plate).Read(CancellationToken.None).Parameter("Density@MaterialData")
+        Assert.Equal(7850.0, density.Value)
+        density.Value = 2700.0
+        Assert.True(CType(density, SolbeLia.Cad.Parameter).Commit())
+
+        Assert.Equal(2700.0, sw.GetOpenDocument(plate).GetUserPreferenceDoubleValue(7))
+    End Sub
+
     ' A command on a document that isn't there fails with the missing file's name.
     <Fact>
     Public Sub OpeningAMissingDocumentFails()
