@@ -228,7 +228,7 @@ Public Class DocumentDataAdapter
     If holder Is Nothing Then Return False
     Dim feature As FeatureHolder
     feature = holder.GetFeatureByFeatureInfo(parameter.ParentFeature)
-    Return True
+    Return Not feature Is Nothing
   End Function
 
   ''' <summary>
