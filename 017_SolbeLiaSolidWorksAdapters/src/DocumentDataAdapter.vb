@@ -273,12 +273,13 @@ Public Class DocumentDataAdapter
       If _documents.ContainsKey(normalizedFileName) Then
         retVal = _documents.Item(normalizedFileName)
         Try
-          ' A holder whose connection cannot be renewed is dropped from the cache, so the next
-          ' lookup for that file builds a new holder.
+          ' A holder whose connection cannot be renewed is dropped from the cache, and this
+          ' lookup builds a new holder for that file below.
           retVal.VerifyConnectionStatus()
         Catch ex As Exception
           'Something changed and we could not renew the invalid connection
           _documents.Remove(retVal)
+          retVal = Nothing
         End Try
       End If
       If retVal Is Nothing Then
