@@ -29,6 +29,9 @@ Public Class TableAnnotationEnumerator
     Private _matchingTableType As swTableAnnotationType_e?
     Private _views As Queue(Of SolidWorksAlias.View)
     Private _current As TableAnnotation
+    ' Where the walk stands, kept apart from _current because the caller may dispose that table.
+    Private _currentAnnotation As SolidWorksAlias.Annotation
+    Private _currentView As SolidWorksAlias.View
 
     Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
         If Not _matchingTableType.HasValue Then Return False
@@ -51,8 +54,8 @@ Public Class TableAnnotationEnumerator
                 annotation = CType(_document, SolidWorksAlias.IModelDoc2).GetFirstAnnotation2
             End If
         Else
-            annotation = _current.Annotation
-            view = _current.View
+            annotation = _currentAnnotation
+            view = _currentView
             annotation = annotation.GetNext3
         End If
         While True
@@ -68,10 +71,12 @@ Public Class TableAnnotationEnumerator
             If annotation Is Nothing Then Exit While
             If CType(annotation, SolidWorksAlias.IAnnotation).GetType = swAnnotationType_e.swTableAnnotation Then
                 Dim tableType As Integer = CType(CType(annotation, SolidWorksAlias.IAnnotation).GetSpecificAnnotation, SolidWorksAlias.TableAnnotation).Type
-                ' Each match is wrapped with its view, so the walk can resume from it on the next
-                ' call.
+                ' Each match is wrapped with its view, and the walk resumes from the match on the
+                ' next call.
                 If tableType = _matchingTableType Then
                     _current = New TableAnnotation(annotation, view)
+                    _currentAnnotation = annotation
+                    _currentView = view
                     Return True
                 End If
             End If

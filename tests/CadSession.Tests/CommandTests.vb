@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Threading
 Imports SolbeLia.Interfaces.Cad
+Imports SolbeLia.ObveVik.Activities.Api
 Imports SolbeLia.SolidWorks.CadSession
 Imports SolidWorks.Interop.sldworks
 Imports Xunit
@@ -209,6 +210,30 @@ Public Class CommandTests
         Assert.True(CType(density, SolbeLia.Cad.Parameter).Commit())
 
         Assert.Equal(2700.0, sw.GetOpenDocument(plate).GetUserPreferenceDoubleValue(7))
+    End Sub
+
+    ' Each BOM table of a drawing is reached in turn, also after the one before was disposed.
+    <Fact>
+    Public Sub EnumerateTheBomTablesOfADrawing()
+        Dim folder = NewFolder()
+        Dim assembly = NewFile(folder, "Frame.SLDASM")
+        Dim template = NewFile(folder, "Parts.sldbomtbt")
+        Dim drawing = Path.Combine(folder, "Frame.SLDDRW")
+        File.WriteAllText(drawing, <StandInDocument type="3"><Sheet name="Sheet1"><View name="Drawing View1" model=<%= assembly %>/></Sheet></StandInDocument>.ToString())
+        Dim session = NewSession(New SldWorks())
+        Run(session, New OpenDocumentCommand(drawing))
+        Run(session, New InsertBomCommand("Drawing View1") With {.BomTemplateFullPath = template})
+        Run(session, New InsertBomCommand("Drawing View1") With {.BomTemplateFullPath = template})
+
+        For Each kind In {TableAnnotationType.Bom}
+            Using tables = session.OpenDocument(drawing).CreateTableAnnotationEnumerator(kind)
+                Assert.True(tables.MoveNext())
+                tables.Current.Dispose()
+                Assert.True(tables.MoveNext())
+                tables.Current.Dispose()
+                Assert.False(tables.MoveNext())
+            End Using
+        Next
     End Sub
 
     ' A command on a document that isn't there fails with the missing file's name.

@@ -1,6 +1,6 @@
 ' Stands in for the SolidWorks drawing objects behind SolidWorks.Interop.sldworks Sheet, View,
-' DrawingComponent, TableAnnotation and BomFeature: sheets and views kept in the drawing's file, and BOM
-' tables built from an assembly's components.
+' DrawingComponent, TableAnnotation, Annotation and BomFeature: sheets and views kept in the drawing's file,
+' and BOM tables built from an assembly's components, held by the view they go into.
 Imports System.IO
 Imports System.Xml.Linq
 
@@ -104,6 +104,14 @@ Namespace SolidWorks.Interop.sldworks
         Private _scale As Double() = {1, 1}
         Private _visible As Boolean = True
         Private _position As Object = New Double() {0, 0}
+        ''' <summary>The tables inserted into this view while the drawing is open, in order; they are not saved.</summary>
+        Friend ReadOnly Annotations As New List(Of AnnotationItem)
+
+        Friend ReadOnly Property Drawing As DrawingDocument
+            Get
+                Return _drawing
+            End Get
+        End Property
 
         Friend Sub New(drawing As DrawingDocument, sheet As SheetItem, name As String, isSheet As Boolean)
             _drawing = drawing
@@ -130,7 +138,7 @@ Namespace SolidWorks.Interop.sldworks
         End Function
 
         Public Function GetFirstAnnotation3() As Object Implements IView.GetFirstAnnotation3
-            Return Nothing
+            Return Annotations.FirstOrDefault()
         End Function
 
         ''' <summary>After the sheet's own view come the drawing views of that sheet.</summary>
@@ -159,7 +167,9 @@ Namespace SolidWorks.Interop.sldworks
         Public Function InsertBomTable2(UseAnchorPoint As Boolean, X As Double, Y As Double, AnchorType As Integer, BomType As Integer, Configuration As String, TableTemplate As String) As BomTableAnnotation Implements IView.InsertBomTable2
             Dim assembly = TryCast(ReferencedDocument, AssemblyDocument)
             If assembly Is Nothing Then Return Nothing
-            Return TableAnnotationItem.Bom(assembly, BomType)
+            Dim table = TableAnnotationItem.Bom(assembly, BomType)
+            Annotations.Add(New AnnotationItem(Me, table))
+            Return table
         End Function
 
         Public ReadOnly Property Name As String Implements IView.Name
@@ -275,6 +285,49 @@ Namespace SolidWorks.Interop.sldworks
                 Return _view
             End Get
         End Property
+    End Class
+
+    ''' <summary>The annotation of a table in a view; the next annotation is that of the view's next table.</summary>
+    Friend Class AnnotationItem
+        Implements Annotation
+
+        Private ReadOnly _view As ViewItem
+        Private ReadOnly _table As TableAnnotationItem
+
+        Friend Sub New(view As ViewItem, table As TableAnnotationItem)
+            _view = view
+            _table = table
+        End Sub
+
+        Public Function GetNext3() As Object Implements IAnnotation.GetNext3
+            Dim index = _view.Annotations.IndexOf(Me)
+            Return If(index + 1 < _view.Annotations.Count, _view.Annotations(index + 1), Nothing)
+        End Function
+
+        Public Function Select3(AllowMultiSelect As Boolean, Data As SelectData) As Boolean Implements IAnnotation.Select3
+            Return _view.Drawing.Selection.Add(Me, SelectionManagerItem.TypeOf(Me), If(Data Is Nothing, 0, Data.Mark), AllowMultiSelect)
+        End Function
+
+        Public Function DeSelect() As Boolean Implements IAnnotation.DeSelect
+            Return _view.Drawing.Selection.Remove(Me)
+        End Function
+
+        Public Function GetSpecificAnnotation() As Object Implements IAnnotation.GetSpecificAnnotation
+            Return _table
+        End Function
+
+        ''' <summary>swAnnotationType_e: 14 table annotation.</summary>
+        Public Function GetAnnotationType() As Integer Implements IAnnotation.GetType
+            Return 14
+        End Function
+
+        Public Function IsDangling() As Boolean Implements IAnnotation.IsDangling
+            Return False
+        End Function
+
+        Public Property Layer As String = String.Empty Implements IAnnotation.Layer
+
+        Public Property Visible As Integer = 1 Implements IAnnotation.Visible
     End Class
 
     ''' <summary>A table of text cells; a BOM table lists the assembly's components with their quantities.</summary>
