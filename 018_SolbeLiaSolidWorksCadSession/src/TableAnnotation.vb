@@ -7,8 +7,8 @@ Imports SolidWorks.Interop.swconst
 Imports SolidWorksAlias = SolidWorks.Interop.sldworks
 Namespace SolbeLia.SolidWorks.CadSession
 ''' <summary>
-''' Yields the tables of one kind found on a drawing's views, or else in a model's annotation list,
-''' in order.
+''' Yields the tables of one kind, or of every kind for All, found on a drawing's views, or else in
+''' a model's annotation list, in order.
 ''' </summary>
 Public Class TableAnnotationEnumerator
     Implements IEnumerator(Of ITableAnnotation)
@@ -16,7 +16,8 @@ Public Class TableAnnotationEnumerator
     Friend Sub New(ByVal document As SolidWorksAlias.ModelDoc2, ByVal tableType As TableAnnotationType)
         _document = document
         _tableType = tableType
-        ' Kinds not listed leave _matchingTableType empty, and then MoveNext always returns False.
+        ' All leaves _matchingTableType empty and takes every table. Any other kind not listed
+        ' leaves it empty too, and then MoveNext always returns False.
         Select Case _tableType
             Case TableAnnotationType.Bom : _matchingTableType = swTableAnnotationType_e.swTableAnnotation_BillOfMaterials
             Case TableAnnotationType.CutList : _matchingTableType = swTableAnnotationType_e.swTableAnnotation_WeldmentCutList
@@ -34,7 +35,7 @@ Public Class TableAnnotationEnumerator
     Private _currentView As SolidWorksAlias.View
 
     Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
-        If Not _matchingTableType.HasValue Then Return False
+        If Not _matchingTableType.HasValue AndAlso _tableType <> TableAnnotationType.All Then Return False
         Dim annotation As SolidWorksAlias.Annotation = Nothing
         Dim view As SolidWorksAlias.View = Nothing
         ' The first call starts at the first annotation. Later calls continue after the previous
@@ -73,7 +74,7 @@ Public Class TableAnnotationEnumerator
                 Dim tableType As Integer = CType(CType(annotation, SolidWorksAlias.IAnnotation).GetSpecificAnnotation, SolidWorksAlias.TableAnnotation).Type
                 ' Each match is wrapped with its view, and the walk resumes from the match on the
                 ' next call.
-                If tableType = _matchingTableType Then
+                If _tableType = TableAnnotationType.All OrElse tableType = _matchingTableType Then
                     _current = New TableAnnotation(annotation, view)
                     _currentAnnotation = annotation
                     _currentView = view

@@ -212,7 +212,7 @@ Public Class CommandTests
         Assert.Equal(2700.0, sw.GetOpenDocument(plate).GetUserPreferenceDoubleValue(7))
     End Sub
 
-    ' Each BOM table of a drawing is reached in turn, also after the one before was disposed.
+    ' Each BOM table of a drawing is reached in turn, also after the one before was disposed, and the kind All takes them too.
     <Fact>
     Public Sub EnumerateTheBomTablesOfADrawing()
         Dim folder = NewFolder()
@@ -225,7 +225,7 @@ Public Class CommandTests
         Run(session, New InsertBomCommand("Drawing View1") With {.BomTemplateFullPath = template})
         Run(session, New InsertBomCommand("Drawing View1") With {.BomTemplateFullPath = template})
 
-        For Each kind In {TableAnnotationType.Bom}
+        For Each kind In {TableAnnotationType.Bom, TableAnnotationType.All}
             Using tables = session.OpenDocument(drawing).CreateTableAnnotationEnumerator(kind)
                 Assert.True(tables.MoveNext())
                 tables.Current.Dispose()
