@@ -63,8 +63,8 @@ Namespace SolbeLia.ObveVik
 			Dim childRules = Rules.FindChildren(Of ClassificationRuleSectionBase)(Nothing)
 			If childRules.Count = 0 Then
 				logger.LogVerbose("No rules, result = False")
-				' A classification with no rules applies whenever its parent applies.
-				Return True
+				' A classification with no rules never applies.
+				Return False
 			End If
 			For Each rule As ClassificationRuleSectionBase In childRules
 				' UseParent tests the selection's parent instead of the selection itself. This is
@@ -175,8 +175,10 @@ Namespace SolbeLia.ObveVik
 				' Every migrated rule gets the same feature, which is captured once before the
 				' loop.
 				Dim getFeature As Func(Of UserDefinedFeatureSection) = Function() feature
-				' Elements with any other name are not turned into rule sections.
-				For Each ruleElement As XElement In rulesElement.Elements()
+				' Elements with any other name are not turned into rule sections. Each rule element is
+				' taken out of the legacy element first, so its feature holds the element itself.
+				For Each ruleElement As XElement In rulesElement.Elements().ToArray()
+					ruleElement.Remove()
 					Dim ruleName = ruleElement.Name.LocalName
 					If ruleName = "DirectoryNameRule" Then
 						Rules.AddChild(Of DirectoryRuleSection)(getFeature, Nothing, ruleElement)

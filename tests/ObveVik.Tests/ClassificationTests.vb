@@ -66,10 +66,10 @@ Public Class ClassificationTests
 
     Private Shared ReadOnly PurchasedFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "Purchased")
 
-    Private Shared Function ClassifyWith(selection As ISelection) As String()
+    Private Shared Function ClassifyWith(selection As ISelection, Optional profile As String = Nothing) As String()
         Environment.SetEnvironmentVariable("OBVEVIK_PURCHASED_PARTS", PurchasedFolder)
         Dim app = ProfileTests.CreateApplication()
-        app.ActivateProfile(ProfileTests.DataFile("Classification.cwpx"), False, False)
+        app.ActivateProfile(If(profile, ProfileTests.DataFile("Classification.cwpx")), False, False)
         Dim mode = app.Profile.Root.Modes.FindChildren(Of PropertiesModeSection)().Single()
         Return mode.GetClassifications().FindChildren(Of ClassificationSection)().
             Where(Function(c) c.AppliesTo(selection, ClassificationSectionBase.DummyLogger.Instance)).
@@ -85,6 +85,40 @@ Public Class ClassificationTests
     <Fact>
     Public Sub Classifications_OfPartsLeaveADrawingOut()
         Assert.Empty(ClassifyWith(New DocumentSelection(IO.Path.Combine(PurchasedFolder, "Bolt.slddrw"), DrawingBits)))
+    End Sub
+
+    ''' <summary>
+    ''' The sample profile changed as given, in a file of its own.
+    ''' </summary>
+    Private Shared Function ChangedProfile(oldText As String, newText As String) As String
+        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), $"Classification-{Guid.NewGuid():N}.cwpx")
+        IO.File.WriteAllText(file, IO.File.ReadAllText(ProfileTests.DataFile("Classification.cwpx")).Replace(oldText, newText))
+        Return file
+    End Function
+
+    <Fact>
+    Public Sub Classifications_LeaveOutOneThatHasNoRules()
+        Dim profile = ChangedProfile("</cw:Feature>",
+            "<cw:CreateSectionFeature Id=""12000000-0000-0000-0000-000000000008"" SectionTypeName=""ClassificationSection"" ParentRef=""Parts@Classifications@12000000-0000-0000-0000-000000001001"" Index=""3"">
+               <cw:Classification Id=""12000000-0000-0000-0000-000000001008"" Name=""Unsorted"" />
+             </cw:CreateSectionFeature></cw:Feature>")
+        Assert.Equal({"Purchased"}, ClassifyWith(New DocumentSelection(IO.Path.Combine(PurchasedFolder, "Bolt.sldprt"), PartBits), profile))
+    End Sub
+
+    ''' <summary>
+    ''' A rule that an older profile holds inside its classification is edited and the profile saved.
+    ''' </summary>
+    <Fact>
+    Public Sub Classifications_SaveTheEditOfARuleHeldInItsClassification()
+        Dim profile = ChangedProfile("Name=""Purchased"" />",
+            "Name=""Purchased""><cw:Rules><cw:DirectoryNameRule Id=""12000000-0000-0000-0000-000000001009"" DirectoryName=""Nowhere"" /></cw:Rules></cw:Classification>")
+        Dim bought = IO.Path.Combine(IO.Path.GetTempPath(), "Bought")
+        Dim app = ProfileTests.CreateApplication()
+        app.ActivateProfile(profile, False, False)
+        app.Profile.Root.FindChildren(Of DirectoryRuleSection)().Single(Function(r) r.DirectoryName = "Nowhere").DirectoryName = bought
+        app.Profile.Save()
+
+        Assert.Equal({"Purchased"}, ClassifyWith(New DocumentSelection(IO.Path.Combine(bought, "Nut.sldprt"), PartBits), profile))
     End Sub
 
 End Class
