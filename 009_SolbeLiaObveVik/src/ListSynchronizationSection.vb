@@ -27,8 +27,8 @@ Namespace SolbeLia.ObveVik
     End Property
 
     ''' <summary>
-    ''' A missing or unparseable IsEnabled reads as False. The setter writes "True" or "False" into
-    ''' an existing attribute and never creates one.
+    ''' A missing or unparseable IsEnabled reads as False. The setter writes "True" or "False",
+    ''' adding the attribute where it is missing.
     ''' </summary>
     Public Property IsEnabled As Boolean
       Get
@@ -80,7 +80,7 @@ Namespace SolbeLia.ObveVik
         End If
       End Get
       Set(value As String)
-        element.Attribute(attributeName).Value = value
+        element.SetAttributeValue(attributeName, value)
       End Set
     End Property
   End Class

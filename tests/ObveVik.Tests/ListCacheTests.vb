@@ -182,6 +182,22 @@ Public Class ListCacheTests
         Assert.Equal({"S235|Structural", "X1|"}, ReadCache(GradesId, "11000000-0000-0000-0000-000000001022", "11000000-0000-0000-0000-000000001023"))
     End Sub
 
+    ''' <summary>
+    ''' A list's synchronization whose element has no IsEnabled is switched on (as the list editor does).
+    ''' </summary>
+    <Fact>
+    Public Sub SynchronizeLists_SwitchesOnASynchronizationWrittenWithoutASwitch()
+        Dim profileFile = Me.ProfileFile()
+        IO.File.WriteAllText(profileFile, IO.File.ReadAllText(profileFile).Replace("TreatFirstRowAsColumnHeaders=""true"" />",
+            "TreatFirstRowAsColumnHeaders=""true""><cw:Synchronizations><cw:ManualSynchronization /></cw:Synchronizations></cw:TextFile>"))
+        Dim app = ProfileTests.CreateApplication()
+        app.ActivateProfile(profileFile, False, False)
+        Dim manual = app.Profile.Root.Lists.FileLists.FindChildren(Of TextFileSection)().Single().Synchronizations.Single()
+
+        manual.IsEnabled = True
+        Assert.True(manual.IsEnabled)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         _listener.Close()
         Try
