@@ -119,6 +119,8 @@ Namespace SolbeLia.ObveVik
             If _valueProvider Is Nothing Then
                 CreateProvider()
             End If
+            ' Without a parent no provider is made, and there is no number.
+            If _valueProvider Is Nothing Then Return Nothing
             Return _valueProvider.GetNextNumber()
         End Function
 
