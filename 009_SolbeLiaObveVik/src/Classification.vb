@@ -537,9 +537,7 @@ Partial Public Class InternallySavedComponentRuleSection
         ' Both markers are required: "^" in the file name and "VC~~" somewhere in the directory
         ' path.
         Dim result As Boolean = fileName.Contains("^") And dirName.Contains("VC~~")
-        ' NotOperator inverts the result, so the rule can match files that are not saved
-        ' internally.
-        If NotOperator Then Return Not result
+        ' NotOperator is applied by the classification that combines its rules, not here.
         Return result
     End Function
 
