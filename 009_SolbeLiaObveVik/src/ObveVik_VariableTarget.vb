@@ -133,6 +133,9 @@ Namespace SolbeLia.ObveVik
                 child.Add(legacyReferenceAttribute)
             End If
 
+            ' The child leaves the wrapper, so the replacement's feature holds the child itself and
+            ' not a copy of it.
+            child.Remove()
             Dim replacement As VariableTargetSection = Nothing
 
             ' Child names not listed here leave replacement as Nothing. Only

@@ -450,6 +450,9 @@ Public Class VariablesSection
         ActualTarget.Add(ColumnRefAttribute)
       End If
 
+      ' The inner target leaves the wrapper, so the replacement's feature holds the target itself
+      ' and not a copy of it.
+      ActualTarget.Remove()
       Dim targetVariable As VariableTargetSection = Nothing
 
       ' An unknown element name leaves targetVariable as Nothing, and no replacement is made.

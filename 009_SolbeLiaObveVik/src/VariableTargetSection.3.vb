@@ -133,6 +133,9 @@ Public Class VariableTargetSection
             legacyTargetElement.Add(columnRef)
         End If
 
+        ' The inner element leaves the wrapper, so the converted section's feature holds the
+        ' element itself and not a copy of it.
+        legacyTargetElement.Remove()
         Dim convertedValueTarget As VariableTargetSection = Nothing
 
         ' An unknown child name converts nothing, but the base legacy parse below still runs.

@@ -137,6 +137,9 @@ Public Class VariableTargetSection
             innerVar.Add(colAtr)
         End If
 
+        ' The inner element leaves the wrapper, so the new target's feature holds the element
+        ' itself and not a copy of it.
+        innerVar.Remove()
         Dim newVar As VariableTargetSection = Nothing
         ' An element name not listed here leaves newVar as Nothing. The section is then only run
         ' through the base legacy parsing, with no type replacement.

@@ -126,6 +126,9 @@ Public Class VariableTargetSection
             columnRef.Remove()
             original.Add(columnRef)
         End If
+        ' The child leaves the wrapper, so the new target's feature holds the child itself and
+        ' not a copy of it.
+        original.Remove()
         Dim newTarget As VariableTargetSection = Nothing
         Select Case original.Name.LocalName
             Case "TemporaryVariable"
