@@ -4,7 +4,7 @@ Imports System.Xml.Linq
 Imports SolbeLia.Interfaces.Cad
 Imports SolbeLia.Library.Extensions
 Imports SolbeLia.Library.Common
-Imports <xmlns:cw="http://www.solbelia.com/Schemas/ObveVik/Profile.6.0.0.xsd">
+Imports <xmlns:cw="http://www.vendor.example/Schemas/ObveVik/Profile.6.0.0.xsd">
 
 Namespace SolbeLia.ObveVik
 
