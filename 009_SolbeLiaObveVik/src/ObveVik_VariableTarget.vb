@@ -490,7 +490,7 @@ Namespace SolbeLia.ObveVik
 
         End Property
 
-        <IsActivityReference("WriteVariable")>
+        <IsActivityReference("ReadVariable")>
         Public Property ReadValueActivity As ActivitySection
             Get
                 Return Me.TypedProperty(Of ActivitySection)("ReadValueActivity").TypedValue

@@ -485,7 +485,7 @@ Public Class ActivityVariableTargetSection
         End Get
     End Property
 
-    <IsActivityReference(NameOf(WriteVariable))>
+    <IsActivityReference(NameOf(ReadVariable))>
     Public Property ReadValueActivity As ActivitySection
         Get
             Return GetTypedPropertyValue(Of ActivitySection)(NameOf(ReadValueActivity))

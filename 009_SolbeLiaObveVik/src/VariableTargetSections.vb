@@ -450,7 +450,7 @@ Public Class ActivityVariableTargetSection
         End Get
     End Property
 
-    <IsActivityReference("WriteVariable")> _
+    <IsActivityReference("ReadVariable")> _
     Public Property ReadValueActivity() As ActivitySection
         Get
             Return TypedProperty(Of ActivitySection)("ReadValueActivity").TypedValue
