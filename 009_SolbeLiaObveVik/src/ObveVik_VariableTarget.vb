@@ -133,6 +133,9 @@ Namespace SolbeLia.ObveVik
                 child.Add(legacyReferenceAttribute)
             End If
 
+            ' The child leaves the wrapper, so the replacement's feature holds the child itself and
+            ' not a copy of it.
+            child.Remove()
             Dim replacement As VariableTargetSection = Nothing
 
             ' Child names not listed here leave replacement as Nothing. Only
@@ -487,7 +490,7 @@ Namespace SolbeLia.ObveVik
 
         End Property
 
-        <IsActivityReference("WriteVariable")>
+        <IsActivityReference("ReadVariable")>
         Public Property ReadValueActivity As ActivitySection
             Get
                 Return Me.TypedProperty(Of ActivitySection)("ReadValueActivity").TypedValue
