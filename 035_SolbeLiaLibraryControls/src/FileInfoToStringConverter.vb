@@ -30,8 +30,13 @@ Public Class FileInfoToStringConverter
         If value Is Nothing OrElse value.ToString().Length = 0 Then
             Return Nothing
         End If
-        ' Built from whatever text is entered; the file does not have to exist.
-        Return New FileInfo(value.ToString())
+        ' Built from whatever text is entered; the file does not have to exist. Text that can't be
+        ' a path gives no value, and the source keeps its file.
+        Try
+            Return New FileInfo(value.ToString())
+        Catch ex As Exception When TypeOf ex Is ArgumentException OrElse TypeOf ex Is NotSupportedException
+            Return System.Windows.DependencyProperty.UnsetValue
+        End Try
 
     End Function
 #End Region

@@ -36,8 +36,13 @@ Public Class FileInfoToStringConverter
         If value Is Nothing OrElse String.IsNullOrEmpty(value.ToString) Then
             ConvertBack = Nothing
         Else
-            ' The text is only wrapped; the file is not checked for existence.
-            ConvertBack = New FileInfo(value.ToString)
+            ' The text is only wrapped; the file is not checked for existence. Text that can't be a
+            ' path gives no value, and the source keeps its file.
+            Try
+                ConvertBack = New FileInfo(value.ToString)
+            Catch ex As Exception When TypeOf ex Is ArgumentException OrElse TypeOf ex Is NotSupportedException
+                ConvertBack = System.Windows.DependencyProperty.UnsetValue
+            End Try
         End If
     End Function
 End Class
