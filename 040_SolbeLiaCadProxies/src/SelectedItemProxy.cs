@@ -290,9 +290,9 @@ namespace SolbeLia.Cad.Proxies
                         SetNeedsUpdateFlag();
                     }
                 }
-
-                base.OnPropertyChanged(e);
             }
+
+            base.OnPropertyChanged(e);
         }
 
         private void AttachEventHandlersTo(SelectionCollection List)
