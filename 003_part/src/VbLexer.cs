@@ -510,7 +510,7 @@ internal class VbLexer : MergableLexerBase {
 		int tokenId = 8;
 		if (isHex) {
 			tokenId = 9;
-			while ((reader.Peek() >= '0' && reader.Peek() <= '9') || (reader.Peek() >= 'A' && reader.Peek() <= 'F'))
+			while ((reader.Peek() >= '0' && reader.Peek() <= '9') || (reader.Peek() >= 'A' && reader.Peek() <= 'F') || (reader.Peek() >= 'a' && reader.Peek() <= 'f'))
 				reader.Read();
 		}
 		else if (isOctal) {
@@ -813,7 +813,7 @@ internal class VbLexer : MergableLexerBase {
 								else if (nextCh == 'H' || nextCh == 'h') {
 									reader.Read();
 									char digit = reader.Peek();
-									if ((digit >= '0' && digit <= '9') || (digit >= 'A' && digit <= 'F'))
+									if ((digit >= '0' && digit <= '9') || (digit >= 'A' && digit <= 'F') || (digit >= 'a' && digit <= 'f'))
 										tokenId = parseNumber(reader, digit, true, false);
 									else
 										reader.ReadReverse();
