@@ -193,10 +193,10 @@ Namespace SolbeLia.ObveVik
                     Return
                 End If
 
-                ' Only rows whose Id equals the configuration name of the changed selection are
-                ' updated. When nothing matches, the grid stays unchanged.
+                ' Only rows whose Id equals the configuration name of the changed selection, when it
+                ' is this grid's component, are updated. When nothing matches, the grid stays unchanged.
                 For Each item In Items
-                    If item.Id = changeFeed.Selection.ConfigurationName Then
+                    If item.Id = changeFeed.Selection.ConfigurationName AndAlso changeFeed.Selection.FullPath.Equals(_component.FullPath) Then
                         item(changeFeed.CacheItem.Id) = changeFeed.CacheItem.Value
 
                     End If

@@ -237,10 +237,10 @@ Namespace SolbeLia.ObveVik
                 name = changeFeed.CacheItem.Id
                 value = changeFeed.CacheItem.Value
 
-                ' Only rows whose Id equals the configuration name of the changed selection are
-                ' updated.
+                ' Only rows whose Id equals the configuration name of the changed selection, when it
+                ' is this grid's component, are updated.
                 For Each item In Items
-                    If item.Id = changeFeed.Selection.ConfigurationName Then
+                    If item.Id = changeFeed.Selection.ConfigurationName AndAlso changeFeed.Selection.FullPath.Equals(_component.FullPath) Then
                         item(changeFeed.CacheItem.Id) = changeFeed.CacheItem.Value
                     End If
                 Next
