@@ -60,10 +60,10 @@ Public Class ReadTextFile
             OnCompleted(context)
             Return
         End If
-        ' Only the ComposeFileName path reads the file, so without its handler the activity
-        ' completes without reading, even when FileName is set.
+        ' Without a ComposeFileName handler the file named by FileName is read as it stands.
         If ComposeFileName Is Nothing OrElse ComposeFileName.Handler Is Nothing Then
-            OnCompleted(context)
+            _fileNameBuilder.Set(context, New Api.StringBuilder(FileName.Get(context)))
+            OnStringBuilderCompleted(context, Nothing, Nothing)
             Return
         End If
         ' The builder starts with the FileName value so that ComposeFileName can edit or extend
