@@ -64,9 +64,10 @@ Public Class ReadTextFileSettings
             OnCompleted(context)
             Return
         End If
-        ' Without a ComposeFileName handler the activity completes with Settings left unset.
+        ' Without a ComposeFileName handler the file named by FileName is read as it stands.
         If ComposeFileName Is Nothing OrElse ComposeFileName.Handler Is Nothing Then
-            OnCompleted(context)
+            _fileNameBuilder.Set(context, New Api.StringBuilder(FileName.Get(context)))
+            OnStringBuilderCompleted(context, Nothing, Nothing)
             Return
         End If
         ' The builder starts with the FileName value so that ComposeFileName can edit or extend
