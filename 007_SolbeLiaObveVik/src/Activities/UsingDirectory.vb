@@ -211,7 +211,7 @@ Namespace SolbeLia.ObveVik.Activities
         ''' </summary>
 
         <Browsable(False)>
-        Public Property ForEachFile As FileInfoEnumeratorDelegate
+        Public Property ForEachFile As DirectoryInfoEnumeratorDelegate
 
         Protected Overrides Function GetEnumerator(context As NativeActivityContext) _
             As Generic.IEnumerator(Of DirectoryInfo)
