@@ -13,7 +13,7 @@ Public Class FileInfoDelegate
 End Class
 
 ''' <summary>
-''' GetFiles and GetDirectories read the output under the key "ExitEnumerator", so this property
+''' GetFiles reads the output under the key "ExitEnumerator", so this property
 ''' name must stay as is. Null or False continues the enumeration, and True stops it after the
 ''' current item.
 ''' </summary>
