@@ -151,25 +151,27 @@ Namespace SolbeLia.ObveVik
 
 						psi = New ProcessStartInfo(serverPath)
 						p = Process.Start(psi)
-						If p IsNot Nothing Then p.Dispose()
 
-						' Waits with no time limit, checking every second and blocking the calling
-						' thread. Any other COM error goes to the outer handler, which returns
-						' False.
-						While 1 = 1
-							Try
-								Dim obj = Runtime.InteropServices.Marshal.GetActiveObject("SldWorks.Application")
-								If (obj IsNot Nothing) Then
-									Return TryConnectToSolidWorks()
-								End If
-							Catch exCom As Runtime.InteropServices.COMException
-								If exCom.ErrorCode = -2147221021 Then
-									Threading.Thread.Sleep(1000)
-								Else
-									Throw
-								End If
-							End Try
-						End While
+						' Waits while the launched server runs, checking every second and blocking
+						' the calling thread; returns False once it ends without registering. Any
+						' other COM error goes to the outer handler, which returns False.
+						Using p
+							While p IsNot Nothing AndAlso Not p.HasExited
+								Try
+									Dim obj = Runtime.InteropServices.Marshal.GetActiveObject("SldWorks.Application")
+									If (obj IsNot Nothing) Then
+										Return TryConnectToSolidWorks()
+									End If
+								Catch exCom As Runtime.InteropServices.COMException
+									If exCom.ErrorCode = -2147221021 Then
+										Threading.Thread.Sleep(1000)
+									Else
+										Throw
+									End If
+								End Try
+							End While
+						End Using
+						Return False
 					Catch exInner As Exception
 						Logging.LogVerbose(exInner.ToString, Me.GetType().Name)
 						Return False
