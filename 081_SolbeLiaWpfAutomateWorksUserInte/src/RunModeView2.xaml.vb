@@ -79,7 +79,8 @@ Partial Public Class RunModeView2
     End Sub
 
     Private Sub Engine_CommandExecuting(s2 As Object, command As CommandEventArgs)
-        Dim setupModePresenter As ConfiguratorModePresenter = CType(Presenter, ConfiguratorModePresenter)
+        ' The engine raises this on its own thread, where the view's DataContext can't be read.
+        Dim setupModePresenter As ConfiguratorModePresenter = subscribedPresenter
 
         Dim commandPresenter As ExecutedCommandPresenter = setupModePresenter.GetCommandPresenter(command.Info)
         ' A command with no row in the grid is not scrolled to.
