@@ -121,7 +121,7 @@ Public Class CommandDataFactory
                     For Each child As Integer In DirectCast(nodes.GetProperty(CType(2, EdmCmdNodeProp), Nothing), Integer())
                         variables.Add(CreateVariable(CWSCAD.CommandVariableType.ChildFileId, child))
                     Next
-                    For Each parentId As Integer In DirectCast(nodes.GetProperty(CType(2, EdmCmdNodeProp), Nothing), Integer())
+                    For Each parentId As Integer In DirectCast(nodes.GetProperty(CType(3, EdmCmdNodeProp), Nothing), Integer())
                         variables.Add(CreateVariable(CWSCAD.CommandVariableType.ParentFileId, parentId))
                     Next
                 End If

@@ -70,12 +70,12 @@ Public Class AddinTests
         Assert.Equal("Add-in is in DISABLED mode.", task.StatusMessage)
     End Sub
 
-    ''' <summary>What the service is sent for a state change: the file as the vault holds it, the transition and the new state.</summary>
+    ''' <summary>What the service is sent for a state change: the file as the vault holds it, the transition, the new state and the node's child and parent files.</summary>
     <Fact>
     Public Sub StateChangeDataCarryTheFileTransitionAndNewState()
         Dim vault As New EdmVault5()
         vault.LoginAuto(TestVault.VaultName, 0)
-        Dim cmd As New EdmCmd With {.meCmdType = EdmCmdType.EdmCmd_PreState, .mpoVault = vault}
+        Dim cmd As New EdmCmd With {.meCmdType = EdmCmdType.EdmCmd_PreState, .mpoVault = vault, .mpoExtra = New Node()}
         Dim data = {New EdmCmdData With {.mlObjectID1 = 21, .mlObjectID2 = 4, .mlObjectID3 = 13, .mlObjectID4 = 2, .mbsStrData2 = "Released", .mlLongData1 = 11, .mlLongData2 = 12}}
 
         Dim parsed = Assert.Single(CommandDataFactory.Parse(cmd, data))
@@ -85,7 +85,17 @@ Public Class AddinTests
         Assert.Equal("a.sldprt", value(CommandVariableType.FileName))
         Assert.Equal("13", value(CommandVariableType.TransitionId))
         Assert.Equal("Released", value(CommandVariableType.DestinationStateName))
+        Dim values = Function(t As CommandVariableType) parsed.Variables.Where(Function(v) v.Type = t).Select(Function(v) v.Value)
+        Assert.Equal({"30", "31"}, values(CommandVariableType.ChildFileId))
+        Assert.Equal({"40"}, values(CommandVariableType.ParentFileId))
     End Sub
+
+    Private Class Node
+        Implements IEdmCmdNode
+        Public Function GetProperty(eProperty As EdmCmdNodeProp, Optional oDefault As Object = Nothing) As Object Implements IEdmCmdNode.GetProperty
+            Return If(CInt(eProperty) = 1, CObj(True), If(CInt(eProperty) = 2, {30, 31}, {40}))
+        End Function
+    End Class
 
     ''' <summary>A hook limited to one transition takes that transition's state change and no other.</summary>
     <Fact>
