@@ -31,8 +31,7 @@ Public Class PdmCheckInFileCommand
     Public Property Comment As String
 
     ''' <summary>
-    ''' Serialized only through the Flags property. Because its setter toggles bits, the result
-    ''' depends on this field's state at the moment of each assignment.
+    ''' Serialized only through the Flags property.
     ''' </summary>
     Private _flags As PdmCheckInFileFlags
 
@@ -44,15 +43,7 @@ Public Class PdmCheckInFileCommand
             Return Me._flags
         End Get
         Set(Value As PdmCheckInFileFlags)
-            ' The setter toggles instead of assigning. If every bit of Value is already set,
-            ' those bits are cleared; otherwise they are added. For example, with flags 0 and
-            ' Value 2, the first assignment gives 2 and a second gives 0. Assigning zero
-            ' changes nothing.
-            If (Not (Me._flags.HasFlag(Value))) Then
-                _flags.AddValue(Value)
-            Else
-                _flags.RemoveValue(Value)
-            End If
+            Me._flags = Value
         End Set
     End Property
 

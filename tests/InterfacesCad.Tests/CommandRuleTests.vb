@@ -18,4 +18,29 @@ Public Class CommandRuleTests
         Assert.Throws(Of InvalidOperationException)(Function() DocumentPrefixCommand.ToAbsolutePath(".."))
     End Sub
 
+    ''' <summary>
+    ''' A job's default check-in flags replace the flags a step's row gave, as any other default replaces its property.
+    ''' </summary>
+    <Fact>
+    Public Sub DefaultCheckInFlagsReplaceTheStepsFlags()
+        Dim engine As New Engine()
+        engine.CreateCommand(New SetDefaultValueCommand With {.CommandTypeName = "PdmCheckInFileCommand", .PropertyName = "Flags", .PropertyValue = "KeepLocked"}).Execute(Nothing)
+        Dim kept As New PdmCheckInFileCommand With {.Flags = PdmCheckInFileFlags.KeepLocked}
+        Dim removed As New PdmCheckInFileCommand With {.Flags = PdmCheckInFileFlags.RemoveLocalCopy}
+
+        engine.ApplyDefaultValues(kept)
+        engine.ApplyDefaultValues(removed)
+
+        Assert.Equal(PdmCheckInFileFlags.KeepLocked, kept.Flags)
+        Assert.Equal(PdmCheckInFileFlags.KeepLocked, removed.Flags)
+    End Sub
+
+    Private Class Engine
+        Inherits CommandEngineBase
+        Public Overrides ReadOnly Property DocumentContextService As IDocumentContextService
+        Public Overrides Function RunTasks(token As Threading.CancellationToken) As Threading.Tasks.Task()
+            Return {}
+        End Function
+    End Class
+
 End Class
