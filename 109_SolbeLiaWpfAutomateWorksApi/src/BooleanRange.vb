@@ -86,10 +86,9 @@ Public Class BooleanRange
         If singleCellRange.Value Is Nothing Then
           Value = False
         Else
-          Dim valueType As Type = singleCellRange.Value.[GetType]()
-          ' The value is converted to its own type, so the Equals checks below still compare by
-          ' type. For example, a TrueValue of Integer 1 does not match a cell holding Double 1.0,
-          ' and a value matching neither leaves Value unchanged.
+          Dim valueType As Type = If(_trueValue, singleCellRange.Value).[GetType]()
+          ' The value is converted to the type of TrueValue, so a TrueValue of Integer 1 matches a
+          ' cell holding Double 1.0. A value matching neither leaves Value unchanged.
           Dim convertedTrueValue As Object = Convert.ChangeType(singleCellRange.Value, valueType)
           If Equals(_trueValue, convertedTrueValue) Then
             Value = True
