@@ -12,8 +12,8 @@ Friend Class PresenterHelper
 
   ''' <summary>
   ''' Creates a presenter of the given interface type for element, chained to the nearest ancestor
-  ''' presenter when one is found. Returns Nothing in the designer or when no IPresenterFactory is
-  ''' registered.
+  ''' presenter. Returns Nothing in the designer, when no ancestor presenter is found or when no
+  ''' IPresenterFactory is registered.
   ''' </summary>
   Friend Shared Function GetPresenter(ByVal element As FrameworkElement, ByVal presenterInterfaceType As Type) As IPresenter
     If element Is Nothing Then
