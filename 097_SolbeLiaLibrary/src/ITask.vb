@@ -19,7 +19,7 @@ Public MustInherit Class Task
     ' fields
     Private _isCanceled As Boolean
 
-    Private ReadOnly _isWorking As Boolean
+    Private _isWorking As Boolean
 
     ' constructors and finalizers 
     Protected Sub New()
@@ -57,6 +57,18 @@ Public MustInherit Class Task
     End Property
 
     ' methods
-    Public MustOverride Sub Execute() Implements Interfaces.Application.ITask.Execute
+    Public MustOverride Sub Execute()
+
+    ''' <summary>
+    ''' IsWorking is True while Execute runs through ITask, as a task list worker runs it.
+    ''' </summary>
+    Private Sub ITask_Execute() Implements Interfaces.Application.ITask.Execute
+        Me._isWorking = True
+        Try
+            Execute()
+        Finally
+            Me._isWorking = False
+        End Try
+    End Sub
 
 End Class
