@@ -432,14 +432,24 @@ Partial Public Class DocumentCollection
                     AddHandlers(doc)
                 Next doc
 
-            Case NotifyCollectionChangedAction.Remove, _
-                NotifyCollectionChangedAction.Reset
+            Case NotifyCollectionChangedAction.Remove
                 For Each doc As Document In e.OldItems
                     RemoveHandlers(doc)
                 Next doc
 
         End Select
 
+    End Sub
+
+    ''' <summary>
+    ''' A Reset carries no old items, so a clear through the base type detaches the documents here.
+    ''' </summary>
+    Protected Overrides Sub ClearItems()
+        Dim oldItems As Document() = Me.ToArray
+        MyBase.ClearItems()
+        For Each doc As Document In oldItems
+            RemoveHandlers(doc)
+        Next doc
     End Sub
 
 

@@ -81,4 +81,22 @@ Public Class DocumentCollectionTests
         Assert.Equal(0, documents.UncommittedChangesCount)
         Assert.Empty(documents.UncommittedChanges)
     End Sub
+
+    <Fact>
+    Public Sub ClearedThroughItsBaseTypeItNoLongerReportsItsFormerDocuments()
+        Dim files As New FakeContext(DocumentContextType.FileSystem)
+        Dim first = files.Add(Path.Combine("parts", "first.sldprt"))
+        first.Values("Description@CustomProperties") = "Bracket"
+        Dim documents = CreateDocuments(files)
+        Dim document = documents(first.FullPath)
+        Dim reported As New List(Of IParameter)
+        AddHandler documents.DocumentParameterValueChanged, Sub(s, e) reported.Add(e.Parameter)
+
+        CType(documents, ObjectModel.ObservableCollection(Of Document)).Clear()
+        document.Parameter("Description@CustomProperties").Value = "Plate"
+
+        Assert.Empty(documents)
+        Assert.Empty(reported)
+        Assert.Equal(0, documents.UncommittedChangesCount)
+    End Sub
 End Class
