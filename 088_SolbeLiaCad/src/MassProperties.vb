@@ -204,9 +204,9 @@ Public Class MassProperties
             Case LengthUnit.Micrometer
                 Return areaInSquareMeters * 1.0E+12
             Case LengthUnit.Mil
-                Return areaInSquareMeters * 1550003.1
+                Return areaInSquareMeters * 1550003100
             Case LengthUnit.MicroInch
-                Return areaInSquareMeters * 1550000000
+                Return areaInSquareMeters * 1.5500031E+15
             Case LengthUnit.Unknown
                 Return areaInSquareMeters
             Case Else

@@ -119,4 +119,10 @@ Public Class MassPropertiesTests
         Assert.Equal(2.0, MassProperties.GetVolumeInDocumentUnit(0.002, VolumeUnit.Liters), 6)
         Assert.Throws(Of ArgumentException)(Function() MassProperties.GetLenthInDocumentUnit(1, LengthUnit.FootInches))
     End Sub
+
+    <Fact>
+    Public Sub AreasInMilsAndMicroinchesAreTheSquareOfTheLength()
+        Assert.Equal(1550003100.0, New MassProperties(1, 1, 1, MassUnit.Kilogram, LengthUnit.Mil, VolumeUnit.Meters3).SurfaceAreaInDocumentUnit, 1.0)
+        Assert.Equal(1.5500031E+15, MassProperties.GetAreaInDocumentUnit(1, LengthUnit.MicroInch), 1.0)
+    End Sub
 End Class
