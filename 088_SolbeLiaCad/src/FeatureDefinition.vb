@@ -176,6 +176,8 @@ Partial Public Class FeatureDefinition
                     AddHandler newFeature.ParameterDeleted, AddressOf ParameterDeletedHandler
                 Next
             Case NotifyCollectionChangedAction.Remove, NotifyCollectionChangedAction.Reset
+                ' A Reset carries no old items.
+                If e.OldItems Is Nothing Then Exit Select
                 For Each oldFeature As FeatureDefinition In e.OldItems
                     ' The handler is removed before the links are cleared, so a detached
                     ' feature no longer reports to its former parent.
@@ -194,6 +196,7 @@ Partial Public Class FeatureDefinition
                     NewParameter.FeatureDefinition = Me
                 Next
             Case NotifyCollectionChangedAction.Remove, NotifyCollectionChangedAction.Reset
+                If e.OldItems Is Nothing Then Exit Select
                 For Each oldParameter As ParameterInfo In e.OldItems
                     ' The deletion is announced while the parameter still points at this
                     ' feature, and only then is the link cleared.
