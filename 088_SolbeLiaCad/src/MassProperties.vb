@@ -234,6 +234,8 @@ Public Class MassProperties
                 Return volumeInCubicMeters * 1000000
             Case VolumeUnit.Meters3
                 Return volumeInCubicMeters
+            Case VolumeUnit.Microinches3
+                Return volumeInCubicMeters * 6.10237440947323E+22
             Case VolumeUnit.Mils3
                 Return volumeInCubicMeters * 61023744094732.8
             Case VolumeUnit.Inches3

@@ -121,8 +121,9 @@ Public Class MassPropertiesTests
     End Sub
 
     <Fact>
-    Public Sub AreasInMilsAndMicroinchesAreTheSquareOfTheLength()
+    Public Sub AreasAndVolumesInMilsAndMicroinchesArePowersOfTheLength()
         Assert.Equal(1550003100.0, New MassProperties(1, 1, 1, MassUnit.Kilogram, LengthUnit.Mil, VolumeUnit.Meters3).SurfaceAreaInDocumentUnit, 1.0)
         Assert.Equal(1.5500031E+15, MassProperties.GetAreaInDocumentUnit(1, LengthUnit.MicroInch), 1.0)
+        Assert.Equal(6.10237440947323E+22, MassProperties.GetVolumeInDocumentUnit(1, VolumeUnit.Microinches3), 1.0E+8)
     End Sub
 End Class
