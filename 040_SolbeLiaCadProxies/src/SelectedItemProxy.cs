@@ -36,6 +36,7 @@ namespace SolbeLia.Cad.Proxies
 
         private ConfigurationProxyCollection _configurations;
         private ParameterProxyCollection _parameters;
+        private List<ISelection> _attachedSelections = new List<ISelection>();
 
         private bool _pullingBehaviorFromSelections = false;
 
@@ -203,9 +204,7 @@ namespace SolbeLia.Cad.Proxies
             {
                 case NotifyCollectionChangedAction.Add:
                     {
-                        // Only Add and Remove are handled. Reset, Replace and Move change the list
-                        // without attaching or detaching handlers, and HasSelections is still
-                        // recomputed.
+                        // Move keeps the same items, so it attaches and detaches nothing.
                         foreach (object item in e.NewItems)
                         {
                             selection = (ISelection)item;
@@ -220,6 +219,20 @@ namespace SolbeLia.Cad.Proxies
                             selection = (ISelection)item;
                             OnSelectionRemoved(selection);
                         }
+                    }
+                    break;
+                case NotifyCollectionChangedAction.Replace:
+                    {
+                        foreach (object item in e.OldItems) OnSelectionRemoved((ISelection)item);
+                        foreach (object item in e.NewItems) OnSelectionAdded((ISelection)item);
+                    }
+                    break;
+                case NotifyCollectionChangedAction.Reset:
+                    {
+                        // Reset names no old items, so every selection attached so far is detached
+                        // and the list as it is now is attached again.
+                        foreach (ISelection item in _attachedSelections.ToList()) OnSelectionRemoved(item);
+                        foreach (ISelection item in Selections.ToList()) OnSelectionAdded(item);
                     }
                     break;
             }
@@ -318,11 +331,13 @@ namespace SolbeLia.Cad.Proxies
         private void AttachEventHandlersTo(ISelection selection)
         {
             selection.ParameterValueChanged += ParameterValueChangedHandler;
+            _attachedSelections.Add(selection);
         }
 
         private void DetachEventHandlersFrom(ISelection selection)
         {
             selection.ParameterValueChanged -= ParameterValueChangedHandler;
+            _attachedSelections.Remove(selection);
         }
 
         private void UpdateHasSelectionsProperty()
@@ -348,7 +363,7 @@ namespace SolbeLia.Cad.Proxies
                 IEnumerable<string> commonConfigurations = new List<string>();
                 List<string> referencedConfigurations = new List<string>();
 
-                foreach (ISelection selection in Selections.ToList())
+                foreach (ISelection selection in (Selections ?? new SelectionCollection()).ToList())
                 {
                     string[] configurations = selection.Configurations.Cast<IConfigurationInfo>().Select(c => c.Name).ToArray();
                     // The first selection in the list seeds the intersection, and every later one
@@ -490,7 +505,7 @@ namespace SolbeLia.Cad.Proxies
             try
             {
                 SelectionType type = SelectionType.Unknown;
-                foreach (ISelection selection in Selections.ToList())
+                foreach (ISelection selection in (Selections ?? new SelectionCollection()).ToList())
                 {
                     SelectionType selectionType = selection.Info.Type;
                     // The types are OR-combined as flags, starting from Invalid. Mixed part kinds
@@ -523,7 +538,7 @@ namespace SolbeLia.Cad.Proxies
                 // empty selection gives Automatic. A selection whose own value is Automatic,
                 // coming after others, is treated as a fresh start.
                 ConfigurationBehavior newBehavior = ConfigurationBehavior.Unspecified;
-                foreach (ISelection selection in Selections.ToList())
+                foreach (ISelection selection in (Selections ?? new SelectionCollection()).ToList())
                 {
                     ConfigurationBehavior selectionBehavior = selection.Behavior;
                     if (newBehavior == ConfigurationBehavior.Unspecified)
@@ -553,7 +568,7 @@ namespace SolbeLia.Cad.Proxies
             bool enable = false;
             // Dimension linking is allowed only for exactly one selection whose component file
             // name is null or empty.
-            if (Selections.Count == 1)
+            if (Selections != null && Selections.Count == 1)
             {
                 if (String.IsNullOrEmpty(Selections[0].Info.ComponentFileName)) enable = true;
             }
