@@ -7,7 +7,7 @@ Public Class ViewExtension
     ''' <summary>
     ''' Returns Nothing in the designer, so no factory or presenter is touched there. Elsewhere
     ''' the target gets a binding to a per-target ViewProxy, so the view is re-created whenever
-    ''' the target's DataContext changes.
+    ''' the target's DataContext changes, with Key as the view filter.
     ''' </summary>
     Public Overrides Function ProvideValue(ByVal serviceProvider As System.IServiceProvider) As Object
         If IsInDesignMode(serviceProvider) Then
@@ -19,7 +19,7 @@ Public Class ViewExtension
         If target Is Nothing Then
             Return Nothing
         End If
-        Dim viewProxy As New ViewProxy(target)
+        Dim viewProxy As New ViewProxy(target, _key)
 
         Dim binding As New Global.System.Windows.Data.Binding("Value")
         binding.Source = viewProxy

@@ -12,7 +12,8 @@ Public Class ViewProxy
 
 #Region "Constructors"
 
-    Public Sub New(ByVal parent As Object)
+    Public Sub New(ByVal parent As Object, ByVal filter As String)
+        _filter = filter
         _frameworkElement = TryCast(parent, FrameworkElement)
         ' At most one of the two fields is set, since FrameworkElement and
         ' FrameworkContentElement are separate hierarchies.
@@ -24,6 +25,7 @@ Public Class ViewProxy
 #Region "Properties"
     Private WithEvents _frameworkElement As FrameworkElement
     Private WithEvents _frameworkContentElement As FrameworkContentElement
+    Private _filter As String
 
     Public Shared ReadOnly ValueProperty As DependencyProperty = DependencyProperty.[Register]("Value", GetType(IView), GetType(ViewProxy), New FrameworkPropertyMetadata())
 
@@ -74,8 +76,8 @@ Public Class ViewProxy
             Return
         End If
 
-        ' Every DataContext change asks the factory for a new view.
-        Value = viewFactory.CreateView(presenter)
+        ' Every DataContext change asks the factory for a new view, picked with the filter.
+        Value = viewFactory.CreateView(presenter, _filter)
     End Sub
 
 #End Region
