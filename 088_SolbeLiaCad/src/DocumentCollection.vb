@@ -852,17 +852,15 @@ Partial Public Class DocumentCollection
     ''' <remarks></remarks>
     Public Function IsMateriaParameterFeature(ByVal param As Parameter) As Boolean
 
-        For Each param In Me.UncommittedChanges
-            If Not param.Definition Is Nothing AndAlso Not param.Definition.Feature Is Nothing Then
+        If Not param.Definition Is Nothing AndAlso Not param.Definition.Feature Is Nothing Then
 
-                ' All three flags must be present together for a match.
-                If (param.Definition.Feature.Type And (FeatureType.ObveVik Or FeatureType.MaterialData Or FeatureType.MaterialProperties)) = _
-                    (FeatureType.ObveVik Or FeatureType.MaterialData Or FeatureType.MaterialProperties) Then
-                    Return True
-                End If
-
+            ' All three flags must be present together for a match.
+            If (param.Definition.Feature.Type And (FeatureType.ObveVik Or FeatureType.MaterialData Or FeatureType.MaterialProperties)) = _
+                (FeatureType.ObveVik Or FeatureType.MaterialData Or FeatureType.MaterialProperties) Then
+                Return True
             End If
-        Next
+
+        End If
 
         Return False
     End Function

@@ -115,6 +115,16 @@ Public Class ParameterDefinitionCollection
         Me._shouldFillParameters = True
     End Sub
 
+    ''' <summary>
+    ''' A Reset carries no old items, so a clear removes the parameters one at a time and the
+    ''' feature announces each deletion.
+    ''' </summary>
+    Protected Overrides Sub ClearItems()
+        While Count > 0
+            RemoveItem(Count - 1)
+        End While
+    End Sub
+
 #End Region
 
 

@@ -300,7 +300,7 @@ Public Class PrinterSettings
             writer = Nothing
         End If
 
-        Return False
+        Return nodes.Count > 0
     End Function
 #End Region
 

@@ -99,4 +99,19 @@ Public Class DocumentCollectionTests
         Assert.Empty(reported)
         Assert.Equal(0, documents.UncommittedChangesCount)
     End Sub
+
+    <Fact>
+    Public Sub OnlyAMaterialParameterIsTakenForAMaterialChange()
+        Dim files As New FakeContext(DocumentContextType.FileSystem)
+        Dim part = files.Add(Path.Combine("parts", "part.sldprt"))
+        Dim documents = CreateDocuments(files)
+        Dim material = CType(documents(part.FullPath).Parameter("Material@ObveVikMaterialData"), Parameter)
+        Dim description = CType(documents(part.FullPath).Parameter("Description@CustomProperties"), Parameter)
+        material.Value = "Steel"
+        description.Value = "Plate"
+
+        Assert.True(documents.HasMaterialChanges())
+        Assert.True(documents.IsMateriaParameterFeature(material))
+        Assert.False(documents.IsMateriaParameterFeature(description))
+    End Sub
 End Class

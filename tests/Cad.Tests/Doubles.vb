@@ -66,6 +66,8 @@ Friend Class FakeDocument
         MyBase.New(context, path)
         AddFeature(New FakeFeature(Me, "CustomProperties", "Description", "ObveVikConfigurationBehavior", "CW_ConfigSpecific"))
         AddFeature(New FakeFeature(Me, "Attributes", "Options"))
+        AddFeature(New FakeFeature(Me, "ObveVikMaterialData", "Material") With {
+            .Kind = CType(SolbeLia.Interfaces.FeatureType.ObveVik Or SolbeLia.Interfaces.FeatureType.MaterialData Or SolbeLia.Interfaces.FeatureType.MaterialProperties, FeatureType)})
     End Sub
 
     Public Overrides ReadOnly Property IsSheetMetal As Boolean
@@ -109,6 +111,14 @@ Friend Class FakeFeature
         _name = name
         _parameterNames = parameterNames
     End Sub
+
+    Public Property Kind As FeatureType
+
+    Public Overrides ReadOnly Property Type As FeatureType
+        Get
+            Return Kind
+        End Get
+    End Property
 
     Protected Overrides Function GetName() As String
         Return _name

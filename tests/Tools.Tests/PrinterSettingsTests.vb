@@ -35,7 +35,7 @@ Public Class PrinterSettingsTests
         Dim file = Path.GetTempFileName()
         IO.File.WriteAllText(file, "<Configuration><Other>1</Other><Printing /></Configuration>")
         Using source = NewSettings("Plotter")
-            source.SaveXml(file, "Printing")
+            Assert.True(source.SaveXml(file, "Printing"))
         End Using
 
         Using target As New PrinterSettings()
