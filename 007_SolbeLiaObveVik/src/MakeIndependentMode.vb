@@ -559,10 +559,10 @@ Public Class MakeIndependentMode
             End If
 
             If _modeSection.ShowSaveAsDialog Then
-                ' With the dialog shown, the loop stops after the first group only when
-                ' multi-selection is on with TreatAsNew. Otherwise it continues to the next group,
+                ' With the dialog shown, the loop continues to the next group only when
+                ' multi-selection is on with TreatAsNew. Otherwise it stops after the first group,
                 ' bypassing the single-selection check below.
-                If Not (_modeSection.EnableMultiSelection And _modeSection.MultiSelectionMode = MakeIndependentMultiSelectionMode.TreatAsNew) Then
+                If _modeSection.EnableMultiSelection And _modeSection.MultiSelectionMode = MakeIndependentMultiSelectionMode.TreatAsNew Then
                     Continue For
                 End If
 

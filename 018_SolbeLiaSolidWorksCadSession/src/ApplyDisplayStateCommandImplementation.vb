@@ -19,6 +19,9 @@ Public Class ApplyDisplayStateCommandImplementation
     Public Overrides Sub Execute(token As CancellationToken)
 
         Dim activeModel = CType(GetActiveModel(), IModelDoc2)
+        If activeModel Is Nothing Then
+            Throw New NoActiveDocumentException()
+        End If
         Dim activeConfiguration = CType(activeModel.GetActiveConfiguration(), Global.SolidWorks.Interop.sldworks.IConfiguration)
         activeConfiguration.ApplyDisplayState(Command.StateName)
 

@@ -143,15 +143,14 @@ Partial Public Class ExportMode
 
     ''' <summary>
     ''' The new presenter subscribes before the old one is disposed. The old documents are disposed
-    ''' and replaced with an empty dictionary.
+    ''' and the dictionary, which the reader shares, is emptied.
     ''' </summary>
     Friend Sub Reset()
         Dim oldPresenter = DirectCast(Me.Presenter, ExportModePresenter)
         Dim presenter As New ExportModePresenter(Me)
         Me.Presenter = presenter
         oldPresenter.Dispose()
-        _documents.Dispose()
-        _documents = New DocumentDictionary
+        _documents.DisposeAll()
     End Sub
 
     ''' <summary>

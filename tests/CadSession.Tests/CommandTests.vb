@@ -247,4 +247,12 @@ Public Class CommandTests
         Assert.Equal(missing, failure.FileName)
     End Sub
 
+    ' Applying a display state with no document open fails as the other commands do.
+    <Fact>
+    Public Sub ApplyingADisplayStateWithNoDocumentOpenFails()
+        Dim session = NewSession(New SldWorks())
+
+        Assert.Throws(Of NoActiveDocumentException)(Sub() Run(session, New ApplyDisplayStateCommand("Display State-1")))
+    End Sub
+
 End Class

@@ -11,6 +11,7 @@ Friend Class ModelContext
     Inherits DocumentContext
 
     Private ReadOnly _documents As New Dictionary(Of String, IDocument)(StringComparer.OrdinalIgnoreCase)
+    Private ReadOnly _moved As New Dictionary(Of String, ModelDocument)(StringComparer.OrdinalIgnoreCase)
 
     Public Sub New()
         MyBase.New(Nothing)
@@ -28,6 +29,21 @@ Friend Class ModelContext
         Dim doc As New ModelDocument(Me, path)
         _documents(path) = doc
         Return doc
+    End Function
+
+    ''' <summary>Adds a document whose direct read gives nothing; only resolving its path against a parent finds it.</summary>
+    Public Function AddMoved(path As String) As ModelDocument
+        _documents(path) = Nothing
+        _moved(path) = New ModelDocument(Me, path)
+        Return _moved(path)
+    End Function
+
+    Public Overrides Function ResolveMissingReference(parentDocument As IDocument, missingReferencePath As String) As IDocument
+        Return _moved(missingReferencePath)
+    End Function
+
+    Public Overrides Function GetFileExtension(documentType As DocumentType) As String
+        Return If(documentType = DocumentType.Drawing, ".slddrw", String.Empty)
     End Function
 
     Public Overrides ReadOnly Property ContextName As String

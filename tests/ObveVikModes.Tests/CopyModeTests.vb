@@ -95,4 +95,25 @@ Public Class CopyModeTests
         End Using
     End Sub
 
+    ' A drawing beside the model that only resolving its path finds is stored as resolved.
+    <Fact>
+    Public Sub Reader_KeepsADrawingFoundByResolvingItsPath()
+        Dim folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "ObveVikCopy" & Guid.NewGuid().ToString("N"))).FullName
+        Dim drawingPath = Path.Combine(folder, "main.slddrw")
+        File.WriteAllText(drawingPath, String.Empty)
+        Dim context As New ModelContext
+        context.Add(Path.Combine(folder, "main.sldasm"))
+        Dim drawing = context.AddMoved(drawingPath)
+        context.Register()
+        Dim documents As New DocumentDictionary
+        Dim reader As New CopyModeAutomation.DocumentReader(documents) With {.RootDocumentPath = Path.Combine(folder, "main.sldasm"),
+                                                                              .FindDrawingsInDocumentFolder = True}
+        Dim [error] As Exception = Nothing
+        reader.Subscribe(Sub(f) Return, Sub(e) [error] = e)
+        reader.Start(False)
+
+        Assert.Null([error])
+        Assert.Same(drawing, documents("main.slddrw"))
+    End Sub
+
 End Class

@@ -315,8 +315,6 @@ Public Class DocumentReader
       End Try
       ' A drawing that cannot be read or resolved is skipped silently after any open-failure feed.
       If drawingDocument IsNot Nothing Then
-        drawingDocument = _documentContextService.CreateDocumentReader(drawingFile.FullName).Read
-
         _documents.Add(drawingFile.Name.ToLower, drawingDocument)
         UpdateDocument(drawingDocument)
 
