@@ -560,9 +560,8 @@ Public Class MakeIndependentMode
 
             If _modeSection.ShowSaveAsDialog Then
                 ' With the dialog shown, the loop continues to the next group only when
-                ' multi-selection is on with TreatAsNew. Otherwise it stops after the first group,
-                ' bypassing the single-selection check below.
-                If _modeSection.EnableMultiSelection And _modeSection.MultiSelectionMode = MakeIndependentMultiSelectionMode.TreatAsNew Then
+                ' multi-selection is on. Otherwise it stops after the first group.
+                If _modeSection.EnableMultiSelection Then
                     Continue For
                 End If
 

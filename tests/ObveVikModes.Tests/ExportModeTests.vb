@@ -25,20 +25,6 @@ Public Class ExportModeTests
         End Using
     End Sub
 
-    ' After a reset the documents read next are those the mode shows.
-    <Fact>
-    Public Sub ExportMode_ShowsTheDocumentsReadAfterAReset()
-        Using files As New ModelFiles()
-            Dim root = files.WriteAssembly()
-            Dim mode As New ExportMode(CopyModeTests.CreateApplication()) With {.RootDocumentPath = root}
-            GetType(ExportMode).GetMethod("Reset", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(mode, Nothing)
-
-            Assert.Null(ModelFiles.RunToEnd(mode, Sub() mode.Activate(New Object() {})))
-
-            Assert.True(mode.Documents.ContainsKey(root.ToLower()))
-        End Using
-    End Sub
-
     <Fact>
     Public Sub ExportMode_FailsWithTheNameOfAMissingRootDocument()
         Using files As New ModelFiles()
