@@ -9,8 +9,6 @@ Namespace SolbeLia.ObveVik
   Public Class ActivityValidation
     Inherits VariableValidationType
 
-    Private _activityRef As String
-
     Public Sub New(section As VariableSection)
       MyBase.New(section)
     End Sub
@@ -21,10 +19,10 @@ Namespace SolbeLia.ObveVik
 
     Public Property ActivityRef As String
       Get
-        Return _activityRef
+        Return Element.@ActivityRef
       End Get
       Set(value As String)
-        _activityRef = value
+        Element.@ActivityRef = value
       End Set
     End Property
 

@@ -167,9 +167,9 @@ readBase64:
 
             Catch ex As Exception
                 Trace.WriteLine(ex.Message)
-                ' Any failure drops every row read from the embedded database, so it is never
-                ' partly imported; rows already converted from inline data stay.
-                elements1.Clear()
+                ' Any failure is passed on, so the load fails before the caller clears the
+                ' embedded database.
+                Throw
             Finally
                 Try
                     ' Delete errors are ignored so cleanup cannot replace the import result or an

@@ -202,8 +202,8 @@ Public Class RegularListSection
             Dim rFileName = Path.GetRandomFileName()
             Dim tempPath = tempFolder & Path.DirectorySeparatorChar & rFileName & ".db"
 
-            ' Any failure while decoding or reading clears newRows. A database therefore imports
-            ' all its rows or none, and the error is only traced.
+            ' Any failure while decoding or reading is traced and passed on, so the load fails
+            ' before the caller clears the embedded database.
             Try
 
                 Me.DecodeCacheFile(base64Data, tempPath)
@@ -237,7 +237,7 @@ Public Class RegularListSection
 
             Catch ex As Exception
                 Trace.WriteLine(ex.Message)
-                newRows.Clear()
+                Throw
             Finally
                 ' A failed delete of the temporary file is ignored so that cleanup cannot replace
                 ' the import result.

@@ -368,7 +368,6 @@ Namespace SolbeLia.ObveVik
     ''' </summary>
     Public Class ActivityValidationValidationType
         Inherits VariableValidationType
-        Private _activityRef As String
 
         Friend Sub New(ByVal e As XElement, ByVal parent As VariableValidationSection)
             MyBase.New(e, parent)
@@ -385,16 +384,15 @@ Namespace SolbeLia.ObveVik
         <IsActivityReference("Validation")>
         Public Property ActivityRef As String
             Get
-                Return _activityRef
+                Return Element.@ActivityRef
             End Get
             Set(value As String)
-                _activityRef = value
+                Element.@ActivityRef = value
             End Set
         End Property
 
         Public Overrides Function IsValid(value As String) As Boolean
-            ' Every value is accepted here, and this class makes no check of its own. ActivityRef
-            ' is held in a field, not in Element.
+            ' Every value is accepted here, and this class makes no check of its own.
             Return True
         End Function
 

@@ -63,6 +63,41 @@ Public Class ProfileTests
     End Sub
 
     ''' <summary>
+    ''' An older profile whose embedded list database can't be read is refused, so its list rows aren't cleared away.
+    ''' </summary>
+    <Fact>
+    Public Sub ActivateProfile_RefusesAProfileWhoseListDatabaseCannotBeRead()
+        Dim file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".cwpx")
+        IO.File.WriteAllText(file, IO.File.ReadAllText(DataFile("Sample.cwpx")).Replace("<cw:Data />",
+            "<cw:ProfileDataSource><cw:List Id=""g1"" Name=""Grades""><cw:Column Id=""c1"" Name=""Code"" /></cw:List></cw:ProfileDataSource>" &
+            "<cw:Data>" & Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("This file is no database at all.")) & "</cw:Data>"))
+        Dim app = CreateApplication()
+        app.ActivateProfile(DataFile("Sample.cwpx"), False, False)
+        Dim active = app.Profile
+
+        Assert.Throws(Of System.Data.SQLite.SQLiteException)(Sub() app.ActivateProfile(file, False, False))
+        Assert.Same(active, app.Profile)
+    End Sub
+
+    ''' <summary>
+    ''' A validation through an activity keeps the activity it names when the profile is saved and read again.
+    ''' </summary>
+    <Fact>
+    Public Sub AValidationThroughAnActivityKeepsItsActivityOverASave()
+        Dim file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".cwpx")
+        IO.File.Copy(DataFile(Path.Combine("DocumentJobs", "Validation.cwpx")), file)
+        Dim app = CreateApplication()
+        app.ActivateProfile(file, False, False)
+        Dim validation = app.Profile.Root.FindChildren(Of VariableValidationSection)().Single()
+        validation.Type = New ActivityValidationValidationType(validation) With {.ActivityRef = "7a000000-0000-4000-8000-000000003001"}
+        app.Profile.Save()
+
+        app.ActivateProfile(file, False, False)
+        Dim reloaded = app.Profile.Root.FindChildren(Of VariableValidationSection)().Single()
+        Assert.Equal("7a000000-0000-4000-8000-000000003001", DirectCast(reloaded.Type, ActivityValidationValidationType).ActivityRef)
+    End Sub
+
+    ''' <summary>
     ''' A new temporary target takes an Id of its own, so two variables' values don't share one path.
     ''' </summary>
     <Fact>
