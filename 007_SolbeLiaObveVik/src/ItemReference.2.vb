@@ -29,6 +29,8 @@ Namespace SolbeLia.ObveVik
 
             _referencedItemCache = root.ItemCache
             _ignoreItemDefinition = ignoreItemDefinition
+            ' This constructor takes no row, so the base row is read on every access.
+            _internalBomRow = Function() MyBase.InternalBomRow
         End Sub
 
         Public Overrides ReadOnly Property ReferencedItemCache As Cache

@@ -165,12 +165,18 @@ Partial Public Class AssignmentVariableProxy
             End If
         End Get
         Set(value As String)
-            ' Writing uses the same order as the getter: the row first, then the item.
+            ' Writing uses the same order as the getter: the row first, then the item. The value
+            ' is dropped when neither has the source variable.
+            If _definition.SourceVariable Is Nothing Then
+                Return
+            End If
             Dim variable = _bomRow.Variable(_definition.SourceVariable.Id)
             If variable Is Nothing Then
                 variable = Item(_definition.SourceVariable.Id)
             End If
-            variable.Value = value
+            If variable IsNot Nothing Then
+                variable.Value = value
+            End If
         End Set
     End Property
 

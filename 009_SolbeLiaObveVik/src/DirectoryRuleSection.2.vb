@@ -93,7 +93,7 @@ Namespace SolbeLia.ObveVik
             End If
 
             ' The directory text, the path preparer and the test are built on the first evaluation
-            ' and are reused for every later selection.
+            ' and are reused for every later selection until DirectoryName or Operator changes.
             If _testFunc Is Nothing Then
                 _directoryName = If(DirectoryName, String.Empty)
                 If _directoryName.Contains("%"c) Then
@@ -138,6 +138,12 @@ Namespace SolbeLia.ObveVik
 
             Return _testFunc(value, _directoryName)
         End Function
+
+        Friend Overrides Sub OnPropertyChanged(prop As ProfileSectionProperty)
+            ' An edited DirectoryName or Operator rebuilds the test on the next evaluation.
+            _testFunc = Nothing
+            MyBase.OnPropertyChanged(prop)
+        End Sub
 
     End Class
 

@@ -78,7 +78,7 @@ Partial Public Class DirectoryRuleSection
 
     ''' <summary>
     ''' Set on the first evaluation together with _prepareValue and _testFunc, and reused for every
-    ''' later call.
+    ''' later call until DirectoryName or Operator changes.
     ''' </summary>
     Private _directoryName As String
 
@@ -142,6 +142,12 @@ Partial Public Class DirectoryRuleSection
             Return _testFunc(preparedValue, _directoryName)
         End If
     End Function
+
+    Friend Overrides Sub OnPropertyChanged(prop As ProfileSectionProperty)
+        ' An edited DirectoryName or Operator rebuilds the test on the next evaluation.
+        _testFunc = Nothing
+        MyBase.OnPropertyChanged(prop)
+    End Sub
 
 #End Region
 

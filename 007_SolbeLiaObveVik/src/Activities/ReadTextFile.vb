@@ -95,8 +95,8 @@ Public Class ReadTextFile
            Not Path.IsPathRooted(fileName) Then
             Dim directoryName As String =
                 CType(
-                    GetObveVik(context).DocumentManagerMode.Application.Profile,
-                    VersionedXmlDocument).DirectoryName
+                    GetObveVik(context)?.DocumentManagerMode.Application.Profile,
+                    VersionedXmlDocument)?.DirectoryName
             ' The separator is added only when it is missing, and an empty directory name leaves
             ' the file name unchanged.
             If (Not String.IsNullOrEmpty(directoryName)) AndAlso

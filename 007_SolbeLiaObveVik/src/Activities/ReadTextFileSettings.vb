@@ -97,8 +97,8 @@ Public Class ReadTextFileSettings
            Not Path.IsPathRooted(fileName) Then
             Dim directoryName As String =
                 CType(
-                    GetObveVik(context).DocumentManagerMode.Application.Profile,
-                    VersionedXmlDocument).DirectoryName
+                    GetObveVik(context)?.DocumentManagerMode.Application.Profile,
+                    VersionedXmlDocument)?.DirectoryName
             If (Not String.IsNullOrEmpty(directoryName)) AndAlso
                 (Not directoryName.EndsWith(Path.DirectorySeparatorChar)) Then
 
