@@ -243,8 +243,8 @@ Public Class StringResource
             Return False
         End If
 
-        ' Every segment after the first, including the last, is looked up as a child section.
-        While q.Count <> 0
+        ' Every segment after the first, except the last, is looked up as a child section.
+        While q.Count <> 1
             sectionName = q.Dequeue()
             currentSection = currentSection.Sections(sectionName, False)
             ' Nested sections created on demand by GetString count as absent here.
@@ -254,7 +254,9 @@ Public Class StringResource
 
         End While
 
-        Return True
+        ' The last segment names a string, looked up without creating it.
+        Dim stringName As String = q.Dequeue()
+        Return currentSection.Strings.Any(Function(s) s IsNot Nothing AndAlso s.Name.Equals(stringName))
     End Function
 
     Public Function PathHasChildren(ByVal path As String, ByVal childSectionWildcard As String) As Boolean Implements ITranslationProvider.PathHasChildren

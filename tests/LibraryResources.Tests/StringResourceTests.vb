@@ -22,6 +22,14 @@ Public Class StringResourceTests
     End Sub
 
     <Fact>
+    Public Sub PathExistsFindsStringsOfASection()
+        Dim strings As StringResource = LoadFinnish()
+
+        Assert.True(strings.PathExists("Menu.Open"))
+        Assert.False(strings.PathExists("Menu.Close"))
+    End Sub
+
+    <Fact>
     Public Sub MissingKeyTakesTheDefaultAndIsWrittenOnSave()
         Dim strings As StringResource = LoadFinnish()
 
