@@ -858,10 +858,10 @@ Partial Public Class DocumentTree
 
                 Dim index As Integer
 
-                ' Restore applies only to columns whose Header's runtime type is exactly XElement.
-                ' Columns with string headers are saved but never restored.
+                ' Restore applies only to columns whose Header's runtime type is exactly XElement or
+                ' ColumnHeader. Columns with string headers are saved but never restored.
                 Dim columnsWithId = From column As DataGridColumn In DataGrid.Columns _
-                                    Where column.Header IsNot Nothing AndAlso column.Header.GetType.Equals(GetType(XElement)) AndAlso _
+                                    Where column.Header IsNot Nothing AndAlso (column.Header.GetType.Equals(GetType(XElement)) OrElse column.Header.GetType.Equals(GetType(ColumnHeader))) AndAlso _
                                     GetId(column.Header) = temp.@Id _
                                     Select column
 
@@ -903,8 +903,8 @@ Partial Public Class DocumentTree
     End Sub
 
     ''' <summary>
-    ''' Headers of any type other than XElement or String give Nothing. A string header serves as
-    ''' its own id.
+    ''' Headers of any type other than XElement, ColumnHeader or String give Nothing. A string
+    ''' header serves as its own id; a ColumnHeader gives the Id of its source element.
     ''' </summary>
     Private Function GetId(ByVal header As Object) As String
 
@@ -913,6 +913,10 @@ Partial Public Class DocumentTree
         If header.GetType Is GetType(XElement) Then
             Dim de As XElement = CType(header, XElement)
             GetId = de.@Id
+        End If
+
+        If header.GetType Is GetType(ColumnHeader) Then
+            GetId = CType(header, ColumnHeader).SourceElement.@Id
         End If
 
         If header.GetType Is GetType(String) Then
