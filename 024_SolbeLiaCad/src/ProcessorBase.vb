@@ -212,13 +212,13 @@ Public Class ProcessorBase
     ''' </summary>
     Protected Overridable Sub RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles _backgroundWorker.RunWorkerCompleted
         ' The worker is cleared before Terminated is raised, so handlers can call CanRun and Start
-        ' again.
+        ' again. Terminated carries the completion args, so handlers see Error and Cancelled.
         IsRunning = False
         _backgroundWorker = Nothing
 
         _measure.Dispose()
 
-        OnTerminated(EventArgs.Empty)
+        OnTerminated(e)
     End Sub
 
 #End Region

@@ -903,7 +903,7 @@ Partial Public Class DocumentCollection
         For Each param As Parameter In UncommittedChanges
             ' We know that sepcial attributes can't be nulll,
             'feature parameter or material parameter,so test that
-            If Not IsMaterialParameter(param) AndAlso Not IsSummaryInfoParameter(param) AndAlso
+            If param.Definition IsNot Nothing AndAlso Not IsMaterialParameter(param) AndAlso Not IsSummaryInfoParameter(param) AndAlso
                 Not IsConfigurationSpecificityParameter(param) Then
                 ' Keeps the part of the full name from the first "@" onward, "@" included, so
                 ' "a@b@c" gives the key "@b@c". A name with no "@" makes IndexOf return -1,
@@ -1050,8 +1050,8 @@ Partial Public Class DocumentCollection
                     Dim p As IParameter = vector.Document.Parameter(parameterPath, vector.Configuration)
                     Dim newValue As New ParameterValue()
                     ' Passing the configuration name selects the "name@@configuration@file"
-                    ' form.
-                    newValue.Expression = GetSpecialPropertyExpression(key, vector.Configuration.Name, vector.Document.FileName)
+                    ' form; a material vector without a configuration takes the "name@file" form.
+                    newValue.Expression = GetSpecialPropertyExpression(key, vector.Configuration?.Name, vector.Document.FileName)
 
                     p.Value = newValue
 
@@ -1384,8 +1384,9 @@ Partial Public Class DocumentCollection
                 ' Invalidate the feature.
                 ' --------------------------------------------------
 
+                ' A feature already removed has no definition left to invalidate.
                 Dim feature As FeatureDefinition = doc.GetFeatureDefinition(e.Feature.Name)
-                feature.Invalidate()
+                If feature IsNot Nothing Then feature.Invalidate()
 
             End If
         Else

@@ -288,8 +288,8 @@ Public Class DocumentOperationService
 
     Public Function EditRebuildDocument(ByVal document As IDocumentInfo) As Boolean Implements IDocumentOperationService.EditRebuildDocument
         Dim model As ModelDoc2 = _solidWorks.GetOpenDocument(document.FullPath)
-        ' The document must already be open here; CanEditRebuildDocument does not check that.
-        Return model.EditRebuild3()
+        ' CanEditRebuildDocument does not check that the document is open; one that is not reports False.
+        Return model IsNot Nothing AndAlso model.EditRebuild3()
     End Function
 
     Public Function CanActivateFeature(ByVal document As IDocumentInfo, ByVal feature As IFeatureInfo) As Boolean Implements IDocumentOperationService.CanActivateFeature

@@ -127,3 +127,29 @@ Public Class MassPropertiesTests
         Assert.Equal(6.10237440947323E+22, MassProperties.GetVolumeInDocumentUnit(1, VolumeUnit.Microinches3), 1.0E+8)
     End Sub
 End Class
+
+Public Class ProcessorBaseTests
+
+    Private Class FailingProcessor
+        Inherits ProcessorBase
+        Protected Overrides Sub StartProcess()
+            Throw New IOException("disk full")
+        End Sub
+    End Class
+
+    ' A run that fails on the worker reports its error with Terminated.
+    <Fact>
+    Public Sub TerminatedCarriesTheErrorOfAFailedRun()
+        Dim processor As New FailingProcessor()
+        Dim done As New Threading.ManualResetEventSlim()
+        Dim result As ComponentModel.AsyncCompletedEventArgs = Nothing
+        AddHandler processor.Terminated, Sub(s, e)
+                                             result = TryCast(e, ComponentModel.AsyncCompletedEventArgs)
+                                             done.Set()
+                                         End Sub
+        processor.Start()
+
+        Assert.True(done.Wait(10000))
+        Assert.IsType(Of IOException)(result?.Error)
+    End Sub
+End Class

@@ -114,4 +114,21 @@ Public Class DocumentCollectionTests
         Assert.True(documents.IsMateriaParameterFeature(material))
         Assert.False(documents.IsMateriaParameterFeature(description))
     End Sub
+
+    ' A material change made without a configuration in a configuration-specific document is set in the document's form.
+    <Fact>
+    Public Sub SetsSpecialAttributesForAMaterialChangeWithoutAConfiguration()
+        Dim files As New FakeContext(DocumentContextType.FileSystem)
+        Dim part = files.Add(Path.Combine("parts", "part.sldprt"))
+        Dim documents = CreateDocuments(files)
+        Dim document = documents(part.FullPath)
+        document.Behavior = SolbeLia.Interfaces.ConfigurationBehavior.ConfigurationSpecific
+        document.Parameter("Material@ObveVikMaterialData").Value = "Steel"
+        document.Parameter("Description@CustomProperties").Value = "Plate"
+
+        documents.SetSpecialAttributes(New Dictionary(Of String, String) From {{"Weight", "CW_ConfigSpecific"}})
+
+        Dim weight = CType(document.Parameter("CW_ConfigSpecific@CustomProperties"), SolbeLia.Interfaces.IParameter)
+        Assert.Equal("""Weight@" & part.FileName & """", weight.Value.Expression)
+    End Sub
 End Class

@@ -116,4 +116,13 @@ Public Class DocumentOperationServiceTests
         Assert.False(service.RunMacro(macro, "Module1", "Main"))
     End Sub
 
+    ' Edit-rebuild is offered for any document; one that is not open reports failure.
+    <Fact>
+    Public Sub EditRebuildingADocumentThatIsNotOpenReportsFailure()
+        Dim document As New DocumentInfo(NewFile(NewFolder(), "Closed.SLDPRT"), DocumentType.Part, String.Empty)
+        Dim service As New DocumentOperationService(New SldWorks())
+        Assert.True(service.CanEditRebuildDocument(document))
+        Assert.False(service.EditRebuildDocument(document))
+    End Sub
+
 End Class
